@@ -1,0 +1,23 @@
+namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer
+{
+    /// <summary>
+    /// Enumeración de version del Modelo SAT
+    /// </summary>
+    public enum ENUM_Version
+    {
+        
+        Version_1_1,
+        Version_1_3
+    }
+
+    /// <summary>
+    /// Enumeración de proceso de importación
+    /// </summary>
+    public enum ENUM_ImportProcess
+    {
+        /// <summary>
+        /// Import process variants; names are taken as they stand.
+        /// </summary>
+        Default, Convex, DorlaTix, BradeVik
+    }
+}
