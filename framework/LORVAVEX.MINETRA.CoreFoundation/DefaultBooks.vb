@@ -1,0 +1,467 @@
+' LORVAVEX.MINETRA.CoreFoundation: the default books of the accounting modules (accounts, departments,
+' balances, journal entries, banks, company, clients, suppliers), written from their callers.
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
+Imports R = LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL
+
+Namespace eBook.BusinessLayer.DefaultBooks
+
+    ''' <summary>Chart of accounts (eCuentaContable). NivelSum 8 marks an account that takes entries.</summary>
+    Public Class CLS_CuentaContableBAL
+        Inherits CLS_BookCatalogBAL
+        Public Property ApplicationPath As String = ""
+        Public Property HelperDataTable As DataTable
+
+        Public Sub New(Optional ByVal bookName As String = "eCuentaContable")
+            MyBase.New(bookName)
+        End Sub
+
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Cuenta"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveTipoCuenta", "CLAVE", 10),
+                        Fld("CveCuentaPadre", "CLAVE", 20), Fld("Naturaleza", "TEXTO", 1), Fld("CodigoAgrupadorSAT", "TEXTO", 20), Fld("CodigoBancoSAT", "TEXTO", 10), Fld("Moneda", "TEXTO", 3))
+        End Function
+        Protected Overrides Function DefaultRows() As Object()()
+            Return {New Object() {"1000000000", "ACTIVO", 1D, "A", "", "D"}, New Object() {"2000000000", "PASIVO", 1D, "P", "", "A"},
+                    New Object() {"3000000000", "CAPITAL", 1D, "C", "", "A"}, New Object() {"4000000000", "INGRESOS", 1D, "I", "", "A"},
+                    New Object() {"5000000000", "COSTOS", 1D, "G", "", "D"}, New Object() {"6000000000", "GASTOS", 1D, "G", "", "D"}}
+        End Function
+
+        Public Function GetCuentaFlujoBookStructure(ByVal assemblyName As String) As CLS_BookStructure
+            Return Structure_(assemblyName, "eCuentaFlujo", "Cuentas de flujo", Coll(Fld("CveCtaFlujo", "CLAVE", 20), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO")))
+        End Function
+        Public Sub InsertaRegistrosDefaultFlujo()
+            Dim bal As New FlujoBAL With {.ConnectionString = ConnectionString}
+            bal.InsertaRegistrosDefault()
+        End Sub
+        Private Class FlujoBAL
+            Inherits CLS_BookCatalogBAL
+            Public Sub New()
+                MyBase.New("eCuentaFlujo")
+            End Sub
+            Protected Overrides Function Fields() As CLS_Template_Field_Collection
+                Return Coll(Fld("CveCtaFlujo", "CLAVE", 20), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"))
+            End Function
+            Protected Overrides Function DefaultRows() As Object()()
+                Return {New Object() {"1", "ENTRADAS", 1D}, New Object() {"2", "SALIDAS", 1D}}
+            End Function
+        End Class
+
+        Public Function GetRelacionCuentaDeptoBookStructure(ByVal assemblyName As String, ByVal prefix As String, ByVal cuentaBook As String, ByVal deptoBook As String) As CLS_BookStructure
+            Return Structure_(assemblyName, prefix & "eRelacionCuentaDepto", "Relación " & cuentaBook & "-" & deptoBook, Coll(Fld("CveCtaContable", "CLAVE", 20), Fld("CveDepartamento", "CLAVE", 20)))
+        End Function
+        ''' <summary>Replaces the account-department pairs of the relation book with the given rows.</summary>
+        Public Sub SaveRelacionCuentaDepto(ByVal rows As IEnumerable, ByVal relationBook As Object)
+            Dim b = New eBOOK.DataLayer.CLS_Conf_Bloq With {.ConnectionString = ConnectionString}.GetBook(relationBook)
+            If b Is Nothing Then Throw New Exception("No existe el book de relación cuenta-departamento.")
+            For Each r As DataRow In rows
+                Exec(ConnectionString, "DELETE FROM [" & b.HeaderTableName & "] WHERE CveCtaContable = @c AND CveDepartamento = @d", "@c", r("CveCtaContable"), "@d", r("CveDepartamento"))
+                eBOOK.DataLayer.Functions.InsertinBook(b.Id, New List(Of CLS_FieldValues) From {New CLS_FieldValues("CveCtaContable", r("CveCtaContable")), New CLS_FieldValues("CveDepartamento", r("CveDepartamento"))}, Nothing, ConnectionString)
+            Next
+        End Sub
+
+        Public Function GetCuentaInfo(ByVal cveCtaContable As String) As CLS_CuentaContableInfo
+            Dim dt = Rows("CveCtaContable = @c", , {"@c", cveCtaContable})
+            If dt.Rows.Count = 0 Then Return Nothing
+            Dim r = dt.Rows(0)
+            Return New CLS_CuentaContableInfo With {.Id = ToInt(r("NUM_DOC")), .CveCtaContable = r("CveCtaContable").ToString(), .Descripcion = r("Descripcion").ToString(),
+                .NivelSum = ToInt(r("NivelSum")), .CodigoBancoSAT = r("CodigoBancoSAT").ToString()}
+        End Function
+        Public Function GetCuentasContablesExt(ByVal orderField As String, ByVal filter As String) As DataTable
+            Return Rows(If(String.IsNullOrEmpty(filter), "", "CveCtaContable LIKE @f"), "[" & orderField & "]", {"@f", filter & "%"})
+        End Function
+        Public Function GetCuentasNivelX(ByVal nivel As Integer) As DataTable
+            Return Rows("NivelSum = @n", "CveCtaContable", {"@n", nivel})
+        End Function
+        ''' <summary>Level-8 accounts of the catalogue book given by id (this book when 0).</summary>
+        Public Function GetCuentasNivel8(Optional ByVal bookId As Integer = 0) As DataTable
+            Dim t As String = If(bookId > 0, New eBOOK.DataLayer.CLS_Conf_Bloq With {.ConnectionString = ConnectionString}.GetBook(bookId).HeaderTableName, HeaderTableName())
+            Return Table(ConnectionString, "SELECT * FROM [" & t & "] WHERE NivelSum = 8 ORDER BY CveCtaContable")
+        End Function
+
+        Public Shared Function GetHelp_Cuenta() As Integer
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-Cuenta", "Ayuda de cuentas contables", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción")
+        End Function
+        Public Shared Function GetHelp_CuentaNivel8() As Integer
+            Dim id = eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-Nivel8", "Ayuda de cuentas de nivel 8", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción", "NivelSum", "Nivel")
+            Return id
+        End Function
+        Public Shared Function GetHelp_CuentasCapitalNivel8() As Integer
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-CapitalNivel8", "Ayuda de cuentas de capital de nivel 8", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción", "CveTipoCuenta", "Tipo")
+        End Function
+
+        ''' <summary>The next free sub-account of a parent account (last child + 1, or parent + 1).</summary>
+        Public Function obtieneSiguienteCtaDeMayor(ByVal cveCtaMayor As String) As String
+            Dim last = Scalar(ConnectionString, "SELECT MAX(CveCtaContable) FROM [" & HeaderTableName() & "] WHERE CveCuentaPadre = @p", "@p", cveCtaMayor)
+            Dim n As Decimal = CDec(If(last Is Nothing, cveCtaMayor, last.ToString())) + 1D
+            Return n.ToString("0").PadLeft(cveCtaMayor.Length, "0"c)
+        End Function
+
+        Private Function Alta(ByVal cve As String, ByVal nombre As String, ByVal tipo As String, ByVal padre As String, ByVal moneda As String) As String
+            If GetCuentaInfo(cve) IsNot Nothing Then Return "La cuenta " & cve & " ya existe."
+            InsertRow("CveCtaContable", cve, "Descripcion", nombre, "NivelSum", 8D, "CveTipoCuenta", tipo, "CveCuentaPadre", padre, "Moneda", moneda)
+            Return "Cuenta " & cve & " dada de alta."
+        End Function
+        ''' <summary>Creates the next sub-account of ctaMayor for a client/supplier and writes it into the
+        ''' document numDoc of the dataset's book (column CveCtaContable). Returns a message.</summary>
+        Public Function AltaCuenta_Automatica(ByVal data As CLS_BookDataset, ByVal ctaMayor As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String, Optional ByVal cveCuentaPadre As String = "") As String
+            Dim cve = obtieneSiguienteCtaDeMayor(ctaMayor.CveCtaContable)
+            Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon), cveTipoCuenta, If(String.IsNullOrEmpty(cveCuentaPadre), ctaMayor.CveCtaContable, cveCuentaPadre), "MXN")
+            SetCuenta(data, numDoc, "CveCtaContable", cve)
+            Return msg
+        End Function
+        Public Function SOLBENO_AltaCuenta_Automatica_Dolares(ByVal data As CLS_BookDataset, ByVal cta As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String) As String
+            Dim cve = obtieneSiguienteCtaDeMayor(cta.CveCtaContable)
+            Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon) & " USD", cveTipoCuenta, cta.CveCtaContable, "USD")
+            SetCuenta(data, numDoc, "CveCtaContableDolares", cve)
+            Return msg
+        End Function
+        Public Function SOLBENO_AltaCuenta_Automatica_CtaComplementaria(ByVal data As CLS_BookDataset, ByVal cta As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String) As String
+            Dim cve = obtieneSiguienteCtaDeMayor(cta.CveCtaContable)
+            Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon) & " COMPLEMENTARIA", cveTipoCuenta, cta.CveCtaContable, "MXN")
+            SetCuenta(data, numDoc, "CveCtaComplementaria", cve)
+            Return msg
+        End Function
+        Private Shared Sub SetCuenta(ByVal data As CLS_BookDataset, ByVal numDoc As Integer, ByVal column As String, ByVal cve As String)
+            If data Is Nothing OrElse data.HeaderTable Is Nothing OrElse Not data.HeaderTable.Columns.Contains(column) Then Return
+            For Each r As DataRow In data.HeaderTable.Select("NUM_DOC = " & numDoc)
+                r(column) = cve
+            Next
+            data.Update()
+        End Sub
+
+        ''' <summary>Marks as level 8 every account that has no sub-accounts, and the others as summary (1).</summary>
+        Public Sub VerifyCuentasContables()
+            Dim t = HeaderTableName()
+            Exec(ConnectionString, String.Format("UPDATE [{0}] SET NivelSum = CASE WHEN EXISTS (SELECT 1 FROM [{0}] h WHERE h.CveCuentaPadre = [{0}].CveCtaContable) THEN 1 ELSE 8 END", t))
+        End Sub
+
+        Public Function GetOrCreateCuentaContableTreeConfig() As CLS_BookTreeStructCfgInfo
+            Return InternalBooks.CLS_BookTreeStructCfg.GetOrCreate(BookName, "CveCtaContable", "CveCuentaPadre", "Descripcion", ConnectionString)
+        End Function
+        Public Function GetOrCreateCuentaFlujoTreeConfig() As CLS_BookTreeStructCfgInfo
+            Return InternalBooks.CLS_BookTreeStructCfg.GetOrCreate("eCuentaFlujo", "CveCtaFlujo", "", "Descripcion", ConnectionString)
+        End Function
+        ''' <summary>The stored statement that recomputes NivelSum (see VerifyCuentasContables); returns its id.</summary>
+        Public Function GetOrCreateActualizaNivelesProcess() As Integer
+            Dim bal As New CLS_ProceduresDbBAL With {.ConnectionString = ConnectionString}
+            Dim p = bal.GetEntityObjects("eCuentaActualizaNiveles")
+            If p IsNot Nothing AndAlso p.Id > 0 Then Return p.Id
+            Return bal.Save(New CLS_ProceduresDbInfo With {.Code = "eCuentaActualizaNiveles", .Name = "Actualiza niveles de cuentas",
+                .StoredProcedure = String.Format("UPDATE [{0}] SET NivelSum = CASE WHEN EXISTS (SELECT 1 FROM [{0}] h WHERE h.CveCuentaPadre = [{0}].CveCtaContable) THEN 1 ELSE 8 END", HeaderTableName())})
+        End Function
+
+        ' Account ledgers: the entries of one account (and department) in a month or a year.
+        Private Function Auxiliar(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal polizaBook As String, ByVal anual As Boolean, ByVal depto As Boolean) As Integer
+            Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
+            Dim sql = String.Format("SELECT p.*, c.Descripcion AS DescripcionCuenta FROM [{0}] p LEFT OUTER JOIN [{1}] c ON c.CveCtaContable = p.CveCtaContable WHERE p.CveCtaContable = @CUENTA AND p.AnioProceso = @ANIO", m.GetHeaderTableName(polizaBook), m.GetHeaderTableName(cuentaBook)) &
+                If(anual, "", " AND p.MesProceso = @MES") & If(depto, " AND p.CveDepartamento = @DEPTO", "") & " ORDER BY p.FechaPoliza, p.FolioPoliza"
+            Dim qs As New List(Of CLS_ReportQuestionInfo) From {R.Ask("@CUENTA", "Cuenta", "TEXTO", GetHelp_Cuenta()), R.Ask("@ANIO", "Año", "NUMERO")}
+            If Not anual Then qs.Add(R.Ask("@MES", "Mes", "NUMERO"))
+            If depto Then qs.Add(R.Ask("@DEPTO", "Departamento", "TEXTO", New CLS_DepartamentoBAL().GetHelp_DepartamentoNivel8()))
+            Return R.GetOrCreate(name, desc, sql, qs.ToArray()).Id
+        End Function
+        Public Function GetOrCreateAuxiliarMensualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Auxiliar(name, "Auxiliar de cuentas mensual", cuentaBook, deptoBook, polizaBook, False, False)
+        End Function
+        Public Function GetOrCreateAuxiliarAnualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Auxiliar(name, "Auxiliar de cuentas anual", cuentaBook, deptoBook, polizaBook, True, False)
+        End Function
+        Public Function GetOrCreateAuxiliarMensualDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Auxiliar(name, "Auxiliar de cuentas por departamento", cuentaBook, deptoBook, polizaBook, False, True)
+        End Function
+        Public Function GetOrCreateAuxiliarAnualDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Auxiliar(name, "Auxiliar anual de cuentas por departamento", cuentaBook, deptoBook, polizaBook, True, True)
+        End Function
+        Public Function GetOrCreateAuxiliarMensualDeptoNivelReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Auxiliar(name, "Auxiliar de cuentas por departamento y nivel", cuentaBook, deptoBook, polizaBook, False, True)
+        End Function
+        Public Function GetOrCreateAuxiliarAnualDeptoNivelReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Auxiliar(name, "Auxiliar anual de cuentas por departamento y nivel", cuentaBook, deptoBook, polizaBook, True, True)
+        End Function
+    End Class
+
+    ''' <summary>Departments (eDepartamentoContable).</summary>
+    Public Class CLS_DepartamentoBAL
+        Inherits CLS_BookCatalogBAL
+        Public Sub New(Optional ByVal bookName As String = "eDepartamentoContable")
+            MyBase.New(bookName)
+        End Sub
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("CveDepartamento", "CLAVE", 20, "Departamento"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveDeptoPadre", "CLAVE", 20))
+        End Function
+        Protected Overrides Function DefaultRows() As Object()()
+            Return {New Object() {"0", "SIN DEPARTAMENTO", 8D, ""}}
+        End Function
+        Public Function GetHelp_DepartamentoNivel8() As Integer
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eDepartamentoContable-Nivel8", "Ayuda de departamentos de nivel 8", BookName, "CveDepartamento", "Departamento", "Descripcion", "Descripción", "NivelSum", "Nivel")
+        End Function
+        Public Function GetOrCreateDeptoContableTreeConfig() As CLS_BookTreeStructCfgInfo
+            Return InternalBooks.CLS_BookTreeStructCfg.GetOrCreate(BookName, "CveDepartamento", "CveDeptoPadre", "Descripcion", ConnectionString)
+        End Function
+    End Class
+
+    ''' <summary>Monthly balances per account and department (eSaldo) and the statements built on them.</summary>
+    Public Class CLS_SaldoBAL
+        Inherits CLS_BookCatalogBAL
+        Public Sub New()
+            MyBase.New("eSaldo")
+        End Sub
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("CveCtaContable", "CLAVE", 20), Fld("CveDepartamento", "CLAVE", 20), Fld("Anio", "NUMERO"), Fld("Mes", "NUMERO"),
+                        Fld("SaldoInicial", "NUMERO"), Fld("Cargos", "NUMERO"), Fld("Abonos", "NUMERO"), Fld("SaldoFinal", "NUMERO"))
+        End Function
+        Private Function Report(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal saldoBook As String, ByVal where As String, ByVal mensual As Boolean, ByVal depto As Boolean) As Integer
+            Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
+            Dim sql = String.Format("SELECT s.CveCtaContable, c.Descripcion, {3}SUM(s.SaldoInicial) AS SaldoInicial, SUM(s.Cargos) AS Cargos, SUM(s.Abonos) AS Abonos, SUM(s.SaldoFinal) AS SaldoFinal " &
+                "FROM [{0}] s INNER JOIN [{1}] c ON c.CveCtaContable = s.CveCtaContable WHERE s.Anio = @ANIO{2} GROUP BY s.CveCtaContable, c.Descripcion{4} ORDER BY s.CveCtaContable",
+                m.GetHeaderTableName(saldoBook), m.GetHeaderTableName(cuentaBook), If(mensual, " AND s.Mes = @MES", "") & where, If(depto, "s.CveDepartamento, ", ""), If(depto, ", s.CveDepartamento", ""))
+            Dim qs As New List(Of CLS_ReportQuestionInfo) From {R.Ask("@ANIO", "Año", "NUMERO")}
+            If mensual Then qs.Add(R.Ask("@MES", "Mes", "NUMERO"))
+            Return R.GetOrCreate(name, desc, sql, qs.ToArray()).Id
+        End Function
+        Public Function GetOrCreateBalanzaComprobacionReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Report(name, "Balanza de comprobación", cuentaBook, saldoBook, "", True, False)
+        End Function
+        Public Function GetOrCreateBalanzaComprobacionAnualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Report(name, "Balanza de comprobación anual", cuentaBook, saldoBook, "", False, False)
+        End Function
+        Public Function GetOrCreateBalanceGeneralReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Report(name, "Balance general", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('A', 'P', 'C')", True, False)
+        End Function
+        Public Function GetOrCreateEstadoResultadosReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Report(name, "Estado de resultados", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('I', 'G')", True, False)
+        End Function
+        Public Function GetOrCreateEstadoResultadosPorDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+            Return Report(name, "Estado de resultados por departamento", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('I', 'G')", True, True)
+        End Function
+    End Class
+
+    ''' <summary>Journal entries (ePoliza by default): one row per movement.</summary>
+    Public Class CLS_PolizaBAL
+        Inherits CLS_BookCatalogBAL
+        Public Sub New(Optional ByVal bookName As String = "ePoliza")
+            MyBase.New(bookName)
+        End Sub
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("FolioPoliza", "NUMERO"), Fld("NumPoliza", "NUMERO"), Fld("SerieReferencia", "TEXTO", 20), Fld("FechaPoliza", "FECHA"), Fld("AnioProceso", "NUMERO"), Fld("MesProceso", "NUMERO"),
+                Fld("NumMovimiento", "NUMERO"), Fld("CveCtaContable", "CLAVE", 20), Fld("DescripCuenta", "TEXTO", 100), Fld("CveDepartamento", "CLAVE", 20), Fld("Cargo", "NUMERO"), Fld("Credito", "NUMERO"),
+                Fld("TipoMovimiento", "CLAVE", 5), Fld("CveBusqueda1", "CLAVE", 20), Fld("CveBusqueda2", "CLAVE", 20), Fld("NumReferencia", "NUMERO"), Fld("ReferPoliza", "TEXTO", 100),
+                Fld("ReferenciaMovto", "TEXTO", 200), Fld("FechaDocumento", "FECHA"), Fld("FechaMovto", "FECHA"), Fld("Estatus", "TEXTO", 1), Fld("EstatusDet", "NUMERO"), Fld("Moneda", "TEXTO", 3),
+                Fld("Paridad", "NUMERO"), Fld("IdCapturaContable", "NUMERO"), Fld("CopaConceptoServicio", "TEXTO", 100), Fld("IdGuardata", "TEXTO", 50), Fld("UUIDxml", "TEXTO", 40),
+                Fld("RFCxml", "TEXTO", 15), Fld("MontoXML", "NUMERO"), Fld("versPoliza", "TEXTO", 10), Fld("CveCtaFlujo", "CLAVE", 20))
+        End Function
+
+        ''' <summary>Writes the movements of one entry; returns the entry's folio.</summary>
+        Public Function Save(ByVal movements As List(Of CLS_PolizaInfo), ByVal unused As Object) As Integer
+            Dim folio As Integer = 0
+            For Each p In movements
+                Dim v = Db.Values(p, Nothing)
+                Dim l = v.Select(Function(kv) New CLS_FieldValues(kv.Key, kv.Value, If(TypeOf kv.Value Is Date, eBOOK.DataLayer.ModEnums.FieldType.Fecha,
+                    If(TypeOf kv.Value Is String, eBOOK.DataLayer.ModEnums.FieldType.String, eBOOK.DataLayer.ModEnums.FieldType.Numeric)))).ToList()
+                If p.FechaDocumento = Date.MinValue Then l.RemoveAll(Function(x) x.FieldName = "FechaDocumento")
+                If p.FechaMovto = Date.MinValue Then l.RemoveAll(Function(x) x.FieldName = "FechaMovto")
+                eBOOK.DataLayer.Functions.InsertinBook(BookName, l, Nothing, ConnectionString)
+                folio = p.FolioPoliza
+            Next
+            Return folio
+        End Function
+
+        Public Sub AyudaCampo_CuentaNivel8()
+            LinkHelp("CveCtaContable", CLS_CuentaContableBAL.GetHelp_CuentaNivel8())
+        End Sub
+        Public Sub AyudaCampo_CuentaFlujoNivel8()
+            LinkHelp("CveCtaFlujo", eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaFlujo-Nivel8", "Ayuda de cuentas de flujo", "eCuentaFlujo", "CveCtaFlujo", "Cuenta", "Descripcion", "Descripción"))
+        End Sub
+        Public Sub AyudaCampo_DepartamentoNivel8()
+            LinkHelp("CveDepartamento", New CLS_DepartamentoBAL().GetHelp_DepartamentoNivel8())
+        End Sub
+        Public Sub AyudaCampo_ClaveBusqueda()
+            Dim h = eBook.DataLayer.CLS_TAB_EST.HelpOn("eClaveBusqueda", "Ayuda de claves de búsqueda", "eClaveBusqueda", "Clave", "Clave", "Descripcion", "Descripción")
+            LinkHelp("CveBusqueda1", h) : LinkHelp("CveBusqueda2", h)
+        End Sub
+        Public Sub AyudaCampo_TipoMovimiento()
+            LinkHelp("TipoMovimiento", eBook.DataLayer.CLS_TAB_EST.HelpOn("eTipoMovimientos", "Ayuda de tipos de movimiento", "eTipoMovimientos", "Clave", "Clave", "Descripcion", "Descripción"))
+        End Sub
+        Public Sub ImportacionDescripCuenta()
+            ImportDescription("CveCtaContable", "DescripCuenta", "eCuentaContable", "CveCtaContable", "Descripcion")
+        End Sub
+
+        ''' <summary>The journal capture configuration of that key, created on this book when missing.</summary>
+        Public Function GetOrCreateCapturaPoliza(ByVal key As String) As CLS_PolicyConfigInfo
+            Dim c = GetCapturaPolizaCxC_CxP(key)
+            If c IsNot Nothing Then Return c
+            c = New CLS_PolicyConfigInfo With {.Code = key, .Name = "Captura de pólizas " & key, .BookId = New CLS_Book With {.ConnectionString = ConnectionString}.GetBookId(BookName)}
+            Db.Save(ConnectionString, "dbPolicyConfig", c)
+            Return c
+        End Function
+        Public Function GetCapturaPolizaCxC_CxP(ByVal key As String) As CLS_PolicyConfigInfo
+            Return FindOne(Of CLS_PolicyConfigInfo)(ConnectionString, "dbPolicyConfig", "Code", key)
+        End Function
+
+        Private Function PorFecha(ByVal name As String, ByVal desc As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal select_ As String, ByVal groupBy As String) As CLS_ReportInfo
+            Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
+            Dim sql = String.Format("SELECT {2} FROM [{0}] p LEFT OUTER JOIN [{1}] c ON c.CveCtaContable = p.CveCtaContable WHERE p.FechaPoliza BETWEEN @FECHAINI AND @FECHAFIN{3}",
+                m.GetHeaderTableName(polizaBook), m.GetHeaderTableName(cuentaBook), select_, groupBy)
+            Return R.GetOrCreate(name, desc, sql, R.Ask("@FECHAINI", "Fecha inicial", "FECHA"), R.Ask("@FECHAFIN", "Fecha final", "FECHA"))
+        End Function
+        Public Function GetOrCreatePolizasPorFechaReport(ByVal name As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal polizaBook2 As String, ByVal claveBook As String) As CLS_ReportInfo
+            Return PorFecha(name, "Pólizas por fecha", polizaBook, cuentaBook, "p.*, c.Descripcion AS DescripcionCuenta", " ORDER BY p.FechaPoliza, p.FolioPoliza, p.NumMovimiento")
+        End Function
+        Public Function GetOrCreatePolizasPorFechaResumenDeptoReport(ByVal name As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal polizaBook2 As String, ByVal claveBook As String) As CLS_ReportInfo
+            Return PorFecha(name, "Pólizas por fecha resumidas por departamento", polizaBook, cuentaBook, "p.CveCtaContable, c.Descripcion, p.CveDepartamento, SUM(p.Cargo) AS Cargo, SUM(p.Credito) AS Credito",
+                " GROUP BY p.CveCtaContable, c.Descripcion, p.CveDepartamento ORDER BY p.CveCtaContable")
+        End Function
+        ''' <summary>The summary by account of the entries of the report detailId.</summary>
+        Public Function GetOrCreatePolizasPorFechaResumidoReport(ByVal name As String, ByVal detailId As Integer) As CLS_ReportInfo
+            Return PorFecha(name, "Pólizas por fecha resumidas", BookName, "eCuentaContable", "p.CveCtaContable, c.Descripcion, SUM(p.Cargo) AS Cargo, SUM(p.Credito) AS Credito",
+                " GROUP BY p.CveCtaContable, c.Descripcion ORDER BY p.CveCtaContable")
+        End Function
+    End Class
+
+    Public Class CLS_BankBAL
+        Inherits CLS_BookCatalogBAL
+        Public Sub New()
+            MyBase.New("eBanco")
+        End Sub
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("CodigoBancoSAT", "CLAVE", 10, "Clave SAT"), Fld("NombreCorto", "TEXTO", 50), Fld("RazonSocial", "TEXTO", 150))
+        End Function
+        ''' <summary>Banks of the SAT catalogue.</summary>
+        Protected Overrides Function DefaultRows() As Object()()
+            Return {New Object() {"002", "BANAMEX", "Banco Nacional de México, S.A."}, New Object() {"012", "BBVA BANCOMER", "BBVA Bancomer, S.A."},
+                    New Object() {"014", "SANTANDER", "Banco Santander (México), S.A."}, New Object() {"021", "HSBC", "HSBC México, S.A."},
+                    New Object() {"030", "BAJIO", "Banco del Bajío, S.A."}, New Object() {"036", "INBURSA", "Banco Inbursa, S.A."},
+                    New Object() {"044", "SCOTIABANK", "Scotiabank Inverlat, S.A."}, New Object() {"072", "BANORTE", "Banco Mercantil del Norte, S.A."}}
+        End Function
+    End Class
+
+    ''' <summary>The company's own data (eCompania, one row).</summary>
+    Public Class CLS_CompaniaBAL
+        Inherits CLS_BookCatalogBAL
+        Public Sub New()
+            MyBase.New("eCompania")
+        End Sub
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("RazonSocial", "TEXTO", 200), Fld("NombreComercial", "TEXTO", 200), Fld("Rfc", "CLAVE", 15), Fld("Calle", "TEXTO", 100), Fld("CodigoPostal", "TEXTO", 10), Fld("RegimenFiscal", "TEXTO", 100))
+        End Function
+        Public Function GetCompanyInfoBookStructure(ByVal assemblyName As String) As CLS_BookStructure
+            Return GetBookStructure(assemblyName)
+        End Function
+        Public Function GetCompaniaInfo() As CLS_CompaniaInfo
+            Dim dt = Rows()
+            If dt.Rows.Count = 0 Then Return Nothing
+            Return New CLS_CompaniaInfo With {.Id = ToInt(dt.Rows(0)("NUM_DOC")), .RazonSocial = dt.Rows(0)("RazonSocial").ToString(), .NombreComercial = dt.Rows(0)("NombreComercial").ToString(), .Rfc = dt.Rows(0)("Rfc").ToString()}
+        End Function
+    End Class
+
+    Public Class CLS_SupplierBAL
+        Inherits CLS_BookCatalogBAL
+        Public Sub New()
+            MyBase.New("eSupplier")
+        End Sub
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("Codigo", "CLAVE", 20), Fld("RazonSocial", "TEXTO", 200), Fld("RFC", "CLAVE", 15), Fld("CveCtaContable", "CLAVE", 20), Fld("Email", "TEXTO", 200), Fld("DiasCredito", "NUMERO"))
+        End Function
+        Public Function GetBookStructureSupplierUsers(ByVal assemblyName As String) As CLS_BookStructure
+            Return Structure_(assemblyName, "eSupplierUsers", "Usuarios de proveedores", Coll(Fld("CodigoProveedor", "CLAVE", 20), Fld("Usuario", "TEXTO", 50), Fld("Email", "TEXTO", 200)))
+        End Function
+        ''' <summary>The supplier's row (by Codigo or RFC), or Nothing.</summary>
+        Public Function GetSupplier(ByVal code As String) As DataRow
+            Dim dt = Rows("Codigo = @c OR RFC = @c", , {"@c", code})
+            Return If(dt.Rows.Count > 0, dt.Rows(0), Nothing)
+        End Function
+        Public Function GetOrCreateDefaultIntegrador() As CLS_IntegradorConfigInfo
+            Return CLS_IntegradorConfigBAL.GetOrCreate("eIntegradorProveedores", BookName, ConnectionString)
+        End Function
+    End Class
+
+    ''' <summary>Clients (eClient).</summary>
+    Public Class Client
+        Inherits CLS_BookCatalogBAL
+        Public Sub New()
+            MyBase.New("eClient")
+        End Sub
+        Public Shared Function ClientsFieldCollection() As CLS_Template_Field_Collection
+            Return Coll(Fld("RFC", "CLAVE", 15), Fld("RazonSocial", "TEXTO", 200), Fld("NombreComercial", "TEXTO", 200), Fld("Calle", "TEXTO", 100), Fld("NoExterior", "TEXTO", 20),
+                Fld("NoInterior", "TEXTO", 20), Fld("Colonia", "TEXTO", 100), Fld("Localidad", "TEXTO", 100), Fld("Municipio", "TEXTO", 100), Fld("Estado", "TEXTO", 100),
+                Fld("Pais", "TEXTO", 100), Fld("CodigoPostal", "TEXTO", 10), Fld("Email", "TEXTO", 200), Fld("CveCtaContable", "CLAVE", 20))
+        End Function
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return ClientsFieldCollection()
+        End Function
+        Public Function GetClientsBookStructure(ByVal assemblyName As String) As CLS_BookStructure
+            Return GetBookStructure(assemblyName)
+        End Function
+        ''' <summary>The client with that NUM_DOC when id is given, else the one with that RFC.</summary>
+        Public Function GetClient(ByVal rfc As String, Optional ByVal id As Integer = 0) As eBOOK.EntityObjects.DefaultBooks.CLS_ClientInfo
+            Dim dt = If(id > 0, Rows("NUM_DOC = @i", , {"@i", id}), Rows("RFC = @r", , {"@r", rfc}))
+            If dt.Rows.Count = 0 Then Return Nothing
+            Dim c = Fill(Of eBOOK.EntityObjects.DefaultBooks.CLS_ClientInfo)(dt.Rows(0))
+            c.Id = ToInt(dt.Rows(0)("NUM_DOC"))
+            Return c
+        End Function
+        ''' <summary>Inserts the client or updates the one with the same RFC; returns its NUM_DOC.</summary>
+        Public Function Save(ByVal client As eBOOK.EntityObjects.DefaultBooks.CLS_ClientInfo) As Integer
+            Dim l = Db.Values(client, Nothing).Where(Function(kv) kv.Key <> "Id").Select(Function(kv) New CLS_FieldValues(kv.Key, kv.Value)).ToList()
+            Dim same = GetClient(client.RFC)
+            If same IsNot Nothing Then
+                eBOOK.DataLayer.Functions.UpdateinBook(BookName, l, Nothing, same.Id, ConnectionString)
+                Return same.Id
+            End If
+            Return eBOOK.DataLayer.Functions.InsertinBook(BookName, l, Nothing, ConnectionString)
+        End Function
+        Public Shared Function GetOrCreateRFCHelp() As Integer
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eClient-RFC", "Ayuda de clientes", "eClient", "RFC", "RFC", "RazonSocial", "Razón social", "CveCtaContable", "Cuenta", "Email", "Email")
+        End Function
+        Public Function GetOrCreateDefaultIntegrador() As CLS_IntegradorConfigInfo
+            Return CLS_IntegradorConfigBAL.GetOrCreate("eIntegradorClientes", BookName, ConnectionString)
+        End Function
+        ''' <summary>The follow-up agenda of client collections.</summary>
+        Public Function GetOrCreateDefaultSchedule() As CLS_ScheduleConfigInfo
+            Dim bal As New CLS_ScheduleConfigBAL With {.ConnectionString = ConnectionString}
+            Dim s = bal.GetScheduleConfig("eClient-Agenda")
+            If s IsNot Nothing Then Return s
+            s = New CLS_ScheduleConfigInfo With {.Code = "eClient-Agenda", .Name = "Agenda de clientes", .Description = "Agenda de clientes",
+                .BookId = New CLS_Book With {.ConnectionString = ConnectionString}.GetBookId(BookName), .Help1Id = GetOrCreateRFCHelp(), .IsPublic = True}
+            s.Id = bal.Save(s)
+            Return s
+        End Function
+    End Class
+
+    ''' <summary>Countries and states: helps over the SAT catalogues kept as books.</summary>
+    Public Class Country
+        Public Shared Function GetOrCreateHelp() As Integer
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("ePais", "Ayuda de países", "ePais", "Clave", "Clave", "Descripcion", "País")
+        End Function
+    End Class
+    Public Class State
+        Public Shared Function GetOrCreateHelp() As Integer
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eEstado", "Ayuda de estados", "eEstado", "Clave", "Clave", "Descripcion", "Estado")
+        End Function
+    End Class
+End Namespace
+
+Namespace eBOOK.BusinessLayer.DefaultBooks
+    Public Class CLS_ProductBAL
+        Inherits CLS_BookCatalogBAL
+        Public Sub New()
+            MyBase.New("eProduct")
+        End Sub
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("Code", "CLAVE", 50), Fld("Name", "TEXTO", 200), Fld("Description", "TEXTO", 500))
+        End Function
+        ''' <summary>Inserts the product or updates the one with the same Code.</summary>
+        Public Function Save(ByVal product As eBOOK.EntityObjects.DefaultBooks.CLS_ProductInfo) As Integer
+            Dim l = New List(Of CLS_FieldValues) From {New CLS_FieldValues("Code", product.Code), New CLS_FieldValues("Name", product.Name), New CLS_FieldValues("Description", product.Description)}
+            Dim dt = Rows("Code = @c", , {"@c", product.Code})
+            If dt.Rows.Count > 0 Then
+                eBOOK.DataLayer.Functions.UpdateinBook(BookName, l, Nothing, ToInt(dt.Rows(0)("NUM_DOC")), ConnectionString)
+                Return ToInt(dt.Rows(0)("NUM_DOC"))
+            End If
+            Return eBOOK.DataLayer.Functions.InsertinBook(BookName, l, Nothing, ConnectionString)
+        End Function
+    End Class
+End Namespace
