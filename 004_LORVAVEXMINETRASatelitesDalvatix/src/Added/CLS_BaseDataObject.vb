@@ -1,0 +1,134 @@
+' Written from the callers (issue 9): base of the Dalvatix DAOs and the module MOD_Funciones they call.
+Imports System.Data.SqlClient
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
+
+''' <summary>Base of the DAOs: one connection string (empty means the system one) and parameterised SQL.</summary>
+Public Class CLS_BaseDataObject
+    Private m_ConnectionString As String = ""
+
+    Public Property ConnectionString As String
+        Get
+            If String.IsNullOrEmpty(m_ConnectionString) AndAlso LORVAVEX.PROCNASA.GLOBAL.CONFIG IsNot Nothing Then Return LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
+            Return m_ConnectionString
+        End Get
+        Set(value As String)
+            m_ConnectionString = value
+        End Set
+    End Property
+
+    Private Function Command(cn As SqlConnection, sql As String, columns As String(), values As Object()) As SqlCommand
+        Dim c As New SqlCommand(sql, cn)
+        If columns IsNot Nothing Then
+            For i As Integer = 0 To columns.Length - 1
+                c.Parameters.AddWithValue(columns(i), If(values(i), DBNull.Value))
+            Next
+        End If
+        Return c
+    End Function
+
+    Public Function ExecuteDatatable(sql As String, Optional columns As String() = Nothing, Optional values As Object() = Nothing) As DataTable
+        Using cn As New SqlConnection(ConnectionString)
+            Dim dt As New DataTable()
+            Using da As New SqlDataAdapter(Command(cn, sql, columns, values))
+                da.Fill(dt)
+            End Using
+            Return dt
+        End Using
+    End Function
+
+    Public Function ExecuteNonQuery(sql As String, Optional columns As String() = Nothing, Optional values As Object() = Nothing) As Integer
+        Using cn As New SqlConnection(ConnectionString)
+            cn.Open()
+            Return Command(cn, sql, columns, values).ExecuteNonQuery()
+        End Using
+    End Function
+
+    Public Function InsertinBook(book As Object, headerFields As List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues), Optional detailRows As List(Of List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)) = Nothing) As Integer
+        Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, headerFields, detailRows, ConnectionString)
+    End Function
+
+    Public Function UpdateinBook(book As Object, headerFields As List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues), Optional detailRows As List(Of List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)) = Nothing, Optional numDoc As Integer = 0) As Integer
+        Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(book, headerFields, detailRows, numDoc, ConnectionString)
+    End Function
+
+    Public Function ExecuteScalar(sql As String, Optional columns As String() = Nothing, Optional values As Object() = Nothing) As Object
+        Using cn As New SqlConnection(ConnectionString)
+            cn.Open()
+            Return Command(cn, sql, columns, values).ExecuteScalar()
+        End Using
+    End Function
+End Class
+
+''' <summary>Book helpers shared by the DAOs.</summary>
+Public Module MOD_Funciones
+
+    ''' <summary>The columns (no rows) of a book's header table; Nothing when the book has none.</summary>
+    Public Function GetHeaderTableSchema(bookName As String, Optional connectionString As String = "") As DataTable
+        Try
+            Dim table As String = Functions.GetHeaderTableName(bookName, connectionString)
+            If String.IsNullOrEmpty(table) Then Return Nothing
+            Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM [" & table & "]", Cs(connectionString))
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
+    Public Function GetHeaderTableName(bookName As String, Optional connectionString As String = "") As String
+        Return Functions.GetHeaderTableName(bookName, connectionString)
+    End Function
+
+    Private Function Cs(connectionString As String) As String
+        Return If(String.IsNullOrEmpty(connectionString), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString, connectionString)
+    End Function
+
+    Private Function Kind(type As ModEnums.FieldType) As String
+        Select Case CInt(type)
+            Case 1, 2 : Return "NUMERO"
+            Case 3 : Return "FECHA"
+            Case 4 : Return "SINO"
+            Case Else : Return "TEXTO"
+        End Select
+    End Function
+
+    ''' <summary>Adds the field to the book's template (cveDoc) when the template lacks it.</summary>
+    Public Sub CheckFieldinTemplate(order As Integer, type As ModEnums.FieldType, fieldName As String, cveDoc As Integer, description As String, length As Integer)
+        CheckFieldinTemplate(order, type, fieldName, fieldName, cveDoc, description, length)
+    End Sub
+
+    Public Sub CheckFieldinTemplate(order As Integer, type As ModEnums.FieldType, fieldName As String, caption As String, cveDoc As Integer, description As String, length As Integer,
+                                    Optional width As Integer = 0, Optional readOnly_ As Boolean = False, Optional helpId As Integer = 0, Optional defaultValue As String = "")
+        If cveDoc <= 0 Then Exit Sub
+        Dim found = CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = cveDoc, .FieldName = fieldName, .SectionType = "E"})
+        If found.Count > 0 Then Exit Sub
+        Call New CLS_Template_Fields With {.TemplateId = cveDoc, .FieldName = fieldName, .Description = caption, .Documentation = description,
+            .FieldType = Kind(type), .Length = length, .SectionType = "E", .TabIndex = order, .Width = width, .Read_Only = readOnly_,
+            .HelpId = helpId, .DefaultValue = If(defaultValue, "")}.Save()
+    End Sub
+
+    ''' <summary>Registers a book with an empty template of its own and creates its tables; returns its id.</summary>
+    Public Function CreateBook(bookName As String, description As String, isInternal As Boolean, isForModule As Boolean, imageIndex As Integer, Optional connectionString As String = "") As Integer
+        Dim book As New CLS_BookInfo With {.Name = bookName, .Description = description, .IsInternalBook = isInternal, .IsForModule = isForModule}
+        Dim struct As New CLS_BookStructure("LORVAVEX.MINETRA.Satelites.Dalvatix", book, description, New CLS_Template With {.Description = description})
+        Return New CLS_Book With {.ConnectionString = connectionString}.VerifyBookStruct(struct)
+    End Function
+End Module
+
+Namespace DataLayer
+    ''' <summary>The book functions as the Dalvatix.DataLayer callers name them (detail rows optional).</summary>
+    Public Class Functions
+        Public Shared Function GetHeaderTableName(bookName As String, Optional connectionString As String = "") As String
+            Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName(bookName, connectionString)
+        End Function
+        Public Shared Function GetDetailTableName(bookName As String, Optional connectionString As String = "") As String
+            Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.GetDetailTableName(bookName, connectionString)
+        End Function
+        Public Shared Function InsertinBook(book As Object, headerFields As List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues), Optional detailRows As List(Of List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)) = Nothing, Optional connectionString As String = "") As Integer
+            Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, headerFields, detailRows, connectionString)
+        End Function
+        Public Shared Function UpdateinBook(book As Object, headerFields As List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues), Optional detailRows As List(Of List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)) = Nothing, Optional numDoc As Integer = 0, Optional connectionString As String = "") As Integer
+            Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(book, headerFields, detailRows, numDoc, connectionString)
+        End Function
+    End Class
+End Namespace

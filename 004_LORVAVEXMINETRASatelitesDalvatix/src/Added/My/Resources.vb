@@ -1,0 +1,60 @@
+' Written from the callers (issue 9): the library's resources (no .resx exists), each in its plainest working form.
+Namespace My.Resources
+    Friend Module Resources
+        Friend ReadOnly Property AssemblyName As String
+            Get
+                Return "LORVAVEX.MINETRA.Satelites.Dalvatix"
+            End Get
+        End Property
+
+        ''' <summary>Loads SAT's list of CSD seals (a '|' separated file at @@FilePath) into SATSellos.</summary>
+        Friend ReadOnly Property CertfSATBulkInsert As String
+            Get
+                Return "IF OBJECT_ID('SATSellos') IS NULL CREATE TABLE SATSellos (no_serie varchar(20), fec_inicial_cert datetime, fec_final_cert datetime, rfc varchar(13), edo_certificado varchar(1));" & vbCrLf &
+                       "BULK INSERT SATSellos FROM '@@FilePath' WITH (FIELDTERMINATOR = '|', ROWTERMINATOR = '\n', FIRSTROW = 2);"
+            End Get
+        End Property
+
+        ''' <summary>SAT catalogue c_Estado (Clave, Descripcion) as a spreadsheet.</summary>
+        Friend ReadOnly Property Estados As Byte()
+            Get
+                Return Sheet("Clave|Descripcion;AGU|Aguascalientes;BCN|Baja California;BCS|Baja California Sur;CAM|Campeche;CHP|Chiapas;CHH|Chihuahua;COA|Coahuila;COL|Colima;DIF|Ciudad de México;DUR|Durango;GUA|Guanajuato;GRO|Guerrero;HID|Hidalgo;JAL|Jalisco;MEX|Estado de México;MIC|Michoacán;MOR|Morelos;NAY|Nayarit;NLE|Nuevo León;OAX|Oaxaca;PUE|Puebla;QUE|Querétaro;ROO|Quintana Roo;SLP|San Luis Potosí;SIN|Sinaloa;SON|Sonora;TAB|Tabasco;TAM|Tamaulipas;TLA|Tlaxcala;VER|Veracruz;YUC|Yucatán;ZAC|Zacatecas")
+            End Get
+        End Property
+
+        ''' <summary>SAT catalogue c_Pais (Clave, Descripcion) as a spreadsheet: North America and the main trade partners.</summary>
+        Friend ReadOnly Property Paises As Byte()
+            Get
+                Return Sheet("Clave|Descripcion;MEX|México;USA|Estados Unidos;CAN|Canadá;GTM|Guatemala;BLZ|Belice;CHN|China;JPN|Japón;KOR|Corea del Sur;DEU|Alemania;ESP|España;FRA|Francia;ITA|Italia;GBR|Reino Unido;BRA|Brasil;ARG|Argentina;CHL|Chile;COL|Colombia;PER|Perú;ECU|Ecuador;ZZZ|Otro")
+            End Get
+        End Property
+
+        ''' <summary>Pending cancellation requests of book eFactCancelacion (columns as CLS_FacturasCancelacion_DAL.GetCancelacionesPendientes reads them).</summary>
+        Friend ReadOnly Property SP_CancelaNet_CancelacionesPendientes As String
+            Get
+                Return "CREATE PROCEDURE usp_RPT_CANCELANET_CANCELACIONESPENDIENTES @TIPO int, @ONLYINPROCESS int, @UUIDS varchar(max) AS" & vbCrLf &
+                    "BEGIN" & vbCrLf &
+                    " DECLARE @tabla sysname, @sql nvarchar(max)" & vbCrLf &
+                    " SELECT TOP 1 @tabla = m.TAB_ENC FROM dbCONF_BLOQ b INNER JOIN dbMAESTRA m ON b.CVE_BLOQ = m.CVE_BLOQ WHERE b.DES_BLOQ = 'eFactCancelacion' AND b.ESTATUS = 'A'" & vbCrLf &
+                    " SET @sql = N'SELECT NUM_DOC,Tipo,EmailEmisor,EmailReceptor,FechaEmision,FolioSerie,FolioNumber,TipoComprobante,RFCEmisor,RFCReceptor,UUID,ISNULL(Total,0) AS Total,FechaSolicitud,FechaCancelacion,ISNULL(EstatusCancelacion,0) AS EstatusCancelacion,ISNULL(OperacionId,0) AS OperacionId,ISNULL(OperacionBookId,0) AS OperacionBookId,ISNULL(ComprobanteId,0) AS ComprobanteId,ISNULL(ComprobanteBookId,0) AS ComprobanteBookId,EmisorRazonSocial,ReceptorRazonSocial,Estatus,UsuarioEstatus FROM ' + QUOTENAME(@tabla) +" & vbCrLf &
+                    "  N' WHERE NUM_DOC > 0 AND Tipo = @t AND (@p = 0 OR EstatusCancelacion = 1) AND (@u = '''' OR CHARINDEX(UUID, @u) > 0)'" & vbCrLf &
+                    " EXEC sp_executesql @sql, N'@t int, @p int, @u varchar(max)', @t = @TIPO, @p = @ONLYINPROCESS, @u = @UUIDS" & vbCrLf &
+                    "END"
+            End Get
+        End Property
+
+        Private Function Sheet(rows As String) As Byte()
+            Using wb As New ClosedXML.Excel.XLWorkbook(), ms As New IO.MemoryStream()
+                Dim ws = wb.Worksheets.Add("Hoja1")
+                Dim r As Integer = 1
+                For Each line In rows.Split(";"c)
+                    Dim c = line.Split("|"c)
+                    ws.Cell(r, 1).Value = c(0) : ws.Cell(r, 2).Value = c(1)
+                    r += 1
+                Next
+                wb.SaveAs(ms)
+                Return ms.ToArray()
+            End Using
+        End Function
+    End Module
+End Namespace

@@ -1,0 +1,107 @@
+' Written from the callers (issue 9): folio series (book eFact_Series, folio ranges in its detail) and document types (book eFact_OperType).
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
+
+Public Class CLS_FoliosInfo
+    Public Property ApprovalNumber As Integer
+    Public Property ApprovalYear As Integer
+    Public Property FirstFolio As Integer
+    Public Property LastFolio As Integer
+    Public Property SerialKey As String = ""
+End Class
+
+Public Class CLS_SerieInfo
+    ''' <summary>Document type of a series: the id of its row in eFact_OperType.</summary>
+    Public Enum TypeCFD
+        Ninguno = 0
+    End Enum
+    Public Property Id As Integer
+    Public Property Serie As String = ""
+    Public Property Rfc As String = ""
+    Public Property OperationType As Integer
+    Public Property BookId As Integer
+    Public Property NextFolio As Integer = 1
+    Public Property FirstFolio As Integer
+    Public Property LastFolio As Integer
+    Public Property ApprovalNumber As Integer
+    Public Property ApprovalYear As Integer
+    Public Property SerialKey As String = ""
+    Public Property Active As Boolean = True
+    Public Property TimbraFactura As Boolean = True
+    Public Property OmitirFactura As Boolean
+    Public Property IsRetencion As Boolean
+    Public Property Folios As New List(Of CLS_FoliosInfo)
+End Class
+
+Public Class CLS_SerieDAO
+    Inherits CLS_BaseDataObject
+    Public Const BookName As String = "eFact_Series"
+
+    Public Function GetSeries(Optional where As String = "", Optional values As Object() = Nothing) As List(Of CLS_SerieInfo)
+        Dim table As String = GetHeaderTableName(BookName, ConnectionString)
+        Dim l As New List(Of CLS_SerieInfo)
+        Dim cols As String() = If(values Is Nothing, Nothing, {"@p"})
+        For Each r As DataRow In ExecuteDatatable("SELECT * FROM [" & table & "] WHERE NUM_DOC > 0" & where & " ORDER BY NUM_DOC", cols, values).Rows
+            Dim s As New CLS_SerieInfo With {.Id = CInt(r("NUM_DOC"))}
+            For Each p In GetType(CLS_SerieInfo).GetProperties()
+                If p.Name <> "Id" AndAlso p.CanWrite AndAlso r.Table.Columns.Contains(p.Name) AndAlso Not IsDBNull(r(p.Name)) AndAlso p.PropertyType IsNot GetType(List(Of CLS_FoliosInfo)) Then p.SetValue(s, CTypeDynamic(r(p.Name), p.PropertyType), Nothing)
+            Next
+            l.Add(s)
+        Next
+        Return l
+    End Function
+
+    Public Function GetSerieBySerie(serie As String) As CLS_SerieInfo
+        Return GetSeries(" AND Serie = @p", {serie}).FirstOrDefault()
+    End Function
+End Class
+
+Namespace BusinessLayer
+    Public Class CLS_SerieBAL
+        Public Property ConnectionString As String = ""
+        Public Const TemplateVersion As String = "1.0.0.0"
+
+        Private Function Dao() As CLS_SerieDAO
+            Return New CLS_SerieDAO With {.ConnectionString = ConnectionString}
+        End Function
+
+        Public Function GetSeries() As List(Of CLS_SerieInfo)
+            Return Dao().GetSeries()
+        End Function
+
+        Public Function GetSeriesBySerie(serie As String) As CLS_SerieInfo
+            Return Dao().GetSerieBySerie(serie)
+        End Function
+
+        Public Function GetSerie(id As Integer) As CLS_SerieInfo
+            Return Dao().GetSeries(" AND NUM_DOC = @p", {id}).FirstOrDefault()
+        End Function
+
+        ''' <summary>The book of the folio series (header: one series; its fields are the members of CLS_SerieInfo).</summary>
+        Public Function GetSeriesBookStructure(AssemblyName As String) As CLS_BookStructure
+            Dim book As New CLS_BookInfo With {.Name = CLS_SerieDAO.BookName, .Description = "Series y folios", .ModuleName = AssemblyName, .IsForModule = True}
+            Dim tpl As New CLS_Template With {.Description = CLS_SerieDAO.BookName, .Version = TemplateVersion}
+            Dim i As Integer = 0
+            For Each f In {"Serie|TEXTO|25", "Rfc|TEXTO|13", "OperationType|NUMERO|0", "BookId|NUMERO|0", "NextFolio|NUMERO|0", "FirstFolio|NUMERO|0", "LastFolio|NUMERO|0",
+                           "ApprovalNumber|NUMERO|0", "ApprovalYear|NUMERO|0", "SerialKey|TEXTO|200", "Active|NUMERO|0", "TimbraFactura|NUMERO|0", "OmitirFactura|NUMERO|0", "IsRetencion|NUMERO|0"}
+                Dim p = f.Split("|"c)
+                tpl.Fields.Add(New CLS_Template_Fields With {.FieldName = p(0), .Description = p(0), .FieldType = p(1), .Length = CInt(p(2)), .SectionType = "E", .TabIndex = i})
+                i += 1
+            Next
+            Return New CLS_BookStructure(AssemblyName, book, "Series de folios de los comprobantes", tpl)
+        End Function
+    End Class
+End Namespace
+
+Public Class CLS_TipoComprobanteDAO
+    Inherits CLS_BaseDataObject
+    Public Const BookName As String = "eFact_OperType"
+
+    Public Function GetTiposComprobante() As List(Of CLS_TipoComprobanteInfo)
+        Dim l As New List(Of CLS_TipoComprobanteInfo)
+        For Each r As DataRow In ExecuteDatatable("SELECT * FROM [" & GetHeaderTableName(BookName, ConnectionString) & "] WHERE NUM_DOC > 0 ORDER BY NUM_DOC").Rows
+            l.Add(New CLS_TipoComprobanteInfo With {.Id = CInt(r("NUM_DOC")), .Descripcion = If(r.Table.Columns.Contains("Descripcion"), r("Descripcion").ToString(), "")})
+        Next
+        Return l
+    End Function
+End Class
