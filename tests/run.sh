@@ -1,13 +1,21 @@
 #!/usr/bin/env bash
-# The README's test command: builds the solution and runs every test project under Mono on a virtual display.
+# The README's test command: builds the solution, starts the SQL Server stand-in on a fresh database with the
+# program's schema (127.0.0.1:14330, as lorvavex.sys says), and runs every test project under Mono on a
+# virtual display.
 set -uo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
+pids=()
+trap 'kill "${pids[@]}" 2>/dev/null' EXIT
 if [ -z "${DISPLAY:-}" ]; then
   Xvfb :97 -screen 0 1280x1024x24 -ac -nolisten tcp >/dev/null 2>&1 &
-  xvfb=$!
-  trap 'kill $xvfb 2>/dev/null' EXIT
+  pids+=($!)
   export DISPLAY=:97
 fi
 dotnet build Sinf.sln -nologo -v q || exit 1
+db=$(mktemp -d)/sinf.db
+dotnet stubs/SqlServer/bin/Debug/SqlServer.dll --port 14330 --db "$db" \
+  --init framework/LORVAVEX.PROCNASA/Schema.sql --init framework/LORVAVEX.MINETRA.CoreFoundation/Schema.sql &
+pids+=($!)
+for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
 dotnet test Sinf.sln --no-build -nologo

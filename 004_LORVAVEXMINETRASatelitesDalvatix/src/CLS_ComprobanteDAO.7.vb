@@ -10,7 +10,7 @@ Partial Public Class CLS_ComprobanteDAO
     Inherits CLS_BaseDataObject
 
     '20220822
-    Public Function GetComprobantesTableEx1(ByVal Book_Name As String, ByVal Anio As Integer, ByVal Mes As Integer) As Data.DataTable
+    Public Function GetComprobantesTableEx1(ByVal Book_Name As String, ByVal Anio As Integer, ByVal Mes As Integer) As System.Data.DataTable
         Dim cMAESTRA As New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
         Try
             Dim Tab_CFD As String = cMAESTRA.GetHeaderTableName(Book_Name)
@@ -411,7 +411,7 @@ Partial Public Class CLS_ComprobanteDAO
         End Try
 
     End Function
-    Public Function GetComprobantesTable3(ByVal Book_Name As String, ByVal Anio As Integer, ByVal Mes As Integer) As Data.DataTable
+    Public Function GetComprobantesTable3(ByVal Book_Name As String, ByVal Anio As Integer, ByVal Mes As Integer) As System.Data.DataTable
         Try
             Dim cMAESTRA As New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
             Dim Tab_CFD As String = cMAESTRA.GetHeaderTableName(Book_Name)
@@ -428,7 +428,7 @@ Partial Public Class CLS_ComprobanteDAO
     End Function
 
     '20220107, 20220820
-    Public Function GetComprobantesTable3(ByVal Book_Name As String, ByVal fini As String, ByVal ffin As String, ByVal usr As String) As Data.DataTable
+    Public Function GetComprobantesTable3(ByVal Book_Name As String, ByVal fini As String, ByVal ffin As String, ByVal usr As String) As System.Data.DataTable
 
         Dim fecini As Date
         Dim fecfin As Date

@@ -13,7 +13,6 @@ Partial Public Class CLS_OperacionDAO
 
     Private BookDataset As CLS_BookDataset
 
-    Public Shared ReadOnly Property BookName As String
 
 #End Region
 

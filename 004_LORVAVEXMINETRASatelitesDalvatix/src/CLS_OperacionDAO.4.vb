@@ -10,7 +10,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Partial Public Class CLS_OperacionDAO
        Inherits CLS_BaseDataObject
 
-       Public Shared ReadOnly Property BookName As String
 
        ''' <summary>
        ''' Builds one UNION ALL query with one SELECT per series header table, so every part must

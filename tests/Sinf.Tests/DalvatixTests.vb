@@ -1,3 +1,5 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.Dalvatix
 Imports LORVAVEX.MINETRA.Satelites.Dalvatix.Data
 
 Public Class DalvatixTests
@@ -15,6 +17,19 @@ Public Class DalvatixTests
         Assert.Equal("dos", copy("NOMBRE"))
         Assert.Equal(2, copy("NUM_DOC"))
         Assert.Equal(2, dt.Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub EstatusCobranza_BookIsCreatedAndDefaultsInstalledOnce()
+        Database.SignIn()
+        Dim bal As New CLS_EstatusCobranzaBAL()
+        Call New CLS_Book().VerifyBookStruct(bal.GetEstatusCobranzaBookStructure("Dalvatix"))
+
+        bal.InstallDefaultValues()
+        bal.InstallDefaultValues()
+
+        Dim names = New CLS_EstatusCobranzaDAL().GetentityObject().Select(Function(x) x.Name).ToList()
+        Assert.Equal({"En curso", "Pendiente", "Terminada"}, names)
     End Sub
 
 End Class

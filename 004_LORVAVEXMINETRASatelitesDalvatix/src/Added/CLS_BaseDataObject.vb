@@ -1,68 +1,15 @@
 ' Written from the callers (issue 9): base of the Dalvatix DAOs and the module MOD_Funciones they call.
-Imports System.Data.SqlClient
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 
-''' <summary>Base of the DAOs: one connection string (empty means the system one) and parameterised SQL.</summary>
-Public Class CLS_BaseDataObject
-    Private m_ConnectionString As String = ""
-
-    Public Property ConnectionString As String
-        Get
-            If String.IsNullOrEmpty(m_ConnectionString) AndAlso LORVAVEX.PROCNASA.GLOBAL.CONFIG IsNot Nothing Then Return LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString
-            Return m_ConnectionString
-        End Get
-        Set(value As String)
-            m_ConnectionString = value
-        End Set
-    End Property
-
-    Private Function Command(cn As SqlConnection, sql As String, columns As String(), values As Object()) As SqlCommand
-        Dim c As New SqlCommand(sql, cn)
-        If columns IsNot Nothing Then
-            For i As Integer = 0 To columns.Length - 1
-                c.Parameters.AddWithValue(columns(i), If(values(i), DBNull.Value))
-            Next
-        End If
-        Return c
-    End Function
-
-    Public Function ExecuteDatatable(sql As String, Optional columns As String() = Nothing, Optional values As Object() = Nothing) As DataTable
-        Using cn As New SqlConnection(ConnectionString)
-            Dim dt As New DataTable()
-            Using da As New SqlDataAdapter(Command(cn, sql, columns, values))
-                da.Fill(dt)
-            End Using
-            Return dt
-        End Using
-    End Function
-
-    Public Function ExecuteNonQuery(sql As String, Optional columns As String() = Nothing, Optional values As Object() = Nothing) As Integer
-        Using cn As New SqlConnection(ConnectionString)
-            cn.Open()
-            Return Command(cn, sql, columns, values).ExecuteNonQuery()
-        End Using
-    End Function
-
-    Public Function InsertinBook(book As Object, headerFields As List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues), Optional detailRows As List(Of List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)) = Nothing) As Integer
-        Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, headerFields, detailRows, ConnectionString)
-    End Function
-
-    Public Function UpdateinBook(book As Object, headerFields As List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues), Optional detailRows As List(Of List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)) = Nothing, Optional numDoc As Integer = 0) As Integer
-        Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(book, headerFields, detailRows, numDoc, ConnectionString)
-    End Function
-
-    Public Function ExecuteScalar(sql As String, Optional columns As String() = Nothing, Optional values As Object() = Nothing) As Object
-        Using cn As New SqlConnection(ConnectionString)
-            cn.Open()
-            Return Command(cn, sql, columns, values).ExecuteScalar()
-        End Using
-    End Function
-End Class
-
 ''' <summary>Book helpers shared by the DAOs.</summary>
 Public Module MOD_Funciones
+
+    ''' <summary>True for a SQL Server version ("8.00.2039", "9.01"...) older than 2005 (major 9).</summary>
+    Public Function SQLIsLowerThan2005(version As String) As Boolean
+        Return Val(If(version, "9").Split("."c)(0)) < 9
+    End Function
 
     ''' <summary>The columns (no rows) of a book's header table; Nothing when the book has none.</summary>
     Public Function GetHeaderTableSchema(bookName As String, Optional connectionString As String = "") As DataTable

@@ -34,6 +34,8 @@ End Class
 Public Class CLS_TipoComprobanteInfo
     Public Property Id As Integer
     Public Property Descripcion As String = ""
+    ''' <summary>Id of the operation kind (CFDLib.TipoOperacion).</summary>
+    Public Property TipoOperacion As Integer
 End Class
 
 Public Class CLS_EstatusCobranzaInfo
@@ -203,7 +205,87 @@ Public Class CLS_InterfaseBetaConfigInfo
     Public Property OrdenarProcesadosPor As eOrdenarProcesadosPor
 End Class
 
+' A stored CFDI (row of the comprobantes book), as the DAOs read and write it.
 Partial Public Class CLS_ComprobanteInfo
+    Public Enum eCFDDirection
+        FacturasEmitidas = 0
+        FacturasRecibidas = 1
+        Recibidos = 1
+    End Enum
+    Public Enum eEsCancelable
+        NINGUNO = 0
+        CANCELABLE_SIN_ACEPTACION = 1
+        CANCELABLE_CON_ACEPTACION = 2
+        NO_CANCELABLE = 3
+    End Enum
+    Public Property Id As Integer
+    Public Property ComprobanteBookId As Integer
+    Public Property FolioApprovalNumber As Integer
+    Public Property FolioApprovalYear As Integer
+    Public Property FolioNumber As Integer
+    Public Property OperationType As Integer
+    Public Property SerieId As Integer
+    Public Property OperationBookId As Integer
+    Public Property OperationId As Integer
+    Public Property IDCliente As Integer
+    Public Property AgrupacionId As Integer
+    Public Property Impresiones As Integer
+    Public Property EstadoPagado As Integer
+    Public Property IsSent As Boolean
+    Public Property IsCancelled As Boolean
+    Public Property isCancelledSAT As Boolean
+    Public Property IsProgramado As Boolean
+    Public Property IsPaid As Boolean
+    Public Property IsInGuardata As Boolean
+    Public Property IsValid As Boolean
+    Public Property IsCancelledInGuardata As Boolean
+    Public Property SendToHub As Boolean
+    Public Property InvoiceDate As Date
+    Public Property CreatedOn As Date
+    Public Property CancelledOn As Date
+    Public Property CancelledOnSAT As Date
+    Public Property PaidOn As Date
+    Public Property FechaTimbrado As Date
+    Public Property FechaActualizacionSAT As Date
+    Public Property SubTotal As Double
+    Public Property Iva As Double
+    Public Property IvaRetenido As Double
+    Public Property IsrRetenido As Double
+    Public Property Total As Double
+    Public Property Paridad As Double
+    Public Property Version As String = ""
+    Public Property FolioSeries As String = ""
+    Public Property CertificateSerialNumber As String = ""
+    Public Property OriginalString As String = ""
+    Public Property DigitalSeal As String = ""
+    Public Property CFDXML As String = ""
+    Public Property Email As String = ""
+    Public Property NumeroControl As String = ""
+    Public Property ReceptorRfc As String = ""
+    Public Property ReceptorName As String = ""
+    Public Property UUID As String = ""
+    Public Property EmisorClave As String = ""
+    Public Property EmisorRFC As String = ""
+    Public Property EmisorName As String = ""
+    Public Property Moneda As String = ""
+    Public Property PDFFile As String = ""
+    Public Property ClaveCliente As String = ""
+    Public Property AcuseCancelado As String = ""
+    Public Property PSECFDI As String = ""
+    Public Property TotalEnLetras As String = ""
+    Public Property CertificadoSAT As String = ""
+    Public Property TimbreDigital As String = ""
+    Public Property EstatusSAT As String = ""
+    Public Property EstatusRelacion As String = ""
+    Public Property Sucursal As String = ""
+    Public Property LugarExpedicion As String = ""
+    Public Property PSECFDICAN As String = ""
+    Public Property FolioCancelacion As String = ""
+    Public Property NumeroOrden As String = ""
+    Public Property NumeroRemision As String = ""
+    Public Property Departamento As String = ""
+    Public Property SatReport As String = ""
+    Public Property EstatusCancelacion As eEstatusCancelacion
     Public Enum eEstatusCancelacion
         Ninguno = 0
         EnProceso = 1

@@ -73,6 +73,13 @@ Namespace BusinessLayer
             Return Dao().GetSerieBySerie(serie)
         End Function
 
+        ''' <summary>SQL fragment (inside dynamic SQL, quotes doubled) that also admits the credit-note series: " or (tbl.FolioSeries in (...))".</summary>
+        Public Function GetSeriesNotasCreditoQueryPart() As String
+            Dim nc = New CLS_TipoComprobanteDAO With {.ConnectionString = ConnectionString}.GetTiposComprobante().Where(Function(t) t.TipoOperacion = CFDLib.TipoOperacion.NotaCredito).Select(Function(t) t.Id).ToList()
+            Dim series = GetSeries().Where(Function(x) nc.Contains(x.OperationType)).Select(Function(x) "''" & x.Serie.Replace("'", "''''") & "''").ToList()
+            Return If(series.Count = 0, "", " or (tbl.FolioSeries in (" & String.Join(",", series) & "))")
+        End Function
+
         Public Function GetSerie(id As Integer) As CLS_SerieInfo
             Return Dao().GetSeries(" AND NUM_DOC = @p", {id}).FirstOrDefault()
         End Function
@@ -100,7 +107,8 @@ Public Class CLS_TipoComprobanteDAO
     Public Function GetTiposComprobante() As List(Of CLS_TipoComprobanteInfo)
         Dim l As New List(Of CLS_TipoComprobanteInfo)
         For Each r As DataRow In ExecuteDatatable("SELECT * FROM [" & GetHeaderTableName(BookName, ConnectionString) & "] WHERE NUM_DOC > 0 ORDER BY NUM_DOC").Rows
-            l.Add(New CLS_TipoComprobanteInfo With {.Id = CInt(r("NUM_DOC")), .Descripcion = If(r.Table.Columns.Contains("Descripcion"), r("Descripcion").ToString(), "")})
+            l.Add(New CLS_TipoComprobanteInfo With {.Id = CInt(r("NUM_DOC")), .Descripcion = If(r.Table.Columns.Contains("Descripcion"), r("Descripcion").ToString(), ""),
+                    .TipoOperacion = If(r.Table.Columns.Contains("TipoOperacion") AndAlso Not IsDBNull(r("TipoOperacion")), CInt(r("TipoOperacion")), 0)})
         Next
         Return l
     End Function

@@ -1,0 +1,57 @@
+' The CFDI library's handler of stamped CFDIs (written from its callers): reading attributes, cancelling and
+' status through the PAC/SAT stand-in in stubs/Pac (each provider name takes the caller's credentials).
+Imports System.Xml
+
+Namespace Bussines
+    Public Class FacturaHandler
+        Public Class CfdiStatusInfo
+            Public Property UUID As String = ""
+            Public Property Estado As String = ""
+            Public Property EsCancelable As String = ""
+            Public Property EstatusCancelacion As String = ""
+            Public Property Fecha As Date = Now
+            Public Property AcuseXml As String = ""
+        End Class
+
+        ''' <summary>Value of an attribute of the root (case-insensitive name, e.g. "version"/"Version"), "" when absent.</summary>
+        Public Function GetDocumentAttribute(ByVal xmlDoc As XmlDocument, ByVal name As String) As String
+            For Each a As XmlAttribute In xmlDoc.DocumentElement.Attributes
+                If String.Equals(a.LocalName, name, StringComparison.OrdinalIgnoreCase) Then Return a.Value
+            Next
+            Return ""
+        End Function
+
+        Private Shared Function Cancel(user As String, rfc As String, uuids As IEnumerable(Of String), ByRef resultado As String) As String
+            If String.IsNullOrEmpty(user) Then Throw New Exception("No se han configurado credenciales de conexión [PAC].")
+            resultado = Pac.PacService.Cancel(rfc, uuids)
+            Return resultado
+        End Function
+
+        Public Function EdicomCancelaCFDI(user As String, password As String, rfc As String, uuids As String(), pfx As Byte(), pfxPassword As String, ByRef resultado As String) As String
+            Return Cancel(user, rfc, uuids, resultado)
+        End Function
+
+        Public Function InvoiceOneCancelaCFDI(user As String, password As String, rfc As String, uuids As String(), pfx As Byte(), pfxPassword As String, ByRef resultado As String) As String
+            Return Cancel(user, rfc, uuids, resultado)
+        End Function
+
+        Public Function ComercioDigitalCancelaCFDI33(produccion As Boolean, formato As String, rfc As String, uuid As String, keyPassword As String, key64 As String, cer64 As String,
+                                                     emailEmisor As String, emailContacto As String, ByRef resultado As String) As String
+            If String.IsNullOrEmpty(key64) OrElse String.IsNullOrEmpty(cer64) Then Throw New Exception("Faltan el certificado o la llave para cancelar.")
+            Return Cancel(rfc, rfc, {uuid}, resultado)
+        End Function
+
+        Private Shared Function Status(rfcEmisor As String, rfcReceptor As String, uuid As String) As CfdiStatusInfo
+            Dim s = Pac.PacService.Status(rfcEmisor, rfcReceptor, uuid)
+            Return New CfdiStatusInfo With {.UUID = s.UUID, .Estado = s.Estado, .EsCancelable = s.EsCancelable, .EstatusCancelacion = s.EstatusCancelacion, .Fecha = s.Fecha}
+        End Function
+
+        Public Function EdicomConsultaCFDI(produccion As Boolean, user As String, password As String, rfcEmisor As String, rfcReceptor As String, uuid As String, total As Double) As CfdiStatusInfo
+            Return Status(rfcEmisor, rfcReceptor, uuid)
+        End Function
+
+        Public Function InvoiceOneConsultaCFDI(produccion As Boolean, user As String, password As String, uuid As String, rfcEmisor As String, rfcReceptor As String, total As Double) As CfdiStatusInfo
+            Return Status(rfcEmisor, rfcReceptor, uuid)
+        End Function
+    End Class
+End Namespace
