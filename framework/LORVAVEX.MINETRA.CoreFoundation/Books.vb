@@ -81,22 +81,22 @@ Namespace eBOOK.DataLayer
     End Class
 
     ''' <summary>Book documents read and written by field name.</summary>
-    Public Class Functions
-        Private Shared Function Book(ByVal bookNameOrId As Object, ByVal cs As String) As CLS_BookInfo
+    Public Module Functions
+        Private Function Book(ByVal bookNameOrId As Object, ByVal cs As String) As CLS_BookInfo
             Dim b As CLS_BookInfo = New CLS_Conf_Bloq With {.ConnectionString = cs}.GetBook(bookNameOrId)
             If b Is Nothing AndAlso TypeOf bookNameOrId Is String AndAlso IsNumeric(bookNameOrId) Then b = New CLS_Conf_Bloq With {.ConnectionString = cs}.GetBook(CInt(bookNameOrId))
             If b Is Nothing Then Throw New Exception(String.Format("El book {0} no existe.", bookNameOrId))
             Return b
         End Function
 
-        Public Shared Function GetHeaderTableName(ByVal bookName As String, Optional ByVal connectionString As String = "") As String
+        Public Function GetHeaderTableName(ByVal bookName As String, Optional ByVal connectionString As String = "") As String
             Return New CLS_MAESTRA With {.ConnectionString = connectionString}.GetHeaderTableName(bookName)
         End Function
-        Public Shared Function GetDetailTableName(ByVal bookName As String, Optional ByVal connectionString As String = "") As String
+        Public Function GetDetailTableName(ByVal bookName As String, Optional ByVal connectionString As String = "") As String
             Return New CLS_MAESTRA With {.ConnectionString = connectionString}.GetDetailTableName(bookName)
         End Function
 
-        Private Shared Function ToDict(ByVal fields As List(Of CLS_FieldValues), ByVal cols As DataColumnCollection) As Dictionary(Of String, Object)
+        Private Function ToDict(ByVal fields As List(Of CLS_FieldValues), ByVal cols As DataColumnCollection) As Dictionary(Of String, Object)
             Dim d As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
             If fields Is Nothing Then Return d
             For Each f In fields
@@ -107,7 +107,7 @@ Namespace eBOOK.DataLayer
             Return d
         End Function
 
-        Private Shared Sub InsertDetails(ByVal b As CLS_BookInfo, ByVal numDoc As Integer, ByVal details As List(Of List(Of CLS_FieldValues)), ByVal cs As String)
+        Private Sub InsertDetails(ByVal b As CLS_BookInfo, ByVal numDoc As Integer, ByVal details As List(Of List(Of CLS_FieldValues)), ByVal cs As String)
             If details Is Nothing OrElse details.Count = 0 Then Return
             Dim cols = Columns(cs, b.DetailTableName)
             Dim ren As Integer = ToInt(Scalar(cs, "SELECT MAX(NUM_REN) FROM [" & b.DetailTableName & "] WHERE NUM_DOC = @d", "@d", numDoc))
@@ -120,7 +120,7 @@ Namespace eBOOK.DataLayer
         End Sub
 
         ''' <summary>Inserts a document (header fields and detail rows); returns its NUM_DOC.</summary>
-        Public Shared Function InsertinBook(ByVal book As Object, ByVal headerFields As List(Of CLS_FieldValues), Optional ByVal detailRows As List(Of List(Of CLS_FieldValues)) = Nothing, Optional ByVal connectionString As String = "") As Integer
+        Public Function InsertinBook(ByVal book As Object, ByVal headerFields As List(Of CLS_FieldValues), Optional ByVal detailRows As List(Of List(Of CLS_FieldValues)) = Nothing, Optional ByVal connectionString As String = "") As Integer
             Dim b = Functions.Book(book, connectionString)
             Dim d = ToDict(headerFields, Columns(connectionString, b.HeaderTableName))
             Dim numDoc As Integer = New CLS_Conf_Bloq With {.ConnectionString = connectionString}.NextFolio(b.Id, b.HeaderTableName)
@@ -132,7 +132,7 @@ Namespace eBOOK.DataLayer
 
         ''' <summary>Updates the header of document numDoc; detail rows given replace its detail.
         ''' Returns the number of header rows changed.</summary>
-        Public Shared Function UpdateinBook(ByVal book As Object, ByVal headerFields As List(Of CLS_FieldValues), ByVal detailRows As List(Of List(Of CLS_FieldValues)), ByVal numDoc As Integer, Optional ByVal connectionString As String = "") As Integer
+        Public Function UpdateinBook(ByVal book As Object, ByVal headerFields As List(Of CLS_FieldValues), Optional ByVal detailRows As List(Of List(Of CLS_FieldValues)) = Nothing, Optional ByVal numDoc As Integer = 0, Optional ByVal connectionString As String = "") As Integer
             Dim b = Functions.Book(book, connectionString)
             Dim n As Integer = Db.Update(connectionString, b.HeaderTableName, ToDict(headerFields, Columns(connectionString, b.HeaderTableName)), "NUM_DOC", numDoc)
             If detailRows IsNot Nothing Then
@@ -141,7 +141,7 @@ Namespace eBOOK.DataLayer
             End If
             Return n
         End Function
-    End Class
+    End Module
 
     ''' <summary>One row of dbDOC_GRL01 (a template field) under its original column names.</summary>
     Public Class CLS_DOC_GRL01
@@ -293,7 +293,7 @@ Namespace eBook.BusinessLayer
         Private ReadOnly m_Book As CLS_BookInfo
         Private ReadOnly m_Cs As String
 
-        Public Sub New(ByVal book As Object, ByVal headerFilter As String, Optional ByVal detailFilter As String = "", Optional ByVal connectionString As String = "")
+        Public Sub New(ByVal book As Object, Optional ByVal headerFilter As String = "", Optional ByVal detailFilter As String = "", Optional ByVal connectionString As String = "")
             m_Cs = connectionString
             m_Book = New eBOOK.DataLayer.CLS_Conf_Bloq With {.ConnectionString = connectionString}.GetBook(book)
             If m_Book Is Nothing Then Return
@@ -386,6 +386,8 @@ Namespace eBook.BusinessLayer
 
     ''' <summary>Base of the module installers: declares the module's books and creates them.</summary>
     Public MustInherit Class CLS_AssemblyStructure
+        ''' <summary>The installer's progress: one row whose Message a progress window shows.</summary>
+        Public Property ProgressTable As DataTable = New LORVAVEX.PROCNASA.Data.GeneralTables.ProgressTableDataTable
         Public MustOverride Function GetAssemblyName() As String
         Public MustOverride Function GetAssemblyDescription() As String
         Public MustOverride Function GetAssemblyIcon() As System.Drawing.Image

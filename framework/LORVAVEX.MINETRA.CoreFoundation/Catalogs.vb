@@ -76,6 +76,13 @@ Namespace eBook.BusinessLayer
         Public Function GetReport(ByVal reportName As String) As CLS_ReportInfo
             Return FindOne(Of CLS_ReportInfo)(ConnectionString, "dbREPORTS", "Name", reportName)
         End Function
+        Public Function GetReport(ByVal reportId As Integer) As CLS_ReportInfo
+            Return FindOne(Of CLS_ReportInfo)(ConnectionString, "dbREPORTS", "Id", reportId)
+        End Function
+        ''' <summary>The report's questions in their order.</summary>
+        Public Function GetQuestions(ByVal reportId As Integer) As List(Of CLS_ReportQuestionInfo)
+            Return Find(Of CLS_ReportQuestionInfo)(ConnectionString, "dbREPORT_QUESTIONS", "ReportId", reportId).OrderBy(Function(q) q.Orden).ToList()
+        End Function
         Public Function GetSimpleHelpTable() As DataTable
             Return Table(ConnectionString, "SELECT Id, Name, Description FROM dbREPORTS ORDER BY Id")
         End Function

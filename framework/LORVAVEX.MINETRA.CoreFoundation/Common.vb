@@ -76,7 +76,10 @@ Namespace Common.DataLayer.DataAccess.SQL
             Return Db.Table(connectionString, sql)
         End Function
         Public Shared Function ExecuteNonQuery(ByVal sql As String, Optional ByVal connectionString As String = "", Optional ByVal timeoutSeconds As Integer = 30) As Integer
-            Return Db.Exec(connectionString, sql)
+            Using cn As New SqlClient.SqlConnection(Db.Cs(connectionString)), c As New SqlClient.SqlCommand(sql, cn) With {.CommandTimeout = timeoutSeconds}
+                cn.Open()
+                Return c.ExecuteNonQuery()
+            End Using
         End Function
     End Class
 End Namespace

@@ -177,7 +177,17 @@ End Module
 ''' <summary>Base of the data objects: one connection (empty means the system one) and SQL with
 ''' optional parameters (names in columns, values in values).</summary>
 Public Class CLS_BaseDataObject
-    Public Property ConnectionString As String = ""
+    Private m_Cs As String = ""
+    ''' <summary>The connection set, else the system one of the loaded settings.</summary>
+    Public Property ConnectionString As String
+        Get
+            If String.IsNullOrEmpty(m_Cs) AndAlso LORVAVEX.PROCNASA.[GLOBAL].CONFIG IsNot Nothing Then Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
+            Return m_Cs
+        End Get
+        Set(ByVal value As String)
+            m_Cs = value
+        End Set
+    End Property
 
     Private Shared Function Pairs(ByVal columns() As String, ByVal values() As Object) As Object()
         Dim l As New List(Of Object)
@@ -196,5 +206,11 @@ Public Class CLS_BaseDataObject
     End Function
     Public Function ExecuteScalar(ByVal sql As String, Optional ByVal columns() As String = Nothing, Optional ByVal values() As Object = Nothing) As Object
         Return Db.Scalar(ConnectionString, sql, Pairs(columns, values))
+    End Function
+    Public Function InsertinBook(ByVal book As Object, ByVal headerFields As List(Of Common.DataLayer.CLS_FieldValues), Optional ByVal detailRows As List(Of List(Of Common.DataLayer.CLS_FieldValues)) = Nothing) As Integer
+        Return eBOOK.DataLayer.Functions.InsertinBook(book, headerFields, detailRows, ConnectionString)
+    End Function
+    Public Function UpdateinBook(ByVal book As Object, ByVal headerFields As List(Of Common.DataLayer.CLS_FieldValues), Optional ByVal detailRows As List(Of List(Of Common.DataLayer.CLS_FieldValues)) = Nothing, Optional ByVal numDoc As Integer = 0) As Integer
+        Return eBOOK.DataLayer.Functions.UpdateinBook(book, headerFields, detailRows, numDoc, ConnectionString)
     End Function
 End Class

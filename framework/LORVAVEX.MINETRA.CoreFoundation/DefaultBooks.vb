@@ -154,31 +154,31 @@ Namespace eBook.BusinessLayer.DefaultBooks
         End Function
 
         ' Account ledgers: the entries of one account (and department) in a month or a year.
-        Private Function Auxiliar(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal polizaBook As String, ByVal anual As Boolean, ByVal depto As Boolean) As Integer
+        Private Function Auxiliar(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal polizaBook As String, ByVal anual As Boolean, ByVal depto As Boolean) As CLS_ReportInfo
             Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
             Dim sql = String.Format("SELECT p.*, c.Descripcion AS DescripcionCuenta FROM [{0}] p LEFT OUTER JOIN [{1}] c ON c.CveCtaContable = p.CveCtaContable WHERE p.CveCtaContable = @CUENTA AND p.AnioProceso = @ANIO", m.GetHeaderTableName(polizaBook), m.GetHeaderTableName(cuentaBook)) &
                 If(anual, "", " AND p.MesProceso = @MES") & If(depto, " AND p.CveDepartamento = @DEPTO", "") & " ORDER BY p.FechaPoliza, p.FolioPoliza"
             Dim qs As New List(Of CLS_ReportQuestionInfo) From {R.Ask("@CUENTA", "Cuenta", "TEXTO", GetHelp_Cuenta()), R.Ask("@ANIO", "Año", "NUMERO")}
             If Not anual Then qs.Add(R.Ask("@MES", "Mes", "NUMERO"))
             If depto Then qs.Add(R.Ask("@DEPTO", "Departamento", "TEXTO", New CLS_DepartamentoBAL().GetHelp_DepartamentoNivel8()))
-            Return R.GetOrCreate(name, desc, sql, qs.ToArray()).Id
+            Return R.GetOrCreate(name, desc, sql, qs.ToArray())
         End Function
-        Public Function GetOrCreateAuxiliarMensualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateAuxiliarMensualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Auxiliar(name, "Auxiliar de cuentas mensual", cuentaBook, deptoBook, polizaBook, False, False)
         End Function
-        Public Function GetOrCreateAuxiliarAnualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateAuxiliarAnualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Auxiliar(name, "Auxiliar de cuentas anual", cuentaBook, deptoBook, polizaBook, True, False)
         End Function
-        Public Function GetOrCreateAuxiliarMensualDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateAuxiliarMensualDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Auxiliar(name, "Auxiliar de cuentas por departamento", cuentaBook, deptoBook, polizaBook, False, True)
         End Function
-        Public Function GetOrCreateAuxiliarAnualDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateAuxiliarAnualDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Auxiliar(name, "Auxiliar anual de cuentas por departamento", cuentaBook, deptoBook, polizaBook, True, True)
         End Function
-        Public Function GetOrCreateAuxiliarMensualDeptoNivelReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateAuxiliarMensualDeptoNivelReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Auxiliar(name, "Auxiliar de cuentas por departamento y nivel", cuentaBook, deptoBook, polizaBook, False, True)
         End Function
-        Public Function GetOrCreateAuxiliarAnualDeptoNivelReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateAuxiliarAnualDeptoNivelReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Auxiliar(name, "Auxiliar anual de cuentas por departamento y nivel", cuentaBook, deptoBook, polizaBook, True, True)
         End Function
     End Class
@@ -213,28 +213,28 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Return Coll(Fld("CveCtaContable", "CLAVE", 20), Fld("CveDepartamento", "CLAVE", 20), Fld("Anio", "NUMERO"), Fld("Mes", "NUMERO"),
                         Fld("SaldoInicial", "NUMERO"), Fld("Cargos", "NUMERO"), Fld("Abonos", "NUMERO"), Fld("SaldoFinal", "NUMERO"))
         End Function
-        Private Function Report(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal saldoBook As String, ByVal where As String, ByVal mensual As Boolean, ByVal depto As Boolean) As Integer
+        Private Function Report(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal saldoBook As String, ByVal where As String, ByVal mensual As Boolean, ByVal depto As Boolean) As CLS_ReportInfo
             Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
             Dim sql = String.Format("SELECT s.CveCtaContable, c.Descripcion, {3}SUM(s.SaldoInicial) AS SaldoInicial, SUM(s.Cargos) AS Cargos, SUM(s.Abonos) AS Abonos, SUM(s.SaldoFinal) AS SaldoFinal " &
                 "FROM [{0}] s INNER JOIN [{1}] c ON c.CveCtaContable = s.CveCtaContable WHERE s.Anio = @ANIO{2} GROUP BY s.CveCtaContable, c.Descripcion{4} ORDER BY s.CveCtaContable",
                 m.GetHeaderTableName(saldoBook), m.GetHeaderTableName(cuentaBook), If(mensual, " AND s.Mes = @MES", "") & where, If(depto, "s.CveDepartamento, ", ""), If(depto, ", s.CveDepartamento", ""))
             Dim qs As New List(Of CLS_ReportQuestionInfo) From {R.Ask("@ANIO", "Año", "NUMERO")}
             If mensual Then qs.Add(R.Ask("@MES", "Mes", "NUMERO"))
-            Return R.GetOrCreate(name, desc, sql, qs.ToArray()).Id
+            Return R.GetOrCreate(name, desc, sql, qs.ToArray())
         End Function
-        Public Function GetOrCreateBalanzaComprobacionReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateBalanzaComprobacionReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Report(name, "Balanza de comprobación", cuentaBook, saldoBook, "", True, False)
         End Function
-        Public Function GetOrCreateBalanzaComprobacionAnualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateBalanzaComprobacionAnualReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Report(name, "Balanza de comprobación anual", cuentaBook, saldoBook, "", False, False)
         End Function
-        Public Function GetOrCreateBalanceGeneralReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateBalanceGeneralReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Report(name, "Balance general", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('A', 'P', 'C')", True, False)
         End Function
-        Public Function GetOrCreateEstadoResultadosReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateEstadoResultadosReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Report(name, "Estado de resultados", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('I', 'G')", True, False)
         End Function
-        Public Function GetOrCreateEstadoResultadosPorDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As Integer
+        Public Function GetOrCreateEstadoResultadosPorDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Report(name, "Estado de resultados por departamento", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('I', 'G')", True, True)
         End Function
     End Class

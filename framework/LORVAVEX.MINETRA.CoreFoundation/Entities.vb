@@ -137,14 +137,41 @@ Namespace eBook.EntityObjects.InternalBooks
         Public Property Id As Integer
         Public Property IdCicloDeFirmas As Integer
         Public Property MultiSelect As Boolean
-        Public Property Processes As String = ""
+        Public Property Processes As New List(Of CLS_SubsetProcessInfo)
         Public Property [ReadOnly] As Boolean
         Public Property SourceId As Integer
         Public Property SourceType As Integer
         Public Property Title As String = ""
     End Class
+    ''' <summary>A program a subset's screen runs on its rows (dbSubsetProcess).</summary>
+    Public Class CLS_SubsetProcessInfo
+        Public Property Id As Integer
+        Public Property SubsetId As Integer
+        Public Property ProcessName As String = ""
+        Public Property FullPath As String = ""
+        Public Property Parameters As String = ""
+        Public Property UpdateAfterExecution As Boolean
+        Public Property Visible As Boolean
+    End Class
 End Namespace
 Namespace eBook.EntityObjects
+    ''' <summary>A file kept for a program section and key (dbFileAttach), e.g. a report layout.</summary>
+    Public Class CLS_FileAttachInfo
+        Public Property Id As Integer
+        Public Property ProgramSec As String = ""
+        Public Property IdSec As Integer
+        Public Property AttachDate As Date
+        Public Property FileName As String = ""
+        Public Property FileData As Byte()
+    End Class
+    Public Class CLS_OLAPCubeInfo
+        Public Property Id As Integer
+        Public Property Name As String = ""
+        Public Property Description As String = ""
+        Public Property ReportSourceId As Integer
+        Public Property AllowExportExcel As Boolean
+        Public Property AllowPrintPreview As Boolean
+    End Class
     Public Class CLS_Bitacora_Info
         Public Property LogDate As Date
         Public Property LogType As Integer

@@ -169,6 +169,9 @@ Namespace eBook.BusinessLayer.InternalBooks
         Public Function GetEntityObject(ByVal programName As String, ByVal sectionName As String) As CLS_DatabaseConnectionInfo
             Return FindOne(Of CLS_DatabaseConnectionInfo)(ConnectionString, "dbDatabaseConnection", "ProgramName", programName, "ProgramSectionName", sectionName)
         End Function
+        Public Function Save(ByVal info As CLS_DatabaseConnectionInfo) As Integer
+            Return Db.Save(ConnectionString, "dbDatabaseConnection", info)
+        End Function
     End Class
 
     Public Class CLS_EmailTemplate
@@ -186,6 +189,9 @@ Namespace eBook.BusinessLayer.InternalBooks
         Inherits CLS_BaseDataObject
         Public Function GetEntityObject(ByVal code As String) As CLS_IntegradorConfigInfo
             Return FindOne(Of CLS_IntegradorConfigInfo)(ConnectionString, "dbIntegradorConfig", "Code", code)
+        End Function
+        Public Function GetEntityObject(ByVal id As Integer) As CLS_IntegradorConfigInfo
+            Return FindOne(Of CLS_IntegradorConfigInfo)(ConnectionString, "dbIntegradorConfig", "Id", id)
         End Function
         Friend Shared Function GetOrCreate(ByVal code As String, ByVal bookName As String, ByVal cs As String) As CLS_IntegradorConfigInfo
             Dim i = New CLS_IntegradorConfigBAL With {.ConnectionString = cs}.GetEntityObject(code)
@@ -269,6 +275,9 @@ Namespace eBook.BusinessLayer.InternalBooks
         Public Function GetEntityObject(ByVal code As String) As CLS_SemaphoreConfigInfo
             Return FindOne(Of CLS_SemaphoreConfigInfo)(ConnectionString, "dbSemaphoreConfig", "Code", code)
         End Function
+        Public Function GetEntityObject(ByVal id As Integer) As CLS_SemaphoreConfigInfo
+            Return FindOne(Of CLS_SemaphoreConfigInfo)(ConnectionString, "dbSemaphoreConfig", "Id", id)
+        End Function
         Public Function Save(ByVal info As CLS_SemaphoreConfigInfo) As Integer
             Return Db.Save(ConnectionString, "dbSemaphoreConfig", info)
         End Function
@@ -278,11 +287,20 @@ Namespace eBook.BusinessLayer.InternalBooks
     Public Class CLS_SubSet
         Inherits CLS_BaseDataObject
         Public Function GetSubSetConfiguration(ByVal code As String) As CLS_SubsetInfo
-            Return FindOne(Of CLS_SubsetInfo)(ConnectionString, "dbSubset", "Code", code)
+            Dim s = FindOne(Of CLS_SubsetInfo)(ConnectionString, "dbSubset", "Code", code)
+            If s IsNot Nothing Then s.Processes = Find(Of CLS_SubsetProcessInfo)(ConnectionString, "dbSubsetProcess", "SubsetId", s.Id)
+            Return s
         End Function
+        ''' <summary>Saves the subset and replaces its processes.</summary>
         Public Function Save(ByVal info As CLS_SubsetInfo) As Integer
             If info.Id = 0 Then info.Id = If(GetSubSetConfiguration(info.Code)?.Id, 0)
-            Return Db.Save(ConnectionString, "dbSubset", info)
+            Dim id = Db.Save(ConnectionString, "dbSubset", info)
+            Exec(ConnectionString, "DELETE FROM dbSubsetProcess WHERE SubsetId = @s", "@s", id)
+            For Each p In If(info.Processes, New List(Of CLS_SubsetProcessInfo))
+                p.Id = 0 : p.SubsetId = id
+                Db.Save(ConnectionString, "dbSubsetProcess", p)
+            Next
+            Return id
         End Function
     End Class
 

@@ -151,6 +151,41 @@ Namespace eBook.BusinessLayer.DefaultBooks
 End Namespace
 
 Namespace eBook.BusinessLayer
+    ''' <summary>Files kept by program section and key (dbFileAttach).</summary>
+    Public Class CLS_FileAttach
+        Inherits CLS_BaseDataObject
+        ''' <summary>The file of that section and key, or Nothing (its data is always read).</summary>
+        Public Function GetFileAttach(ByVal programSec As String, ByVal idSec As Integer, ByVal unused As Boolean) As CLS_FileAttachInfo
+            Return FindOne(Of CLS_FileAttachInfo)(ConnectionString, "dbFileAttach", "ProgramSec", programSec, "IdSec", idSec)
+        End Function
+        Public Function Save(ByVal info As CLS_FileAttachInfo) As Integer
+            Return Db.Save(ConnectionString, "dbFileAttach", info)
+        End Function
+    End Class
+
+    ''' <summary>OLAP cube views over a report (dbOLAPCube).</summary>
+    Public Class CLS_OLAPCube
+        Inherits CLS_BaseDataObject
+        Public Function FindBy(ByVal filter As CLS_OLAPCubeInfo) As List(Of CLS_OLAPCubeInfo)
+            Return Db.FindBy(Of CLS_OLAPCubeInfo)(ConnectionString, "dbOLAPCube", filter)
+        End Function
+        Public Function Save(ByVal info As CLS_OLAPCubeInfo) As Integer
+            Return Db.Save(ConnectionString, "dbOLAPCube", info)
+        End Function
+    End Class
+
+    ''' <summary>Variables kept for a session key (dbSESS_VARS), e.g. for a report to read.</summary>
+    Public Class CLS_SESS_VARS
+        Private ReadOnly m_Session As String
+        Public Sub New(ByVal session As String)
+            m_Session = session
+        End Sub
+        Public Sub putVar(ByVal name As String, ByVal value As Object)
+            Exec("", "DELETE FROM dbSESS_VARS WHERE SessionId = @s AND VarName = @n", "@s", m_Session, "@n", name)
+            Exec("", "INSERT INTO dbSESS_VARS (SessionId, VarName, VarValue) VALUES (@s, @n, @v)", "@s", m_Session, "@n", name, "@v", If(value, "").ToString())
+        End Sub
+    End Class
+
     ''' <summary>The program's log (dbBitacora).</summary>
     Public Class CLS_Bitacora
         Public Shared Function Save(ByVal info As CLS_Bitacora_Info) As Integer
@@ -193,7 +228,7 @@ Namespace Estuder.BusinessLayer
                 .OptionName = r("OPCION00").ToString(), .ProgramCode = r("PROGRAMCODE").ToString()}).ToList()
         End Function
         ''' <summary>The folder of that text under parentId, created when missing; returns its id.</summary>
-        Public Function CreateMenuItem(ByVal parentId As Integer, ByVal text As String, ByVal description As String, ByVal programCode As String) As Integer
+        Public Function CreateMenuItem(ByVal parentId As Integer, ByVal text As String, Optional ByVal description As String = "", Optional ByVal programCode As String = "") As Integer
             Dim id = ToInt(Scalar(ConnectionString, "SELECT TOP 1 ID FROM dbNIVMEN00 WHERE IDPADRE00 = @p AND OPCION00 = @o", "@p", parentId, "@o", text))
             If id > 0 Then Return id
             Return Db.Insert(ConnectionString, "dbNIVMEN00", New Dictionary(Of String, Object) From {{"IDPADRE00", parentId}, {"OPCION00", text}, {"DESCRIPCION", description}, {"PROGRAMCODE", programCode}}, "ID")
@@ -201,8 +236,8 @@ Namespace Estuder.BusinessLayer
         ''' <summary>The option of that text under parentId, created when missing; returns its id. The
         ''' target is an executable (EXE) or the id of a report, integrator, subset or semaphore.
         ''' Callers pass either (…, parameters, icon, x, programCode, y) or (…, icon, x, programCode, y).</summary>
-        Public Function CreateMenuOption(ByVal parentId As Integer, ByVal text As String, ByVal description As String, ByVal optionType As String, ByVal target As Object,
-                                         ByVal parameters As Object, Optional ByVal icon As Object = Nothing, Optional ByVal a As String = "", Optional ByVal b As String = "", Optional ByVal c As String = "") As Integer
+        Public Function CreateMenuOption(ByVal parentId As Integer, ByVal text As String, Optional ByVal description As String = "", Optional ByVal optionType As String = "", Optional ByVal target As Object = Nothing,
+                                         Optional ByVal parameters As Object = Nothing, Optional ByVal icon As Object = Nothing, Optional ByVal a As String = "", Optional ByVal b As String = "", Optional ByVal c As String = "") As Integer
             Dim programCode As String = b
             If TypeOf parameters Is Byte() Then
                 icon = parameters : parameters = "" : programCode = a

@@ -311,7 +311,6 @@ CREATE TABLE dbSubset (
     [DisplayPreviewButton] BIT NULL,
     [IdCicloDeFirmas] INT NULL,
     [MultiSelect] BIT NULL,
-    [Processes] NVARCHAR(255) NULL,
     [ReadOnly] BIT NULL,
     [SourceId] INT NULL,
     [SourceType] INT NULL,
@@ -387,4 +386,35 @@ CREATE TABLE dbSatellites (
     [IsActive] BIT NULL,
     [ProgramCode] NVARCHAR(255) NULL,
     [Version] NVARCHAR(255) NULL
+);
+-- subset processes, attached files, OLAP cubes, session variables
+CREATE TABLE dbSubsetProcess (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [SubsetId] INT NULL,
+    [ProcessName] NVARCHAR(255) NULL,
+    [FullPath] NVARCHAR(255) NULL,
+    [Parameters] NVARCHAR(255) NULL,
+    [UpdateAfterExecution] BIT NULL,
+    [Visible] BIT NULL
+);
+CREATE TABLE dbFileAttach (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [ProgramSec] NVARCHAR(100) NULL,
+    [IdSec] INT NULL,
+    [AttachDate] DATETIME NULL,
+    [FileName] NVARCHAR(255) NULL,
+    [FileData] VARBINARY(MAX) NULL
+);
+CREATE TABLE dbOLAPCube (
+    Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    [Name] NVARCHAR(255) NULL,
+    [Description] NVARCHAR(255) NULL,
+    [ReportSourceId] INT NULL,
+    [AllowExportExcel] BIT NULL,
+    [AllowPrintPreview] BIT NULL
+);
+CREATE TABLE dbSESS_VARS (
+    [SessionId] NVARCHAR(50) NOT NULL,
+    [VarName] NVARCHAR(100) NOT NULL,
+    [VarValue] NVARCHAR(MAX) NULL
 );

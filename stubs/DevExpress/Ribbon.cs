@@ -148,8 +148,10 @@ namespace DevExpress.XtraBars.Ribbon
                 {
                     if (!group.Visible) continue;
                     var box = new GroupBox { Text = group.Text, AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, Padding = new Padding(2) };
-                    var inner = new FlowLayoutPanel { Dock = DockStyle.Fill, AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, WrapContents = false };
+                    // Not docked: the box grows to the inner panel's preferred size, so every item shows.
+                    var inner = new FlowLayoutPanel { AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, WrapContents = false, Margin = Padding.Empty };
                     foreach (var link in group.ItemLinks) AddLink(inner.Controls, link);
+                    inner.Location = box.DisplayRectangle.Location;
                     box.Controls.Add(inner);
                     flow.Controls.Add(box);
                 }
