@@ -3,7 +3,7 @@ using System.Data;
 using System.Collections.Generic;
 using System.IO;
 using LORVAVEX. MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCuenta;
-using LORVAVEX. PROCNASA.GLOBAL;
+using static LORVAVEX. PROCNASA.GLOBAL;
 using LORVAVEX. MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtility;
 using LORVAVEX. MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.EstadosDeCuenta;
 

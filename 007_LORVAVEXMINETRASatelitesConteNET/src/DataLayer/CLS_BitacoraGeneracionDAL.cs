@@ -39,13 +39,13 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
             if (BitacoraGeneralInfo != null)
             {
                 List<CLS_FieldValues> Fields = new List<CLS_FieldValues>();
-                Fields.Add(new CLS_FieldValues("Anio", BitacoraGeneralInfo.Anio.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
+                Fields.Add(new CLS_FieldValues("Anio", BitacoraGeneralInfo.Anio.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
                 Fields.Add(new CLS_FieldValues("Archivo", BitacoraGeneralInfo.Archivo.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Ninguno));
                 // The date is sent as DateTime.ToString, so its text format depends on the current
                 // culture.
                 Fields.Add(new CLS_FieldValues("Fecha", BitacoraGeneralInfo.Fecha.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.DateHour));
-                Fields.Add(new CLS_FieldValues("Mes", BitacoraGeneralInfo.Mes.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
-                Fields.Add(new CLS_FieldValues("TipoArchivo", BitacoraGeneralInfo.TipoArchivo.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
+                Fields.Add(new CLS_FieldValues("Mes", BitacoraGeneralInfo.Mes.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
+                Fields.Add(new CLS_FieldValues("TipoArchivo", BitacoraGeneralInfo.TipoArchivo.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
                 int num = Functions.InsertinBook(BookName, Fields, null);
                 return true;
             }

@@ -48,11 +48,11 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
                 // NullReferenceException, so these fields must be set before saving.
                 Fields.Add(new CLS_FieldValues("RFCcliente", GeneralConfigEntity.RFCcliente.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Ninguno));
                 Fields.Add(new CLS_FieldValues("PathArchivosXML", GeneralConfigEntity.PathArchivosXML.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Ninguno));
-                Fields.Add(new CLS_FieldValues("ImportProcess", ImportProcess, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
-                Fields.Add(new CLS_FieldValues("IdProyectoEspirit", GeneralConfigEntity.IdProyectoEspirit.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
+                Fields.Add(new CLS_FieldValues("ImportProcess", ImportProcess, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
+                Fields.Add(new CLS_FieldValues("IdProyectoEspirit", GeneralConfigEntity.IdProyectoEspirit.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
                 // Version is stored as its underlying integer, so an enum value of 2 is saved as
                 // "2", not as its name.
-                Fields.Add(new CLS_FieldValues("Version", Convert.ToInt32(GeneralConfigEntity.Version).ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
+                Fields.Add(new CLS_FieldValues("Version", Convert.ToInt32(GeneralConfigEntity.Version).ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
                 Fields.Add(new CLS_FieldValues("PathImport", GeneralConfigEntity.PathImport.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Ninguno));
                 int num = Functions.InsertinBook(BookName, Fields, null, this.m_ConnectionString);
                 return num;
@@ -72,9 +72,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
                 List<CLS_FieldValues> Fields = new List<CLS_FieldValues>();
                 Fields.Add(new CLS_FieldValues("RFCcliente", GeneralConfigEntity.RFCcliente.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Ninguno));
                 Fields.Add(new CLS_FieldValues("PathArchivosXML", GeneralConfigEntity.PathArchivosXML.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Ninguno));
-                Fields.Add(new CLS_FieldValues("ImportProcess", ImportProcess, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
-                Fields.Add(new CLS_FieldValues("IdProyectoEspirit", GeneralConfigEntity.IdProyectoEspirit.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
-                Fields.Add(new CLS_FieldValues("Version", Convert.ToInt32(GeneralConfigEntity.Version).ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Numerico));
+                Fields.Add(new CLS_FieldValues("ImportProcess", ImportProcess, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
+                Fields.Add(new CLS_FieldValues("IdProyectoEspirit", GeneralConfigEntity.IdProyectoEspirit.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
+                Fields.Add(new CLS_FieldValues("Version", Convert.ToInt32(GeneralConfigEntity.Version).ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
                 Fields.Add(new CLS_FieldValues("PathImport", GeneralConfigEntity.PathImport.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Ninguno));
                 int num = Functions.UpdateinBook(BookName, Fields, null, GeneralConfigEntity.Id, this.m_ConnectionString);
                 return num;

@@ -7,7 +7,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer
     {
         
         Version_1_1,
-        Version_1_3
+        Version_1_3,
+        Version10 = Version_1_1, Version11 = Version_1_1, Version13 = Version_1_3 // names Sinf's forms use
     }
 
     /// <summary>

@@ -1,4 +1,4 @@
-namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.Properties {
+namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.Properties {
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "16.0.0.0")]
     [System.Diagnostics.DebuggerNonUserCodeAttribute()]
     [System.Runtime.CompilerServices.CompilerGeneratedAttribute()]

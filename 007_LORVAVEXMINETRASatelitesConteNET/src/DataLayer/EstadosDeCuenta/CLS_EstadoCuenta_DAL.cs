@@ -2,7 +2,7 @@ using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.EstadosDeCuen
 using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer;
 using LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer;
 using LORVAVEX.PROCNASA.DataAccess;
-using LORVAVEX.PROCNASA.GLOBAL;
+using static LORVAVEX.PROCNASA.GLOBAL;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -87,7 +87,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                     Field.Add(new CLS_FieldValues("DescripcionCCI", EstadosCuentaInfo.DescripcionCCI, LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.CARACTERES));
                     // ToString() formats the date with the current culture, so the book layer must
                     // parse it under that same culture.
-                    Field.Add(new CLS_FieldValues("FechaMovimientoBanco", EstadosCuentaInfo.FechaMovimientoBanco.ToString(), LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.FECHA));
+                    Field.Add(new CLS_FieldValues("FechaMovimientoBanco", EstadosCuentaInfo.FechaMovimientoBanco.ToString(), LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Fecha));
                     Field.Add(new CLS_FieldValues("Texto", EstadosCuentaInfo.Texto, LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.CARACTERES));
                     Field.Add(new CLS_FieldValues("ReferenciaERP", EstadosCuentaInfo.ReferenciaERP.ToString(), LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
                     Field.Add(new CLS_FieldValues("IdCuentaERP", EstadosCuentaInfo.IdCuentaERP.ToString(), LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));

@@ -15,8 +15,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
         #region [ENUM]
         public enum FieldType { Texto, Numero, Fecha, SINO }
         public enum PDFTypeMark { NoAplica, Subrayado, Resaltar, Tachado }
-        public enum PDFTypeMarking { MarcaDefault, NumeracionPorOrdenBusqueda, NumeracionPorValor }
-        public enum PDFSortType { Consecutivo, ReiniciarNumeracionPorArchivo }
+        public enum PDFTypeMarking { MarcaDefault, NumeracionPorOrdenBusqueda, NumeracionPorValor, Manual }
+        public enum PDFSortType { Consecutivo, ReiniciarNumeracionPorArchivo, CompletarNumeracion }
         public enum PDFBrandPlace { Columna, Fila }
         public enum Posicion { Arriba, Izquierda, Derecha, Abajo, PosicionPDF }
         #endregion

@@ -15,6 +15,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
         }
         public int Id { get; set; }
         public string Text { get; set; }        
+        public string Name { get; set; } public string Imagen { get; set; } public string Prefix { get; set; }
         public MarkStyle Mark { get; set; }
         public RowStyle Row { get; set; }
     }

@@ -15,6 +15,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
         public double Height { get; set; }        
         public int Order { get; set; }
         public bool ItIsValid { get; set; }
+        public string Key { get; set; } public string File { get; set; } public string FieldName { get; set; }
 
         public class FieldNames
         {
@@ -45,6 +46,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
         /// always holds the path of the last account used.
         /// </summary>
         public static string PathFileNameConfig = "Config\\ListSearch_{0}.xml";
+        public static string PathFileNameTmp = System.IO.Path.GetTempPath().TrimEnd(System.IO.Path.DirectorySeparatorChar);
 
         /// <summary>
         /// Returns an empty list, not null, when no file exists yet for the account. Any failure is

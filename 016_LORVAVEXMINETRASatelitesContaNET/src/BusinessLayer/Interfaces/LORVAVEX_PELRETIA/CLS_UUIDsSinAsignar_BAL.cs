@@ -9,7 +9,7 @@ using CoreFoundation = LORVAVEX.MINETRA.CoreFoundation;
 using CoreFoundationEntities = LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects;
 using CoreFoundationBAL = LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer;
 using CoreFoundationBOOKBAL = LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer;
-using LORVAVEX.PROCNASA.GLOBAL;
+using static LORVAVEX.PROCNASA.GLOBAL;
 using LORVAVEX.PROCNASA.DataAccess;
 
 namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.Interfaces.LORVAVEX_PELRETIA

@@ -4,10 +4,10 @@ using System.Data;
 using LORVAVEX.MINETRA.Satelites.ContaNET.ContaNetCore.EntityLayer.Interfaces.LORVAVEX_PELRETIA;
 using LORVAVEX.PROCNASA.DataAccess;
 using LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer;
-using LORVAVEX.PROCNASA.GLOBAL;
+using static LORVAVEX.PROCNASA.GLOBAL;
 using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer;
 
-namespace LORVAVEX.MINETRA.Satelites.ContaNET.ContaNetCore.DataLayer.Interfaces.LORVAVEX_PELRETIA {
+namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.DataLayer.Interfaces.LORVAVEX_PELRETIA {
     /// <summary>
     /// Reads and writes the rows of the book named by BookName, whose physical table is looked up
     /// at run time.
