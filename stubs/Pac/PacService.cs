@@ -51,7 +51,9 @@ namespace Pac
             var rows = Load();
             rows.Add(new[] { uuid, (string)c.Element(Cfdi + "Emisor")?.Attribute("Rfc") ?? "", (string)c.Element(Cfdi + "Receptor")?.Attribute("Rfc") ?? "", (string)c.Attribute("Total") ?? "", "V" });
             Save(rows);
-            return doc.Declaration + doc.ToString(SaveOptions.DisableFormatting);
+            var stamped = doc.Declaration + doc.ToString(SaveOptions.DisableFormatting);
+            DalvatixCentral.Register(stamped);
+            return stamped;
         }
 
         /// <summary>Cancels the issuer's UUIDs this PAC stamped; returns the acuse (status 201 cancelled, 205 unknown).</summary>

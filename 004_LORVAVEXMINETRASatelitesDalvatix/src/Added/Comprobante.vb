@@ -60,6 +60,7 @@ End Class
 
 ''' <summary>The general configuration loaded by the entry points (CLS_GeneralConfigBAL.LoadGeneralConfiguracion).</summary>
 Public Module MOD_General
+    Public gSystemConfig As New CLS_ConfiguracionInfo
     Public gGeneralConfig As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Dalvatix.CLS_GeneralConfigInfo
 End Module
 

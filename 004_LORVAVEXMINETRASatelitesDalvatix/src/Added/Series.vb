@@ -80,6 +80,15 @@ Namespace BusinessLayer
             Return If(series.Count = 0, "", " or (tbl.FolioSeries in (" & String.Join(",", series) & "))")
         End Function
 
+        ''' <summary>Per series, the percentage of its folio range already used.</summary>
+        Public Function GetPorcentajeFoliosConsumidos() As SortedList(Of String, Integer)
+            Dim r As New SortedList(Of String, Integer)
+            For Each s In GetSeries().Where(Function(x) x.Active AndAlso x.LastFolio > 0 AndAlso x.LastFolio >= x.FirstFolio)
+                r(s.Serie) = CInt(Math.Floor((s.NextFolio - s.FirstFolio) * 100.0 / (s.LastFolio - s.FirstFolio + 1)))
+            Next
+            Return r
+        End Function
+
         Public Function GetSerie(id As Integer) As CLS_SerieInfo
             Return Dao().GetSeries(" AND NUM_DOC = @p", {id}).FirstOrDefault()
         End Function

@@ -1,0 +1,145 @@
+' Written from the callers (issue 9): the interface settings (gSystemConfig, xFEC640110), the Dalvatix general
+' configuration, document types, payment accounts, the module installer and the central-service client.
+Imports System.IO
+Imports System.Xml.Serialization
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+
+''' <summary>Settings of the invoice interface (directories, printers, mail, interface kind).</summary>
+Public Class CLS_ConfiguracionInfo
+    Public Enum eInterfaseType
+        Alpha
+        Zensis
+        GenericMegaMax
+        Soldenia
+    End Enum
+    Public Enum eImportProcess
+        Manual
+    End Enum
+    Public Enum eFeedBackProcess
+        Ninguno
+    End Enum
+    Public Enum eEncodingType
+        UTF8
+        [Default]
+    End Enum
+    Public Property ModuleName As String = ""
+    Public Property ApplicationDirectory As String = ""
+    Public Property SucursalPrefix As String = ""
+    Public Property AutoStart As Boolean
+    Public Property AutomaticSendToMailFactura As Boolean
+    Public Property AutomaticSendToMailNota As Boolean
+    Public Property AutomaticSendToMailPagos As Boolean
+    Public Property DefaultMail As String = ""
+    Public Property AutomaticSendToPrinterFactura As Boolean
+    Public Property AutomaticSendToPrinterNota As Boolean
+    Public Property AutomaticSendToPrinterPagos As Boolean
+    Public Property PrinterNameFacturas As String = ""
+    Public Property PrinterNameFacturasAux As String = ""
+    Public Property PrinterNameNotas As String = ""
+    Public Property NumberOfCopiesFactura As Integer = 1
+    Public Property NumberOfCopiesNotas As Integer = 1
+    Public Property Attemps As Integer = 1
+    Public Property InputDirectory As String = ""
+    Public Property OutputDirectory As String = ""
+    Public Property TempDirectory As String = ""
+    Public Property AutoSaveClients As Boolean
+    Public Property AutoSaveProducts As Boolean
+    Public Property AutoPrintPreInvoice As Boolean
+    Public Property SavePrePago As Boolean
+    Public Property InterfaseType As eInterfaseType
+    Public Property ImportProcess As eImportProcess
+    Public Property FeedBackProcess As eFeedBackProcess
+    Public Property Encoding As eEncodingType
+    Public Property RfcCompany As String = ""
+    Public Property EbookServer As String = ""
+    Public Property EbookDatabase As String = ""
+    Public Property EbookUser As String = ""
+    Public Property EbookPassword As String = ""
+End Class
+
+''' <summary>Keeps the interface settings in eFactInterfase.xml in the working folder.</summary>
+Public Class CLS_ConfiguracionBAL
+    Private Shared ReadOnly FilePath As String = Path.Combine(Environment.CurrentDirectory, "eFactInterfase.xml")
+
+    Public Function LoadConfiguracionInterfase() As CLS_ConfiguracionInfo
+        If Not File.Exists(FilePath) Then Return Nothing
+        Using s = File.OpenRead(FilePath)
+            Return CType(New XmlSerializer(GetType(CLS_ConfiguracionInfo)).Deserialize(s), CLS_ConfiguracionInfo)
+        End Using
+    End Function
+
+    Public Sub Save(info As CLS_ConfiguracionInfo)
+        Using s = File.Create(FilePath)
+            Call New XmlSerializer(GetType(CLS_ConfiguracionInfo)).Serialize(s, info)
+        End Using
+    End Sub
+End Class
+
+''' <summary>Client of the central Dalvatix service (issued CFDIs by date, cancellations).</summary>
+Public Class CLS_DalvatixServiceProxy
+    Public Function GetCFDIsXFechas(rfc As String, fechaInicial As Date, fechaFinal As Date) As DataTable
+        Return Pac.DalvatixCentral.CfdisByDate(rfc, fechaInicial, fechaFinal)
+    End Function
+
+    Public Function CancelaCFDI(rfc As String, uuid As String) As Boolean
+        Return Pac.DalvatixCentral.Cancel(rfc, uuid)
+    End Function
+End Class
+
+Namespace BusinessLayer
+    Public Class CLS_GeneralConfigBAL
+        Inherits LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Dalvatix.CLS_GeneralConfigBAL
+    End Class
+
+    Public Class CLS_TipoComprobanteBAL
+        Public Property ConnectionString As String = ""
+        Public Function GetTipoComprobante(id As Integer) As CLS_TipoComprobanteInfo
+            Return New CLS_TipoComprobanteDAO With {.ConnectionString = ConnectionString}.GetTiposComprobante().FirstOrDefault(Function(t) t.Id = id)
+        End Function
+    End Class
+
+    ''' <summary>Sends the folios each series has used to the central service.</summary>
+    Public Class CLS_FoliosConsumidos_BAL
+        Public Sub SendFoliosToCentral()
+            For Each s In New CLS_SerieBAL().GetSeries()
+                Pac.DalvatixCentral.ReportFolios(s.Rfc, s.Serie, Math.Max(0, s.NextFolio - s.FirstFolio))
+            Next
+        End Sub
+    End Class
+
+    Namespace Complementos
+        Public Class CLS_CuentaPagoBAL
+            Inherits LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Dalvatix.CLS_CuentaPagoBAL
+        End Class
+    End Namespace
+
+    Namespace AssemblyStructures
+        ''' <summary>Installer of the Dalvatix books.</summary>
+        Public Class CLS_eFacturacion
+            Inherits CLS_AssemblyStructure
+            Private Const Name As String = "LORVAVEX.MINETRA.Satelites.Dalvatix"
+            Public Overrides Function GetAssemblyName() As String
+                Return Name
+            End Function
+            Public Overrides Function GetAssemblyDescription() As String
+                Return "Dalvatix"
+            End Function
+            Public Overrides Function GetAssemblyIcon() As Image
+                Return Nothing
+            End Function
+            Public Overrides Function GetAssemblyUrl() As String
+                Return ""
+            End Function
+            Public Overrides Function GetDefaultBookStruct() As List(Of CLS_BookStructure)
+                Dim catalogos As New CLS_CatalogosBAL
+                Return New List(Of CLS_BookStructure) From {
+                    New CLS_SerieBAL().GetSeriesBookStructure(Name), New CLS_CertificadoBAL().GetCertificateBookStructure(Name),
+                    New CLS_MailTemplateBAL().GetEmailBookStructure(Name), New CLS_ListanegraBAL().GetBookStructure(Name),
+                    New CLS_EstatusCobranzaBAL().GetEstatusCobranzaBookStructure(Name), New CLS_Pais_BAL().GetBookStructure(Name),
+                    New CLS_Estado_BAL().GetBookStructure(Name), New CLS_TipoNacionalidad_BAL().GetBookStructure(Name),
+                    catalogos.GetFormaPagoBookStructure(), catalogos.GetMetodoPagoBookStructure(),
+                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name)}
+            End Function
+        End Class
+    End Namespace
+End Namespace
