@@ -29,7 +29,7 @@ Public Class CLS_BasicSINFReportBAL
         data.DatosDeEmpresa()
         data.ConfigGeneralCXC()
         '-----------------------------
-        Dim Saldos As New CLS_SaldoBAL
+        Dim Saldos As New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_SaldoBAL
         Saldos.GetOrCreateBalanzaComprobacionReport("cxcBalanzaDeComprobacion", "ECUENTACONTABLE", "EDEPARTAMENTOCONTABLE", "ESALDO", "EPOLIZA")
         Saldos.GetOrCreateBalanzaComprobacionAnualReport("cxcBalanzaDeComprobacionAnual", "ECUENTACONTABLE", "EDEPARTAMENTOCONTABLE", "ESALDO", "EPOLIZA")
         Saldos.GetOrCreateEstadoResultadosReport("sinfEstadoDeResultados", "ECUENTACONTABLE", "EDEPARTAMENTOCONTABLE", "ESALDO", "EPOLIZA")
@@ -381,7 +381,7 @@ Public Class CLS_BasicSINFReportBAL
         Dim RepName As String = "cxcPolizasxFechaConUUID"
         Dim RepDesc As String = "Reporte de Pólizas x Fecha Con UUID"
         Dim Bal As New CLS_BasicCxCReportDAL()
-        Dim ScriptString As String = Bal.GetPolizasXFechaConUUIDScript()
+        Bal.GetPolizasXFechaConUUIDScript() : Dim ScriptString As String
         ' Builds "EXEC usp_RPT_CXCPOLIZASXFECHA03
         ' @INITIALDATE,@FINALDATE,@TIPOPOLIZA,@POLIZAXHOJA,@FOLINICIAL,@FOLFINAL,@NUMPOLIZA,@NUMPOLFIN".
         ' The eight names, in this order, must match the FilterName of the questions below.

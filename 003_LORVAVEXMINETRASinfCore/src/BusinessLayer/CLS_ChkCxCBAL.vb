@@ -242,7 +242,7 @@ Namespace BusinessLayer
 				bookStructList.Add(deptoBAL.GetBookStructure(m_AssemblyName))
 
 				'Se crea la estructura del book eClaveBusqueda.
-				Dim claveBusquedaBAL As New CLS_ClaveBusquedaBAL()
+				Dim claveBusquedaBAL As New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ClaveBusquedaBAL()
 				bookStructList.Add(claveBusquedaBAL.GetBookStructure(m_AssemblyName))
 
 				'Se crea la estructura del book eCuenta.
@@ -280,7 +280,7 @@ Namespace BusinessLayer
                 bookStructList.Add(polizaBAL.GetBookStructure(m_AssemblyName))
 
                 'Se crea el book de eSaldo
-                Dim DefaultBAL As New CLS_SaldoBAL()
+                Dim DefaultBAL As New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_SaldoBAL()
                 bookStructList.Add(DefaultBAL.GetBookStructure(m_AssemblyName))
 
                 'Se crea el book de eCliente
@@ -751,7 +751,7 @@ Namespace BusinessLayer
                 tMovsBAL.InsertaRegistrosDefault()
 
                 'Se crea el book eClaveBusqueda.
-                Dim claveBusquedaBAL As New CLS_ClaveBusquedaBAL()
+                Dim claveBusquedaBAL As New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ClaveBusquedaBAL()
                 claveBusquedaBAL.InsertaRegistrosDefault()
 
                 'Se crea el book eDepartamento.

@@ -106,7 +106,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
 
             ePoliza_Dataset = New CLS_BookDataset("ePoliza", "1 > 2")
 
-            Dim polizaRows As New List(Of EntityObjects.DefaultBooks.CLS_PolizaInfo)
+            Dim polizaRows As New List(Of CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_PolizaInfo)
             Dim ConceptoRow As DataRow
             Dim ImportaPoliza_BAL As New CLS_ImportaPolizaBAL
 

@@ -86,17 +86,17 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
             dtconfCXC = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT * FROM " & Tabla_cxcconfigG & " WHERE num_doc > 0 ", PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
             If dtconfCXC IsNot Nothing AndAlso dtconfCXC.Rows.Count > 0 Then
-                cuenta_IVA16 = dtconfCXC(0).Item("CveCtaIva16").ToString.Trim
-                cuenta_IVA11 = dtconfCXC(0).Item("CveCtaIva11").ToString.Trim
-                cuenta_Desctos = dtconfCXC(0).Item("CveCtaDescuento").ToString.Trim
-                cuenta_ISH = dtconfCXC(0).Item("CveCtaISH").ToString.Trim
-                cuenta_ISR = dtconfCXC(0).Item("CveCtaISR").ToString.Trim
-                cuenta_IVARetenido = dtconfCXC(0).Item("CveCtaIvaRetenido").ToString.Trim
-                cuenta_Propina = dtconfCXC(0).Item("CveCtaPropinaFront").ToString.Trim
-                cuenta_Ajuste = dtconfCXC(0).Item("CveCtaAjuste").ToString.Trim
-                FacturasAPolizasDolaresAsientoComplementaria = dtconfCXC(0).Item("FacturasAPolizasDolares").ToString.Trim
-                cuenta_ImpDerecho = dtconfCXC(0).Item("CveCtaImpDerecho").ToString.Trim
-                cuenta_ImpRetlocal = dtconfCXC(0).Item("CveCtaRetencionlocal").ToString.Trim
+                cuenta_IVA16 = dtconfCXC.Rows(0).Item("CveCtaIva16").ToString.Trim
+                cuenta_IVA11 = dtconfCXC.Rows(0).Item("CveCtaIva11").ToString.Trim
+                cuenta_Desctos = dtconfCXC.Rows(0).Item("CveCtaDescuento").ToString.Trim
+                cuenta_ISH = dtconfCXC.Rows(0).Item("CveCtaISH").ToString.Trim
+                cuenta_ISR = dtconfCXC.Rows(0).Item("CveCtaISR").ToString.Trim
+                cuenta_IVARetenido = dtconfCXC.Rows(0).Item("CveCtaIvaRetenido").ToString.Trim
+                cuenta_Propina = dtconfCXC.Rows(0).Item("CveCtaPropinaFront").ToString.Trim
+                cuenta_Ajuste = dtconfCXC.Rows(0).Item("CveCtaAjuste").ToString.Trim
+                FacturasAPolizasDolaresAsientoComplementaria = dtconfCXC.Rows(0).Item("FacturasAPolizasDolares").ToString.Trim
+                cuenta_ImpDerecho = dtconfCXC.Rows(0).Item("CveCtaImpDerecho").ToString.Trim
+                cuenta_ImpRetlocal = dtconfCXC.Rows(0).Item("CveCtaRetencionlocal").ToString.Trim
                 ' Only the 16% VAT account is required at this point. The other accounts are
                 ' checked by the Valida_ functions before posting.
                 If cuenta_IVA16 = "" Then

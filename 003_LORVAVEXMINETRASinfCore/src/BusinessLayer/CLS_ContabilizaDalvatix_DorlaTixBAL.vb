@@ -10,7 +10,7 @@ Namespace BusinessLayer
 ''' </summary>
 Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
     Dim ePoliza_Dataset As CLS_BookDataset
-    Dim Book_PreFacturas As EntityObjects.CLS_BookInfo
+    Dim Book_PreFacturas As CoreFoundation.eBook.EntityObjects.CLS_BookInfo
 
     ''' <summary>
     ''' Defaults to the current month and year. cargaVariableGlobales replaces both with the
@@ -48,9 +48,9 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
     ''' </summary>
     Public Sub cargaVariableGlobales(ByVal PreFacturaBookId As Integer)
         Try
-            Book_PreFacturas = New BusinessLayer.CLS_Book().GetBook(PreFacturaBookId)
-            Dim Project_Var As BusinessLayer.InternalBooks.CLS_ProjectVariableBAL = New BusinessLayer.InternalBooks.CLS_ProjectVariableBAL
-            Dim ProjectVariableInfo As EntityObjects.InternalBooks.CLS_ProjectVariableInfo
+            Book_PreFacturas = New CoreFoundation.eBook.BusinessLayer.CLS_Book().GetBook(PreFacturaBookId)
+            Dim Project_Var As CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProjectVariableBAL = New CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProjectVariableBAL
+            Dim ProjectVariableInfo As CoreFoundation.eBook.EntityObjects.InternalBooks.CLS_ProjectVariableInfo
             ProjectVariableInfo = Project_Var.GetProjectVariable(ProgramName, SectionName, "MesProceso")
             MesProceso = CInt(ProjectVariableInfo.NumeroValue)
             ProjectVariableInfo = Project_Var.GetProjectVariable(ProgramName, SectionName, "AnioProceso")
@@ -63,8 +63,8 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
     End Sub
     Private Sub obtenIdCapturaDePoliza()
         Try
-            Dim PolicyConfigInfo As New EntityObjects.InternalBooks.CLS_PolicyConfigInfo
-            PolicyConfigInfo = New BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza").GetCapturaPolizaCxC_CxP("PolizaCxC")
+            Dim PolicyConfigInfo As New CoreFoundation.eBook.EntityObjects.InternalBooks.CLS_PolicyConfigInfo
+            PolicyConfigInfo = New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza").GetCapturaPolizaCxC_CxP("PolizaCxC")
             ' A missing capture configuration leaves idCaptura_PolizaCxC unchanged instead of
             ' failing.
             If Not PolicyConfigInfo Is Nothing Then
@@ -83,7 +83,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
     Public Function carga_dtcxcConfigGral() As String
         carga_dtcxcConfigGral = ""
         Try
-            Dim Book As EntityObjects.CLS_BookInfo = New BusinessLayer.CLS_Book().GetBook("eConfigGral")
+            Dim Book As CoreFoundation.eBook.EntityObjects.CLS_BookInfo = New CoreFoundation.eBook.BusinessLayer.CLS_Book().GetBook("eConfigGral")
             Dim dt As DataTable
             Dim strTableName As String = ""
 
@@ -389,7 +389,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             ' in cxcFolioPolizaCanc. The cancellation check reads cxcFolioPolizaCanc first on the
             ' next run.
             If StatusFactura = "F" Then
-                Dim CLS_BookDocument_PreFactura = New BusinessLayer.CLS_Book_Document(Book_PreFacturas)
+                Dim CLS_BookDocument_PreFactura = New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(Book_PreFacturas)
                 CLS_BookDocument_PreFactura.SetNumDocto(RowFactura("Num_Doc"))
                 If CLS_BookDocument_PreFactura.dtEnc.Rows.Count > 0 Then
                     CLS_BookDocument_PreFactura.dtEnc.Rows(0).Item("cxcFolioPoliza") = nextPolizaFolio
@@ -400,7 +400,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
                 RowFactura("cxcFolioPoliza") = nextPolizaFolio
             End If
             If StatusFactura = "C" Then
-                Dim CLS_BookDocument_PreFactura = New BusinessLayer.CLS_Book_Document(Book_PreFacturas)
+                Dim CLS_BookDocument_PreFactura = New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(Book_PreFacturas)
                 CLS_BookDocument_PreFactura.SetNumDocto(RowFactura("Num_Doc"))
                 If CLS_BookDocument_PreFactura.dtEnc.Rows.Count > 0 Then
                     CLS_BookDocument_PreFactura.dtEnc.Rows(0).Item("cxcFolioPolizaCanc") = nextPolizaFolio
@@ -439,7 +439,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
                 ' Back-fills the folio on the pre-invoice when it was posted earlier but never
                 ' recorded. The invoice is still rejected.
                 If String.IsNullOrEmpty(RowFactura("cxcFolioPoliza").ToString.Trim) Then
-                    Dim CLS_BookDocument_PreFactura = New BusinessLayer.CLS_Book_Document(Book_PreFacturas)
+                    Dim CLS_BookDocument_PreFactura = New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(Book_PreFacturas)
                     CLS_BookDocument_PreFactura.SetNumDocto(RowFactura("Num_Doc"))
                     If CLS_BookDocument_PreFactura.dtEnc.Rows.Count > 0 Then
                         CLS_BookDocument_PreFactura.dtEnc.Rows(0).Item("cxcFolioPoliza") = FolioPoliza
@@ -492,7 +492,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
                 ' Back-fills cxcFolioPolizaCanc only when the row had no cancellation folio. The
                 ' cancellation is still rejected.
                 If String.IsNullOrEmpty(FolioPolizaCancelacion) Then
-                    Dim CLS_BookDocument_PreFactura = New BusinessLayer.CLS_Book_Document(Book_PreFacturas)
+                    Dim CLS_BookDocument_PreFactura = New CoreFoundation.eBook.BusinessLayer.CLS_Book_Document(Book_PreFacturas)
                     CLS_BookDocument_PreFactura.SetNumDocto(RowFactura("Num_Doc"))
                     If CLS_BookDocument_PreFactura.dtEnc.Rows.Count > 0 Then
                         CLS_BookDocument_PreFactura.dtEnc.Rows(0).Item("cxcFolioPolizaCanc") = FolioPoliza
@@ -608,7 +608,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
         Try
             If cuenta_Ajuste Is Nothing OrElse cuenta_Ajuste = "" Then
 
-                Dim Verifica = New BusinessLayer.DefaultBooks.CLS_CuentaContableBAL
+                Dim Verifica = New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_CuentaContableBAL
                 Verifica.VerifyCuentasContables()
                 ' 6300000002	AJUSTES POR REDONDEO (SOLBENO)			EGRESOS Ajustar al peso
                 '2017-04-18
@@ -1707,7 +1707,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             Dim strSql As String = ""
             Dim dt As DataTable = Nothing
             Dim rowsCliente() As DataRow = Nothing
-            Dim Book As EntityObjects.CLS_BookInfo = New BusinessLayer.CLS_Book().GetBook("eClient")
+            Dim Book As CoreFoundation.eBook.EntityObjects.CLS_BookInfo = New CoreFoundation.eBook.BusinessLayer.CLS_Book().GetBook("eClient")
             Dim strTableName As String = ""
             strTableName = Book.HeaderTableName
             strSql = "SELECT * FROM " & strTableName
@@ -1729,7 +1729,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
     ''' Every failure, including no match, is written to the console and rethrown as a plain
     ''' Exception whose message begins with Client.GetEntityObject:.
     ''' </summary>
-    Public Function GetClientSOLBENO(ByVal RFC As String, nombreComercial As String) As EntityObjects.DefaultBooks.CLS_ClientInfo
+    Public Function GetClientSOLBENO(ByVal RFC As String, nombreComercial As String) As CoreFoundation.eBook.EntityObjects.DefaultBooks.CLS_ClientInfo
         GetClientSOLBENO = Nothing
         Try
             Dim clientData As DataTable
@@ -1738,7 +1738,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
                 clientData = EVRERA.DataAccess.SqlHelper.ExecuteDatatable("SELECT * FROM " & BookName & " WHERE RFC='" & Replace(RFC, "'", "''") & "' AND nombreComercial='" & Replace(nombreComercial, "'", "''") & "' AND num_doc > 0", EVRERA.GLOBAL.CONFIG.SystemConnectionString)
 
                 If Not clientData Is Nothing AndAlso clientData.Rows.Count > 0 Then
-                    GetClientSOLBENO = (New DataLayer.DefaultBooks.CLS_ClientDAL).GetClient(clientData.Rows(0))
+                    GetClientSOLBENO = (New CoreFoundation.eBook.DataLayer.DefaultBooks.CLS_ClientDAL).GetClient(clientData.Rows(0))
                 Else
                     Throw New Exception("No encontré el registro deseado")
                 End If

@@ -164,7 +164,7 @@ Public Class CLS_ContabilizaPagoCxC_DorlaTixBAL
             Dim ComplementariaBUS As String = ""
             ' Only the first eConfigGral row with num_Doc > 0 is read, and having no such row
             ' throws.
-            ComplementariaBUS = SqlHelper.ExecuteDatatable("SELECT * FROM eConfigGral WHERE num_Doc>0", CONFIG.SystemConnectionString)(0)("SOLBENOCtaBancosCom").ToString.Trim
+            ComplementariaBUS = SqlHelper.ExecuteDatatable("SELECT * FROM eConfigGral WHERE num_Doc>0", CONFIG.SystemConnectionString).Rows(0)("SOLBENOCtaBancosCom").ToString.Trim
             If String.IsNullOrEmpty(ComplementariaBUS) Then
                 msgError = "Falta configurar en el book 'eConfigGral', cual será la cuenta SOLBENO CveCtaBancos_ComplementariaMExt."
                 Throw New Exception(msgError)

@@ -688,7 +688,7 @@ Public Class CLS_GenDoctosPagoBAL
             If Not drPro Is Nothing AndAlso drPro.Rows.Count > 0 Then
                 ' Only the first matching supplier row is used when several share the same ledger
                 ' account.
-                Dim CveFormaPago As String = drPro(0)("cxpFormaPago").ToString.Trim
+                Dim CveFormaPago As String = drPro.Rows(0)("cxpFormaPago").ToString.Trim
 
                 'Si esta vacia la forma de pago asigna la forma de pago de cheques
                 If String.IsNullOrEmpty(CveFormaPago) Then
@@ -724,7 +724,7 @@ Public Class CLS_GenDoctosPagoBAL
 
                     If Not drTab20 Is Nothing AndAlso drTab20.Rows.Count > 0 Then
                         Dim CveBusqDefault As String = ""
-                        CveBusqDefault = drTab20(0)("CveBusqDefault").ToString.Trim
+                        CveBusqDefault = drTab20.Rows(0)("CveBusqDefault").ToString.Trim
                         ' This assignment changes the instance field that GrabaDoctosGenerar
                         ' writes into CveBus17. When no cxpTab20 row matches the payment method,
                         ' the field keeps its previous value.

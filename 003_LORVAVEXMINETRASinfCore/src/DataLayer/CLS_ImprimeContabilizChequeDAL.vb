@@ -62,7 +62,7 @@ Namespace DataLayer
                 dtSalida = SqlHelper.ExecuteDatatable(strSql, CONFIG.SystemConnectionString)
                 If Not dtSalida Is Nothing Then
                     If dtSalida.Rows.Count > 0 Then
-                        CadSalida = dtSalida(0).Item("NUM_DOC").ToString
+                        CadSalida = dtSalida.Rows(0).Item("NUM_DOC").ToString
                     End If
                 End If
                 Return CadSalida

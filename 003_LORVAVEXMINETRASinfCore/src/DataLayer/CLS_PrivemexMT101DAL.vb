@@ -27,7 +27,7 @@ Namespace DataLayer
             Try
                 ' The header table is resolved at run time from the book name rather than taken
                 ' from HeaderTableName.
-                Dim HeaderTable As String = DataLayer.Functions.GetHeaderTableName(BookName, [GLOBAL].CONFIG.SystemConnectionString)
+                Dim HeaderTable As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName(BookName, [GLOBAL].CONFIG.SystemConnectionString)
                 ' Id is an Integer, so it is formatted as a bare numeric literal; only the first
                 ' returned row is read.
                 Dim Tb As DataTable = DataAccess.SqlHelper.ExecuteDatatable(String.Format("Select * from {0} where NUM_DOC = {1}", HeaderTable, Id), [GLOBAL].CONFIG.SystemConnectionString)
@@ -93,7 +93,7 @@ Namespace DataLayer
                     FieldValues.Add(New CLS_FieldValues("RegulatoryReporting", .RegulatoryReporting, ModEnums.FieldType.Normal))
                     FieldValues.Add(New CLS_FieldValues("DetailsOfCharges", .DetailsOfCharges, ModEnums.FieldType.Normal))
                 End With
-                Return DataLayer.Functions.InsertinBook(BookName, FieldValues, Nothing, [GLOBAL].CONFIG.SystemConnectionString)
+                Return CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(BookName, FieldValues, Nothing, [GLOBAL].CONFIG.SystemConnectionString)
             Catch ex As Exception
                 Dim ErrorMessage As String = String.Format("CLS_PrivemexMT101DAL.Insert: {0}", ex.Message)
                 Console.WriteLine(ErrorMessage)
@@ -128,7 +128,7 @@ Namespace DataLayer
                         FieldValues.Add(New CLS_FieldValues("DetailsOfCharges", .DetailsOfCharges, ModEnums.FieldType.Normal))
                     End With
                     ' The Integer from UpdateinBook is returned to the caller unchanged.
-                    Return DataLayer.Functions.UpdateinBook(BookName, FieldValues, Nothing, .Id, [GLOBAL].CONFIG.SystemConnectionString)
+                    Return CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(BookName, FieldValues, Nothing, .Id, [GLOBAL].CONFIG.SystemConnectionString)
                 End With
             Catch ex As Exception
                 Dim ErrorMessage As String = String.Format("CLS_PrivemexMT101DAL.Update: {0}", ex.Message)
