@@ -10,7 +10,7 @@ Namespace eBook.EntityObjects
     Public Class CLS_BookInfo
         ''' <summary>Status letter of the book (dbCONF_BLOQ.ESTATUS): A active, D in definition.</summary>
         Public Enum eStatus
-            Active = 65 : Activo = 65 : Alta = 65 : BOOK_ACTIVE = 65 : Publicado = 65
+            Active = 65 : Activo = 65 : Alta = 65 : BOOK_ACTIVE = 65 : Publicado = 65 : Open = 65 : Ready = 65 : Completar = 65
             Definition = 68
         End Enum
         Public Property Id As Integer
@@ -193,7 +193,7 @@ Namespace eBook.BusinessLayer
             Dim dt = Table("", "SELECT * FROM dbPLANTILLA WHERE Id = @i", "@i", templateId)
             If dt.Rows.Count = 0 Then Return
             Id = templateId : Description = dt.Rows(0)("Description").ToString() : Version = dt.Rows(0)("Version").ToString()
-            Fields = CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = templateId, .SectionType = ""})
+            Fields = CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = templateId, .SectionType = ChrW(0)})
         End Sub
     End Class
 
@@ -214,7 +214,7 @@ Namespace eBook.BusinessLayer
         ''' <summary>TEXTO, CLAVE, NUMERO, FECHA, SINO or ARCHIVO.</summary>
         Public Property FieldType As String = "TEXTO"
         Public Property Length As Integer = 50
-        Public Property SectionType As String = "E"
+        Public Property SectionType As Char = "E"c
         Public Property Coord_X As Integer
         Public Property Coord_Y As Integer
         Public Property Width As Integer
@@ -240,7 +240,7 @@ Namespace eBook.BusinessLayer
             Dim w As New List(Of Object)
             If filter.TemplateId > 0 Then w.AddRange({"TemplateId", filter.TemplateId})
             If Not String.IsNullOrEmpty(filter.FieldName) Then w.AddRange({"FieldName", filter.FieldName})
-            If Not String.IsNullOrEmpty(filter.SectionType) AndAlso filter.SectionType <> ChrW(0) Then w.AddRange({"SectionType", filter.SectionType})
+            If filter.SectionType <> ChrW(0) AndAlso filter.SectionType <> " "c Then w.AddRange({"SectionType", filter.SectionType.ToString()})
             Dim c As New CLS_Template_Field_Collection
             c.AddRange(Find(Of CLS_Template_Fields)("", TableName, w.ToArray()))
             Return c
@@ -478,7 +478,7 @@ Namespace eBOOK.BusinessLayer
         End Function
 
         Private Sub CreateTables(ByVal book As CLS_BookInfo)
-            Dim fields = If(book.TemplateId > 0, CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = book.TemplateId, .SectionType = ""}), New CLS_Template_Field_Collection)
+            Dim fields = If(book.TemplateId > 0, CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = book.TemplateId, .SectionType = ChrW(0)}), New CLS_Template_Field_Collection)
             MakeTable(book.HeaderTableName, "NUM_DOC INT NOT NULL PRIMARY KEY", fields.Where(Function(f) f.SectionType <> "D"))
             MakeTable(book.DetailTableName, "NUM_DOC INT NOT NULL, NUM_REN INT NOT NULL, PRIMARY KEY (NUM_DOC, NUM_REN)", fields.Where(Function(f) f.SectionType = "D"))
         End Sub
@@ -519,10 +519,10 @@ Namespace eBOOK.BusinessLayer
                 Else
                     tpl.Id = Db.Insert(ConnectionString, "dbPLANTILLA", tv)
                 End If
-                Dim current = CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = tpl.Id, .SectionType = ""})
+                Dim current = CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = tpl.Id, .SectionType = ChrW(0)})
                 For Each f In If(tpl.Fields, New CLS_Template_Field_Collection)
                     f.TemplateId = tpl.Id
-                    If String.IsNullOrEmpty(f.SectionType) Then f.SectionType = "E"
+                    If f.SectionType = ChrW(0) OrElse f.SectionType = " "c Then f.SectionType = "E"c
                     Dim same = current.FirstOrDefault(Function(c) String.Equals(c.FieldName, f.FieldName, StringComparison.OrdinalIgnoreCase) AndAlso c.SectionType = f.SectionType)
                     If same IsNot Nothing Then
                         f.Id = same.Id

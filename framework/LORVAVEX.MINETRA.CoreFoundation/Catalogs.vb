@@ -197,7 +197,7 @@ Namespace eBook.BusinessLayer
         Protected Sub LinkHelp(ByVal fieldName As String, ByVal helpId As Integer, Optional ByVal bookName As String = Nothing)
             Dim b = New CLS_Book With {.ConnectionString = ConnectionString}.GetBook(If(bookName, Me.BookName))
             If b Is Nothing Then Throw New Exception("El book " & If(bookName, Me.BookName) & " no existe.")
-            For Each f In CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = b.TemplateId, .FieldName = fieldName, .SectionType = ""})
+            For Each f In CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = b.TemplateId, .FieldName = fieldName, .SectionType = ChrW(0)})
                 f.HelpId = helpId
                 f.Save()
             Next

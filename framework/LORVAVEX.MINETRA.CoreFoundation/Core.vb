@@ -110,7 +110,7 @@ Friend Module Db
             If Not row.Table.Columns.Contains(m.Name) OrElse row(m.Name) Is DBNull.Value Then Continue For
             Dim vt As Type = MemberType(m)
             Dim v As Object = row(m.Name)
-            v = If(vt.IsEnum, [Enum].ToObject(vt, CInt(v)), If(vt Is GetType(Byte()), v, Convert.ChangeType(v, vt)))
+            v = If(vt.IsEnum, [Enum].ToObject(vt, CInt(v)), If(vt Is GetType(Byte()), v, If(vt Is GetType(Char), (v.ToString() & ChrW(0))(0), Convert.ChangeType(v, vt))))
             If TypeOf m Is FieldInfo Then DirectCast(m, FieldInfo).SetValue(o, v) Else DirectCast(m, PropertyInfo).SetValue(o, v, Nothing)
         Next
         Return o
@@ -122,6 +122,7 @@ Friend Module Db
             If cols IsNot Nothing AndAlso Not cols.Contains(m.Name) Then Continue For
             Dim v As Object = If(TypeOf m Is FieldInfo, DirectCast(m, FieldInfo).GetValue(o), DirectCast(m, PropertyInfo).GetValue(o, Nothing))
             If v IsNot Nothing AndAlso v.GetType().IsEnum Then v = CInt(v)
+            If TypeOf v Is Char Then v = If(CChar(v) = ChrW(0), "", v.ToString())
             d(m.Name) = v
         Next
         Return d
@@ -187,6 +188,13 @@ Public Class CLS_BaseDataObject
         Set(ByVal value As String)
             m_Cs = value
         End Set
+    End Property
+    ''' <summary>This object: derived data objects write CLS_BaseDataObject.ConnectionString for their own
+    ''' connection (004 CLS_ComprobanteDAO.2); a Shared property could not be set in the callers' object initializers.</summary>
+    Protected ReadOnly Property CLS_BaseDataObject As CLS_BaseDataObject
+        Get
+            Return Me
+        End Get
     End Property
 
     Private Shared Function Pairs(ByVal columns() As String, ByVal values() As Object) As Object()

@@ -363,15 +363,18 @@ Namespace eBook.BusinessLayer.DefaultBooks
             MyBase.New("eSupplier")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("Codigo", "CLAVE", 20), Fld("RazonSocial", "TEXTO", 200), Fld("RFC", "CLAVE", 15), Fld("CveCtaContable", "CLAVE", 20), Fld("Email", "TEXTO", 200), Fld("DiasCredito", "NUMERO"))
+            Return Coll(Fld("Codigo", "CLAVE", 20), Fld("RazonSocial", "TEXTO", 200), Fld("NombreComercial", "TEXTO", 200), Fld("RFC", "CLAVE", 15), Fld("CveCtaContable", "CLAVE", 20), Fld("Email", "TEXTO", 200), Fld("DiasCredito", "NUMERO"))
         End Function
         Public Function GetBookStructureSupplierUsers(ByVal assemblyName As String) As CLS_BookStructure
             Return Structure_(assemblyName, "eSupplierUsers", "Usuarios de proveedores", Coll(Fld("CodigoProveedor", "CLAVE", 20), Fld("Usuario", "TEXTO", 50), Fld("Email", "TEXTO", 200)))
         End Function
-        ''' <summary>The supplier's row (by Codigo or RFC), or Nothing.</summary>
-        Public Function GetSupplier(ByVal code As String) As DataRow
-            Dim dt = Rows("Codigo = @c OR RFC = @c", , {"@c", code})
-            Return If(dt.Rows.Count > 0, dt.Rows(0), Nothing)
+        ''' <summary>The supplier with that NUM_DOC (empty when there is none).</summary>
+        Public Function GetSupplier(ByVal code As Integer) As CLS_SupplierInfo
+            Dim dt = Rows("NUM_DOC = @c", , {"@c", code})
+            If dt.Rows.Count = 0 Then Return New CLS_SupplierInfo
+            Dim s = Fill(Of CLS_SupplierInfo)(dt.Rows(0))
+            s.Id = code
+            Return s
         End Function
         Public Function GetOrCreateDefaultIntegrador() As CLS_IntegradorConfigInfo
             Return CLS_IntegradorConfigBAL.GetOrCreate("eIntegradorProveedores", BookName, ConnectionString)
@@ -399,9 +402,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
         Public Function GetClient(ByVal rfc As String, Optional ByVal id As Integer = 0) As eBOOK.EntityObjects.DefaultBooks.CLS_ClientInfo
             Dim dt = If(id > 0, Rows("NUM_DOC = @i", , {"@i", id}), Rows("RFC = @r", , {"@r", rfc}))
             If dt.Rows.Count = 0 Then Return Nothing
-            Dim c = Fill(Of eBOOK.EntityObjects.DefaultBooks.CLS_ClientInfo)(dt.Rows(0))
-            c.Id = ToInt(dt.Rows(0)("NUM_DOC"))
-            Return c
+            Return New eBook.DataLayer.DefaultBooks.CLS_ClientDAL().GetClient(dt.Rows(0))
         End Function
         ''' <summary>Inserts the client or updates the one with the same RFC; returns its NUM_DOC.</summary>
         Public Function Save(ByVal client As eBOOK.EntityObjects.DefaultBooks.CLS_ClientInfo) As Integer
@@ -462,6 +463,17 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
                 Return ToInt(dt.Rows(0)("NUM_DOC"))
             End If
             Return eBOOK.DataLayer.Functions.InsertinBook(BookName, l, Nothing, ConnectionString)
+        End Function
+    End Class
+End Namespace
+
+Namespace eBook.DataLayer.DefaultBooks
+    Public Class CLS_ClientDAL
+        ''' <summary>The client of a row of book eClient (Id is its NUM_DOC).</summary>
+        Public Function GetClient(ByVal row As DataRow) As eBOOK.EntityObjects.DefaultBooks.CLS_ClientInfo
+            Dim c = Fill(Of eBOOK.EntityObjects.DefaultBooks.CLS_ClientInfo)(row)
+            c.Id = ToInt(row("NUM_DOC"))
+            Return c
         End Function
     End Class
 End Namespace

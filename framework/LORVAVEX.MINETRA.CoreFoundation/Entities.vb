@@ -55,7 +55,7 @@ Namespace eBook.EntityObjects.InternalBooks
     End Class
     Public Class CLS_EmailTemplateInfo
         Public Property Body As String = ""
-        Public Property DisplayName As Boolean
+        Public Property DisplayName As String = ""
         Public Property EmailSender As String = ""
         Public Property Id As Integer
         Public Property Name As String = ""
@@ -155,6 +155,10 @@ Namespace eBook.EntityObjects.InternalBooks
     End Class
 End Namespace
 Namespace eBook.EntityObjects
+    ''' <summary>The base field a template field stands for (CLS_Template_Fields.BaseField); Nada: none.</summary>
+    Public Enum Fields
+        Nada = -1 : Codigo = 0 : Descripcion = 1 : Clave = 2 : NombreContable = 3
+    End Enum
     ''' <summary>A file kept for a program section and key (dbFileAttach), e.g. a report layout.</summary>
     Public Class CLS_FileAttachInfo
         Public Property Id As Integer
@@ -303,6 +307,12 @@ Namespace eBOOK.EntityObjects.DefaultBooks
     End Class
 End Namespace
 Namespace eBook.EntityObjects.DefaultBooks
+    Public Class CLS_SupplierInfo
+        Public Property Id As Integer
+        Public Property RFC As String = ""
+        Public Property RazonSocial As String = ""
+        Public Property NombreComercial As String = ""
+    End Class
     Public Class CLS_CompaniaInfo
         Public Property Id As Integer
         Public Property NombreComercial As String = ""

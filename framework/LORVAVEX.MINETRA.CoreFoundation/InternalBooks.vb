@@ -145,6 +145,14 @@ Namespace eBook.BusinessLayer.InternalBooks
         End Function
     End Class
 
+    ''' <summary>Catalogue configurations (dbCatalogoConfig) by id.</summary>
+    Public Class CLS_CatalogoConfigBAL
+        Inherits CLS_BaseDataObject
+        Public Function GetEntityObject(ByVal id As Integer) As CLS_CatalogoConfigInfo
+            Return FindOne(Of CLS_CatalogoConfigInfo)(ConnectionString, "dbCatalogoConfig", "Id", id)
+        End Function
+    End Class
+
     ''' <summary>Buttons that programs show in their sections (dbButton).</summary>
     Public Class CLS_Button
         Inherits CLS_BaseDataObject

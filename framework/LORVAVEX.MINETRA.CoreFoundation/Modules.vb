@@ -246,8 +246,25 @@ Namespace Estuder.BusinessLayer
             If id > 0 Then Return id
             Dim kind As Integer = Array.IndexOf({"EXE", "INTEGRADOR", "REPORTE", "SUBSET", "SEMAFORO"}, (If(optionType, "")).ToUpperInvariant()) + 1
             Return Db.Insert(ConnectionString, "dbDBFILE01", New Dictionary(Of String, Object) From {{"IDPADRE01", parentId}, {"DESCCT01", text}, {"DESCRIPCION", description},
-                {"TIPO01", kind}, {"TIPOOPCION", optionType}, {"EXE01", If(kind = 1, CStr(target), "")}, {"DESCLG01", If(kind = 1, 0, ToInt(target))},
+                {"TIPO01", kind}, {"TIPOOPCION", optionType}, {"EXE01", If(TypeOf target Is String, CStr(target), "")}, {"DESCLG01", ToInt(target)},
                 {"PARAM01", If(parameters, "").ToString()}, {"ICONO01", If(TypeOf icon Is Byte(), icon, Nothing)}, {"PROGRAMCODE", programCode}}, "ID")
+        End Function
+        ''' <summary>The folder with that menu code, else CreateMenuItem's, which then takes the code.</summary>
+        Public Function CreateMenuItem(ByVal code As String, ByVal parentId As Integer, ByVal text As String, ByVal description As String, ByVal programCode As String) As Integer
+            Dim id = ToInt(Scalar(ConnectionString, "SELECT TOP 1 ID FROM dbNIVMEN00 WHERE CLAVE = @k", "@k", code))
+            If id > 0 Then Return id
+            id = CreateMenuItem(parentId, text, description, programCode)
+            Exec(ConnectionString, "UPDATE dbNIVMEN00 SET CLAVE = @k WHERE ID = @i", "@k", code, "@i", id)
+            Return id
+        End Function
+        ''' <summary>The option with that menu code, else CreateMenuOption's, which then takes the code.</summary>
+        Public Function CreateMenuOption(ByVal code As String, ByVal parentId As Integer, ByVal text As String, ByVal description As String, ByVal optionType As String, ByVal target As Object,
+                                         ByVal parameters As Object, Optional ByVal icon As Object = Nothing, Optional ByVal a As String = "", Optional ByVal b As String = "") As Integer
+            Dim id = ToInt(Scalar(ConnectionString, "SELECT TOP 1 ID FROM dbDBFILE01 WHERE CLAVE = @k", "@k", code))
+            If id > 0 Then Return id
+            id = CreateMenuOption(parentId, text, description, optionType, target, parameters, icon, a, b)
+            Exec(ConnectionString, "UPDATE dbDBFILE01 SET CLAVE = @k WHERE ID = @i", "@k", code, "@i", id)
+            Return id
         End Function
     End Class
 
