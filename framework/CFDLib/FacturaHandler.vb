@@ -11,6 +11,12 @@ Namespace Bussines
             Public Property EstatusCancelacion As String = ""
             Public Property Fecha As Date = Now
             Public Property AcuseXml As String = ""
+            ''' <summary>Same as Estado (Vigente, Cancelado, No Encontrado).</summary>
+            Public Property Estatus As String = ""
+            ''' <summary>The provider that answered (an ePSECFDI name).</summary>
+            Public Property PAC As String = ""
+            ''' <summary>SAT cancellation code: 0 cancelled, 903 not cancelled.</summary>
+            Public Property ExtraValue As String = ""
         End Class
 
         ''' <summary>Value of an attribute of the root (case-insensitive name, e.g. "version"/"Version"), "" when absent.</summary>
@@ -41,17 +47,18 @@ Namespace Bussines
             Return Cancel(rfc, rfc, {uuid}, resultado)
         End Function
 
-        Private Shared Function Status(rfcEmisor As String, rfcReceptor As String, uuid As String) As CfdiStatusInfo
+        Private Shared Function Status(rfcEmisor As String, rfcReceptor As String, uuid As String, Optional pacName As String = "") As CfdiStatusInfo
             Dim s = Pac.PacService.Status(rfcEmisor, rfcReceptor, uuid)
-            Return New CfdiStatusInfo With {.UUID = s.UUID, .Estado = s.Estado, .EsCancelable = s.EsCancelable, .EstatusCancelacion = s.EstatusCancelacion, .Fecha = s.Fecha}
+            Return New CfdiStatusInfo With {.UUID = s.UUID, .Estado = s.Estado, .Estatus = s.Estado, .EsCancelable = s.EsCancelable, .EstatusCancelacion = s.EstatusCancelacion,
+                .Fecha = s.Fecha, .PAC = pacName, .ExtraValue = If(s.Estado = "Cancelado", "0", "903")}
         End Function
 
         Public Function EdicomConsultaCFDI(produccion As Boolean, user As String, password As String, rfcEmisor As String, rfcReceptor As String, uuid As String, total As Double) As CfdiStatusInfo
-            Return Status(rfcEmisor, rfcReceptor, uuid)
+            Return Status(rfcEmisor, rfcReceptor, uuid, "EdicomConsulta")
         End Function
 
         Public Function InvoiceOneConsultaCFDI(produccion As Boolean, user As String, password As String, uuid As String, rfcEmisor As String, rfcReceptor As String, total As Double) As CfdiStatusInfo
-            Return Status(rfcEmisor, rfcReceptor, uuid)
+            Return Status(rfcEmisor, rfcReceptor, uuid, "InvoiceOneConsulta")
         End Function
     End Class
 End Namespace

@@ -22,6 +22,20 @@ Public Module MOD_Funciones
         End Try
     End Function
 
+    ''' <summary>Connection string of a project, as the licence service describes it.</summary>
+    Public Function GetProjectConnectionString(projectId As Integer) As String
+        With New LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer.CLS_LicenseServiceProxy().GetProject(projectId)
+            Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.BuildSQLConnectionString(.EbookServer, .EbookUser, .EbookPassword, .EbookDatabase)
+        End With
+    End Function
+
+    ''' <summary>Nothing when the satellite is active in the project's database (dbSatellites), else the reason.</summary>
+    Public Function GetSatelliteAlert(connectionString As String, programCode As String) As String
+        Dim active = New LORVAVEX.MINETRA.CoreFoundation.CLS_BaseDataObject With {.ConnectionString = connectionString}.ExecuteScalar("SELECT IsActive FROM dbSatellites WHERE ProgramCode = @p", {"@p"}, {programCode})
+        If active IsNot Nothing AndAlso Not IsDBNull(active) AndAlso CBool(active) Then Return Nothing
+        Return String.Format("El satélite {0} no está instalado o activo en el proyecto.", programCode)
+    End Function
+
     Public Function GetHeaderTableName(bookName As String, Optional connectionString As String = "") As String
         Return Functions.GetHeaderTableName(bookName, connectionString)
     End Function

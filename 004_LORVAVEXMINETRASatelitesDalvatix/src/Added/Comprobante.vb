@@ -40,20 +40,22 @@ End Class
 
 ''' <summary>Series assigned to users (book eFact_UserSerie).</summary>
 Public Class CLS_UserSerieBAL
+    Public Property ConnectionString As String = ""
     Public Function GetUserSerie(ByVal Filter As String) As List(Of CLS_UserSerieInfo)
-        Dim tab = MOD_Funciones.GetHeaderTableName("eFact_UserSerie")
+        Dim tab = MOD_Funciones.GetHeaderTableName("eFact_UserSerie", ConnectionString)
         If String.IsNullOrEmpty(tab) Then Return New List(Of CLS_UserSerieInfo)
-        Return New CLS_BaseDataObject().ExecuteDatatable(String.Format("select * from {0} where num_doc > 0 and ({1})", tab, Filter)).AsEnumerable().
+        Return New CLS_BaseDataObject With {.ConnectionString = ConnectionString}.ExecuteDatatable(String.Format("select * from {0} where num_doc > 0 and ({1})", tab, Filter)).AsEnumerable().
             Select(Function(r) New CLS_UserSerieInfo With {.Id = r("NUM_DOC"), .Serie = r("Serie").ToString(), .AsignadoAUsuario = r("AsignadoAUsuario").ToString()}).ToList()
     End Function
 End Class
 
 ''' <summary>Branches assigned to users (book eFact_UserSucursal).</summary>
 Public Class CLS_UserSucursalBAL
+    Public Property ConnectionString As String = ""
     Public Function GetUserSucursal(ByVal Filter As String) As List(Of CLS_UserSucursalInfo)
-        Dim tab = MOD_Funciones.GetHeaderTableName("eFact_UserSucursal")
+        Dim tab = MOD_Funciones.GetHeaderTableName("eFact_UserSucursal", ConnectionString)
         If String.IsNullOrEmpty(tab) Then Return New List(Of CLS_UserSucursalInfo)
-        Return New CLS_BaseDataObject().ExecuteDatatable(String.Format("select * from {0} where num_doc > 0 and ({1})", tab, Filter)).AsEnumerable().
+        Return New CLS_BaseDataObject With {.ConnectionString = ConnectionString}.ExecuteDatatable(String.Format("select * from {0} where num_doc > 0 and ({1})", tab, Filter)).AsEnumerable().
             Select(Function(r) New CLS_UserSucursalInfo With {.Id = r("NUM_DOC"), .Sucursal = r("Sucursal").ToString(), .AsignadoAUsuario = r("AsignadoAUsuario").ToString()}).ToList()
     End Function
 End Class

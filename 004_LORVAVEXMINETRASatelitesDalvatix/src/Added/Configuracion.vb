@@ -94,7 +94,16 @@ Namespace BusinessLayer
     Public Class CLS_TipoComprobanteBAL
         Public Property ConnectionString As String = ""
         Public Function GetTipoComprobante(id As Integer) As CLS_TipoComprobanteInfo
-            Return New CLS_TipoComprobanteDAO With {.ConnectionString = ConnectionString}.GetTiposComprobante().FirstOrDefault(Function(t) t.Id = id)
+            Return GetTiposComprobante().FirstOrDefault(Function(t) t.Id = id)
+        End Function
+        Public Function GetTiposComprobante() As List(Of CLS_TipoComprobanteInfo)
+            Return New CLS_TipoComprobanteDAO With {.ConnectionString = ConnectionString}.GetTiposComprobante()
+        End Function
+        Public Function FindBy(filter As CLS_TipoComprobanteInfo) As List(Of CLS_TipoComprobanteInfo)
+            Return New CLS_TipoComprobanteDAO With {.ConnectionString = ConnectionString}.FindBy(filter)
+        End Function
+        Public Function GetTipoComprobanteByClave(clave As String) As CLS_TipoComprobanteInfo
+            Return GetTiposComprobante().FirstOrDefault(Function(t) String.Equals(t.Clave.Trim(), If(clave, "").Trim(), StringComparison.OrdinalIgnoreCase))
         End Function
     End Class
 
@@ -132,13 +141,13 @@ Namespace BusinessLayer
             End Function
             Public Overrides Function GetDefaultBookStruct() As List(Of CLS_BookStructure)
                 Dim catalogos As New CLS_CatalogosBAL
-                Return New List(Of CLS_BookStructure) From {
+                Return Complementos.CLS_ComercioExteriorBAL.GetBookStructures(Name).Concat(New List(Of CLS_BookStructure) From {
                     New CLS_SerieBAL().GetSeriesBookStructure(Name), New CLS_CertificadoBAL().GetCertificateBookStructure(Name),
                     New CLS_MailTemplateBAL().GetEmailBookStructure(Name), New CLS_ListanegraBAL().GetBookStructure(Name),
                     New CLS_EstatusCobranzaBAL().GetEstatusCobranzaBookStructure(Name), New CLS_Pais_BAL().GetBookStructure(Name),
                     New CLS_Estado_BAL().GetBookStructure(Name), New CLS_TipoNacionalidad_BAL().GetBookStructure(Name),
                     catalogos.GetFormaPagoBookStructure(), catalogos.GetMetodoPagoBookStructure(),
-                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name)}
+                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name)}).ToList()
             End Function
         End Class
     End Namespace

@@ -36,6 +36,10 @@ Public Class CLS_TipoComprobanteInfo
     Public Property Descripcion As String = ""
     ''' <summary>Id of the operation kind (CFDLib.TipoOperacion).</summary>
     Public Property TipoOperacion As Integer
+    Public Property CFDDirection As CLS_ComprobanteInfo.eCFDDirection
+    Public Property TipoCfd As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.TypeCFD
+    Public Property IsRetencion As Boolean
+    Public Property Clave As String = ""
 End Class
 
 Public Class CLS_EstatusCobranzaInfo
@@ -59,7 +63,7 @@ Public Class CLS_FileInfo
     Public Property Fecha As Date = Now
 End Class
 
-Public Class CLS_RuleInfo
+Partial Public Class CLS_RuleInfo
     Public Property Id As Integer
     Public Property TemplateId As Integer
     Public Property Nombre As String = ""
@@ -108,10 +112,15 @@ Public Class CLS_FacturasCancelacion_Info
         RespuestaPendienteAProveedor = 2
     End Enum
 
+    ''' <summary>One query of the request (a detail row; column names end in _).</summary>
     Public Class DetailsInfo
         Public Property Id As Integer
-        Public Property UUID As String = ""
-        Public Property Estatus As String = ""
+        Public Property FechaConsulta_ As Date
+        Public Property Usuario_ As String = ""
+        Public Property UUID_ As String = ""
+        Public Property FolioSerie_ As String = ""
+        Public Property FolioNumber_ As Integer
+        Public Property PSECFDI_ As Integer
     End Class
 
     Public Property Id As Integer

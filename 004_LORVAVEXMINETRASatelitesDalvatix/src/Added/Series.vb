@@ -1,6 +1,7 @@
 ' Written from the callers (issue 9): folio series (book eFact_Series, folio ranges in its detail) and document types (book eFact_OperType).
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
+Imports LORVAVEX.MINETRA.Satelites.Dalvatix.DataLayer
 
 Public Class CLS_FoliosInfo
     Public Property ApprovalNumber As Integer
@@ -33,6 +34,7 @@ Public Class CLS_SerieInfo
     Public Property Folios As New List(Of CLS_FoliosInfo)
 End Class
 
+Namespace DataLayer
 Public Class CLS_SerieDAO
     Inherits CLS_BaseDataObject
     Public Const BookName As String = "eFact_Series"
@@ -54,7 +56,15 @@ Public Class CLS_SerieDAO
     Public Function GetSerieBySerie(serie As String) As CLS_SerieInfo
         Return GetSeries(" AND Serie = @p", {serie}).FirstOrDefault()
     End Function
+
+    ''' <summary>The invoice (not retention) series; filter is a condition on the user-series book (alias us), e.g. us.AsignadoAUsuario='X'.</summary>
+    Public Function GetSeriesComprobantes(Optional filter As String = "") As List(Of CLS_SerieInfo)
+        Dim w As String = " AND (IsRetencion IS NULL OR IsRetencion = 0)"
+        If filter <> "" Then w &= " AND Serie IN (SELECT us.Serie FROM [" & GetHeaderTableName("eFact_UserSerie", ConnectionString) & "] us WHERE " & filter & ")"
+        Return GetSeries(w)
+    End Function
 End Class
+End Namespace
 
 Namespace BusinessLayer
     Public Class CLS_SerieBAL
@@ -67,6 +77,15 @@ Namespace BusinessLayer
 
         Public Function GetSeries() As List(Of CLS_SerieInfo)
             Return Dao().GetSeries()
+        End Function
+
+        Public Function GetSeriesComprobantes() As List(Of CLS_SerieInfo)
+            Return Dao().GetSeriesComprobantes()
+        End Function
+
+        ''' <summary>The series (the folio is not needed to tell series apart here).</summary>
+        Public Function GetSeriesBySerieFolio(serie As String, folio As Integer) As CLS_SerieInfo
+            Return GetSeriesBySerie(serie)
         End Function
 
         Public Function GetSeriesBySerie(serie As String) As CLS_SerieInfo
@@ -87,6 +106,28 @@ Namespace BusinessLayer
                 r(s.Serie) = CInt(Math.Floor((s.NextFolio - s.FirstFolio) * 100.0 / (s.LastFolio - s.FirstFolio + 1)))
             Next
             Return r
+        End Function
+
+        ''' <summary>Stores the series (a new one when Id is 0); with CreateBook its operation book eFact_S{Serie}09 is
+        ''' made when missing and its fields checked. Returns the series' Id.</summary>
+        Public Function Save(SerieInfo As CLS_SerieInfo, CreateBook As Boolean) As Integer
+            If CreateBook Then
+                Dim name As String = String.Format("eFact_S{0}09", SerieInfo.Serie)
+                Dim bk As New CLS_Book With {.ConnectionString = ConnectionString}
+                SerieInfo.BookId = If(bk.ChkifBookExists(name), bk.GetBookId(name), MOD_Funciones.CreateBook(name, "Prefacturas de la serie " & SerieInfo.Serie, True, False, 0, ConnectionString))
+                Call New CLS_OperacionDAO With {.ConnectionString = ConnectionString}.CheckFields(name)
+            End If
+            Dim f As New List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)
+            For Each p In GetType(CLS_SerieInfo).GetProperties().Where(Function(x) x.Name <> "Id" AndAlso x.Name <> "Folios")
+                Dim v = p.GetValue(SerieInfo, Nothing)
+                f.Add(New LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues(p.Name, If(TypeOf v Is Boolean, If(CBool(v), 1, 0), v)))
+            Next
+            If SerieInfo.Id > 0 Then
+                LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(CLS_SerieDAO.BookName, f, Nothing, SerieInfo.Id, ConnectionString)
+            Else
+                SerieInfo.Id = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(CLS_SerieDAO.BookName, f, Nothing, ConnectionString)
+            End If
+            Return SerieInfo.Id
         End Function
 
         Public Function GetSerie(id As Integer) As CLS_SerieInfo
@@ -115,10 +156,20 @@ Public Class CLS_TipoComprobanteDAO
 
     Public Function GetTiposComprobante() As List(Of CLS_TipoComprobanteInfo)
         Dim l As New List(Of CLS_TipoComprobanteInfo)
-        For Each r As DataRow In ExecuteDatatable("SELECT * FROM [" & GetHeaderTableName(BookName, ConnectionString) & "] WHERE NUM_DOC > 0 ORDER BY NUM_DOC").Rows
-            l.Add(New CLS_TipoComprobanteInfo With {.Id = CInt(r("NUM_DOC")), .Descripcion = If(r.Table.Columns.Contains("Descripcion"), r("Descripcion").ToString(), ""),
-                    .TipoOperacion = If(r.Table.Columns.Contains("TipoOperacion") AndAlso Not IsDBNull(r("TipoOperacion")), CInt(r("TipoOperacion")), 0)})
+        Dim table As String = GetHeaderTableName(BookName, ConnectionString)
+        If String.IsNullOrEmpty(table) Then Return l
+        For Each r As DataRow In ExecuteDatatable("SELECT * FROM [" & table & "] WHERE NUM_DOC > 0 ORDER BY NUM_DOC").Rows
+            Dim t As New CLS_TipoComprobanteInfo With {.Id = CInt(r("NUM_DOC"))}
+            For Each p In GetType(CLS_TipoComprobanteInfo).GetProperties()
+                If p.Name <> "Id" AndAlso r.Table.Columns.Contains(p.Name) AndAlso Not IsDBNull(r(p.Name)) Then p.SetValue(t, CTypeDynamic(If(p.PropertyType.IsEnum, CInt(r(p.Name)), r(p.Name)), p.PropertyType), Nothing)
+            Next
+            l.Add(t)
         Next
         Return l
+    End Function
+
+    ''' <summary>The document types of the filter's direction (CFDDirection).</summary>
+    Public Function FindBy(filter As CLS_TipoComprobanteInfo) As List(Of CLS_TipoComprobanteInfo)
+        Return GetTiposComprobante().Where(Function(t) t.CFDDirection = filter.CFDDirection).ToList()
     End Function
 End Class

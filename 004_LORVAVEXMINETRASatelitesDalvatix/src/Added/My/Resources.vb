@@ -43,6 +43,23 @@ Namespace My.Resources
             End Get
         End Property
 
+        ''' <summary>Button icons (blank placeholders).</summary>
+        Friend ReadOnly Property PDF As Drawing.Bitmap
+            Get
+                Return New Drawing.Bitmap(16, 16)
+            End Get
+        End Property
+        Friend ReadOnly Property ExportXML As Drawing.Bitmap
+            Get
+                Return New Drawing.Bitmap(16, 16)
+            End Get
+        End Property
+        Friend ReadOnly Property Bitacora As Drawing.Bitmap
+            Get
+                Return New Drawing.Bitmap(16, 16)
+            End Get
+        End Property
+
         Private Function Sheet(rows As String) As Byte()
             Using wb As New ClosedXML.Excel.XLWorkbook(), ms As New IO.MemoryStream()
                 Dim ws = wb.Worksheets.Add("Hoja1")
