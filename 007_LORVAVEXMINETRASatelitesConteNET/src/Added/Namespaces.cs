@@ -9,6 +9,9 @@ global using LORVAVEX.MINETRA.Satelites.ContaNET.Core.EntityLayer.Interfaces.LOR
 global using LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer;
 global using RowStyle = LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtility.RowStyle;
 global using CLS_ExternalAccountStatements_BAL = LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.EstadosDeCuenta.CLS_ExternalAccountStatements_BAL;
+global using CLS_EstadoCuenta_BAL = LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.EstadosDeCuenta.CLS_EstadoCuenta_BAL;
+global using CLS_MovimientosEstadosCuentaERP_BAL = LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.EstadosDeCuenta.CLS_MovimientosEstadosCuentaERP_BAL;
+global using CLS_PapelTrabajoERP_BAL = LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.EstadosDeCuenta.CLS_PapelTrabajoERP_BAL;
 
 namespace LORVAVEX.MINETRA.EntityLayer { }
 namespace eFacturas.Cryptography.BusinessLayer { }

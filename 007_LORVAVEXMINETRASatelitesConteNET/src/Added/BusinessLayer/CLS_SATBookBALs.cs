@@ -60,7 +60,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             string table = Functions.GetHeaderTableName(CLS_ContabilidadPolizasSATDAL.BookName);
             if (string.IsNullOrEmpty(table)) return;
             foreach (var f in Fields)
-                SqlHelper.ExecuteNonQuery(string.Format("IF COL_LENGTH('{0}', '{1}') IS NULL ALTER TABLE {0} ADD {1} {2} NULL", table, f.Name,
+                SqlHelper.ExecuteNonQuery(string.Format("IF NOT EXISTS (SELECT 1 FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = '{0}' AND COLUMN_NAME = '{1}') ALTER TABLE {0} ADD {1} {2} NULL", table, f.Name,
                     f.Type == "NUMERO" ? "DECIMAL(18,4)" : f.Type == "FECHA" ? "DATETIME" : "VARCHAR(" + f.Length + ")"), CONFIG.SystemConnectionString);
         }
 
