@@ -8,6 +8,8 @@ using Microsoft.SqlServer.TransactSql.ScriptDom;
 namespace SqlServerStandIn;
 
 class SqlError : Exception { public int Number; public SqlError(int n, string m) : base(m) { Number = n; } }
+record TableRef(string Name);
+record TableValue(string Type, List<object[]> Rows);
 class ReturnSignal : Exception { public object Value; }
 class BreakSignal : Exception { }
 class ContinueSignal : Exception { }
@@ -16,6 +18,8 @@ class Scope
 {
     public readonly Dictionary<string, object> Vars = new(StringComparer.OrdinalIgnoreCase);
     public readonly Dictionary<string, string> Types = new(StringComparer.OrdinalIgnoreCase);
+    public readonly Dictionary<string, string> Tables = new(StringComparer.OrdinalIgnoreCase); // table variable -> temp table
+    public readonly List<string> Owned = new();
     public void Set(string name, object v) =>
         Vars[name] = Types.TryGetValue(name, out var t) && v != null && !(v is DBNull) ? Functions.ConvertTo(t, Values.ToDb(v), 0) : Values.ToDb(v);
 }
@@ -26,7 +30,7 @@ class Engine : IDisposable
     static readonly bool Trace = Environment.GetEnvironmentVariable("SQLSTANDIN_TRACE") == "1";
     readonly SqliteConnection db;
     readonly string database;
-    int tranCount; bool noCount, fmtOnly;
+    int tranCount, tableVars; bool noCount, fmtOnly, browse;
     long rowCount, fetchStatus = -1;
     string bulkTable;
     readonly Dictionary<string, (SelectStatement q, Translator tr, Scope sc, List<object[]> rows, int pos)> cursors = new(StringComparer.OrdinalIgnoreCase);
@@ -38,7 +42,7 @@ CREATE TEMP VIEW IF NOT EXISTS sysobjects AS
   SELECT name COLLATE CI AS name, rowid AS id, CASE type WHEN 'table' THEN 'U' ELSE 'V' END AS xtype, CASE type WHEN 'table' THEN 'U' ELSE 'V' END AS type, 1 AS uid, 0 AS parent_obj, datetime('now') AS crdate
     FROM main.sqlite_master WHERE type IN ('table','view') AND name NOT LIKE 'sqlite%' AND name <> '__procs'
   UNION ALL SELECT name, 1000000 + rowid, 'U', 'U', 1, 0, datetime('now') FROM temp.sqlite_master WHERE type = 'table'
-  UNION ALL SELECT name, 2000000 + rowid, type, type, 1, 0, created FROM __procs;
+  UNION ALL SELECT name, 2000000 + rowid, type, type, 1, 0, created FROM __procs WHERE type <> 'TT';
 CREATE TEMP VIEW IF NOT EXISTS sys_objects AS SELECT name, id AS object_id, xtype AS type, CASE xtype WHEN 'U' THEN 'USER_TABLE' WHEN 'V' THEN 'VIEW' WHEN 'P' THEN 'SQL_STORED_PROCEDURE' ELSE 'SQL_SCALAR_FUNCTION' END AS type_desc, 1 AS schema_id, crdate AS create_date, crdate AS modify_date FROM sysobjects;
 CREATE TEMP VIEW IF NOT EXISTS sys_tables AS SELECT * FROM sys_objects WHERE type = 'U';
 CREATE TEMP VIEW IF NOT EXISTS sys_procedures AS SELECT * FROM sys_objects WHERE type = 'P';
@@ -46,7 +50,7 @@ CREATE TEMP VIEW IF NOT EXISTS sys_columns AS SELECT m.rowid AS object_id, p.nam
   FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table';
 CREATE TEMP VIEW IF NOT EXISTS sys_indexes AS SELECT substr(i.name, length(i.tbl_name) + 2) COLLATE CI AS name, t.rowid AS object_id, 2 AS type
   FROM main.sqlite_master i JOIN main.sqlite_master t ON t.name = i.tbl_name AND t.type = 'table' WHERE i.type = 'index' AND i.sql IS NOT NULL;
-CREATE TEMP VIEW IF NOT EXISTS sys_types AS SELECT 'int' AS name, 0 AS is_table_type WHERE 0;
+CREATE TEMP VIEW IF NOT EXISTS sys_types AS SELECT name COLLATE CI AS name, 3000000 + rowid AS user_type_id, 1 AS schema_id, 1 AS is_user_defined, 1 AS is_table_type FROM __procs WHERE type = 'TT';
 CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_TABLES AS SELECT 'dbo' AS TABLE_SCHEMA, name COLLATE CI AS TABLE_NAME, CASE xtype WHEN 'U' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE FROM sysobjects WHERE xtype IN ('U','V');
 CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_ROUTINES AS SELECT 'dbo' AS ROUTINE_SCHEMA, name COLLATE CI AS ROUTINE_NAME, CASE type WHEN 'P' THEN 'PROCEDURE' ELSE 'FUNCTION' END AS ROUTINE_TYPE, body AS ROUTINE_DEFINITION FROM __procs;
 CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TABLE_SCHEMA, m.name COLLATE CI AS TABLE_NAME, p.name COLLATE CI AS COLUMN_NAME, p.cid + 1 AS ORDINAL_POSITION,
@@ -88,8 +92,9 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
             if (string.IsNullOrWhiteSpace(part)) continue;
             try { ExecScript(part, sc); }
             catch (ReturnSignal) { }
-            catch (Exception e) { Fail(e); return; }
+            catch (Exception e) { Fail(e); EndScope(sc); return; }
         }
+        EndScope(sc);
         if (ps != null) foreach (var p in ps) if (p.Output) p.Value = sc.Vars.GetValueOrDefault(p.Name);
     }
 
@@ -98,7 +103,9 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         sink = s;
         if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
         {
+            bool nc = noCount;
             ExecuteBatch(Values.ToText(ps[0].Value), ps.Skip(ps.Count > 1 ? 2 : 1).ToList(), s);
+            noCount = nc;
             return 0;
         }
         try { return CallProcedure(Name(proc), ps.Select(p => (p.Name, (object)Values.ToDb(p.Value), p.Output)).ToList(), out var outs, ps); }
@@ -117,6 +124,13 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         }
         else if (e is SqlError q) sink.Error(q.Number, q.Message);
         else sink.Error(50000, e.Message);
+    }
+
+    // sp_reset_connection (a pooled connection handed out again): session options and #tables go.
+    public void Reset()
+    {
+        Rollback(); noCount = fmtOnly = browse = false; cursors.Clear();
+        foreach (var r in Rows("SELECT name FROM temp.sqlite_master WHERE type = 'table'", null)) Run($"DROP TABLE temp.{Translator.Quote((string)r[0])}", null);
     }
 
     public void Begin() { if (tranCount++ == 0) Run("BEGIN", null); }
@@ -153,7 +167,33 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         foreach (var b in ((TSqlScript)frag).Batches) ExecList(b.Statements, sc, tr);
     }
 
-    void ExecList(IEnumerable<TSqlStatement> list, Scope sc, Translator tr) { foreach (var s in list) Exec(s, sc, tr); }
+    void ExecList(IEnumerable<TSqlStatement> list, Scope sc, Translator tr) { tr.TableVars = sc.Tables; foreach (var s in list) Exec(s, sc, tr); }
+
+    // A table variable is a TEMP table of this connection, dropped when its scope ends.
+    void NewTableVar(Scope sc, string var, string type, Func<string, string> create)
+    {
+        string name = $"__tv{++tableVars}_{type}";
+        Run(create(name), null);
+        sc.Tables[var] = name; sc.Owned.Add(name);
+    }
+
+    void NewTableVar(Scope sc, string var, string type)
+    {
+        var body = Scalar("SELECT body FROM __procs WHERE name = @v_n AND type = 'TT'", Vars(("@v_n", type))) as string;
+        if (body == null) throw new SqlError(2715, $"Column, parameter, or variable: Cannot find data type {type}.");
+        var frag = new TSql160Parser(true).Parse(new StringReader(body), out _);
+        var ct = (CreateTypeTableStatement)((TSqlScript)frag).Batches[0].Statements[0];
+        NewTableVar(sc, var, type, n => new Translator(frag).CreateTable(n, ct.Definition, true));
+    }
+
+    bool IsTableType(DataTypeReference t) => t is UserDataTypeReference u &&
+        Scalar("SELECT count(*) FROM __procs WHERE name = @v_n AND type = 'TT'", Vars(("@v_n", u.Name.BaseIdentifier.Value))) is long n && n > 0;
+
+    void EndScope(Scope sc)
+    {
+        foreach (var t in sc.Owned) try { Run($"DROP TABLE IF EXISTS temp.{Translator.Quote(t)}", null); } catch (SqliteException) { }
+        sc.Owned.Clear();
+    }
 
     void Done(long n, bool select = false) { rowCount = n; sink.Done(n, !noCount, select); }
 
@@ -163,14 +203,38 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         {
             case SelectStatement sel: Select(sel, sc, tr); break;
             case InsertBulkStatement ib: bulkTable = ib.To.BaseIdentifier.Value; break;
+            case BulkInsertStatement bi: // from a text file on this machine: FIELDTERMINATOR, ROWTERMINATOR ('\n' is CR LF or LF), FIRSTROW
+                {
+                    string Opt(BulkInsertOptionKind k, string d) => bi.Options.OfType<LiteralBulkInsertOption>().FirstOrDefault(o => o.OptionKind == k)?.Value is Literal l ? l.Value : d;
+                    string ft = Opt(BulkInsertOptionKind.FieldTerminator, "\t").Replace("\\t", "\t"), rt = Opt(BulkInsertOptionKind.RowTerminator, "\\n");
+                    var text = File.ReadAllText(Values.ToText(bi.From.ValueExpression is Literal fl ? fl.Value : bi.From.Identifier.Value));
+                    var lines = (rt == "\\n" ? Regex.Split(text, "\r?\n") : text.Split(rt)).Skip(int.Parse(Opt(BulkInsertOptionKind.FirstRow, "1")) - 1).Where(l => l.Length > 0).ToList();
+                    var tcols = Rows($"SELECT name, type FROM pragma_table_info({Translator.Lit(bi.To.BaseIdentifier.Value)})", null);
+                    object Val(string v, int i) => i >= tcols.Count || v == "" ? null : Regex.IsMatch((string)tcols[i][1], "date|time", RegexOptions.IgnoreCase) ? Values.Text(Values.ToDate(v).Value) : v;
+                    bulkTable = bi.To.BaseIdentifier.Value;
+                    BulkInsert(tcols.Select(r => (string)r[0]).ToList(), lines.Select(l => l.Split(ft).Concat(Enumerable.Repeat("", tcols.Count)).Take(tcols.Count).Select(Val).ToArray()).ToList(), sink);
+                    break;
+                }
             case InsertStatement or UpdateStatement or DeleteStatement or MergeStatement: Done(Run(tr.Render(s), sc)); break;
             case DeclareVariableStatement d:
                 foreach (var v in d.Declarations)
                 {
+                    if (IsTableType(v.DataType)) { NewTableVar(sc, v.VariableName.Value, ((UserDataTypeReference)v.DataType).Name.BaseIdentifier.Value); continue; }
                     sc.Types[v.VariableName.Value] = tr.Raw(v.DataType);
                     sc.Vars[v.VariableName.Value] = null;
                     if (v.Value != null) sc.Set(v.VariableName.Value, Eval(v.Value, sc, tr));
                 }
+                break;
+            case DeclareTableVariableStatement dtv:
+                NewTableVar(sc, dtv.Body.VariableName.Value, "table", n => tr.CreateTable(n, dtv.Body.Definition, true)); break;
+            case CreateTypeTableStatement ctt:
+                if (IsTableType(new UserDataTypeReference { Name = ctt.Name }))
+                    throw new SqlError(219, $"The type '{ctt.Name.BaseIdentifier.Value}' already exists, or you do not have permission to create it.");
+                Run("INSERT INTO __procs (name, type, body, created) VALUES (@v_n, 'TT', @v_b, datetime('now'))", Vars(("@v_n", ctt.Name.BaseIdentifier.Value), ("@v_b", tr.Raw(ctt))));
+                break;
+            case DropTypeStatement dty:
+                if (Run("DELETE FROM __procs WHERE name = @v_n AND type = 'TT'", Vars(("@v_n", dty.Name.BaseIdentifier.Value))) == 0 && !dty.IsIfExists)
+                    throw new SqlError(218, $"Cannot find the type '{dty.Name.BaseIdentifier.Value}', because it does not exist or you do not have permission.");
                 break;
             case SetVariableStatement sv:
                 var val = Eval(sv.Expression, sc, tr);
@@ -206,6 +270,7 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
             case PredicateSetStatement ps:
                 if (ps.Options.HasFlag(SetOptions.NoCount)) noCount = ps.IsOn;
                 if (ps.Options.HasFlag(SetOptions.FmtOnly)) fmtOnly = ps.IsOn;
+                if (ps.Options.HasFlag(SetOptions.NoBrowsetable)) browse = ps.IsOn;
                 break;
             case CreateTableStatement ct: Run(tr.CreateTable(ct), sc); break;
             case AlterTableAddTableElementStatement at:
@@ -323,6 +388,14 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
             Query("SELECT cid + 1 AS colid, name, NULL AS tds_collation, NULL AS collation_name FROM pragma_table_info(tsql_objname(@v_t))", Vars(("@v_t", args[0].value)));
             return 0;
         }
+        if (name.Equals("sp_helpindex", StringComparison.OrdinalIgnoreCase))
+        {
+            sc = null;
+            Query(@"SELECT CASE WHEN il.origin = 'pk' THEN 'PK_' || @v_t ELSE substr(il.name, length(@v_t) + 2) END AS index_name,
+                CASE WHEN il.origin = 'pk' THEN 'clustered, unique, primary key located on PRIMARY' WHEN il.""unique"" THEN 'nonclustered, unique located on PRIMARY' ELSE 'nonclustered located on PRIMARY' END AS index_description,
+                (SELECT group_concat(name, ', ') FROM pragma_index_info(il.name)) AS index_keys FROM pragma_index_list(@v_t) il", Vars(("@v_t", Functions.ObjName(Values.ToText(args[0].value)))));
+            return 0;
+        }
         var p = (ProcedureStatementBody)Load(name, "P", out var tr);
         sc = new Scope();
         for (int i = 0; i < p.Parameters.Count; i++)
@@ -331,14 +404,28 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
             sc.Types[pn] = tr.Raw(pp.DataType);
             int at = args.FindIndex(a => string.Equals(a.name, pn, StringComparison.OrdinalIgnoreCase));
             if (at < 0 && i < args.Count && string.IsNullOrEmpty(args[i].name)) at = i;
-            if (at >= 0) sc.Set(pn, args[at].value);
+            if (at >= 0 && args[at].value is TableRef tref) sc.Tables[pn] = tref.Name;
+            else if (IsTableType(pp.DataType))
+            {
+                NewTableVar(sc, pn, ((UserDataTypeReference)pp.DataType).Name.BaseIdentifier.Value);
+                if (at >= 0 && args[at].value is TableValue tv)
+                    foreach (var row in tv.Rows)
+                        Run($"INSERT INTO {Translator.Quote(sc.Tables[pn])} VALUES ({string.Join(", ", row.Select((_, k) => "@v_c" + k))})", Vars(row.Select((v, k) => ("@v_c" + k, Values.ToDb(v))).ToArray()));
+            }
+            else if (at >= 0) sc.Set(pn, args[at].value);
             else if (pp.Value != null) sc.Set(pn, Eval(pp.Value, sc, tr));
             else throw new SqlError(201, $"Procedure or function '{name}' expects parameter '{pn}', which was not supplied.");
         }
         int status = 0; bool nc = noCount;
+        const string temps = "SELECT name FROM temp.sqlite_master WHERE type = 'table' AND name LIKE '#%'";
+        var before = Rows(temps, null).Select(r => (string)r[0]).ToHashSet();
         try { ExecList(p.StatementList.Statements, sc, tr); }
         catch (ReturnSignal r) { status = r.Value == null ? 0 : Convert.ToInt32(r.Value); }
-        finally { noCount = nc; }
+        finally
+        {
+            noCount = nc; EndScope(sc); // the procedure's #tables end with it
+            foreach (var t in Rows(temps, null).Select(r => (string)r[0]).Where(t => !before.Contains(t))) Run($"DROP TABLE temp.{Translator.Quote(t)}", null);
+        }
         if (rpc != null) foreach (var a in rpc) if (a.Output) a.Value = sc.Vars.GetValueOrDefault(a.Name);
         return status;
     }
@@ -376,7 +463,8 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         }
         var pr = (ExecutableProcedureReference)spec.ExecutableEntity;
         string name = pr.ProcedureReference.ProcedureReference.Name.BaseIdentifier.Value;
-        var args = pr.Parameters.Select(a => (a.Variable?.Name, a.ParameterValue is DefaultLiteral ? null : Eval(a.ParameterValue, sc, tr), a.IsOutput)).ToList();
+        var args = pr.Parameters.Select(a => (a.Variable?.Name, a.ParameterValue is DefaultLiteral ? null
+            : a.ParameterValue is VariableReference tv && sc.Tables.TryGetValue(tv.Name, out var tn) ? new TableRef(tn) : Eval(a.ParameterValue, sc, tr), a.IsOutput)).ToList();
         if (name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
         {
             var inner = new Scope();
@@ -445,6 +533,22 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
             }
             cols = new List<Col>();
             for (int i = 0; i < rd.FieldCount; i++) cols.Add(Describe(rd.GetName(i), decl[i], rows, i));
+            if (browse && Stmt(rd) is { } h)
+                for (int i = 0; i < cols.Count; i++)
+                {
+                    var col = cols[i]; col.Browse = true;
+                    col.Table = SQLitePCL.raw.sqlite3_column_table_name(h, i).utf8_to_string();
+                    if (col.Table == null) continue;
+                    col.BaseName = SQLitePCL.raw.sqlite3_column_origin_name(h, i).utf8_to_string();
+                    SQLitePCL.raw.sqlite3_table_column_metadata(db.Handle, SQLitePCL.raw.sqlite3_column_database_name(h, i).utf8_to_string(), col.Table, col.BaseName,
+                        out string _, out string _, out int nn, out int pk, out int ai);
+                    col.Key = pk != 0; col.Identity = ai != 0; col.NotNull = nn != 0 || pk != 0;
+                }
+            foreach (var g in cols.Where(k => k.Key).GroupBy(k => k.Table)) // a key counts only when all its columns are in the result
+            {
+                using var pc = Command("SELECT count(*) FROM pragma_table_info(@v_t) WHERE pk > 0", Vars(("@v_t", g.Key)));
+                if ((long)pc.ExecuteScalar() != g.Count()) foreach (var k in g) k.Key = false;
+            }
             rowCount = rows.Count;
             return rows;
         }

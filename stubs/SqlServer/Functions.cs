@@ -82,6 +82,8 @@ static class Functions
     public static int Compare(string a, string b) =>
         string.Compare(a?.TrimEnd(' '), b?.TrimEnd(' '), CultureInfo.InvariantCulture, CompareOptions.IgnoreCase);
 
+    public static string ObjName(string s) => s?.Split('.').Last().Trim('[', ']', '"');
+
     public static void Register(SqliteConnection c)
     {
         c.CreateCollation("CI", Compare);
@@ -105,8 +107,19 @@ static class Functions
             var s = Math.Round(Convert.ToDouble(Values.Number(x)), d, MidpointRounding.AwayFromZero).ToString("F" + d, Inv);
             return s.Length > l ? new string('*', l) : s.PadLeft(l);
         });
+        c.CreateFunction("tsql_stuff", (string s, long start, long n, string r) =>
+            s == null || start < 1 || start > s.Length ? null : s.Remove((int)start - 1, (int)Math.Min(Math.Max(n, 0), s.Length - start + 1)).Insert((int)start - 1, r ?? ""));
+        c.CreateFunction("tsql_patindex", (string p, string s) =>
+        {
+            if (p == null || s == null) return (object)null;
+            bool any = p.StartsWith('%'), open = p.EndsWith('%') && p.Length > 1;
+            var core = Regex.Replace(p.Substring(any ? 1 : 0, p.Length - (any ? 1 : 0) - (open ? 1 : 0)), @"\[[^\]]*\]|%|_|[^\[%_]+",
+                m => m.Value == "%" ? ".*?" : m.Value == "_" ? "." : m.Value.StartsWith('[') ? m.Value : Regex.Escape(m.Value));
+            var r = Regex.Match(s, (any ? "" : "^") + core + (open ? "" : "$"), RegexOptions.IgnoreCase | RegexOptions.Singleline);
+            return (long)(r.Success ? r.Index + 1 : 0);
+        });
         c.CreateFunction("tsql_newid", () => Guid.NewGuid().ToString().ToUpperInvariant());
-        c.CreateFunction("tsql_objname", (string s) => s == null ? null : s.Split('.').Last().Trim('[', ']', '"'));
+        c.CreateFunction("tsql_objname", (string s) => ObjName(s));
         c.CreateFunction("tsql_round", (object x, long n, object f) =>
         {
             if (x == null) return null;

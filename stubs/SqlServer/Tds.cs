@@ -11,6 +11,7 @@ public enum Kind { Int, BigInt, Bit, Decimal, Float, DateTime, NVarChar, NVarCha
 public class Col
 {
     public string Name; public Kind Kind; public byte Precision = 38, Scale;
+    public bool Browse, Key, Identity, NotNull; public string Table, BaseName; // SET NO_BROWSETABLE ON: base table and key of each column
     public Col(string name, Kind kind) { Name = name; Kind = kind; }
 }
 
@@ -43,8 +44,9 @@ class TdsConnection : ISink
         {
             while (true)
             {
-                var (type, data) = ReadMessage();
+                var (type, data, reset) = ReadMessage();
                 if (data == null) break;
+                if (reset) engine?.Reset();
                 var r = new BinaryReader(new MemoryStream(data), Encoding.Unicode);
                 buf.SetLength(0); failed = false; inProc = false;
                 switch (type)
@@ -66,18 +68,18 @@ class TdsConnection : ISink
         finally { engine?.Dispose(); client.Close(); }
     }
 
-    (int, byte[]) ReadMessage()
+    (int, byte[], bool) ReadMessage()
     {
-        var ms = new MemoryStream(); int type = 0; var h = new byte[8];
+        var ms = new MemoryStream(); int type = 0; var h = new byte[8]; bool reset = false;
         while (true)
         {
-            if (!ReadFull(h, 8)) return (0, null);
-            type = h[0];
+            if (!ReadFull(h, 8)) return (0, null, false);
+            type = h[0]; reset |= (h[1] & 0x18) != 0;
             int len = (h[2] << 8) | h[3];
             var body = new byte[len - 8];
-            if (!ReadFull(body, body.Length)) return (0, null);
+            if (!ReadFull(body, body.Length)) return (0, null, false);
             ms.Write(body);
-            if ((h[1] & 1) != 0) return (type, ms.ToArray());
+            if ((h[1] & 1) != 0) return (type, ms.ToArray(), reset);
         }
     }
 
@@ -233,7 +235,26 @@ class TdsConnection : ISink
     public void Result(List<Col> cols, List<object[]> rows)
     {
         w.Write((byte)0x81); w.Write((ushort)cols.Count);
-        foreach (var c in cols) { w.Write(0); w.Write((ushort)0x09); WriteTypeInfo(c); BVarChar(c.Name ?? ""); }
+        foreach (var c in cols)
+        {
+            w.Write(0); w.Write((ushort)(!c.Browse ? 0x09 : (c.NotNull ? 0 : 1) | (c.Table == null ? 0 : c.Identity ? 0x10 : 0x08))); // nullable, updatable (bit 3, as the client reads it) or identity
+            WriteTypeInfo(c); BVarChar(c.Name ?? "");
+        }
+        if (cols.Count > 0 && cols[0].Browse)
+        {
+            // TABNAME (dbo.table per base table) and COLINFO (table number, expression/key/different-name status per column)
+            var tabs = cols.Where(c => c.Table != null).Select(c => c.Table).Distinct(StringComparer.OrdinalIgnoreCase).ToList();
+            w.Write((byte)0xA4); w.Write((ushort)tabs.Sum(t => 1 + 2 + 6 + 2 + 2 * t.Length));
+            foreach (var t in tabs) { w.Write((byte)2); UsVarChar("dbo"); UsVarChar(t); }
+            bool Diff(Col c) => c.Table != null && c.BaseName != c.Name;
+            w.Write((byte)0xA5); w.Write((ushort)cols.Sum(c => 3 + (Diff(c) ? 1 + 2 * c.BaseName.Length : 0)));
+            for (int i = 0; i < cols.Count; i++)
+            {
+                var c = cols[i]; int tn = c.Table == null ? 0 : tabs.FindIndex(t => t.Equals(c.Table, StringComparison.OrdinalIgnoreCase)) + 1;
+                w.Write((byte)(i + 1)); w.Write((byte)tn); w.Write((byte)((tn == 0 ? 0x04 : 0) | (c.Key ? 0x08 : 0) | (Diff(c) ? 0x20 : 0)));
+                if (Diff(c)) BVarChar(c.BaseName);
+            }
+        }
         foreach (var row in rows)
         {
             w.Write((byte)0xD1);
@@ -252,8 +273,12 @@ class TdsConnection : ISink
     }
 
     // ---- types
+    // A NOT NULL column goes out as the fixed-length type, as SQL Server sends it (the client reads it so).
+    static byte? Fixed(Col c) => !c.NotNull ? null : c.Kind switch { Kind.Int => 0x38, Kind.BigInt => 0x7F, Kind.Bit => 0x32, Kind.Float => 0x3E, Kind.DateTime => 0x3D, _ => null };
+
     void WriteTypeInfo(Col c)
     {
+        if (Fixed(c) is byte f) { w.Write(f); return; }
         switch (c.Kind)
         {
             case Kind.Int: w.Write((byte)0x26); w.Write((byte)4); break;
@@ -273,6 +298,11 @@ class TdsConnection : ISink
     void WriteValue(Col c, object v)
     {
         if (v is DBNull) v = null;
+        if (v != null && Fixed(c) != null)
+        {
+            var ms = buf.Position; WriteValue(new Col(null, c.Kind) { Precision = c.Precision, Scale = c.Scale }, v);
+            var b = buf.ToArray()[(int)ms..]; buf.SetLength(ms); buf.Position = ms; w.Write(b, 1, b.Length - 1); return; // without the length byte
+        }
         switch (c.Kind)
         {
             case Kind.Int: if (v == null) w.Write((byte)0); else { w.Write((byte)4); w.Write((int)Convert.ToInt64(Values.Number(v))); } break;
@@ -306,7 +336,7 @@ class TdsConnection : ISink
         }
     }
 
-    class TypeInfo { public byte Type; public int Len; public Col Col; }
+    class TypeInfo { public byte Type; public int Len; public Col Col; public string TvpType; public List<TypeInfo> TvpCols; }
 
     static TypeInfo ReadTypeInfo(BinaryReader r, bool colMeta)
     {
@@ -340,6 +370,12 @@ class TdsConnection : ISink
                 if (colMeta) { int parts = r.ReadByte(); for (int i = 0; i < parts; i++) r.ReadBytes(r.ReadUInt16() * 2); }
                 k = t.Type == 0x22 ? Kind.VarBinaryMax : Kind.NVarCharMax; break;
             case 0xF1: if (r.ReadByte() != 0) { r.ReadBytes(r.ReadByte() * 2); r.ReadBytes(r.ReadByte() * 2); r.ReadBytes(r.ReadUInt16() * 2); } t.Len = 0xFFFF; k = Kind.NVarCharMax; break;
+            case 0xF3: // table-valued parameter: type name, column types, optional ordering tokens
+                r.ReadBytes(r.ReadByte() * 2); r.ReadBytes(r.ReadByte() * 2); t.TvpType = Encoding.Unicode.GetString(r.ReadBytes(r.ReadByte() * 2));
+                t.TvpCols = new(); int nc = r.ReadUInt16();
+                for (int i = 0; nc != 0xFFFF && i < nc; i++) { r.ReadUInt32(); r.ReadUInt16(); t.TvpCols.Add(ReadTypeInfo(r, false)); r.ReadBytes(r.ReadByte() * 2); }
+                for (byte tok; (tok = r.ReadByte()) != 0;) r.ReadBytes(r.ReadUInt16() * (tok == 0x10 ? 3 : 2));
+                break;
             default: throw new NotSupportedException($"TDS type 0x{t.Type:X2}");
         }
         t.Col = new Col(null, k) { Precision = prec, Scale = scale };
@@ -349,6 +385,12 @@ class TdsConnection : ISink
     static object ReadValue(BinaryReader r, TypeInfo t)
     {
         byte ty = t.Type;
+        if (t.TvpCols != null)
+        {
+            var rows = new List<object[]>();
+            while (r.ReadByte() == 0x01) rows.Add(t.TvpCols.Select(c => ReadValue(r, c)).ToArray());
+            return new TableValue(t.TvpType, rows);
+        }
         bool plp = t.Len == 0xFFFF && (ty is 0xA5 or 0xA7 or 0xE7 or 0xF1 or 0xAD or 0xAF or 0xEF);
         byte[] raw;
         if (plp)

@@ -13,6 +13,7 @@ class Translator
     readonly HashSet<TSqlFragment> active = new();
     public readonly HashSet<string> Vars = new();
     public string Database = "master";
+    public Dictionary<string, string> TableVars;
 
     public Translator(TSqlFragment root)
     {
@@ -29,7 +30,7 @@ class Translator
             bool want = n switch
             {
                 SchemaObjectName or NamedTableReference or FunctionCall or CastCall or ConvertCall or TryCastCall or TryConvertCall
-                    or LeftFunctionCall or RightFunctionCall or IIfCall or ExistsPredicate or ParameterlessCall or GlobalVariableExpression or SelectSetVariable => true,
+                    or LeftFunctionCall or RightFunctionCall or IIfCall or ExistsPredicate or ParameterlessCall or GlobalVariableExpression or SelectSetVariable or VariableTableReference => true,
                 BinaryExpression b => b.BinaryExpressionType == BinaryExpressionType.Add,
                 QuerySpecification q => q.TopRowFilter != null,
                 SelectScalarExpression s => s.ColumnName != null && s.ColumnName.FirstTokenIndex < s.Expression.FirstTokenIndex,
@@ -113,6 +114,9 @@ class Translator
         switch (n)
         {
             case SchemaObjectName o: return ObjectName(o);
+            case VariableTableReference v:
+                if (TableVars == null || !TableVars.TryGetValue(v.Variable.Name, out var tv)) throw new SqlError(1087, $"Must declare the table variable \"{v.Variable.Name}\".");
+                return Quote(tv) + (v.Alias != null ? " AS " + Quote(v.Alias.Value) : "");
             case NamedTableReference t: return ObjectName(t.SchemaObject) + (t.Alias != null ? " AS " + Quote(t.Alias.Value) : "");
             case BinaryExpression b: return $"tsql_add({Render(b.FirstExpression)}, {Render(b.SecondExpression)})";
             case CastCall c: return $"tsql_convert({Lit(Raw(c.DataType))}, {Render(c.Parameter)}, NULL)";
@@ -169,6 +173,9 @@ class Translator
             "round" => $"tsql_round({Arg(ps, 0)}, {Arg(ps, 1)}, {Arg(ps, 2)})",
             "newid" => "tsql_newid()",
             "scope_identity" or "ident_current" => "last_insert_rowid()",
+            "col_length" => $"(SELECT CASE WHEN type LIKE '%2147483647%' THEN -1 WHEN type LIKE '%(%' THEN CAST(substr(type, instr(type, '(') + 1) AS INTEGER) * CASE WHEN type LIKE 'n%' THEN 2 ELSE 1 END ELSE 8 END FROM pragma_table_info(tsql_objname({Arg(ps, 0)})) WHERE name = {Arg(ps, 1)} COLLATE NOCASE)",
+            "indexproperty" => $"(SELECT m.rowid FROM main.sqlite_master m JOIN sysobjects o ON m.tbl_name = o.name WHERE o.id = {Arg(ps, 0)} AND m.type = 'index' AND lower(m.name) = lower(o.name || '$' || {Arg(ps, 1)}))",
+            "stuff" or "patindex" => $"tsql_{name}({Args(ps)})",
             "object_id" => $"(SELECT id FROM sysobjects WHERE name = tsql_objname({Arg(ps, 0)}))",
             "db_name" => Lit(Database),
             "ceiling" or "floor" or "power" or "sqrt" or "concat" or "isnumeric" or "isdate" or "format" => $"tsql_{name}({Args(ps)})",
@@ -219,15 +226,15 @@ class Translator
         return sb.ToString();
     }
 
-    public string CreateTable(CreateTableStatement s)
+    public string CreateTable(CreateTableStatement s) => CreateTable(s.SchemaObjectName.BaseIdentifier.Value, s.Definition, false);
+
+    public string CreateTable(string name, TableDefinition d, bool temp)
     {
-        var d = s.Definition;
         bool identity = d.ColumnDefinitions.Any(c => c.IdentityOptions != null);
         var parts = d.ColumnDefinitions.Select(c => ColumnDef(c, !identity)).ToList();
         foreach (var k in d.TableConstraints.OfType<UniqueConstraintDefinition>())
             if (!(k.IsPrimaryKey && identity))
                 parts.Add((k.IsPrimaryKey ? "PRIMARY KEY (" : "UNIQUE (") + string.Join(", ", k.Columns.Select(c => Quote(c.Column.MultiPartIdentifier.Identifiers.Last().Value))) + ")");
-        string name = s.SchemaObjectName.BaseIdentifier.Value;
-        return $"CREATE {(name.StartsWith("#") ? "TEMP " : "")}TABLE {Quote(name)} (\n  {string.Join(",\n  ", parts)}\n)";
+        return $"CREATE {(temp || name.StartsWith("#") ? "TEMP " : "")}TABLE {Quote(name)} (\n  {string.Join(",\n  ", parts)}\n)";
     }
 }
