@@ -6,6 +6,7 @@ Imports LORVAVEX.MINETRA.WinForms.Common.Classes
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Dalvatix
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Dalvatix
 Imports LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer
+Imports CLS_ComprobanteBAL = LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_ComprobanteBAL
 Imports LORVAVEX.PROCNASA.Interfaces
 Imports LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.Interfaces
 Imports CFDLib.Bussines

@@ -72,6 +72,9 @@ Namespace eBOOK.DataLayer
         Public Function GetHeaderTableName(ByVal bookName As String) As String
             Return CStr(If(Scalar(ConnectionString, "SELECT TOP 1 m.TAB_ENC FROM dbMAESTRA m INNER JOIN dbCONF_BLOQ b ON m.CVE_BLOQ = b.CVE_BLOQ WHERE b.DES_BLOQ = @n AND b.ESTATUS = 'A' ORDER BY b.CVE_BLOQ", "@n", bookName), ""))
         End Function
+        Public Function GetHeaderTableName(ByVal bookId As Integer) As String
+            Return CStr(If(Scalar(ConnectionString, "SELECT TAB_ENC FROM dbMAESTRA WHERE CVE_BLOQ = @i", "@i", bookId), ""))
+        End Function
         Public Function GetDetailTableName(ByVal bookName As String) As String
             Return CStr(If(Scalar(ConnectionString, "SELECT TOP 1 m.TAB_DET FROM dbMAESTRA m INNER JOIN dbCONF_BLOQ b ON m.CVE_BLOQ = b.CVE_BLOQ WHERE b.DES_BLOQ = @n AND b.ESTATUS = 'A' ORDER BY b.CVE_BLOQ", "@n", bookName), ""))
         End Function

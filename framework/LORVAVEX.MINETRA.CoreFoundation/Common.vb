@@ -76,10 +76,7 @@ Namespace Common.DataLayer.DataAccess.SQL
             Return Db.Table(connectionString, sql)
         End Function
         Public Shared Function ExecuteNonQuery(ByVal sql As String, Optional ByVal connectionString As String = "", Optional ByVal timeoutSeconds As Integer = 30) As Integer
-            Using cn As New SqlClient.SqlConnection(Db.Cs(connectionString)), c As New SqlClient.SqlCommand(sql, cn) With {.CommandTimeout = timeoutSeconds}
-                cn.Open()
-                Return c.ExecuteNonQuery()
-            End Using
+            Return Db.Run(connectionString, sql, New Object() {}, Function(c) c.ExecuteNonQuery(), timeoutSeconds)
         End Function
     End Class
 End Namespace

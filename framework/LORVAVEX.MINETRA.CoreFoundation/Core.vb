@@ -20,30 +20,41 @@ Friend Module Db
         Return c
     End Function
 
+    ''' <summary>Runs a command on a fresh connection or, while an installer holds one for this connection
+    ''' string (SqlHelper.CHKConnections), on that connection inside its transaction.</summary>
+    Function Run(Of T)(ByVal connectionString As String, ByVal sql As String, ByVal args() As Object, ByVal body As Func(Of SqlCommand, T), Optional ByVal timeout As Integer = -1) As T
+        Dim tr = LORVAVEX.PROCNASA.DataAccess.SqlHelper.CHKConnections?.GetTransaction(Cs(connectionString))
+        Dim cn = If(tr IsNot Nothing, tr.Connection, New SqlConnection(Cs(connectionString)))
+        Try
+            Using c = Cmd(cn, sql, args)
+                c.Transaction = tr
+                If timeout >= 0 Then c.CommandTimeout = timeout
+                If cn.State <> ConnectionState.Open Then cn.Open()
+                Return body(c)
+            End Using
+        Finally
+            If tr Is Nothing Then cn.Dispose()
+        End Try
+    End Function
+
     ''' <summary>Runs a query; args are pairs of parameter name and value.</summary>
     Function Table(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray args() As Object) As DataTable
-        Using cn As New SqlConnection(Cs(connectionString))
-            Dim dt As New DataTable()
-            Using da As New SqlDataAdapter(Cmd(cn, sql, args))
-                da.Fill(dt)
-            End Using
-            Return dt
-        End Using
+        Return Run(connectionString, sql, args, Function(c)
+                                                    Dim dt As New DataTable()
+                                                    Using da As New SqlDataAdapter(c)
+                                                        da.Fill(dt)
+                                                    End Using
+                                                    Return dt
+                                                End Function)
     End Function
 
     Function Exec(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray args() As Object) As Integer
-        Using cn As New SqlConnection(Cs(connectionString))
-            cn.Open()
-            Return Cmd(cn, sql, args).ExecuteNonQuery()
-        End Using
+        Return Run(connectionString, sql, args, Function(c) c.ExecuteNonQuery())
     End Function
 
     Function Scalar(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray args() As Object) As Object
-        Using cn As New SqlConnection(Cs(connectionString))
-            cn.Open()
-            Dim r As Object = Cmd(cn, sql, args).ExecuteScalar()
-            Return If(r Is DBNull.Value, Nothing, r)
-        End Using
+        Dim r As Object = Run(connectionString, sql, args, Function(c) c.ExecuteScalar())
+        Return If(r Is DBNull.Value, Nothing, r)
     End Function
 
     Function ToInt(ByVal v As Object) As Integer

@@ -9,7 +9,8 @@ Imports R = LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL
 
 Namespace eBook.BusinessLayer.DefaultBooks
 
-    ''' <summary>Chart of accounts (eCuentaContable). NivelSum 8 marks an account that takes entries.</summary>
+    ''' <summary>Chart of accounts (eCuentaContable). NivelSum 8 marks an account that takes entries; TipoCuenta is
+    ''' 1 activo, 2 pasivo, 3 capital, 4 ingresos, 5 costos, 6 gastos, 8 orden; CveTipoCuenta is the caller's kind (C client, N other).</summary>
     Public Class CLS_CuentaContableBAL
         Inherits CLS_BookCatalogBAL
         Public Property ApplicationPath As String = ""
@@ -20,13 +21,13 @@ Namespace eBook.BusinessLayer.DefaultBooks
         End Sub
 
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Cuenta"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveTipoCuenta", "CLAVE", 10),
+            Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Cuenta"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("TipoCuenta", "TEXTO", 2), Fld("CveTipoCuenta", "CLAVE", 10),
                         Fld("CveCuentaPadre", "CLAVE", 20), Fld("Naturaleza", "TEXTO", 1), Fld("CodigoAgrupadorSAT", "TEXTO", 20), Fld("CodigoBancoSAT", "TEXTO", 10), Fld("Moneda", "TEXTO", 3))
         End Function
         Protected Overrides Function DefaultRows() As Object()()
-            Return {New Object() {"1000000000", "ACTIVO", 1D, "A", "", "D"}, New Object() {"2000000000", "PASIVO", 1D, "P", "", "A"},
-                    New Object() {"3000000000", "CAPITAL", 1D, "C", "", "A"}, New Object() {"4000000000", "INGRESOS", 1D, "I", "", "A"},
-                    New Object() {"5000000000", "COSTOS", 1D, "G", "", "D"}, New Object() {"6000000000", "GASTOS", 1D, "G", "", "D"}}
+            Return {New Object() {"1000000000", "ACTIVO", 1D, "1", "", "", "D"}, New Object() {"2000000000", "PASIVO", 1D, "2", "", "", "A"},
+                    New Object() {"3000000000", "CAPITAL", 1D, "3", "", "", "A"}, New Object() {"4000000000", "INGRESOS", 1D, "4", "", "", "A"},
+                    New Object() {"5000000000", "COSTOS", 1D, "5", "", "", "D"}, New Object() {"6000000000", "GASTOS", 1D, "6", "", "", "D"}}
         End Function
 
         Public Function GetCuentaFlujoBookStructure(ByVal assemblyName As String) As CLS_BookStructure
@@ -49,7 +50,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
             End Function
         End Class
 
-        Public Function GetRelacionCuentaDeptoBookStructure(ByVal assemblyName As String, ByVal prefix As String, ByVal cuentaBook As String, ByVal deptoBook As String) As CLS_BookStructure
+        Public Function GetRelacionCuentaDeptoBookStructure(ByVal assemblyName As String, Optional ByVal prefix As String = "", Optional ByVal cuentaBook As String = "eCuentaContable", Optional ByVal deptoBook As String = "eDepartamentoContable") As CLS_BookStructure
             Return Structure_(assemblyName, prefix & "eRelacionCuentaDepto", "Relación " & cuentaBook & "-" & deptoBook, Coll(Fld("CveCtaContable", "CLAVE", 20), Fld("CveDepartamento", "CLAVE", 20)))
         End Function
         ''' <summary>Replaces the account-department pairs of the relation book with the given rows.</summary>
@@ -89,7 +90,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Return id
         End Function
         Public Shared Function GetHelp_CuentasCapitalNivel8() As Integer
-            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-CapitalNivel8", "Ayuda de cuentas de capital de nivel 8", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción", "CveTipoCuenta", "Tipo")
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-CapitalNivel8", "Ayuda de cuentas de capital de nivel 8", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción", "TipoCuenta", "Tipo")
         End Function
 
         ''' <summary>The next free sub-account of a parent account (last child + 1, or parent + 1).</summary>
@@ -101,7 +102,8 @@ Namespace eBook.BusinessLayer.DefaultBooks
 
         Private Function Alta(ByVal cve As String, ByVal nombre As String, ByVal tipo As String, ByVal padre As String, ByVal moneda As String) As String
             If GetCuentaInfo(cve) IsNot Nothing Then Return "La cuenta " & cve & " ya existe."
-            InsertRow("CveCtaContable", cve, "Descripcion", nombre, "NivelSum", 8D, "CveTipoCuenta", tipo, "CveCuentaPadre", padre, "Moneda", moneda)
+            Dim tipoCuenta = Scalar(ConnectionString, "SELECT TipoCuenta FROM [" & HeaderTableName() & "] WHERE CveCtaContable = @p", "@p", padre)
+            InsertRow("CveCtaContable", cve, "Descripcion", nombre, "NivelSum", 8D, "TipoCuenta", If(tipoCuenta, ""), "CveTipoCuenta", tipo, "CveCuentaPadre", padre, "Moneda", moneda)
             Return "Cuenta " & cve & " dada de alta."
         End Function
         ''' <summary>Creates the next sub-account of ctaMayor for a client/supplier and writes it into the
@@ -203,21 +205,32 @@ Namespace eBook.BusinessLayer.DefaultBooks
         End Function
     End Class
 
-    ''' <summary>Monthly balances per account and department (eSaldo) and the statements built on them.</summary>
+    ''' <summary>Balances (eSaldo): one row per year (CveAnioEjer), kind (TipoInfo 1 = real), account and department with the
+    ''' balance at the end of each month (Saldo00 = opening … Saldo12, Saldo13 = closing entries) and the month's net movement
+    ''' (MovMes00–MovMes13); and the statements built on them.</summary>
     Public Class CLS_SaldoBAL
         Inherits CLS_BookCatalogBAL
         Public Sub New()
             MyBase.New("eSaldo")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("CveCtaContable", "CLAVE", 20), Fld("CveDepartamento", "CLAVE", 20), Fld("Anio", "NUMERO"), Fld("Mes", "NUMERO"),
-                        Fld("SaldoInicial", "NUMERO"), Fld("Cargos", "NUMERO"), Fld("Abonos", "NUMERO"), Fld("SaldoFinal", "NUMERO"))
+            Dim f As New List(Of CLS_Template_Fields) From {Fld("CveAnioEjer", "NUMERO"), Fld("TipoInfo", "NUMERO"), Fld("CveCtaContable", "CLAVE", 20), Fld("CveDepartamento", "CLAVE", 20)}
+            For Each p In {"Saldo", "MovMes"}
+                f.AddRange(Enumerable.Range(0, 14).Select(Function(m) Fld(p & m.ToString("00"), "NUMERO")))
+            Next
+            Return Coll(f.ToArray())
+        End Function
+        ''' <summary>CASE over @MES picking column prefix + (month + offset), e.g. Saldo of the month before.</summary>
+        Private Shared Function ByMonth(ByVal prefix As String, ByVal offset As Integer) As String
+            Return "ISNULL(CASE @MES " & String.Join(" ", Enumerable.Range(1, 12).Select(Function(m) String.Format("WHEN {0} THEN s.{1}{2:00}", m, prefix, m + offset))) & " END, 0)"
         End Function
         Private Function Report(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal saldoBook As String, ByVal where As String, ByVal mensual As Boolean, ByVal depto As Boolean) As CLS_ReportInfo
             Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
-            Dim sql = String.Format("SELECT s.CveCtaContable, c.Descripcion, {3}SUM(s.SaldoInicial) AS SaldoInicial, SUM(s.Cargos) AS Cargos, SUM(s.Abonos) AS Abonos, SUM(s.SaldoFinal) AS SaldoFinal " &
-                "FROM [{0}] s INNER JOIN [{1}] c ON c.CveCtaContable = s.CveCtaContable WHERE s.Anio = @ANIO{2} GROUP BY s.CveCtaContable, c.Descripcion{4} ORDER BY s.CveCtaContable",
-                m.GetHeaderTableName(saldoBook), m.GetHeaderTableName(cuentaBook), If(mensual, " AND s.Mes = @MES", "") & where, If(depto, "s.CveDepartamento, ", ""), If(depto, ", s.CveDepartamento", ""))
+            Dim cols = If(mensual, {ByMonth("Saldo", -1), ByMonth("MovMes", 0), ByMonth("Saldo", 0)},
+                          {"ISNULL(s.Saldo00, 0)", String.Join(" + ", Enumerable.Range(1, 12).Select(Function(i) "ISNULL(s.MovMes" & i.ToString("00") & ", 0)")), "ISNULL(s.Saldo12, 0)"})
+            Dim sql = String.Format("SELECT s.CveCtaContable, c.Descripcion, {3}SUM({5}) AS SaldoInicial, SUM({6}) AS Movimientos, SUM({7}) AS SaldoFinal " &
+                "FROM [{0}] s INNER JOIN [{1}] c ON c.CveCtaContable = s.CveCtaContable WHERE s.CveAnioEjer = @ANIO AND s.TipoInfo = 1{2} GROUP BY s.CveCtaContable, c.Descripcion{4} ORDER BY s.CveCtaContable",
+                m.GetHeaderTableName(saldoBook), m.GetHeaderTableName(cuentaBook), where, If(depto, "s.CveDepartamento, ", ""), If(depto, ", s.CveDepartamento", ""), cols(0), cols(1), cols(2))
             Dim qs As New List(Of CLS_ReportQuestionInfo) From {R.Ask("@ANIO", "Año", "NUMERO")}
             If mensual Then qs.Add(R.Ask("@MES", "Mes", "NUMERO"))
             Return R.GetOrCreate(name, desc, sql, qs.ToArray())
@@ -229,13 +242,13 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Return Report(name, "Balanza de comprobación anual", cuentaBook, saldoBook, "", False, False)
         End Function
         Public Function GetOrCreateBalanceGeneralReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
-            Return Report(name, "Balance general", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('A', 'P', 'C')", True, False)
+            Return Report(name, "Balance general", cuentaBook, saldoBook, " AND c.TipoCuenta IN ('1', '2', '3')", True, False)
         End Function
         Public Function GetOrCreateEstadoResultadosReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
-            Return Report(name, "Estado de resultados", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('I', 'G')", True, False)
+            Return Report(name, "Estado de resultados", cuentaBook, saldoBook, " AND c.TipoCuenta IN ('4', '5', '6')", True, False)
         End Function
         Public Function GetOrCreateEstadoResultadosPorDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
-            Return Report(name, "Estado de resultados por departamento", cuentaBook, saldoBook, " AND c.CveTipoCuenta IN ('I', 'G')", True, True)
+            Return Report(name, "Estado de resultados por departamento", cuentaBook, saldoBook, " AND c.TipoCuenta IN ('4', '5', '6')", True, True)
         End Function
     End Class
 

@@ -191,7 +191,8 @@ Namespace eBook.EntityObjects
             Documentos = 3
             ExcelData = 4
         End Enum
-        Public Property ActualizarPorChk As Boolean
+        ''' <summary>True for a new report: an installer (re)writes it; a stored one keeps what dbREPORTS holds.</summary>
+        Public Property ActualizarPorChk As Boolean = True
         Public Property Description As String = ""
         Public Property Id As Integer
         Public Property Name As String = ""

@@ -72,7 +72,7 @@ Namespace eBook.BusinessLayer.InternalBooks
             Return Coll(Fld("CveTipoCuenta", "CLAVE", 10), Fld("Descripcion", "TEXTO", 100), Fld("Naturaleza", "TEXTO", 1))
         End Function
         Protected Overrides Function DefaultRows() As Object()()
-            Return {New Object() {"A", "ACTIVO", "D"}, New Object() {"P", "PASIVO", "A"}, New Object() {"C", "CAPITAL", "A"}, New Object() {"I", "INGRESOS", "A"}, New Object() {"G", "EGRESOS", "D"}, New Object() {"O", "ORDEN", "D"}}
+            Return {New Object() {"1", "ACTIVO", "D"}, New Object() {"2", "PASIVO", "A"}, New Object() {"3", "CAPITAL", "A"}, New Object() {"4", "INGRESOS", "A"}, New Object() {"5", "COSTOS", "D"}, New Object() {"6", "GASTOS", "D"}, New Object() {"8", "ORDEN", "D"}}
         End Function
     End Class
 

@@ -260,6 +260,9 @@ CREATE TABLE dbProceduresDb (
     [Name] NVARCHAR(255) NULL,
     [StoredProcedure] NVARCHAR(MAX) NULL
 );
+-- ...registered as the internal book ProceduresDb, whose table installers look up by book name
+INSERT INTO dbCONF_BLOQ (DES_BLOQ, DESCRIPCION, ESTATUS, INTERNO) VALUES ('ProceduresDb', 'Procedimientos del sistema', 'A', 1);
+INSERT INTO dbMAESTRA (CVE_BLOQ, TAB_ENC) SELECT CVE_BLOQ, 'dbProceduresDb' FROM dbCONF_BLOQ WHERE DES_BLOQ = 'ProceduresDb';
 -- program variables
 CREATE TABLE dbProjectVariable (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,

@@ -201,13 +201,14 @@ Namespace eBook
             End Using
         End Sub
 
-        ''' <summary>The report's rows: its SQL or stored procedure with one parameter per question,
-        ''' valued in order from the given values (else asked for, the default offered).</summary>
+        ''' <summary>The report's rows: its SQL or stored procedure (its SQL when it names none) with one
+        ''' parameter per question, valued in order from the given values (else asked for, the default offered).</summary>
         Public Shared Function GetData(ByVal report As CLS_ReportInfo, ByVal parameters As IList) As DataTable
             Dim questions = New CLS_ReportBAL().GetQuestions(report.Id)
             Using cn As New System.Data.SqlClient.SqlConnection(PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
-                Dim cmd As New System.Data.SqlClient.SqlCommand(If(report.ReportType = 2, report.StoredProcedure, report.SQLStatement), cn)
-                If report.ReportType = 2 Then cmd.CommandType = CommandType.StoredProcedure
+                Dim isProc = report.ReportType = 2 AndAlso Not String.IsNullOrWhiteSpace(report.StoredProcedure)
+                Dim cmd As New System.Data.SqlClient.SqlCommand(If(isProc, report.StoredProcedure, report.SQLStatement), cn)
+                If isProc Then cmd.CommandType = CommandType.StoredProcedure
                 For i = 0 To questions.Count - 1
                     Dim q = questions(i)
                     Dim value As Object = If(parameters IsNot Nothing AndAlso i < parameters.Count, parameters(i),

@@ -32,7 +32,7 @@ Namespace LORVAVEX.PROCNASA.Clases
         End Function
 
         ''' <summary>The open transaction whose connection was made with this connection string, or Nothing.</summary>
-        Friend Function GetTransaction(ByVal connectionString As String) As SqlTransaction
+        Public Function GetTransaction(ByVal connectionString As String) As SqlTransaction
             If connectionString Is Nothing OrElse Not mOpen.ContainsKey(connectionString) Then Return Nothing
             Return mOpen(connectionString)
         End Function

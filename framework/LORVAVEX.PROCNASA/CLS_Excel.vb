@@ -7,10 +7,11 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
         Protected Sub New()
         End Sub
 
-        ''' <summary>One DataTable per worksheet; the first used row gives the column names.</summary>
+        ''' <summary>One DataTable per worksheet; the first used row gives the column names. The file is read
+        ''' as a stream, so a workbook saved under an .xls name opens too.</summary>
         Public Shared Function GetExcelData(ByVal fileName As String) As DataSet
             Dim ds As New DataSet()
-            Using wb As New XLWorkbook(fileName)
+            Using fs = File.OpenRead(fileName), wb As New XLWorkbook(fs)
                 For Each ws In wb.Worksheets
                     Dim dt = ds.Tables.Add(ws.Name)
                     Dim range = ws.RangeUsed()

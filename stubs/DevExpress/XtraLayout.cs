@@ -22,8 +22,10 @@ namespace DevExpress.XtraLayout
     public class OptionsCustomizationForm { public Rectangle? DesignTimeCustomizationFormPositionAndSize { get; set; } }
     public class LayoutOptionsView { public bool UseDefaultDragAndDropRendering { get; set; } }
 
-    public class BaseLayoutItem : Component
+    public class BaseLayoutItem : Component, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         LayoutVisibility visibility;
         internal Label CaptionLabel;
         public string Name { get; set; }

@@ -130,7 +130,7 @@ End Class
 
 Namespace BusinessLayer.Interfaces
     ''' <summary>The folios reserved for CFDIs being issued (table InvoiceControl: serie, folio, issuer RFC).</summary>
-    Public Class CLS_InvoiceControlBAL
+    Partial Public Class CLS_InvoiceControlBAL
         Inherits CLS_BaseDataObject
 
         Private Sub Ensure()

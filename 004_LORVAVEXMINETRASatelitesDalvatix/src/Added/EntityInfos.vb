@@ -102,6 +102,7 @@ Public Class CLS_SurcursalInfo
     Public Property Telefono As String = ""
     Public Property LugarExpedicion As String = ""
     Public Property ZonaHoraria As String = ""
+    Public Property IsDefault As Boolean
 End Class
 
 ''' <summary>A cancellation request (issued or received CFDI); its properties are the columns of its book.</summary>
@@ -245,6 +246,7 @@ Partial Public Class CLS_ComprobanteInfo
     Public Property isCancelledSAT As Boolean
     Public Property IsProgramado As Boolean
     Public Property IsPaid As Boolean
+    Public Property IsEspecial As Boolean
     Public Property IsInGuardata As Boolean
     Public Property IsValid As Boolean
     Public Property IsCancelledInGuardata As Boolean

@@ -67,7 +67,7 @@ End Class
 End Namespace
 
 Namespace BusinessLayer
-    Public Class CLS_SerieBAL
+    Partial Public Class CLS_SerieBAL
         Public Property ConnectionString As String = ""
         Public Const TemplateVersion As String = "1.0.0.0"
 

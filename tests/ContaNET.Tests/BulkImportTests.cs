@@ -1,0 +1,59 @@
+using System;
+using System.IO;
+using ClosedXML.Excel;
+using LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer;
+using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Interfaces;
+using Xunit;
+
+namespace ContaNET.Tests
+{
+    public class BulkImportTests
+    {
+        static readonly string[] Named = { "VersionDocumentoSAT", "RFCcontribuyente", "MesPeriodo", "AnioPeriodo", "NumPoliza", "FechaPoliza",
+            "ConceptoPoliza", "NumCuenta", "ConceptoPartida", "Cargos", "Creditos", "Moneda", "UUID - NumAtCard", "UUID Nomina" };
+
+        // A workbook of the 31 columns the import asks for; each row gives the named columns in order.
+        static string Workbook(params object[][] rows)
+        {
+            string path = Path.Combine(Path.GetTempPath(), "polizas" + Guid.NewGuid().ToString("N") + ".xlsx");
+            using (var wb = new XLWorkbook())
+            {
+                var ws = wb.Worksheets.Add("Polizas");
+                for (int c = 0; c < 31; c++) ws.Cell(1, c + 1).Value = c < Named.Length ? Named[c] : "Extra" + c;
+                for (int r = 0; r < rows.Length; r++)
+                    for (int c = 0; c < rows[r].Length; c++) ws.Cell(r + 2, c + 1).Value = rows[r][c];
+                wb.SaveAs(path);
+            }
+            return path;
+        }
+
+        static object[] Row(int mes, string cuenta, double cargo, double abono, string uuid = "") =>
+            new object[] { "1.1", Database.Rfc, mes, 2024, "P1", "2024-0" + mes + "-15", "Pago renta", cuenta, "Renta " + cuenta, cargo, abono, "MXN", uuid, "" };
+
+        static int Stored(int anio, int mes) =>
+            new CLS_BookDataset("ContaNET_NewPolizasSAT", "MesPeriodo = " + mes + " AND AnioPeriodo = " + anio + " AND [NUM_DOC]>0").HeaderTable.Rows.Count;
+
+        // Any faulty row stops the whole file: unbalanced totals, another RFC, another month, a malformed UUID.
+        [Fact]
+        public void FaultyWorkbookIsRejectedAndNothingIsStored()
+        {
+            Database.Books();
+            var bal = new CLS_ConvexBAL();
+            var otherRfc = Row(5, "1020", 0, 100); otherRfc[1] = "XAXX010101000";
+            var cases = new[]
+            {
+                (Workbook(Row(5, "6010", 100, 0), Row(5, "1020", 0, 99.5)), "La suma de las Columnas de Cargos y Creditos no coinciden"),
+                (Workbook(Row(5, "6010", 100, 0), otherRfc), "Columna RFCcontribuyente no coincide"),
+                (Workbook(Row(5, "6010", 100, 0), Row(6, "1020", 0, 100)), "Columna MesPeriodo no coincide"),
+                (Workbook(Row(5, "6010", 100, 0), Row(5, "1020", 0, 100, "no-es-uuid")), "CompNal UUID especificado no es valido"),
+            };
+            foreach (var (file, expected) in cases)
+            {
+                Assert.True(bal.ImportPolizasXlsFile(file, 2024, 5, out string msg));
+                Assert.Contains("Renglón: 3 Msje: " + expected, msg);
+            }
+            Assert.Equal(0, Stored(2024, 5));
+            Assert.False(bal.ExistsPoliza(2024, 5));
+        }
+    }
+}

@@ -1,0 +1,91 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.Drawing;
+using System.IO;
+using DevExpress.Pdf;
+using LORVAVEX.PROCNASA.BackgroundTask;
+using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtility;
+using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtility;
+using PdfSharp.Drawing;
+using Xunit;
+
+namespace ContaNET.Tests
+{
+    public class PdfTests
+    {
+        // A statement page written with PDFsharp: one movement per line.
+        static string MakeStatement(params string[] lines)
+        {
+            var doc = new PdfSharp.Pdf.PdfDocument();
+            var page = doc.AddPage();
+            CreateGraphicsFonts();
+            using (var g = XGraphics.FromPdfPage(page))
+            {
+                var font = new XFont("Arial", 10);
+                for (int i = 0; i < lines.Length; i++) g.DrawString(lines[i], font, XBrushes.Black, 60, 100 + 20 * i);
+            }
+            string path = Path.Combine(Path.GetTempPath(), "edo" + Guid.NewGuid().ToString("N") + ".pdf");
+            doc.Save(path);
+            return path;
+        }
+
+        // The stand-in's graphics install the font resolver PDFsharp needs off Windows.
+        static void CreateGraphicsFonts() { using (new PdfDocumentProcessor().CreateGraphics()) { } }
+
+        static DataTable Movements(params double[] amounts)
+        {
+            var dt = new DataTable();
+            dt.Columns.Add("No", typeof(int));
+            dt.Columns.Add("Importe", typeof(double));
+            for (int i = 0; i < amounts.Length; i++) dt.Rows.Add(i + 1, amounts[i]);
+            return dt;
+        }
+
+        static CLS_PDF Searcher(List<LORVAVEX.EVRERA.BackgroundTask.CLS_BackgroundResponseInfo> events)
+        {
+            var cb = new CLS_BackgroundCallBack();
+            cb.GralCallBack += (s, e) => events.Add(e.Response);
+            return new CLS_PDF
+            {
+                CallBack = cb,
+                keyFieldName = "",
+                Fields = new List<CLS_PDFUtility.Field> { new CLS_PDFUtility.Field { Name = "Importe", Type = CLS_PDFUtility.FieldType.Numero, Format = "N2" } }
+            };
+        }
+
+        [Fact]
+        public void SearchFindsAmountsAndMarkLandsBesideEach()
+        {
+            string pdf = MakeStatement("01/03 DEPOSITO 1,500.50", "02/03 CHEQUE 230.00", "03/03 COMISION 12.00");
+            var events = new List<LORVAVEX.EVRERA.BackgroundTask.CLS_BackgroundResponseInfo>();
+            var p = Searcher(events);
+            p.FindDataTable(pdf, Movements(1500.5, 12));
+            Assert.DoesNotContain(events, e => e.StepCustom == "ERROR");
+            Assert.Equal("Busqueda finalizada", events[events.Count - 1].MssgGral);
+            Assert.Equal(new[] { 1, 2 }, p.PDFSearchResults.ConvertAll(r => r.Order).ToArray());
+
+            string marked = Path.ChangeExtension(pdf, ".marked.pdf");
+            var mark = new MarkStyle { TextFont = "Arial", TextSize = 8, TextColor = Color.Red.ToArgb(), Position = CLS_PDFUtility.Posicion.Derecha };
+            p.MarkPDF(pdf, marked, new List<CLS_MarkingConfiguration_Info>
+            {
+                new CLS_MarkingConfiguration_Info { Id = 1, Text = "OK1", Mark = mark },
+                new CLS_MarkingConfiguration_Info { Id = 2, Text = "OK2", Mark = mark },
+            });
+            Assert.Contains(events, e => e.StepCustom == "FINISHED" && e.StrValue == marked);
+
+            using (var check = new PdfDocumentProcessor())
+            {
+                check.LoadDocument(marked);
+                foreach (var (amount, label) in new[] { ("1,500.50", "OK1"), ("12.00", "OK2") })
+                {
+                    var hit = check.FindText(amount).Rectangles[0];
+                    var m = check.FindText(label);
+                    Assert.Equal(PdfTextSearchStatus.Found, m.Status);
+                    Assert.InRange(m.Rectangles[0].Left, hit.Left + hit.Width - 1, hit.Left + hit.Width + 3);
+                    Assert.InRange(m.Rectangles[0].Top, hit.Top - 4, hit.Top + 4);
+                }
+            }
+        }
+    }
+}
