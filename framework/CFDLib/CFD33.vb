@@ -65,7 +65,7 @@ Public Class CFD33
             Dim v = p.GetValue(o, Nothing)
             If v Is Nothing Then Continue For
             If TypeOf v Is String OrElse v.GetType().IsValueType Then
-                Dim s = Format(v)
+                Dim s = If(p.Name = "TasaOCuota", CDec(v).ToString("0.000000", CultureInfo.InvariantCulture), Format(v))
                 If s <> "" Then e.SetAttributeValue(p.Name, s)
             ElseIf TypeOf v Is IList Then
                 Dim items = CType(v, IList).Cast(Of Object)().ToList()
@@ -74,7 +74,7 @@ Public Class CFD33
                 Dim itemName = ItemNames(p.Name)
                 Dim els = items.Select(Function(i) Element(itemNs, itemName, i)).ToList()
                 If p.Name = "Documentos" OrElse p.Name = "Pagos" Then children.AddRange(els) Else children.Add(New XElement(itemNs + p.Name, els))
-            ElseIf TypeOf v Is Complementos.CLS_RecepcionPagos Then
+            ElseIf TypeOf v Is Complementos.RecepcionPagos.CLS_RecepcionPagos Then
                 children.Add(Element(NsPago, "Pagos", v))
             Else
                 children.Add(Element(ns, p.Name, v))

@@ -130,19 +130,16 @@ Namespace Entities.Cfd33
         Public Property Importe As Decimal?
     End Class
     Public Class Complemento
-        Public Property RecepcionPagos As Complementos.CLS_RecepcionPagos
-    End Class
-End Namespace
-
-Namespace Entities.Complementos
-    ''' <summary>Complemento de recepción de pagos 1.0 (pago10:Pagos).</summary>
-    Public Class CLS_RecepcionPagos
-        Public Property Version As String = "1.0"
-        Public Property Pagos As List(Of RecepcionPagos.CLS_Pago)
+        Public Property RecepcionPagos As Complementos.RecepcionPagos.CLS_RecepcionPagos
     End Class
 End Namespace
 
 Namespace Entities.Complementos.RecepcionPagos
+    ''' <summary>Complemento de recepción de pagos 1.0 (pago10:Pagos).</summary>
+    Public Class CLS_RecepcionPagos
+        Public Property Version As String = "1.0"
+        Public Property Pagos As List(Of CLS_Pago)
+    End Class
     Public Class CLS_Pago
         Public Property FechaPago As Date
         Public Property FormaDePagoP As String

@@ -60,5 +60,29 @@ Namespace Bussines
         Public Function InvoiceOneConsultaCFDI(produccion As Boolean, user As String, password As String, uuid As String, rfcEmisor As String, rfcReceptor As String, total As Double) As CfdiStatusInfo
             Return Status(rfcEmisor, rfcReceptor, uuid, "InvoiceOneConsulta")
         End Function
+        ''' <summary>Status query of the Comercio Digital PAC (CFDI 3.3).</summary>
+        Public Function ComercioDigitalCancelaCFDI33(produccion As Boolean, user As String, password As String, formato As String, rfcEmisor As String, uuid As String, keyPassword As String,
+                                                     key64 As String, cer64 As String, emailEmisor As String, emailReceptor As String, rfcReceptor As String, total As Double, tipoComprobante As String) As CfdiStatusInfo
+            Return Status(rfcEmisor, rfcReceptor, uuid, "PACCOMERCIODIGITAL33")
+        End Function
+
+        ''' <summary>UUIDs issued to rfc whose cancellation awaits rfc's answer.</summary>
+        Public Function InvoiceOneCancelacionesPendientesPorResponder(produccion As Boolean, user As String, password As String, rfc As String) As List(Of String)
+            If String.IsNullOrEmpty(user) Then Throw New Exception("No se han configurado credenciales de conexión [PAC].")
+            Return Pac.PacService.Pending(rfc)
+        End Function
+
+        Public Function InvoiceOneAceptaCancelacion(produccion As Boolean, user As String, password As String, rfc As String, uuids As String(), pfx As Byte(), pfxPassword As String) As List(Of CfdiStatusInfo)
+            Return Respond(user, rfc, uuids, True)
+        End Function
+
+        Public Function InvoiceOneRechazaCancelacion(produccion As Boolean, user As String, password As String, rfc As String, uuids As String(), pfx As Byte(), pfxPassword As String) As List(Of CfdiStatusInfo)
+            Return Respond(user, rfc, uuids, False)
+        End Function
+
+        Private Shared Function Respond(user As String, rfc As String, uuids As String(), accept As Boolean) As List(Of CfdiStatusInfo)
+            If String.IsNullOrEmpty(user) Then Throw New Exception("No se han configurado credenciales de conexión [PAC].")
+            Return Pac.PacService.Respond(rfc, uuids, accept).Select(Function(s) New CfdiStatusInfo With {.UUID = s.UUID, .Estado = s.Estado, .Estatus = s.Estado, .EstatusCancelacion = s.EstatusCancelacion, .Fecha = s.Fecha, .PAC = "InvoiceOne"}).ToList()
+        End Function
     End Class
 End Namespace

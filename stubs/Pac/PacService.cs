@@ -64,7 +64,8 @@ namespace Pac
             foreach (var u in uuids ?? new string[0])
             {
                 var r = rows.FirstOrDefault(x => string.Equals(x[0], u, StringComparison.OrdinalIgnoreCase) && string.Equals(x[1], rfcEmisor, StringComparison.OrdinalIgnoreCase));
-                if (r != null) r[4] = "C";
+                // SAT: over 5,000 with a named receiver the receiver must accept (P = pending), else cancelled at once.
+                if (r != null) r[4] = r[2] != "XAXX010101000" && decimal.TryParse(r[3], System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out var t) && t > 5000 ? "P" : "C";
                 acuse.Add(new XElement("Folios", new XElement("UUID", u), new XElement("EstatusUUID", r != null ? "201" : "205")));
             }
             Save(rows);
@@ -79,8 +80,28 @@ namespace Pac
             if (r == null || (!string.IsNullOrEmpty(rfcEmisor) && !string.Equals(r[1], rfcEmisor, StringComparison.OrdinalIgnoreCase))) { s.Estado = "No Encontrado"; return s; }
             s.Estado = r[4] == "C" ? "Cancelado" : "Vigente";
             s.EsCancelable = r[4] == "C" ? "" : "Cancelable sin aceptación";
-            s.EstatusCancelacion = r[4] == "C" ? "Cancelado sin aceptación" : "";
+            s.EstatusCancelacion = r[4] == "C" ? "Cancelado sin aceptación" : r[4] == "P" ? "En proceso" : r[4] == "A" ? "Cancelado con aceptación" : r[4] == "R" ? "Solicitud rechazada" : "";
+            if (r[4] == "A") { s.Estado = "Cancelado"; s.EsCancelable = ""; }
             return s;
+        }
+    
+        /// <summary>UUIDs issued to the receiver whose cancellation awaits the receiver's answer.</summary>
+        public static List<string> Pending(string rfcReceptor) =>
+            Load().Where(x => x[4] == "P" && string.Equals(x[2], rfcReceptor, StringComparison.OrdinalIgnoreCase)).Select(x => x[0]).ToList();
+
+        /// <summary>The receiver accepts (cancelled) or rejects (stays valid) pending cancellations; status of each UUID.</summary>
+        public static List<CfdiStatus> Respond(string rfcReceptor, IEnumerable<string> uuids, bool accept)
+        {
+            var rows = Load();
+            var result = new List<CfdiStatus>();
+            foreach (var u in uuids ?? new string[0])
+            {
+                var r = rows.FirstOrDefault(x => x[4] == "P" && string.Equals(x[0], u, StringComparison.OrdinalIgnoreCase) && string.Equals(x[2], rfcReceptor, StringComparison.OrdinalIgnoreCase));
+                if (r != null) r[4] = accept ? "A" : "R";
+                result.Add(new CfdiStatus { UUID = u, Estado = r == null ? "No Encontrado" : accept ? "Cancelado" : "Vigente", EstatusCancelacion = r == null ? "" : accept ? "Aceptacion" : "Rechazo" });
+            }
+            Save(rows);
+            return result;
         }
     }
 }

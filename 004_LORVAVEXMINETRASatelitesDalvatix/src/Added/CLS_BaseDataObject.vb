@@ -6,6 +6,16 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 ''' <summary>Book helpers shared by the DAOs.</summary>
 Public Module MOD_Funciones
 
+    ''' <summary>Locks a book's document (row NUM_DOC = id) for the rest of the transaction.</summary>
+    Public Sub LockBookByUpdate(bookName As String, id As Integer, cmd As LORVAVEX.PROCNASA.DataAccess.CLS_SqlCommandWithTransaction)
+        Using c As New SqlClient.SqlCommand("SELECT m.TAB_ENC FROM dbCONF_BLOQ b INNER JOIN dbMAESTRA m ON b.CVE_BLOQ = m.CVE_BLOQ WHERE b.DES_BLOQ = @b", cmd.Connection, cmd.Transaction)
+            c.Parameters.AddWithValue("@b", bookName)
+            c.CommandText = "UPDATE [" & Convert.ToString(c.ExecuteScalar()) & "] SET NUM_DOC = NUM_DOC WHERE NUM_DOC = @id"
+            c.Parameters.AddWithValue("@id", id)
+            c.ExecuteNonQuery()
+        End Using
+    End Sub
+
     ''' <summary>True for a SQL Server version ("8.00.2039", "9.01"...) older than 2005 (major 9).</summary>
     Public Function SQLIsLowerThan2005(version As String) As Boolean
         Return Val(If(version, "9").Split("."c)(0)) < 9

@@ -71,5 +71,11 @@ Namespace DataLayer.Complementos
     Public Class CLS_RecepcionPagosDAO
         Inherits CLS_BaseDataObject
         Public Shared ReadOnly Property BookName2 As String = "eFact_RecepcionPagos"
+        ''' <summary>The ledger account (CveCtaContable) of payment account Id (book eCuentaPago); "" when none.</summary>
+        Public Function CuentaPago(Id As Integer) As String
+            Dim t = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName("eCuentaPago", ConnectionString)
+            If String.IsNullOrEmpty(t) Then Return ""
+            Return Convert.ToString(ExecuteScalar("SELECT CveCtaContable FROM [" & t & "] WHERE NUM_DOC = @id", {"@id"}, {Id}))
+        End Function
     End Class
 End Namespace

@@ -170,6 +170,6 @@ Public Class CLS_TipoComprobanteDAO
 
     ''' <summary>The document types of the filter's direction (CFDDirection).</summary>
     Public Function FindBy(filter As CLS_TipoComprobanteInfo) As List(Of CLS_TipoComprobanteInfo)
-        Return GetTiposComprobante().Where(Function(t) t.CFDDirection = filter.CFDDirection).ToList()
+        Return GetTiposComprobante().Where(Function(t) t.CFDDirection = filter.CFDDirection AndAlso (filter.TipoOperacion = 0 OrElse t.TipoOperacion = filter.TipoOperacion)).ToList()
     End Function
 End Class

@@ -840,7 +840,7 @@ Namespace BusinessLayer
                         End If
 
                         With CancelacionInfo
-                            .Tipo = Dalvatix.EntityObjects.CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor
+                            .Tipo = CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteAProveedor
                             .UUID = UUID
 
                             ' A request date on or before the 1900 cutoff counts as unset. A

@@ -167,11 +167,11 @@ Namespace BusinessLayer.Complementos
             If SerieInfo.Serie = "" Then
                 'Se crea una serie por default para los pagos
                 Dim TipoOperacionBAL As New CLS_TipoOperacionBAL
-                Dim TipoOperacionInfo As CLS_TipoOperacionInfo = TipoOperacionBAL.GetTipoOperacionByTypeCFD(TypeCFD.Pago)
+                Dim TipoOperacionInfo As CLS_TipoOperacionInfo = TipoOperacionBAL.GetTipoOperacionByTypeCFD(EntityObjects.TypeCFD.Pago)
                 Dim TipoComprobanteBAL As New CLS_TipoComprobanteBAL
                 Dim TipoComprobanteInfoTMP As New CLS_TipoComprobanteInfo
                 TipoComprobanteInfoTMP.TipoOperacion = TipoOperacionInfo.Id
-                TipoComprobanteInfoTMP.TipoCfd = TypeCFD.Pago
+                TipoComprobanteInfoTMP.TipoCfd = EntityObjects.TypeCFD.Pago
                 Dim TipoComprobanteList As List(Of CLS_TipoComprobanteInfo) = TipoComprobanteBAL.FindBy(TipoComprobanteInfoTMP)
                 ' A series is created only if a voucher type of kind Pago exists. Otherwise
                 ' SerieInfo stays empty and the invoice is built with an empty series and default
