@@ -191,6 +191,10 @@ Namespace eBook.BusinessLayer
         Public Property Fields As New CLS_Template_Field_Collection
         Public Sub New()
         End Sub
+        ''' <summary>The last stored template of that description (the book name the default books give it).</summary>
+        Public Sub New(ByVal description As String)
+            Me.New(ToInt(Scalar("", "SELECT MAX(Id) FROM dbPLANTILLA WHERE Description = @d", "@d", description)))
+        End Sub
         ''' <summary>The stored template and its fields (Id 0 when it does not exist).</summary>
         Public Sub New(ByVal templateId As Integer)
             Dim dt = Table("", "SELECT * FROM dbPLANTILLA WHERE Id = @i", "@i", templateId)
@@ -352,7 +356,7 @@ Namespace eBook.BusinessLayer
                     r("NUM_DOC") = New eBOOK.DataLayer.CLS_Conf_Bloq With {.ConnectionString = m_Cs}.NextFolio(m_Book.Id, m_Book.HeaderTableName)
                 End If
             Next
-            Dim n As Integer = HeaderTable.GetChanges()?.Rows.Count
+            Dim n As Integer = If(HeaderTable.GetChanges()?.Rows.Count, 0)
             Write(HeaderTable) : Write(DetailTable)
             Return n
         End Function
@@ -400,6 +404,7 @@ Namespace eBook.BusinessLayer
         ''' <summary>Creates or updates every book the module declares; returns how many.</summary>
         Public Overridable Function ExecuteAssemblyBookStructure() As Integer
             Dim book As New CLS_Book
+            book.VerifyBookStruct(New InternalBooks.CLS_AgendaSistema().GetBookStructure("LORVAVEX.MINETRA.CoreFoundation"))
             Dim n As Integer = 0
             For Each s In GetDefaultBookStruct()
                 If s Is Nothing Then Continue For

@@ -51,15 +51,24 @@ Namespace eBook.BusinessLayer.DefaultBooks
         End Class
 
         Public Function GetRelacionCuentaDeptoBookStructure(ByVal assemblyName As String, Optional ByVal prefix As String = "", Optional ByVal cuentaBook As String = "eCuentaContable", Optional ByVal deptoBook As String = "eDepartamentoContable") As CLS_BookStructure
-            Return Structure_(assemblyName, prefix & "eRelacionCuentaDepto", "Relación " & cuentaBook & "-" & deptoBook, Coll(Fld("CveCtaContable", "CLAVE", 20), Fld("CveDepartamento", "CLAVE", 20)))
+            ' One document per account (header CveCtaContable, Descripcion) whose detail rows (table <name>_Det) are its departments.
+            Dim s = Structure_(assemblyName, prefix & "eRelCuentaDepto", "Relación " & cuentaBook & "-" & deptoBook, Coll(Fld("CveCtaContable", "CLAVE", 20), Fld("Descripcion", "TEXTO", 100), Fld("CveDepartamento", "CLAVE", 20, , "D")))
+            s.Book.DetailTableName = s.Book.Name & "_Det"
+            Return s
         End Function
-        ''' <summary>Replaces the account-department pairs of the relation book with the given rows.</summary>
+        ''' <summary>Writes each row (CUENTA, DESCRIPCION and one Boolean column per department code) as the account's
+        ''' document of the relation book, replacing the one it had; its True columns become the detail rows.</summary>
         Public Sub SaveRelacionCuentaDepto(ByVal rows As IEnumerable, ByVal relationBook As Object)
             Dim b = New eBOOK.DataLayer.CLS_Conf_Bloq With {.ConnectionString = ConnectionString}.GetBook(relationBook)
             If b Is Nothing Then Throw New Exception("No existe el book de relación cuenta-departamento.")
             For Each r As DataRow In rows
-                Exec(ConnectionString, "DELETE FROM [" & b.HeaderTableName & "] WHERE CveCtaContable = @c AND CveDepartamento = @d", "@c", r("CveCtaContable"), "@d", r("CveDepartamento"))
-                eBOOK.DataLayer.Functions.InsertinBook(b.Id, New List(Of CLS_FieldValues) From {New CLS_FieldValues("CveCtaContable", r("CveCtaContable")), New CLS_FieldValues("CveDepartamento", r("CveDepartamento"))}, Nothing, ConnectionString)
+                Dim cta = r("CUENTA").ToString()
+                Exec(ConnectionString, "DELETE FROM [" & b.DetailTableName & "] WHERE NUM_DOC IN (SELECT NUM_DOC FROM [" & b.HeaderTableName & "] WHERE CveCtaContable = @c)", "@c", cta)
+                Exec(ConnectionString, "DELETE FROM [" & b.HeaderTableName & "] WHERE CveCtaContable = @c", "@c", cta)
+                Dim deptos = r.Table.Columns.Cast(Of DataColumn).Where(Function(c) c.DataType Is GetType(Boolean) AndAlso r(c) IsNot DBNull.Value AndAlso CBool(r(c))).
+                    Select(Function(c) New List(Of CLS_FieldValues) From {New CLS_FieldValues("CveDepartamento", c.ColumnName)}).ToList()
+                eBOOK.DataLayer.Functions.InsertinBook(b.Id, New List(Of CLS_FieldValues) From {New CLS_FieldValues("CveCtaContable", cta),
+                    New CLS_FieldValues("Descripcion", If(r.Table.Columns.Contains("DESCRIPCION"), r("DESCRIPCION"), ""))}, deptos, ConnectionString)
             Next
         End Sub
 
@@ -366,7 +375,8 @@ Namespace eBook.BusinessLayer.DefaultBooks
         Public Function GetCompaniaInfo() As CLS_CompaniaInfo
             Dim dt = Rows()
             If dt.Rows.Count = 0 Then Return Nothing
-            Return New CLS_CompaniaInfo With {.Id = ToInt(dt.Rows(0)("NUM_DOC")), .RazonSocial = dt.Rows(0)("RazonSocial").ToString(), .NombreComercial = dt.Rows(0)("NombreComercial").ToString(), .Rfc = dt.Rows(0)("Rfc").ToString()}
+            Return New CLS_CompaniaInfo With {.Id = ToInt(dt.Rows(0)("NUM_DOC")), .RazonSocial = dt.Rows(0)("RazonSocial").ToString(), .NombreComercial = dt.Rows(0)("NombreComercial").ToString(), .Rfc = dt.Rows(0)("Rfc").ToString(),
+                .RegimenFiscal = dt.Rows(0)("RegimenFiscal").ToString(), .CodigoPostal = dt.Rows(0)("CodigoPostal").ToString()}
         End Function
     End Class
 

@@ -319,6 +319,8 @@ Namespace eBook.EntityObjects.DefaultBooks
         Public Property NombreComercial As String = ""
         Public Property RazonSocial As String = ""
         Public Property Rfc As String = ""
+        Public Property RegimenFiscal As String = ""
+        Public Property CodigoPostal As String = ""
     End Class
     Public Class CLS_CuentaContableInfo
         Public Property CodigoBancoSAT As String = ""

@@ -93,6 +93,17 @@ Namespace eBook.BusinessLayer.InternalBooks
         End Sub
     End Class
 
+    ''' <summary>The system agenda (Agenda_Sistema): the follow-ups that schedule configurations write; every installer makes it.</summary>
+    Friend Class CLS_AgendaSistema
+        Inherits CLS_BookCatalogBAL
+        Public Sub New()
+            MyBase.New("Agenda_Sistema")
+        End Sub
+        Protected Overrides Function Fields() As CLS_Template_Field_Collection
+            Return Coll(Fld("Fecha", "FECHA"), Fld("Titulo", "TEXTO", 200), Fld("Descripcion", "TEXTO", 2000), Fld("Usuario", "TEXTO", 50), Fld("Estatus", "TEXTO", 1), Fld("CveCtaContable", "CLAVE", 20))
+        End Function
+    End Class
+
     Public Class CLS_EjerciciosBAL
         Inherits CLS_BookCatalogBAL
         Public Sub New()

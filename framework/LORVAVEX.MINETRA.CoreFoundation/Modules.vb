@@ -221,17 +221,17 @@ Namespace Estuder.BusinessLayer
     Public Class CLS_MENU
         Inherits CLS_BaseDataObject
         Public Function FindBy(ByVal filter As Estuder.EntityObjects.CLS_MenuInfo) As List(Of Estuder.EntityObjects.CLS_MenuInfo)
-            Dim dt = Table(ConnectionString, "SELECT * FROM dbNIVMEN00 WHERE (@p < 0 OR IDPADRE00 = @p) AND (@c = '' OR PROGRAMCODE = @c) AND (@o = '' OR OPCION00 = @o) ORDER BY ID",
+            Dim dt = Table(ConnectionString, "SELECT * FROM dbNIVMEN00 WHERE (@p < 0 OR IDPADRE00 = @p) AND (@c = '' OR PROGRAMCODE00 = @c) AND (@o = '' OR OPCION00 = @o) ORDER BY ID",
                            "@p", If(filter.ParentId = 0 AndAlso String.IsNullOrEmpty(filter.ProgramCode) AndAlso String.IsNullOrEmpty(filter.OptionName), -1, filter.ParentId),
                            "@c", If(filter.ProgramCode, ""), "@o", If(filter.OptionName, ""))
             Return dt.Rows.Cast(Of DataRow).Select(Function(r) New Estuder.EntityObjects.CLS_MenuInfo With {.Id = ToInt(r("ID")), .ParentId = ToInt(r("IDPADRE00")),
-                .OptionName = r("OPCION00").ToString(), .ProgramCode = r("PROGRAMCODE").ToString()}).ToList()
+                .OptionName = r("OPCION00").ToString(), .ProgramCode = r("PROGRAMCODE00").ToString()}).ToList()
         End Function
         ''' <summary>The folder of that text under parentId, created when missing; returns its id.</summary>
         Public Function CreateMenuItem(ByVal parentId As Integer, ByVal text As String, Optional ByVal description As String = "", Optional ByVal programCode As String = "") As Integer
             Dim id = ToInt(Scalar(ConnectionString, "SELECT TOP 1 ID FROM dbNIVMEN00 WHERE IDPADRE00 = @p AND OPCION00 = @o", "@p", parentId, "@o", text))
             If id > 0 Then Return id
-            Return Db.Insert(ConnectionString, "dbNIVMEN00", New Dictionary(Of String, Object) From {{"IDPADRE00", parentId}, {"OPCION00", text}, {"DESCRIPCION", description}, {"PROGRAMCODE", programCode}}, "ID")
+            Return Db.Insert(ConnectionString, "dbNIVMEN00", New Dictionary(Of String, Object) From {{"IDPADRE00", parentId}, {"OPCION00", text}, {"DESCRIPCION", description}, {"PROGRAMCODE00", programCode}}, "ID")
         End Function
         ''' <summary>The option of that text under parentId, created when missing; returns its id. The
         ''' target is an executable (EXE) or the id of a report, integrator, subset or semaphore.
@@ -298,7 +298,7 @@ Namespace Estuder.BusinessLayer
             Return Db.Save(ConnectionString, "dbRIBBON", info)
         End Function
         Public Function GetSimpleTable() As DataTable
-            Return Table(ConnectionString, "SELECT * FROM dbRIBBON ORDER BY ParentId, [Order], Id")
+            Return Table(ConnectionString, "SELECT *, Descripcion AS Description FROM dbRIBBON ORDER BY ParentId, [Order], Id")
         End Function
 
         ' Pages (ItemType 0), groups (1) and buttons (2) that open the menu option of the same text.
@@ -335,7 +335,7 @@ Namespace Estuder.BusinessLayer
         End Sub
         ''' <summary>The menu options (id, text, program) that ribbon buttons can point at.</summary>
         Public Function GetOptionMenu() As DataTable
-            Return Table(ConnectionString, "SELECT ID, DESCCT01, PROGRAMCODE, TIPO01 FROM dbDBFILE01 ORDER BY ID")
+            Return Table(ConnectionString, "SELECT ID, DESCCT01 AS Opcion, PROGRAMCODE, TIPO01 FROM dbDBFILE01 ORDER BY ID")
         End Function
     End Class
 

@@ -13,7 +13,7 @@ namespace ContaNET.Tests
             "ConceptoPoliza", "NumCuenta", "ConceptoPartida", "Cargos", "Creditos", "Moneda", "UUID - NumAtCard", "UUID Nomina" };
 
         // A workbook of the 31 columns the import asks for; each row gives the named columns in order.
-        static string Workbook(params object[][] rows)
+        internal static string Workbook(params object[][] rows)
         {
             string path = Path.Combine(Path.GetTempPath(), "polizas" + Guid.NewGuid().ToString("N") + ".xlsx");
             using (var wb = new XLWorkbook())
@@ -21,13 +21,13 @@ namespace ContaNET.Tests
                 var ws = wb.Worksheets.Add("Polizas");
                 for (int c = 0; c < 31; c++) ws.Cell(1, c + 1).Value = c < Named.Length ? Named[c] : "Extra" + c;
                 for (int r = 0; r < rows.Length; r++)
-                    for (int c = 0; c < rows[r].Length; c++) ws.Cell(r + 2, c + 1).Value = rows[r][c];
+                    for (int c = 0; c < rows[r].Length; c++) ws.Cell(r + 2, c + 1).SetValue(rows[r][c]); // SetValue keeps text as text (a date stays the text the layout holds)
                 wb.SaveAs(path);
             }
             return path;
         }
 
-        static object[] Row(int mes, string cuenta, double cargo, double abono, string uuid = "") =>
+        internal static object[] Row(int mes, string cuenta, double cargo, double abono, string uuid = "") =>
             new object[] { "1.1", Database.Rfc, mes, 2024, "P1", "2024-0" + mes + "-15", "Pago renta", cuenta, "Renta " + cuenta, cargo, abono, "MXN", uuid, "" };
 
         static int Stored(int anio, int mes) =>
@@ -54,6 +54,29 @@ namespace ContaNET.Tests
             }
             Assert.Equal(0, Stored(2024, 5));
             Assert.False(bal.ExistsPoliza(2024, 5));
+        }
+
+        [Fact]
+        public void ConvexImportPutsBalancedEntriesInTheBook()
+        {
+            Database.Books();
+            string file = Workbook(Row(3, "6010", 1000, 0, "6F9619FF-8B86-D011-B42D-00C04FC964FF"), Row(3, "1020", 0, 1000));
+            Assert.True(new CLS_ConvexBAL().ImportPolizasXlsFile(file, 2024, 3, out string msg));
+            Assert.Equal("Archivo de PÓLIZAS procesado correctamente.", msg);
+            Assert.Equal(2, Stored(2024, 3));
+            Assert.True(new CLS_ConvexBAL().ExistsPoliza(2024, 3));
+        }
+
+        [Fact]
+        public void DorlaTixReimportReplacesThePeriod()
+        {
+            Database.Books();
+            var bal = new CLS_DorlaTixBAL();
+            bal.ImportPolizasXlsFile(Workbook(Row(4, "6010", 50, 0), Row(4, "1020", 0, 20), Row(4, "1030", 0, 30)), 2024, 4, out string first);
+            Assert.Equal(3, Stored(2024, 4));
+            bal.ImportPolizasXlsFile(Workbook(Row(4, "6010", 80, 0), Row(4, "1020", 0, 80)), 2024, 4, out string second);
+            Assert.Equal("Archivo de PÓLIZAS procesado correctamente.", second);
+            Assert.Equal(2, Stored(2024, 4));
         }
     }
 }

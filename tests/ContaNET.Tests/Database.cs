@@ -34,7 +34,23 @@ namespace ContaNET.Tests
             config.Update();
             booksReady = true;
         }
+        public static void Install()
+        {
+            SignIn();
+            if (!installed)
+            {
+                installed = true;
+                try
+                {
+                    new LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.CLS_ContaNET { ApplicationPath = AppDomain.CurrentDomain.BaseDirectory }
+                        .ExecuteAssemblyBookStructure();
+                }
+                catch (Exception ex) { installError = ex; }
+            }
+            if (installError != null) throw new Exception("CHK_CONTANET failed", installError);
+        }
         public const string Rfc = "AAA010101AAA";
-        static bool booksReady;
+        static bool booksReady, installed;
+        static Exception installError;
     }
 }

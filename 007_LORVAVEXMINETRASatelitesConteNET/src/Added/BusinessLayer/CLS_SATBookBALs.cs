@@ -41,14 +41,29 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
     public class CLS_PolizasSAT_BAL
     {
+        // The names the imports (015 CLS_ConvexBAL/CLS_DorlaTixBAL, 013 CLS_ContabilidadPolizasSATDAL.ImportBulkERP) write
+        // and the CLS_PLZ_* entities' DataBaseFieldName constants name.
         static readonly (string Name, string Type, int Length, string Description)[] Fields =
         {
             ("NumUnIdenPol", "TEXTO", 50, "Número de póliza"), ("Fecha", "FECHA", 0, "Fecha"), ("Concepto", "TEXTO", 300, "Concepto"),
-            ("NumUnIdenParti", "TEXTO", 50, "Partida"), ("NumCta", "TEXTO", 100, "Cuenta"), ("DesCta", "TEXTO", 400, "Descripción de la cuenta"),
-            ("ConceptoPartida", "TEXTO", 300, "Concepto de la partida"), ("Debe", "NUMERO", 18, "Debe"), ("Haber", "NUMERO", 18, "Haber"),
-            ("UUID_CFDI", "TEXTO", 36, "UUID"), ("RFC", "TEXTO", 13, "RFC"), ("MontoTotal", "NUMERO", 18, "Monto total"),
+            ("NumUnIdenParti", "TEXTO", 50, "Partida"), ("VersionDocumentoSAT", "TEXTO", 10, "Versión"), ("RFCcontribuyente", "TEXTO", 13, "RFC del contribuyente"),
+            SatFields.Mes, SatFields.Anio, ("TipoSolicitud", "TEXTO", 2, "Tipo de solicitud"), ("NumOrden", "TEXTO", 13, "Número de orden"),
+            ("NumTramite", "TEXTO", 14, "Número de trámite"), ("Sello", "TEXTO", 4000, "Sello"), ("noCertificado", "TEXTO", 20, "Número de certificado"),
+            ("Certificado", "TEXTO", 4000, "Certificado"),
+            ("NumCuenta", "TEXTO", 100, "Cuenta"), ("DescCta", "TEXTO", 400, "Descripción de la cuenta"), ("ConceptoPartida", "TEXTO", 300, "Concepto de la partida"),
+            ("Cargos", "NUMERO", 18, "Cargos"), ("Creditos", "NUMERO", 18, "Créditos"),
+            ("UUID_CFDI", "TEXTO", 36, "UUID"), ("CompNalRFC", "TEXTO", 13, "RFC del CFDI"), ("CompNalMontoTotal", "NUMERO", 18, "Monto del CFDI"),
+            ("CompNalMoneda", "TEXTO", 3, "Moneda del CFDI"), ("CompNalTipCambio", "NUMERO", 18, "Tipo de cambio del CFDI"),
+            ("Serie_CFDI", "TEXTO", 25, "Serie del CFDI"), ("Folio_CFDI", "TEXTO", 40, "Folio del CFDI"),
+            ("CFD_CBB_Serie", "TEXTO", 10, "Serie CFD/CBB"), ("CFD_CBB_NumFol", "NUMERO", 18, "Folio CFD/CBB"), ("CompNalOtrRFC", "TEXTO", 13, "RFC CFD/CBB"),
+            ("CompNalOtrMontoTotal", "NUMERO", 18, "Monto CFD/CBB"), ("CompNalOtrMoneda", "TEXTO", 3, "Moneda CFD/CBB"), ("CompNalOtrTipCamb", "NUMERO", 18, "Tipo de cambio CFD/CBB"),
+            ("CompExtMontoTotal", "NUMERO", 18, "Monto del comprobante extranjero"),
+            ("ChequeFecha", "FECHA", 0, "Fecha del cheque"), ("ChequeMonto", "NUMERO", 18, "Monto del cheque"),
+            ("TransfFecha", "FECHA", 0, "Fecha de la transferencia"), ("TransfMonto", "NUMERO", 18, "Monto de la transferencia"),
+            ("MetFecha", "FECHA", 0, "Fecha del otro método de pago"), ("MetMonto", "NUMERO", 18, "Monto del otro método de pago"),
+            ("Moneda", "TEXTO", 3, "Moneda"), ("TipCamb", "NUMERO", 18, "Tipo de cambio"),
             ("ReferenciaERP", "TEXTO", 100, "Referencia ERP"), ("OrigenDocERP", "TEXTO", 50, "Origen"), ("TipoDocERP", "TEXTO", 50, "Tipo de documento"),
-            SatFields.Mes, SatFields.Anio
+            ("KeyOriginalERP", "TEXTO", 100, "Clave original ERP"), ("ResultadoERP", "TEXTO", 300, "Resultado ERP"), ("FiltroBusqERP", "TEXTO", 300, "Filtro de búsqueda ERP")
         };
 
         public CLS_BookStructure GetBookStructure(string AssemblyName) =>
