@@ -195,3 +195,13 @@ Public Class CLS_MultiCompanyConfigInfo
         End Using
     End Function
 End Class
+
+Partial Public Module MOD_Funciones_Extra
+    ''' <summary>Address of one of SAT's blacklists (CLS_ListanegraBAL.Save): the setting SatListasUrl (appSettings) or, by default,
+    ''' the local stand-in: the folder ListasSAT beside the program, served through file://, which holds the lists to load.</summary>
+    Public Function SatListUrl(fileName As String) As String
+        Dim baseUrl As String = System.Configuration.ConfigurationManager.AppSettings("SatListasUrl")
+        If String.IsNullOrEmpty(baseUrl) Then baseUrl = New Uri(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ListasSAT") & IO.Path.DirectorySeparatorChar).AbsoluteUri
+        Return baseUrl.TrimEnd("/"c) & "/" & fileName
+    End Function
+End Module

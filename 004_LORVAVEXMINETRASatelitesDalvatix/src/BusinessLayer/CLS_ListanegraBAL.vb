@@ -88,11 +88,11 @@ Namespace BusinessLayer
                     ' Fill also creates the columns. Without it NewRow has no CVE_BLOQ, NUM_DOC or
                     ' other columns, and the assignments below throw.
                     _ListanegraAdapter.Fill(_Tmp)
-                    Dim Url_LFContribuyentes_Incumplidos As String = "https://siat.sat.gob.mx/PTSC/consultapdc/articulo69/inc_fm_todos/fis_mor/efed/TODAS/globalIncumplidos.xlsx"
-                    Dim Url_LFContribuyentes_NoLocalizados As String = "https://siat.sat.gob.mx/PTSC/consultapdc/articulo69/gral_no_localizados/fis_mor/efed/TODAS/globalNoLocalizados.xlsx"
-                    Dim Url_LFContribuyentes_Presuntos As String = "https://siat.sat.gob.mx/PTSC/consultapdc/articulo69b/presuntos/fis_mor/TODAS/globalPresuntos.xlsx"
-                    Dim Url_LFContribuyentes_Definitivos As String = "https://siat.sat.gob.mx/PTSC/consultapdc/articulo69b/definitivos/fis_mor/TODAS/globalDefinitivos.xlsx"
-                    Dim Url_LFContribuyentes_Desvirtuaron As String = "https://siat.sat.gob.mx/PTSC/consultapdc/articulo69b/desvirtuaron/fis_mor/TODAS/globalDesvirtuaron.xlsx"
+                    Dim Url_LFContribuyentes_Incumplidos As String = SatListUrl("globalIncumplidos.xlsx")
+                    Dim Url_LFContribuyentes_NoLocalizados As String = SatListUrl("globalNoLocalizados.xlsx")
+                    Dim Url_LFContribuyentes_Presuntos As String = SatListUrl("globalPresuntos.xlsx")
+                    Dim Url_LFContribuyentes_Definitivos As String = SatListUrl("globalDefinitivos.xlsx")
+                    Dim Url_LFContribuyentes_Desvirtuaron As String = SatListUrl("globalDesvirtuaron.xlsx")
                     Dim RFC As String = ""
                     Dim Name As String = ""
 
