@@ -13,6 +13,7 @@ if [ -z "${DISPLAY:-}" ]; then
   export DISPLAY=:97
 fi
 dotnet build Sinf.sln -nologo -v q || exit 1
+if (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null; then echo "127.0.0.1:14330 is in use: stop what listens there first" >&2; exit 1; fi
 db=$(mktemp -d)/sinf.db
 dotnet stubs/SqlServer/bin/Debug/SqlServer.dll --port 14330 --db "$db" \
   --init framework/LORVAVEX.PROCNASA/Schema.sql --init framework/LORVAVEX.MINETRA.CoreFoundation/Schema.sql &
