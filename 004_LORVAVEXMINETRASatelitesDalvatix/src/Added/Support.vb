@@ -140,7 +140,7 @@ End Class
 
 Public Class CLS_CicloDeFirmasBAL
     Inherits CLS_BookEntityBAL(Of CLS_CicloDeFirmasInfo)
-    Protected Overrides ReadOnly Property BookName As String = "eFact_CicloDeFirmas"
+    Protected Overrides ReadOnly Property BookName As String = "iCicloDeFirmas"
     Protected Overrides ReadOnly Property KeyField As String = "Clave"
 End Class
 
@@ -155,7 +155,7 @@ End Class
 
 Public Class CLS_GruposFirmantesBAL
     Inherits CLS_BookEntityBAL(Of CLS_GruposFirmantesInfo)
-    Protected Overrides ReadOnly Property BookName As String = "eFact_GruposFirmantes"
+    Protected Overrides ReadOnly Property BookName As String = "iGruposFirmantes"
     Protected Overrides ReadOnly Property KeyField As String = "Clave"
 End Class
 
@@ -169,7 +169,7 @@ End Class
 
 Public Class CLS_UsuariosFirmantesBAL
     Inherits CLS_BookEntityBAL(Of CLS_UsuariosFirmantesInfo)
-    Protected Overrides ReadOnly Property BookName As String = "eFact_UsuariosFirmantes"
+    Protected Overrides ReadOnly Property BookName As String = "iUsuariosFirmantes"
     Protected Overrides ReadOnly Property KeyField As String = "IdUsuario"
 End Class
 

@@ -60,6 +60,76 @@ Namespace My.Resources
             End Get
         End Property
 
+        ''' <summary>Crystal templates of the basic invoicing reports (the Crystal stand-in reads a title line).</summary>
+        Private Function Rpt(name As String) As Byte()
+            Return Text.Encoding.UTF8.GetBytes("Title: " & name & vbCrLf)
+        End Function
+        Friend ReadOnly Property Rpt_Fctrk_ConsecutivoFacturas05 As Byte()
+            Get
+                Return Rpt("Consecutivo de facturas")
+            End Get
+        End Property
+        Friend ReadOnly Property Rpt_Fctrk_CFDsListado As Byte()
+            Get
+                Return Rpt("Listado de facturas")
+            End Get
+        End Property
+        Friend ReadOnly Property Rpt_Fctrk_CFDsByClient As Byte()
+            Get
+                Return Rpt("Facturas por cliente")
+            End Get
+        End Property
+        Friend ReadOnly Property Rpt_Fctrk_ProdByClient As Byte()
+            Get
+                Return Rpt("Productos por cliente")
+            End Get
+        End Property
+        Friend ReadOnly Property Rpt_Fctrk_CFDsByClientMayor As Byte()
+            Get
+                Return Rpt("Clientes mayores")
+            End Get
+        End Property
+        Friend ReadOnly Property Rpt_Fctrk_GetResultFile_v1_4 As Byte()
+            Get
+                Return Rpt("Acuse de validación")
+            End Get
+        End Property
+        Friend ReadOnly Property Rpt_Fctrk_GetImportResult_v1_0 As Byte()
+            Get
+                Return Rpt("Acuse de CFD importados")
+            End Get
+        End Property
+
+        ' Signature-cycle reports over the received CFDIs (#… = book tables, @CICLO/@IdCiclo = the cycle; a signature row of
+        ' iFirmaDelDocumento is IdCiclo, IdDocumento, IdGrupo, IdUsuario, Fecha).
+        Private Const FirmaCols As String = "SELECT r.NUM_DOC AS IdDocumento, r.EmisorRFC, r.EmisorName, r.FolioSeries, r.FolioNumber, r.InvoiceDate, r.Total, r.UUID"
+        Private Const Mes As String = " WHERE r.NUM_DOC > 0 AND YEAR(r.InvoiceDate) = @ANIO AND MONTH(r.InvoiceDate) = @MES"
+        Friend ReadOnly Property FirmasDeFacturasRecibidas As String
+            Get
+                Return FirmaCols & ", o.Descripcion AS TipoOperacion, (SELECT COUNT(*) FROM #FirmasDelDocumento f WHERE f.IdCiclo = @IdCiclo AND f.IdDocumento = r.NUM_DOC) AS Firmas," &
+                    " (SELECT COUNT(*) FROM #GruposFirmantes g WHERE g.CicloId = @IdCiclo) AS FirmasRequeridas FROM #ComprobantesRecibidos r LEFT JOIN #TiposDeOperacion o ON o.NUM_DOC = r.OperationType" & Mes
+            End Get
+        End Property
+        Friend ReadOnly Property FirmasDeFacturasGenerales As String
+            Get
+                Return FirmaCols & ", g.Nombre AS Grupo, f.IdUsuario, f.Fecha AS FechaFirma FROM #ComprobantesRecibidos r INNER JOIN #FirmasDelDocumento f ON f.IdDocumento = r.NUM_DOC AND f.IdCiclo = @CICLO" &
+                    " LEFT JOIN #GruposFirmantes g ON g.NUM_DOC = f.IdGrupo" & Mes
+            End Get
+        End Property
+        Friend ReadOnly Property FirmasDeFacturasFirmadas As String
+            Get
+                Return FirmaCols & ", f.Fecha AS FechaFirma FROM #ComprobantesRecibidos r INNER JOIN #FirmasDelDocumento f ON f.IdDocumento = r.NUM_DOC AND f.IdCiclo = @CICLO" &
+                    " INNER JOIN #UsuariosFirmantes u ON u.IdUsuario = f.IdUsuario" & Mes & " AND u.Iniciales = @INICIALES"
+            End Get
+        End Property
+        Friend ReadOnly Property FirmasDeFacturasPorFirmar As String
+            Get
+                Return FirmaCols & ", g.Nombre AS Grupo FROM #ComprobantesRecibidos r CROSS JOIN #UsuariosFirmantes u INNER JOIN #GruposFirmantes g ON g.NUM_DOC = u.IdGrupo" &
+                    " INNER JOIN #Ciclos ci ON ci.NUM_DOC = g.CicloId AND ci.NUM_DOC = @CICLO" & Mes & " AND u.Iniciales = @INICIALES" &
+                    " AND NOT EXISTS (SELECT 1 FROM #FirmasDelDocumento f WHERE f.IdCiclo = @CICLO AND f.IdDocumento = r.NUM_DOC AND f.IdGrupo = g.NUM_DOC)"
+            End Get
+        End Property
+
         Private Function Sheet(rows As String) As Byte()
             Using wb As New ClosedXML.Excel.XLWorkbook(), ms As New IO.MemoryStream()
                 Dim ws = wb.Worksheets.Add("Hoja1")
