@@ -358,7 +358,7 @@ Partial Public Class frmChequesEmision03
                 dt = SqlHelper.ExecuteDatatable(myQuery, [GLOBAL].CONFIG.SystemConnectionString)
 
                 If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
-                    sigfol = dt(0)("FolChe20")
+                    sigfol = dt.Rows(0)("FolChe20")
                 End If
 
             End If

@@ -1,4 +1,4 @@
-Partial Class frmChequesEmision03
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Class frmChequesEmision03
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
 
     'NOTE: The following procedure is required by the Windows Form Designer

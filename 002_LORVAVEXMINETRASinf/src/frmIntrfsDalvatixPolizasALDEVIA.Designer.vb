@@ -1,4 +1,4 @@
-Partial Class frmIntrfsDalvatixPolizasALDEVIA
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Class frmIntrfsDalvatixPolizasALDEVIA
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
 
     'NOTE: The following procedure is required by the Windows Form Designer

@@ -1,4 +1,4 @@
-Partial Class frmIntrfsDalvatixPolizasECUA
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Class frmIntrfsDalvatixPolizasECUA
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
 
     'NOTA: el Diseñador de Windows Forms necesita el siguiente procedimiento

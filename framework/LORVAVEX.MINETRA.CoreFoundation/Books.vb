@@ -110,14 +110,26 @@ Namespace eBOOK.DataLayer
             Return d
         End Function
 
+        ''' <summary>Sets the control columns that the table has and the caller left unset (pairs of name and value).</summary>
+        Private Sub Stamp(ByVal d As IDictionary(Of String, Object), ByVal cols As DataColumnCollection, ByVal ParamArray pairs() As Object)
+            For i As Integer = 0 To pairs.Length - 2 Step 2
+                If cols IsNot Nothing AndAlso cols.Contains(CStr(pairs(i))) AndAlso Not d.ContainsKey(CStr(pairs(i))) Then d(CStr(pairs(i))) = pairs(i + 1)
+            Next
+        End Sub
+        Private Function User() As String
+            Return If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, "")
+        End Function
+
         Private Sub InsertDetails(ByVal b As CLS_BookInfo, ByVal numDoc As Integer, ByVal details As List(Of List(Of CLS_FieldValues)), ByVal cs As String)
             If details Is Nothing OrElse details.Count = 0 Then Return
             Dim cols = Columns(cs, b.DetailTableName)
             Dim ren As Integer = ToInt(Scalar(cs, "SELECT MAX(NUM_REN) FROM [" & b.DetailTableName & "] WHERE NUM_DOC = @d", "@d", numDoc))
+            Dim cveEnc = If(cols.Contains("CVE_ENC") AndAlso Columns(cs, b.HeaderTableName).Contains("CVE_ENC"), Scalar(cs, "SELECT CVE_ENC FROM [" & b.HeaderTableName & "] WHERE NUM_DOC = @d", "@d", numDoc), Nothing)
             For Each row In details
                 Dim d = ToDict(row, cols)
                 ren += 1
                 d("NUM_DOC") = numDoc : d("NUM_REN") = ren
+                Stamp(d, cols, "CVE_BLOQ", b.Id, "CVE_ENC", cveEnc, "FHA_ALTA", Now, "USUARIO", User())
                 Db.Insert(cs, b.DetailTableName, d, Nothing)
             Next
         End Sub
@@ -125,9 +137,11 @@ Namespace eBOOK.DataLayer
         ''' <summary>Inserts a document (header fields and detail rows); returns its NUM_DOC.</summary>
         Public Function InsertinBook(ByVal book As Object, ByVal headerFields As List(Of CLS_FieldValues), Optional ByVal detailRows As List(Of List(Of CLS_FieldValues)) = Nothing, Optional ByVal connectionString As String = "") As Integer
             Dim b = Functions.Book(book, connectionString)
-            Dim d = ToDict(headerFields, Columns(connectionString, b.HeaderTableName))
+            Dim cols = Columns(connectionString, b.HeaderTableName)
+            Dim d = ToDict(headerFields, cols)
             Dim numDoc As Integer = New CLS_Conf_Bloq With {.ConnectionString = connectionString}.NextFolio(b.Id, b.HeaderTableName)
             d("NUM_DOC") = numDoc
+            Stamp(d, cols, "CVE_BLOQ", b.Id, "FHA_ALTA", Now, "USUARIO", User())
             Db.Insert(connectionString, b.HeaderTableName, d, Nothing)
             InsertDetails(b, numDoc, detailRows, connectionString)
             Return numDoc
@@ -137,7 +151,10 @@ Namespace eBOOK.DataLayer
         ''' Returns the number of header rows changed.</summary>
         Public Function UpdateinBook(ByVal book As Object, ByVal headerFields As List(Of CLS_FieldValues), Optional ByVal detailRows As List(Of List(Of CLS_FieldValues)) = Nothing, Optional ByVal numDoc As Integer = 0, Optional ByVal connectionString As String = "") As Integer
             Dim b = Functions.Book(book, connectionString)
-            Dim n As Integer = Db.Update(connectionString, b.HeaderTableName, ToDict(headerFields, Columns(connectionString, b.HeaderTableName)), "NUM_DOC", numDoc)
+            Dim cols = Columns(connectionString, b.HeaderTableName)
+            Dim d = ToDict(headerFields, cols)
+            Stamp(d, cols, "FHA_CAMBIO", Now, "ULTIMOUSR", User())
+            Dim n As Integer = Db.Update(connectionString, b.HeaderTableName, d, "NUM_DOC", numDoc)
             If detailRows IsNot Nothing Then
                 Exec(connectionString, "DELETE FROM [" & b.DetailTableName & "] WHERE NUM_DOC = @d", "@d", numDoc)
                 InsertDetails(b, numDoc, detailRows, connectionString)
@@ -322,9 +339,12 @@ Namespace eBook.BusinessLayer
             For Each r As DataRow In dt.Rows.Cast(Of DataRow).ToList()
                 Select Case r.RowState
                     Case DataRowState.Added
-                        Dim v As New Dictionary(Of String, Object)
+                        Dim v As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
                         For Each c As DataColumn In dt.Columns
                             If r(c) IsNot DBNull.Value Then v(c.ColumnName) = r(c)
+                        Next
+                        For Each kv In {New KeyValuePair(Of String, Object)("CVE_BLOQ", m_Book.Id), New KeyValuePair(Of String, Object)("FHA_ALTA", Now), New KeyValuePair(Of String, Object)("USUARIO", If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, ""))}
+                            If dt.Columns.Contains(kv.Key) AndAlso Not v.ContainsKey(kv.Key) Then v(kv.Key) = kv.Value
                         Next
                         Db.Insert(m_Cs, dt.TableName, v, Nothing)
                     Case DataRowState.Modified, DataRowState.Deleted
@@ -337,9 +357,11 @@ Namespace eBook.BusinessLayer
                         If r.RowState = DataRowState.Deleted Then
                             Exec(m_Cs, "DELETE FROM [" & dt.TableName & "] WHERE " & where, args.ToArray())
                         Else
+                            If dt.Columns.Contains("FHA_CAMBIO") Then r("FHA_CAMBIO") = Now
+                            If dt.Columns.Contains("ULTIMOUSR") Then r("ULTIMOUSR") = If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, "")
                             Dim sets As New List(Of String)
                             For Each c As DataColumn In dt.Columns
-                                If keys.Contains(c.ColumnName) Then Continue For
+                                If keys.Contains(c.ColumnName) OrElse c.ColumnName.Equals("CVE_ENC", StringComparison.OrdinalIgnoreCase) Then Continue For
                                 sets.Add(String.Format("[{0}] = @v{1}", c.ColumnName, c.Ordinal)) : args.Add("@v" & c.Ordinal) : args.Add(r(c, version))
                             Next
                             Exec(m_Cs, "UPDATE [" & dt.TableName & "] SET " & String.Join(", ", sets) & " WHERE " & where, args.ToArray())
@@ -487,20 +509,30 @@ Namespace eBOOK.BusinessLayer
 
         Private Sub CreateTables(ByVal book As CLS_BookInfo)
             Dim fields = If(book.TemplateId > 0, CLS_Template_Fields.FindBy(New CLS_Template_Fields With {.TemplateId = book.TemplateId, .SectionType = ChrW(0)}), New CLS_Template_Field_Collection)
-            MakeTable(book.HeaderTableName, "NUM_DOC INT NOT NULL PRIMARY KEY", fields.Where(Function(f) f.SectionType <> "D"))
-            MakeTable(book.DetailTableName, "NUM_DOC INT NOT NULL, NUM_REN INT NOT NULL, PRIMARY KEY (NUM_DOC, NUM_REN)", fields.Where(Function(f) f.SectionType = "D"))
+            MakeTable(book.HeaderTableName, "NUM_DOC INT NOT NULL PRIMARY KEY", fields.Where(Function(f) f.SectionType <> "D"), HeaderControl)
+            MakeTable(book.DetailTableName, "NUM_DOC INT NOT NULL, NUM_REN INT NOT NULL, PRIMARY KEY (NUM_DOC, NUM_REN)", fields.Where(Function(f) f.SectionType = "D"), DetailControl)
         End Sub
 
-        Private Sub MakeTable(ByVal name As String, ByVal keys As String, ByVal fields As IEnumerable(Of CLS_Template_Fields))
+        ''' <summary>Control columns of every header and detail table (book, header key, who and when).</summary>
+        Private Shared ReadOnly HeaderControl As String() = {"CVE_ENC INT IDENTITY(1,1) NOT NULL", "CVE_BLOQ INT NULL", "FHA_ALTA DATETIME NULL", "FHA_CAMBIO DATETIME NULL",
+            "USUARIO NVARCHAR(50) NULL", "ULTIMOUSR NVARCHAR(50) NULL", "NUMDOCPADRE INT NULL", "BLQPADRE INT NULL", "ACTUALIZADO INT NULL", "CONT_ENC INT NULL"}
+        Private Shared ReadOnly DetailControl As String() = {"CVE_BLOQ INT NULL", "CVE_ENC INT NULL", "FHA_ALTA DATETIME NULL", "USUARIO NVARCHAR(50) NULL", "CONT_DET INT NULL"}
+
+        Private Sub MakeTable(ByVal name As String, ByVal keys As String, ByVal fields As IEnumerable(Of CLS_Template_Fields), ByVal control As String())
             Dim cols = Columns(ConnectionString, name)
             If cols Is Nothing Then
                 Dim defs As New List(Of String) From {keys.Replace("PRIMARY KEY (", "|").Split("|"c)(0).TrimEnd(" "c, ",")}
-                For Each f In fields.GroupBy(Function(x) x.FieldName.ToUpperInvariant()).Select(Function(g) g.First())
+                defs.AddRange(control)
+                For Each f In fields.GroupBy(Function(x) x.FieldName.ToUpperInvariant()).Select(Function(g) g.First()).Where(Function(x) Not control.Any(Function(c) c.StartsWith(x.FieldName & " ", StringComparison.OrdinalIgnoreCase)))
                     defs.Add("[" & f.FieldName & "] " & f.SqlType() & " NULL")
                 Next
                 If keys.Contains("PRIMARY KEY (") Then defs.Add("PRIMARY KEY (" & keys.Split({"PRIMARY KEY ("}, StringSplitOptions.None)(1))
                 Exec(ConnectionString, "CREATE TABLE [" & name & "] (" & String.Join(", ", defs) & ")")
             Else
+                For Each c In control.Where(Function(x) Not cols.Contains(x.Split(" "c)(0)))
+                    Exec(ConnectionString, "ALTER TABLE [" & name & "] ADD " & c.Replace("IDENTITY(1,1) NOT NULL", "NULL"))
+                Next
+                cols = Columns(ConnectionString, name)
                 For Each f In fields
                     If Not cols.Contains(f.FieldName) Then
                         Exec(ConnectionString, "ALTER TABLE [" & name & "] ADD [" & f.FieldName & "] " & f.SqlType() & " NULL")

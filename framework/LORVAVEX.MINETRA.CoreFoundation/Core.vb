@@ -121,7 +121,7 @@ Friend Module Db
             If Not row.Table.Columns.Contains(m.Name) OrElse row(m.Name) Is DBNull.Value Then Continue For
             Dim vt As Type = MemberType(m)
             Dim v As Object = row(m.Name)
-            v = If(vt.IsEnum, [Enum].ToObject(vt, CInt(v)), If(vt Is GetType(Byte()), v, If(vt Is GetType(Char), (v.ToString() & ChrW(0))(0), Convert.ChangeType(v, vt))))
+            v = If(vt.IsEnum, [Enum].ToObject(vt, CInt(v)), If(vt Is GetType(Byte()), v, If(vt Is GetType(Char), (v.ToString() & ChrW(0))(0), If(vt Is GetType(Decimal), CDec(v) / 1.0000000000000000000000000000D, Convert.ChangeType(v, vt)))))
             If TypeOf m Is FieldInfo Then DirectCast(m, FieldInfo).SetValue(o, v) Else DirectCast(m, PropertyInfo).SetValue(o, v, Nothing)
         Next
         Return o

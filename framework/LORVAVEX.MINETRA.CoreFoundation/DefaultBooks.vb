@@ -273,7 +273,9 @@ Namespace eBook.BusinessLayer.DefaultBooks
                 Fld("TipoMovimiento", "CLAVE", 5), Fld("CveBusqueda1", "CLAVE", 20), Fld("CveBusqueda2", "CLAVE", 20), Fld("NumReferencia", "NUMERO"), Fld("ReferPoliza", "TEXTO", 100),
                 Fld("ReferenciaMovto", "TEXTO", 200), Fld("FechaDocumento", "FECHA"), Fld("FechaMovto", "FECHA"), Fld("Estatus", "TEXTO", 1), Fld("EstatusDet", "NUMERO"), Fld("Moneda", "TEXTO", 3),
                 Fld("Paridad", "NUMERO"), Fld("IdCapturaContable", "NUMERO"), Fld("CopaConceptoServicio", "TEXTO", 100), Fld("IdGuardata", "TEXTO", 50), Fld("UUIDxml", "TEXTO", 40),
-                Fld("RFCxml", "TEXTO", 15), Fld("MontoXML", "NUMERO"), Fld("versPoliza", "TEXTO", 10), Fld("CveCtaFlujo", "CLAVE", 20))
+                Fld("RFCxml", "TEXTO", 15), Fld("MontoXML", "NUMERO"), Fld("versPoliza", "TEXTO", 10), Fld("CveCtaFlujo", "CLAVE", 20),
+                Fld("INV_IdSupplier", "NUMERO"), Fld("INV_TipoDoc", "TEXTO", 10), Fld("INV_NoDoc", "TEXTO", 50),
+                Fld("CveFlujo", "CLAVE", 20), Fld("CveEmpresa", "TEXTO", 20), Fld("FolioPolizaOriginal", "NUMERO"), Fld("MesSinfExport", "NUMERO"), Fld("IdProcesoImportacion", "NUMERO"), Fld("IdGrupoXMLs", "NUMERO"))
         End Function
 
         ''' <summary>Writes the movements of one entry; returns the entry's folio.</summary>

@@ -143,6 +143,14 @@ Namespace eBook.EntityObjects.InternalBooks
         Public Property SourceType As Integer
         Public Property Title As String = ""
     End Class
+    Public Class CLS_OLAPCubeInfo
+        Public Property Id As Integer
+        Public Property Name As String = ""
+        Public Property Description As String = ""
+        Public Property ReportSourceId As Integer
+        Public Property AllowExportExcel As Boolean
+        Public Property AllowPrintPreview As Boolean
+    End Class
     ''' <summary>A program a subset's screen runs on its rows (dbSubsetProcess).</summary>
     Public Class CLS_SubsetProcessInfo
         Public Property Id As Integer
@@ -167,14 +175,6 @@ Namespace eBook.EntityObjects
         Public Property AttachDate As Date
         Public Property FileName As String = ""
         Public Property FileData As Byte()
-    End Class
-    Public Class CLS_OLAPCubeInfo
-        Public Property Id As Integer
-        Public Property Name As String = ""
-        Public Property Description As String = ""
-        Public Property ReportSourceId As Integer
-        Public Property AllowExportExcel As Boolean
-        Public Property AllowPrintPreview As Boolean
     End Class
     Public Class CLS_Bitacora_Info
         Public Property LogDate As Date

@@ -378,3 +378,16 @@ Namespace eBook.DataLayer.InternalBooks
         End Function
     End Class
 End Namespace
+
+Namespace eBook.BusinessLayer.InternalBooks
+    ''' <summary>OLAP cube views over a report (dbOLAPCube).</summary>
+    Public Class CLS_OLAPCube
+        Inherits CLS_BaseDataObject
+        Public Function FindBy(ByVal filter As CLS_OLAPCubeInfo) As List(Of CLS_OLAPCubeInfo)
+            Return Db.FindBy(Of CLS_OLAPCubeInfo)(ConnectionString, "dbOLAPCube", filter)
+        End Function
+        Public Function Save(ByVal info As CLS_OLAPCubeInfo) As Integer
+            Return Db.Save(ConnectionString, "dbOLAPCube", info)
+        End Function
+    End Class
+End Namespace

@@ -163,14 +163,23 @@ Namespace eBook.BusinessLayer
         End Function
     End Class
 
-    ''' <summary>OLAP cube views over a report (dbOLAPCube).</summary>
-    Public Class CLS_OLAPCube
-        Inherits CLS_BaseDataObject
-        Public Function FindBy(ByVal filter As CLS_OLAPCubeInfo) As List(Of CLS_OLAPCubeInfo)
-            Return Db.FindBy(Of CLS_OLAPCubeInfo)(ConnectionString, "dbOLAPCube", filter)
-        End Function
-        Public Function Save(ByVal info As CLS_OLAPCubeInfo) As Integer
-            Return Db.Save(ConnectionString, "dbOLAPCube", info)
+    ''' <summary>A view of a book: a template of its own (dbPLANTILLA with BookId and ParentTemplate, the book's template) and the fields it shows.</summary>
+    Public Class CLS_View
+        Public Property Id As Integer
+        Public Property Description As String = ""
+        Public Property Fields As New CLS_Template_Field_Collection
+        Public Property BookId As Integer
+        Public Property ParentTemplate As Integer
+        ''' <summary>Stores the view's template (new when Id is 0) and replaces its fields; returns its id.</summary>
+        Public Function Save() As Integer
+            Dim v As New Dictionary(Of String, Object) From {{"Description", Description}, {"Version", "1"}, {"BookId", BookId}, {"ParentTemplate", ParentTemplate}}
+            If Id > 0 Then Db.Update("", "dbPLANTILLA", v, "Id", Id) Else Id = Db.Insert("", "dbPLANTILLA", v)
+            Exec("", "DELETE FROM dbDOC_GRL01 WHERE TemplateId = @t", "@t", Id)
+            For Each f In Fields
+                f.Id = 0 : f.TemplateId = Id
+                f.Save()
+            Next
+            Return Id
         End Function
     End Class
 

@@ -24,7 +24,9 @@ CREATE TABLE dbMAESTRA (
 CREATE TABLE dbPLANTILLA (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Description NVARCHAR(255) NULL,
-    Version NVARCHAR(50) NULL
+    Version NVARCHAR(50) NULL,
+    BookId INT NULL,
+    ParentTemplate INT NULL
 );
 -- menus: folders and options
 CREATE TABLE dbNIVMEN00 (
@@ -385,6 +387,8 @@ CREATE TABLE dbEstuderConfiguration (
     [SmtpServer] NVARCHAR(255) NULL,
     BackgroundImage VARBINARY(MAX) NULL
 );
+-- mail goes to the local SMTP sink (stubs/Smtp, started on port 2525)
+INSERT INTO dbEstuderConfiguration (SmtpServer, SmtpPort, SmtpSSL, IsProxy) VALUES ('127.0.0.1', 2525, 0, 0);
 -- installed satellites
 CREATE TABLE dbSatellites (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,

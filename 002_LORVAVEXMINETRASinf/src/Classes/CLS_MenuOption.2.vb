@@ -35,7 +35,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.SinfCore
-Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
+'Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer (repeats line 21: BC31051)
 Imports System.Linq
 
 
@@ -429,7 +429,7 @@ Partial Public Class CLS_MenuOption
                             ' The confirmation only appears when the whole requisition has no
                             ' supplier. A mix of real suppliers and zero goes ahead without asking
                             ' and still builds a supplier-0 order.
-                            If dtProveedores.Rows.Count = 1 AndAlso CInt(IIf(IsDBNull(dtProveedores(0).Item("docProveedor")), 0, dtProveedores(0).Item("docProveedor"))) = 0 Then
+                            If dtProveedores.Rows.Count = 1 AndAlso CInt(IIf(IsDBNull(dtProveedores.Rows(0).Item("docProveedor")), 0, dtProveedores.Rows(0).Item("docProveedor"))) = 0 Then
                                 If MessageBox.Show("El detalle de la Requisición tiene todos los Proveedores en CERO, ¿Desea continuar?", "", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> Windows.Forms.DialogResult.Yes Then
                                     MessageBox.Show("Proceso no fué llevado a cabo.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                     Return False

@@ -60,7 +60,7 @@ Namespace Classes
                     Case "CIERRESALDOS"
                         MessageBox.Show("Opción ya no disponible.")
 
-                    Case "CIERRES"
+                    Case "CIERRES", "CIERRES APERTURA", "CIERRES CIERRE", "CIERRES RECALCULO"
                         Dim iMes As String = ""
                         ' Any count other than one passes an empty string to Execute_Cierres.
                         If Me.ParameterList.Count = 1 Then

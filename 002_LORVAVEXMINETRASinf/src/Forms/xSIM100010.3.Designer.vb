@@ -34,6 +34,6 @@ Partial Class xSIM100010
     Friend WithEvents ConfigGralContanetBButtonItm As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents InterfaseFact_PolizaALDEVIABButtonItm As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents InterfaseFac_PolizaADDSABButtonItm As DevExpress.XtraBars.BarButtonItem
-    Friend WithEvents ProcesarXLS_QUITAREALBButtonItm As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents ProcesarXLS_DALLATIABButtonItm As DevExpress.XtraBars.BarButtonItem
 End Class
 End Namespace

@@ -1,5 +1,5 @@
 Namespace Forms
-Partial Class xSIM100010
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Class xSIM100010
    Inherits LORVAVEX.MINETRA.WinForms.MinetraMainMenuRibbonMDIForm
 
    'NOTE: The following procedure is required by the Windows Form Designer

@@ -17,7 +17,7 @@ Namespace My
         
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>  _
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.LORVAVEX.MINETRA.Sinf.xSIM100010
+            Me.MainForm = Global.LORVAVEX.MINETRA.Sinf.Forms.xSIM100010
         End Sub
     End Class
 End Namespace

@@ -20,28 +20,36 @@ Namespace BusinessLayer
             If String.IsNullOrEmpty(t) Then Throw New Exception(String.Format("No encontré la tabla de encabezado del book {0}", bookName))
             Return t
         End Function
-        ''' <summary>Runs sql with @p0, @p1… bound to args.</summary>
-        Friend Function Table(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray args() As Object) As DataTable
-            Using cn As New SqlConnection(Conn(connectionString)), cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i, If(args(i), DBNull.Value))
-                Next
-                Dim dt As New DataTable
-                cn.Open()
-                Using r = cmd.ExecuteReader()
-                    dt.Load(r)
+        ''' <summary>Runs body on a command for sql (@p0, @p1… bound to args): inside the installer's transaction
+        ''' (PROCNASA SqlHelper.CHKConnections) when it holds one for that connection, else on a fresh connection.</summary>
+        Private Function Run(Of T)(ByVal connectionString As String, ByVal sql As String, ByVal args() As Object, ByVal body As Func(Of SqlCommand, T)) As T
+            Dim cs = Conn(connectionString)
+            Dim k = PROCNASA.DataAccess.SqlHelper.CHKConnections
+            Dim tr = If(k Is Nothing, Nothing, k.GetTransaction(cs))
+            Dim cn = If(tr Is Nothing, New SqlConnection(cs), tr.Connection)
+            Try
+                Using cmd As New SqlCommand(sql, cn) With {.Transaction = tr}
+                    For i = 0 To args.Length - 1
+                        cmd.Parameters.AddWithValue("@p" & i, If(args(i), DBNull.Value))
+                    Next
+                    If tr Is Nothing Then cn.Open()
+                    Return body(cmd)
                 End Using
-                Return dt
-            End Using
+            Finally
+                If tr Is Nothing Then cn.Dispose()
+            End Try
+        End Function
+        Friend Function Table(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray args() As Object) As DataTable
+            Return Run(connectionString, sql, args, Function(cmd)
+                                                        Dim dt As New DataTable
+                                                        Using r = cmd.ExecuteReader()
+                                                            dt.Load(r)
+                                                        End Using
+                                                        Return dt
+                                                    End Function)
         End Function
         Friend Function Exec(ByVal connectionString As String, ByVal sql As String, ByVal ParamArray args() As Object) As Integer
-            Using cn As New SqlConnection(Conn(connectionString)), cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i, If(args(i), DBNull.Value))
-                Next
-                cn.Open()
-                Return cmd.ExecuteNonQuery()
-            End Using
+            Return Run(connectionString, sql, args, Function(cmd) cmd.ExecuteNonQuery())
         End Function
     End Module
 

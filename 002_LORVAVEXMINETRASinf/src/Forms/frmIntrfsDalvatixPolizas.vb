@@ -1,0 +1,45 @@
+' Added (no copy in the first commit): the standard Dalvatix invoice interface (INTERFASE, INTERFASE_PEND_CONT);
+' ECUA, ALDEVIA and SOLDENIA are the customers' versions of it.
+Imports DevExpress.XtraEditors
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
+Imports LORVAVEX.MINETRA.Sinf.Classes
+
+''' <summary>Dalvatix invoices of a series (book) and a date range, posted one by one through CLS_ContabilizaDalvatixBAL.</summary>
+Public Class frmIntrfsDalvatixPolizas
+    Inherits frmSinfProceso
+    Public Property lPend_Conta_Mostrar As Boolean
+    Private ReadOnly Serie As TextEdit = AgregaEditor(Of TextEdit)("Serie (book)")
+    Private ReadOnly Desde As DateEdit = AgregaEditor(Of DateEdit)("Desde")
+    Private ReadOnly Hasta As DateEdit = AgregaEditor(Of DateEdit)("Hasta")
+    Private Book As CoreFoundation.eBook.EntityObjects.CLS_BookInfo
+
+    Public Sub New()
+        MyBase.New("Interfase Facturas a Pólizas")
+        Desde.DateTime = New Date(Today.Year, Today.Month, 1) : Hasta.DateTime = Today
+        AgregaBoton("Cargar", AddressOf Carga)
+        AgregaBoton("Contabilizar", AddressOf Contabiliza)
+    End Sub
+
+    Private Sub Carga()
+        Book = New CLS_Book().GetBook(Serie.Text.Trim)
+        If Book Is Nothing Then Throw New Exception("No existe el book de la serie " & Serie.Text)
+        Dim dt = CLS_MenuOption.Consulta(String.Format("SELECT * FROM [{0}] WHERE isGenerated = 1 AND num_doc > 0 AND InvoiceDate >= @p0 AND InvoiceDate < @p1 ORDER BY FolioNumber", Book.HeaderTableName), Desde.DateTime.Date, Hasta.DateTime.Date.AddDays(1))
+        If lPend_Conta_Mostrar AndAlso dt.Columns.Contains("FolioPoliza") Then
+            For Each r In dt.Select("FolioPoliza IS NOT NULL AND FolioPoliza <> 0") : r.Delete() : Next
+            dt.AcceptChanges()
+        End If
+        Muestra(dt)
+    End Sub
+
+    Private Sub Contabiliza()
+        If Book Is Nothing OrElse Tabla Is Nothing Then Throw New Exception("Cargue las facturas.")
+        Dim bal As New CLS_ContabilizaDalvatixBAL()
+        Dim n = 0
+        For Each r As DataRow In Tabla.Rows
+            bal.ContabilizaFactura(r("num_doc").ToString, Book.Id) : n += 1
+        Next
+        MessageBox.Show(String.Format("Facturas contabilizadas: {0}", n), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Carga()
+    End Sub
+End Class
