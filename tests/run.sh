@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # The README's test command: builds the solution, starts the SQL Server stand-in on a fresh database with the
-# program's schema (127.0.0.1:14330, as lorvavex.sys says), and runs every test project under Mono on a
+# program's schema (127.0.0.1:14330, as lorvavex.sys says), and runs the test projects one after another under Mono on a
 # virtual display.
 set -uo pipefail
 cd "$(dirname "$0")/.."
@@ -19,4 +19,7 @@ dotnet stubs/SqlServer/bin/Debug/SqlServer.dll --port 14330 --db "$db" \
   --init framework/LORVAVEX.PROCNASA/Schema.sql --init framework/LORVAVEX.MINETRA.CoreFoundation/Schema.sql &
 pids+=($!)
 for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
-dotnet test Sinf.sln --no-build -nologo
+# One test project at a time: they share the database.
+rc=0
+for p in tests/*/*.vbproj tests/*/*.csproj; do dotnet test "$p" --no-build -nologo || rc=1; done
+exit $rc
