@@ -87,7 +87,7 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         if (Trace) Console.Error.WriteLine("BATCH> " + sql);
         var sc = new Scope();
         if (ps != null) foreach (var p in ps) sc.Vars[p.Name] = Values.ToDb(p.Value);
-        foreach (var part in Regex.Split(sql, @"^\s*GO\s*(?:--.*)?$", RegexOptions.Multiline | RegexOptions.IgnoreCase))
+        foreach (var part in Regex.Split(sql ?? "", @"^\s*GO\s*(?:--.*)?$", RegexOptions.Multiline | RegexOptions.IgnoreCase))
         {
             if (string.IsNullOrWhiteSpace(part)) continue;
             try { ExecScript(part, sc); }
@@ -160,6 +160,7 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
     // ---------- statements
     void ExecScript(string sql, Scope sc)
     {
+        if (string.IsNullOrWhiteSpace(sql)) return; // EXEC (NULL) / sp_executesql NULL run nothing
         var parser = new TSql160Parser(true);
         var frag = parser.Parse(new StringReader(sql), out var errors);
         if (errors.Count > 0) throw new SqlError(102, $"Incorrect syntax near line {errors[0].Line}: {errors[0].Message}");

@@ -160,9 +160,9 @@ static class Functions
     public static object ConvertTo(string type, object v, int style)
     {
         if (v == null) return null;
-        type = type.ToLowerInvariant().Replace(" ", "");
+        type = Regex.Replace(type.ToLowerInvariant(), @"[\s\[\]]|^(sys|dbo)\.", "");
         var m = Regex.Match(type, @"^(\w+)(?:\((max|\d+)(?:,(\d+))?\))?$");
-        string name = m.Groups[1].Value;
+        string name = m.Groups[1].Value switch { "integer" => "int", "dec" => "decimal", "doubleprecision" => "float", var x => x };
         switch (name)
         {
             case "int": case "bigint": case "smallint": case "tinyint":

@@ -37,11 +37,20 @@ class Translator
                 UpdateSpecification u => u.FromClause != null,
                 _ => false
             };
-            if (want && n.FirstTokenIndex >= 0)
-            {
-                if (!t.nodes.TryGetValue(n.FirstTokenIndex, out var l)) t.nodes[n.FirstTokenIndex] = l = new();
-                l.Add(n);
-            }
+            if (want) Add(n);
+            // SQLite takes no parentheses around a whole query, a UNION operand or an INSERT source: each becomes SELECT * FROM (…)
+            if (n is BinaryQueryExpression bq) { Wrap(bq.FirstQueryExpression); Wrap(bq.SecondQueryExpression); }
+            else if (n is SelectStatement ss) Wrap(ss.QueryExpression);
+            else if (n is SelectInsertSource si) Wrap(si.Select);
+        }
+
+        void Wrap(QueryExpression q) { if (q is QueryParenthesisExpression) Add(q); }
+
+        void Add(TSqlFragment n)
+        {
+            if (n.FirstTokenIndex < 0) return;
+            if (!t.nodes.TryGetValue(n.FirstTokenIndex, out var l)) t.nodes[n.FirstTokenIndex] = l = new();
+            l.Add(n);
         }
     }
 
@@ -142,6 +151,7 @@ class Translator
                 var top = q.TopRowFilter;
                 return Render(q.FirstTokenIndex, top.FirstTokenIndex - 1) + Render(top.LastTokenIndex + 1, q.LastTokenIndex) + " LIMIT " + Render(top.Expression);
             case UpdateSpecification u: return UpdateFrom(u);
+            case QueryParenthesisExpression p: return "SELECT * FROM " + Render(p.FirstTokenIndex, p.LastTokenIndex);
             case FunctionCall f: return Function(f);
         }
         return Render(n.FirstTokenIndex, n.LastTokenIndex);
@@ -190,9 +200,11 @@ class Translator
     {
         var target = (u.Target as NamedTableReference)?.SchemaObject.BaseIdentifier.Value;
         string alias = target, table = target;
-        foreach (var r in Tables(u.FromClause.TableReferences))
-            if (string.Equals(r.Alias?.Value, target, StringComparison.OrdinalIgnoreCase) || r.Alias == null && string.Equals(r.SchemaObject.BaseIdentifier.Value, target, StringComparison.OrdinalIgnoreCase))
-            { table = r.SchemaObject.BaseIdentifier.Value; alias = r.Alias?.Value ?? table; }
+        bool Is(string a, string b) => string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
+        var refs = Tables(u.FromClause.TableReferences).ToList(); // the target is an alias, else the unaliased table, else the table under an alias
+        var r = refs.FirstOrDefault(x => Is(x.Alias?.Value, target)) ?? refs.FirstOrDefault(x => x.Alias == null && Is(x.SchemaObject.BaseIdentifier.Value, target))
+            ?? refs.FirstOrDefault(x => Is(x.SchemaObject.BaseIdentifier.Value, target));
+        if (r != null) { table = r.SchemaObject.BaseIdentifier.Value; alias = r.Alias?.Value ?? table; }
         string from = Render(u.FromClause), where = u.WhereClause != null ? Render(u.WhereClause) + " AND " : "WHERE ";
         string corr = $"{Quote(alias)}.rowid = \"__u\".rowid";
         var sets = u.SetClauses.OfType<AssignmentSetClause>().Select(s =>
