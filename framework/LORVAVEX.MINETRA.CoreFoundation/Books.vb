@@ -286,7 +286,7 @@ Namespace eBook.BusinessLayer
         ''' <summary>The SQL Server type of the column this field makes.</summary>
         Friend Function SqlType() As String
             Select Case (If(FieldType, "")).Trim().ToUpperInvariant()
-                Case "NUMERO" : Return "DECIMAL(18,6)"
+                Case "NUMERO" : Return "FLOAT"
                 Case "FECHA" : Return "DATETIME"
                 Case "SINO" : Return "NVARCHAR(1)"
                 Case "ARCHIVO" : Return "VARBINARY(MAX)"

@@ -9,24 +9,24 @@ Namespace eBook.BusinessLayer.InternalBooks
     Public Class CLS_AniosBAL
         Inherits CLS_BookCatalogBAL
         Public Sub New()
-            MyBase.New("eAnios")
+            MyBase.New("Anios")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("Anio", "NUMERO", , "Año"), Fld("Descripcion", "TEXTO", 50))
+            Return Coll(Fld("NumeroAnio", "NUMERO", , "Año"))
         End Function
         ''' <summary>The years from 2000 to next year.</summary>
         Protected Overrides Function DefaultRows() As Object()()
-            Return Enumerable.Range(2000, Date.Today.Year - 1998).Select(Function(y) New Object() {CDec(y), y.ToString()}).ToArray()
+            Return Enumerable.Range(2000, Date.Today.Year - 1998).Select(Function(y) New Object() {CDec(y)}).ToArray()
         End Function
     End Class
 
     Public Class CLS_MesesBAL
         Inherits CLS_BookCatalogBAL
         Public Sub New()
-            MyBase.New("eMeses")
+            MyBase.New("Meses")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("Mes", "NUMERO"), Fld("Descripcion", "TEXTO", 20))
+            Return Coll(Fld("NumeroMes", "NUMERO", , "Mes"), Fld("NombreMes", "TEXTO", 20, "Nombre"))
         End Function
         Protected Overrides Function DefaultRows() As Object()()
             Dim es = Globalization.CultureInfo.GetCultureInfo("es-MX").DateTimeFormat

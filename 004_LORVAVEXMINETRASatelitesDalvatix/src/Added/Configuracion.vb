@@ -147,7 +147,19 @@ Namespace BusinessLayer
                     New CLS_EstatusCobranzaBAL().GetEstatusCobranzaBookStructure(Name), New CLS_Pais_BAL().GetBookStructure(Name),
                     New CLS_Estado_BAL().GetBookStructure(Name), New CLS_TipoNacionalidad_BAL().GetBookStructure(Name),
                     catalogos.GetFormaPagoBookStructure(), catalogos.GetMetodoPagoBookStructure(),
-                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name)}).ToList()
+                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name), FoliosControlStructure()}).ToList()
+            End Function
+            ' The purchased folio pool (header: counts and key; detail: purchases) that CLS_FoliosControlDAO reads.
+            Private Shared Function FoliosControlStructure() As CLS_BookStructure
+                Dim tpl As New CLS_Template With {.Description = DataLayer.CLS_FoliosControlDAO.BookName}
+                Dim i As Integer = 0
+                For Each f In {"FoliosConsumidos|NUMERO|0|E", "FoliosComprados|NUMERO|0|E", "SerialKeyENC|TEXTO|500|E", "FechaCompra|FECHA|0|D", "Cantidad|NUMERO|0|D", "SerialKeyDET|TEXTO|500|D"}
+                    Dim p = f.Split("|"c)
+                    tpl.Fields.Add(New CLS_Template_Fields With {.FieldName = p(0), .Description = p(0), .FieldType = p(1), .Length = CInt(p(2)), .SectionType = p(3), .TabIndex = i})
+                    i += 1
+                Next
+                Return New CLS_BookStructure(Name, New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_BookInfo With {.Name = DataLayer.CLS_FoliosControlDAO.BookName, .Description = "Control de folios", .ModuleName = Name, .IsForModule = True, .IsInternalBook = True},
+                                             "Control de folios comprados", tpl)
             End Function
         End Class
     End Namespace
