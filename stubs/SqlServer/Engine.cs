@@ -164,7 +164,7 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         var parser = new TSql160Parser(true);
         var frag = parser.Parse(new StringReader(sql), out var errors);
         if (errors.Count > 0) throw new SqlError(102, $"Incorrect syntax near line {errors[0].Line}: {errors[0].Message}");
-        var tr = new Translator(frag) { Database = database };
+        var tr = new Translator(frag) { Database = database, TableColumns = TableColumns };
         foreach (var b in ((TSqlScript)frag).Batches) ExecList(b.Statements, sc, tr);
     }
 
@@ -200,6 +200,7 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
 
     void Exec(TSqlStatement s, Scope sc, Translator tr)
     {
+        tr.MarkDates(s);
         switch (s)
         {
             case SelectStatement sel: Select(sel, sc, tr); break;
@@ -377,7 +378,7 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         if (body == null) throw new SqlError(2812, $"Could not find stored procedure '{name}'.");
         var frag = new TSql160Parser(true).Parse(new StringReader(body), out var errs);
         if (errs.Count > 0) throw new SqlError(102, errs[0].Message);
-        tr = new Translator(frag) { Database = database };
+        tr = new Translator(frag) { Database = database, TableColumns = TableColumns };
         return ((TSqlScript)frag).Batches[0].Statements[0];
     }
 
@@ -482,6 +483,21 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
     }
 
     // ---------- SQLite access
+    List<(string, string)> TableColumns(string table)
+    {
+        using var c = db.CreateCommand();
+        c.CommandText = "SELECT name, type FROM pragma_table_info(@t)";
+        c.Parameters.AddWithValue("@t", table);
+        using var r = c.ExecuteReader();
+        var l = new List<(string, string)>();
+        while (r.Read())
+        {
+            var m = Regex.Match(r.IsDBNull(1) ? "" : r.GetString(1), @"^\s*(smalldatetime|datetime2|datetime|date)\b", RegexOptions.IgnoreCase);
+            l.Add((r.GetString(0), m.Success ? m.Groups[1].Value.ToLowerInvariant() : null));
+        }
+        return l;
+    }
+
     SqliteCommand Command(string sql, Scope sc)
     {
         var c = db.CreateCommand();

@@ -24,7 +24,7 @@ static class Values
             case DateTime d: return d;
             case long or double or decimal: return new DateTime(1900, 1, 1).AddDays(Convert.ToDouble(v));
         }
-        var s = v.ToString().Trim();
+        var s = Regex.Replace(v.ToString().Trim(), @"\b([ap])\.?\s?m\.?$", "$1M", RegexOptions.IgnoreCase); // es-MX "p. m."
         string[] f = style switch { 103 or 3 or 104 or 105 => new[] { "d/M/yyyy", "d/M/yyyy H:mm:ss", "d.M.yyyy", "d-M-yyyy" }, 101 or 1 => new[] { "M/d/yyyy" }, 112 => new[] { "yyyyMMdd" }, _ => Formats };
         if (DateTime.TryParseExact(s, f, Inv, DateTimeStyles.AllowWhiteSpaces, out var r)) return r;
         if (DateTime.TryParse(s, Inv, DateTimeStyles.AllowWhiteSpaces, out r)) return r;
@@ -174,6 +174,7 @@ static class Functions
                 var d = Math.Round(Convert.ToDecimal(Values.Number(v)), scale, MidpointRounding.AwayFromZero);
                 return d == Math.Truncate(d) && Math.Abs(d) < long.MaxValue ? (object)(long)d : (double)d;
             case "float": case "real": return Convert.ToDouble(Values.Number(v));
+            case "datetime" or "smalldatetime" or "datetime2" or "date" when v is string e && e.Trim() == "": return "1900-01-01 00:00:00";
             case "datetime": case "smalldatetime": case "datetime2": return Values.Text(Values.ToDate(v, style).Value);
             case "date": return Values.Text(Values.ToDate(v, style).Value.Date);
             case "uniqueidentifier": return Values.ToText(v).ToUpperInvariant();

@@ -14,6 +14,9 @@ class Translator
     public readonly HashSet<string> Vars = new();
     public string Database = "master";
     public Dictionary<string, string> TableVars;
+    public Func<string, List<(string name, string dateType)>> TableColumns; // a table's columns; dateType is date/datetime/… or null
+    readonly Dictionary<TSqlFragment, string> dateWraps = new(ReferenceEqualityComparer.Instance);
+    readonly HashSet<TSqlFragment> marked = new(ReferenceEqualityComparer.Instance), wrapped = new(ReferenceEqualityComparer.Instance);
 
     public Translator(TSqlFragment root)
     {
@@ -52,6 +55,76 @@ class Translator
             if (!t.nodes.TryGetValue(n.FirstTokenIndex, out var l)) t.nodes[n.FirstTokenIndex] = l = new();
             l.Add(n);
         }
+    }
+
+    // SQL Server converts a string stored into (or compared with) a date column to a date: such values go through tsql_convert.
+    class DateSites : TSqlFragmentVisitor
+    {
+        public readonly List<TSqlFragment> All = new();
+        public override void Visit(TSqlFragment n) { if (n is TSqlStatement or NamedTableReference or InsertSpecification or UpdateSpecification or BooleanComparisonExpression or BooleanTernaryExpression) All.Add(n); }
+    }
+
+    public void MarkDates(TSqlStatement s)
+    {
+        if (TableColumns == null || s is ProcedureStatementBodyBase || !marked.Add(s)) return;
+        var v = new DateSites(); s.Accept(v);
+        var cache = new Dictionary<string, List<(string name, string dateType)>>(StringComparer.OrdinalIgnoreCase);
+        var refs = v.All.OfType<NamedTableReference>().Where(t => t.SchemaObject.SchemaIdentifier?.Value?.ToLowerInvariant() is not ("sys" or "information_schema")).ToList();
+        List<(string name, string dateType)> Cols(NamedTableReference t)
+        {
+            var n = t.SchemaObject.BaseIdentifier.Value;
+            if (!cache.TryGetValue(n, out var c)) cache[n] = c = TableColumns(n);
+            return c;
+        }
+        NamedTableReference Target(TableReference t, FromClause from) => t is NamedTableReference n && n.SchemaObject.SchemaIdentifier == null && from != null
+            ? Tables(from.TableReferences).FirstOrDefault(x => string.Equals(x.Alias?.Value, n.SchemaObject.BaseIdentifier.Value, StringComparison.OrdinalIgnoreCase)) ?? n : t as NamedTableReference;
+        string TypeOf(List<(string name, string dateType)> cols, string col) => cols.FirstOrDefault(c => string.Equals(c.name, col, StringComparison.OrdinalIgnoreCase)).dateType;
+        var any = refs.SelectMany(Cols).Where(c => c.dateType != null).GroupBy(c => c.name, StringComparer.OrdinalIgnoreCase).ToDictionary(g => g.Key, g => g.First().dateType, StringComparer.OrdinalIgnoreCase);
+        foreach (var n in v.All)
+            switch (n)
+            {
+                case TSqlStatement st: marked.Add(st); break;
+                case InsertSpecification ins when Target(ins.Target, null) is { } t:
+                    var cols = Cols(t);
+                    var types = ins.Columns.Count > 0 ? ins.Columns.Select(c => TypeOf(cols, c.MultiPartIdentifier.Identifiers.Last().Value)).ToList() : cols.Select(c => c.dateType).ToList();
+                    if (ins.InsertSource is ValuesInsertSource vs)
+                        foreach (var row in vs.RowValues) for (int i = 0; i < row.ColumnValues.Count && i < types.Count; i++) Wrap(row.ColumnValues[i], types[i]);
+                    else if (ins.InsertSource is SelectInsertSource si) WrapQuery(si.Select, types);
+                    break;
+                case UpdateSpecification up when Target(up.Target, up.FromClause) is { } t:
+                    foreach (var sc in up.SetClauses.OfType<AssignmentSetClause>())
+                        if (sc.Column != null && sc.AssignmentKind == AssignmentKind.Equals) Wrap(sc.NewValue, TypeOf(Cols(t), sc.Column.MultiPartIdentifier.Identifiers.Last().Value));
+                    break;
+                case BooleanComparisonExpression bc: Compare(bc.FirstExpression, bc.SecondExpression, any); Compare(bc.SecondExpression, bc.FirstExpression, any); break;
+                case BooleanTernaryExpression bt: Compare(bt.FirstExpression, bt.SecondExpression, any); Compare(bt.FirstExpression, bt.ThirdExpression, any); break;
+            }
+    }
+
+    void Compare(ScalarExpression col, ScalarExpression other, Dictionary<string, string> dateCols)
+    {
+        if (col is ColumnReferenceExpression c && c.MultiPartIdentifier != null && other is StringLiteral or VariableReference
+            && dateCols.TryGetValue(c.MultiPartIdentifier.Identifiers.Last().Value, out var t)) Wrap(other, t);
+    }
+
+    void WrapQuery(QueryExpression q, List<string> types)
+    {
+        switch (q)
+        {
+            case QuerySpecification qs:
+                for (int i = 0; i < qs.SelectElements.Count && i < types.Count; i++) if (qs.SelectElements[i] is SelectScalarExpression e) Wrap(e.Expression, types[i]);
+                break;
+            case BinaryQueryExpression b: WrapQuery(b.FirstQueryExpression, types); WrapQuery(b.SecondQueryExpression, types); break;
+            case QueryParenthesisExpression p: WrapQuery(p.QueryExpression, types); break;
+        }
+    }
+
+    void Wrap(ScalarExpression e, string type)
+    {
+        if (type == null || e == null || e is NullLiteral || e.FirstTokenIndex < 0 || !wrapped.Add(e)) return;
+        var m = new ParenthesisExpression { FirstTokenIndex = e.FirstTokenIndex, LastTokenIndex = e.LastTokenIndex };
+        dateWraps[m] = type;
+        if (!nodes.TryGetValue(m.FirstTokenIndex, out var l)) nodes[m.FirstTokenIndex] = l = new();
+        l.Insert(0, m);
     }
 
     public static string Quote(string name) => "\"" + name.Replace("\"", "\"\"") + "\"";
@@ -120,6 +193,7 @@ class Translator
 
     string Node(TSqlFragment n)
     {
+        if (dateWraps.TryGetValue(n, out var dt)) return $"tsql_convert({Lit(dt)}, {Render(n.FirstTokenIndex, n.LastTokenIndex)}, NULL)";
         switch (n)
         {
             case SchemaObjectName o: return ObjectName(o);

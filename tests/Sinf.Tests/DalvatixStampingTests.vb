@@ -66,7 +66,7 @@ Public Class DalvatixStampingTests
         Return o
     End Function
 
-    <Fact(Skip:="SQL Server stand-in keeps text dates in DATETIME columns, so GetCertificadoActivo finds no certificate (filed in /tmp/requests_sqlserver.md)")>
+    <Fact>
     Public Sub Stamping_IsRefusedWithoutPurchasedFolios_AndNothingIsIssued()
         Dim s = Setup("DVTA")
         Dim o = NewOperacion(s)
