@@ -61,4 +61,21 @@ Public Class SinfCoreTests
         Assert.Contains("No se ha podido verificar", Assert.ThrowsAny(Of Exception)(Function() bal.Exists(dep)).Message)
     End Sub
 
+    <Fact>
+    Public Sub ChkSinf_InstallsItsBooksAndScripts_AndASecondRunChangesNothing()
+        Database.SignIn()
+        Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
+        Dim cs = LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
+        Dim books = CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM dbCONF_BLOQ", cs))
+        Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
+
+        Assert.Equal(books, CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM dbCONF_BLOQ", cs)))
+        Dim book As New CLS_Book()
+        For Each name In {"ePoliza", "Meses", "cxpDB00po14", "sinfPolizaNomina"}
+            Assert.True(book.GetBookId(name) > 0, name)
+        Next
+        Assert.Equal(12, CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM Meses WHERE NUM_DOC > 0", cs)))
+        Assert.Equal(0D, CDec(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT dbo.FNT_SEMAFOROSALDOCXCFACTURA('105-99', 1)", cs)))
+    End Sub
+
 End Class
