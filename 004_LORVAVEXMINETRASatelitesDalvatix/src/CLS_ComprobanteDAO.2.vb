@@ -221,7 +221,7 @@ Partial Public Class CLS_ComprobanteDAO
             ' is caught below and rethrown with the method name prefixed.
             If Not (SerieName Is Nothing OrElse OperationId <= 0) Then
                 Dim SQL As String = "select b.des_bloq, m.tab_enc from dbconf_bloq b left outer join dbmaestra m on (b.cve_bloq = m.cve_bloq) where b.des_bloq like 'eFact_Cfds%' and b.estatus = 'A' order by b.cve_bloq desc"
-                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString, 90)
+                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, CLS_BaseDataObject.ConnectionString, 90)
                 Dim UnionQuery As New StringBuilder
                 If Not Data Is Nothing AndAlso Data.Rows.Count > 0 Then
                     For Each Row As DataRow In Data.Rows
@@ -246,7 +246,7 @@ Partial Public Class CLS_ComprobanteDAO
                 End If
                 ' When no table qualifies, no second query runs and Info stays Nothing.
                 If Not String.IsNullOrEmpty(UnionQuery.ToString().Trim()) Then
-                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), Me.ConnectionString, 90)
+                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), CLS_BaseDataObject.ConnectionString, 90)
                     If Not Source Is Nothing AndAlso Source.Rows.Count > 0 Then
                         Info = GetComprobante(Source.Rows(0))
                     End If
@@ -276,7 +276,7 @@ Partial Public Class CLS_ComprobanteDAO
                 ' select * returns whatever columns the table has, so the table must hold every
                 ' column that GetComprobante reads without a Contains check.
                 Dim SQL As String = String.Format("select * from dbENC{0} where {1} = '{2}' and {1} > 0", BookId, "num_doc", Num_Doc.Replace("'", "''"))
-                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString, 90)
+                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, CLS_BaseDataObject.ConnectionString, 90)
                 If Not Data Is Nothing AndAlso Data.Rows.Count > 0 Then
                     Info = GetComprobante(Data.Rows(0))
                 End If
@@ -306,7 +306,7 @@ Partial Public Class CLS_ComprobanteDAO
                 ' blocks, so the result is Nothing. SQL Server rejects a negative TOP, and that
                 ' error comes back wrapped by the catch.
                 Dim SQL As String = String.Format("select top({0}) b.des_bloq, m.tab_enc from dbconf_bloq b left outer join dbmaestra m on (b.cve_bloq = m.cve_bloq) where b.des_bloq <= '{1}' and b.des_bloq like 'eFact_Cfds%' and b.estatus = 'A' order by b.cve_bloq desc", MesesConsulta, Info_Folio)
-                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString, 90)
+                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, CLS_BaseDataObject.ConnectionString, 90)
                 Dim UnionQuery As New StringBuilder
                 If Not Data Is Nothing AndAlso Data.Rows.Count > 0 Then
                     For Each Row As DataRow In Data.Rows
@@ -325,7 +325,7 @@ Partial Public Class CLS_ComprobanteDAO
                     Next
                 End If
                 If Not String.IsNullOrEmpty(UnionQuery.ToString().Trim()) Then
-                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), Me.ConnectionString, 90)
+                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), CLS_BaseDataObject.ConnectionString, 90)
                     If Not Source Is Nothing AndAlso Source.Rows.Count > 0 Then
                         Info = GetComprobante(Source.Rows(0))
                     End If
@@ -351,7 +351,7 @@ Partial Public Class CLS_ComprobanteDAO
             ' Only SerieName is checked. FolioNumber is passed on as given.
             If Not (SerieName Is Nothing) Then
                 Dim SQL As String = "select b.des_bloq, m.tab_enc from dbconf_bloq b left outer join dbmaestra m on (b.cve_bloq = m.cve_bloq) where b.des_bloq like 'eFact_Cfds%' and b.estatus = 'A' order by b.cve_bloq desc"
-                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
+                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, CLS_BaseDataObject.ConnectionString)
                 Dim UnionQuery As New StringBuilder
                 If Not Data Is Nothing AndAlso Data.Rows.Count > 0 Then
                     For Each Row As DataRow In Data.Rows
@@ -371,7 +371,7 @@ Partial Public Class CLS_ComprobanteDAO
                     Next
                 End If
                 If Not String.IsNullOrEmpty(UnionQuery.ToString().Trim()) Then
-                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), Me.ConnectionString)
+                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), CLS_BaseDataObject.ConnectionString)
                     If Not Source Is Nothing AndAlso Source.Rows.Count > 0 Then
                         Info = GetComprobante(Source.Rows(0))
                     End If
@@ -395,7 +395,7 @@ Partial Public Class CLS_ComprobanteDAO
         Try
             If Not (UUID Is Nothing) Then
                 Dim SQL As String = "select b.des_bloq, m.tab_enc from dbconf_bloq b left outer join dbmaestra m on (b.cve_bloq = m.cve_bloq) where b.des_bloq like 'eFact_Cfds%' and b.estatus = 'A' order by b.cve_bloq desc"
-                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
+                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, CLS_BaseDataObject.ConnectionString)
                 Dim UnionQuery As New StringBuilder
                 If Not Data Is Nothing AndAlso Data.Rows.Count > 0 Then
                     For Each Row As DataRow In Data.Rows
@@ -412,7 +412,7 @@ Partial Public Class CLS_ComprobanteDAO
                     Next
                 End If
                 If Not String.IsNullOrEmpty(UnionQuery.ToString().Trim()) Then
-                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), Me.ConnectionString)
+                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), CLS_BaseDataObject.ConnectionString)
                     If Not Source Is Nothing AndAlso Source.Rows.Count > 0 Then
                         Info = GetComprobante(Source.Rows(0))
                     End If
@@ -438,7 +438,7 @@ Partial Public Class CLS_ComprobanteDAO
             ' and that error returns wrapped like any other.
             If Not (NoControl Is Nothing) Then
                 Dim SQL As String = "select b.des_bloq, m.tab_enc from dbconf_bloq b left outer join dbmaestra m on (b.cve_bloq = m.cve_bloq) where b.des_bloq like 'eFact_Cfds%' and b.estatus = 'A' order by b.cve_bloq desc"
-                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, Me.ConnectionString)
+                Dim Data As DataTable = SqlHelper.ExecuteDatatable(SQL, CLS_BaseDataObject.ConnectionString)
                 Dim UnionQuery As New StringBuilder
                 If Not Data Is Nothing AndAlso Data.Rows.Count > 0 Then
                     For Each Row As DataRow In Data.Rows
@@ -455,7 +455,7 @@ Partial Public Class CLS_ComprobanteDAO
                     Next
                 End If
                 If Not String.IsNullOrEmpty(UnionQuery.ToString().Trim()) Then
-                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), Me.ConnectionString)
+                    Dim Source As DataTable = SqlHelper.ExecuteDatatable(UnionQuery.ToString(), CLS_BaseDataObject.ConnectionString)
                     If Not Source Is Nothing AndAlso Source.Rows.Count > 0 Then
                         Info = GetComprobante(Source.Rows(0))
                     End If
