@@ -362,6 +362,7 @@ Public Class CLS_ChkSINFbal
 
             Dim lSaldoBal As New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_SaldoBAL()
             lLibrosList.Add(lSaldoBal.GetBookStructure(m_AssemblyName))
+            lLibrosList.Add(New CLS_AlertasConfigBAL().GetBookStructure(m_AssemblyName)) ' the process-month alert (CLS_AlertasBAL)
 
             'Adicion de Campos Especificos
             Dim lClienteBal As New CoreFoundation.eBOOK.BusinessLayer.DefaultBooks.Client()
