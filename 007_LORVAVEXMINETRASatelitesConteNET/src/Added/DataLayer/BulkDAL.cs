@@ -17,6 +17,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.Bulk
             using (var cn = new SqlConnection(CONFIG.SystemConnectionString))
             using (var da = new SqlDataAdapter("SELECT * FROM " + table + " WHERE 1 = 0", cn))
                 da.FillSchema(dt, SchemaType.Source);
+            dt.PrimaryKey = null; dt.Constraints.Clear(); // the server numbers CVE_ENC; new rows carry none
             foreach (DataColumn c in dt.Columns) { c.AutoIncrement = false; c.ReadOnly = false; c.AllowDBNull = true; }
             return dt;
         }
