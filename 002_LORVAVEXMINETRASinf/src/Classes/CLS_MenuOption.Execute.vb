@@ -151,7 +151,7 @@ Namespace Classes
             Dim libro() As String
             Select Case TipoAlta
                 Case "C" : libro = {"Cliente", "eClient", "NombreComercial", "RazonSocial", "C"}
-                Case "P" : libro = {"Producto", "eProducto", "Descripcion", "Descripcion", "P"}
+                Case "P" : libro = {"Producto", "eProduct", "Name", "Description", "P"}
                 Case "PROV" : libro = {"Proveedor", "eSupplier", "NombreComercial", "RazonSocial", "PROV"}
                 Case Else
                     MessageBox.Show("Tipo de alta debe ser C, P o PROV.", "Información", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -292,7 +292,7 @@ Namespace Classes
         End Sub
 
         Private Sub Execute_EmisionCrearCheques(ByVal IdChequera As Integer, ByVal CveChequera As String, ByVal Cantidad As Double, ByVal FolioPoliza As Integer)
-            Using frm As New frmChequesEmision03 With {.IdChequera = IdChequera, .CveChequera = CveChequera, .FolioPolizaParametro = If(FolioPoliza = 0, "", FolioPoliza.ToString)}
+            Using frm As New frmChequesEmision03 With {.IdChequera = IdChequera, .CveChequera = CveChequera, .FolioPolizaParametro = FolioPoliza.ToString}
                 frm.ShowDialog()
             End Using
         End Sub

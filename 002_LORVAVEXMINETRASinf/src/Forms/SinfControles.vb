@@ -25,7 +25,7 @@ Public Class CTRL_ClientesCtaAltaAutomatica
 
     Public Sub LoadControl()
         Select Case TipoDeAlta
-            Case "P" : Libro = {"eProducto", "Descripcion", "Descripcion", "P"}
+            Case "P" : Libro = {"eProduct", "Name", "Description", "P"}
             Case "PROV" : Libro = {"eSupplier", "NombreComercial", "RazonSocial", "PROV"}
             Case Else : Libro = {"eClient", "NombreComercial", "RazonSocial", "C"}
         End Select
