@@ -21,10 +21,10 @@ Public Class SinfCoreJobsTests
     End Sub
 
     ''' <summary>A journal line in ePoliza, as a posting writes it.</summary>
-    Private Shared Sub Partida(cuenta As String, referencia As Integer, cargo As Double, credito As Double)
+    Private Shared Sub Partida(cuenta As String, referencia As Integer, cargo As Double, credito As Double, Optional fecha As Date = #3/10/2024#)
         LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("ePoliza", New List(Of CLS_FieldValues) From {
             New CLS_FieldValues("CveCtaContable", cuenta), New CLS_FieldValues("NumReferencia", referencia), New CLS_FieldValues("Cargo", cargo),
-            New CLS_FieldValues("Credito", credito), New CLS_FieldValues("FechaPoliza", #3/10/2024#), New CLS_FieldValues("FechaDocumento", #3/1/2024#),
+            New CLS_FieldValues("Credito", credito), New CLS_FieldValues("FechaPoliza", fecha), New CLS_FieldValues("FechaDocumento", #3/1/2024#),
             New CLS_FieldValues("NumPoliza", 1), New CLS_FieldValues("ReferenciaMovto", "F-" & referencia)}, Nothing, Cs())
     End Sub
 
@@ -85,6 +85,24 @@ Public Class SinfCoreJobsTests
         Install()
         Dim ex = Assert.ThrowsAny(Of Exception)(Function() New CLS_ConsolidaLorvavexBAL().VerificationProject("7"))
         Assert.Contains("servicio de licencias", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub MonthClose_CarriesTheClosingBalanceIntoTheNextMonth()
+        Install()
+        Dim cuenta = "110-" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("eCuentaContable", New List(Of CLS_FieldValues) From {
+            New CLS_FieldValues("CveCtaContable", cuenta), New CLS_FieldValues("Descripcion", "Bancos"), New CLS_FieldValues("NivelSum", 8), New CLS_FieldValues("TipoCuenta", "1")}, Nothing, Cs())
+        Partida(cuenta, 601, 1000, 0, #1/10/2025#)
+        Partida(cuenta, 602, 0, 400, #1/20/2025#)
+        Partida(cuenta, 603, 50, 0, #2/5/2025#)
+
+        Assert.True(New CLS_SaldoBAL().CierreMensualSaldosIniciales(1, 2025))
+        Assert.True(New CLS_SaldoBAL().CierreMensualSaldosIniciales(2, 2025))
+
+        Dim t = SqlHelper.ExecuteDatatable("SELECT Saldo01, MovMes01, Saldo02, MovMes02 FROM eSaldo WHERE CveCtaContable = '" & cuenta & "' AND CveAnioEjer = 2025 AND TipoInfo = 1 AND NUM_DOC > 0", Cs())
+        Dim r = Assert.Single(t.Rows.Cast(Of DataRow)())
+        Assert.Equal({600.0, 600.0, 650.0, 50.0}, {CDbl(r(0)), CDbl(r(1)), CDbl(r(2)), CDbl(r(3))})
     End Sub
 
 End Class

@@ -261,6 +261,10 @@ Namespace BusinessLayer
         Public Sub Execute_createIndex_Poliza_CveCtaContableNumReferencia()
             dal.Execute_createIndex_Poliza_CveCtaContableNumReferencia()
         End Sub
+        ''' <summary>The trial balance the month close reads (CLS_SaldoDAL.BalanzaDeComprobacion), created when missing.</summary>
+        Public Sub ExecuteScript_usp_RPT_CXCBALANZADECOMPROBACION()
+            If Not PROCNASA.DataAccess.SqlHelper.StoreProcedureExists("usp_RPT_CXCBALANZADECOMPROBACION") Then PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(My.Resources.usp_RPT_CXCBALANZADECOMPROBACION, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+        End Sub
         Public Sub Execute_createIndex_Poliza_FolioPolizaINV_IdSupplier()
             dal.Execute_createIndex_Poliza_FolioPolizaINV_IdSupplier()
         End Sub
@@ -359,6 +363,13 @@ Namespace BusinessLayer
             Return help.Save(New CLS_TabEstInfo With {.Description = "AYUDA-FoliosPolizas", .Field1 = "FolioPoliza", .Header1 = "Folio", .Field2 = "NumPoliza", .Header2 = "Póliza",
                 .TableName = HeaderTable("ePoliza"), .Code = "AF4-FOLIOSPOLIZA", .Status = CLS_TabEstInfo.eStatus.Activo})
         End Function
+    End Class
+
+    ''' <summary>Cheque settings (cxpTab97): default payment account, cash-flow account and legend; the first row is read.</summary>
+    Public Class CLS_Tab97BAL
+        Inherits CLS_SinfBookBase
+        Protected Overrides ReadOnly Property Book As String = "cxpTab97"
+        Protected Overrides ReadOnly Property FieldList As String() = {"CveCon97:CLAVE:20", "CveFlu97:NUMERO:10", "Leyenda97:TEXTO:250"}
     End Class
 
     Public Class CLS_ConfigChequeraProvBAL

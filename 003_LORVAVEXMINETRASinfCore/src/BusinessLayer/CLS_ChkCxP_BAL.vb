@@ -456,6 +456,7 @@ Public Class CLS_ChkCxP_BAL
 
             Dim objConfigChequeraProvBal As New CLS_ConfigChequeraProvBAL
             oCuentasBalList.Add(objConfigChequeraProvBal.GetBookStructure(m_AssemblyName))
+            oCuentasBalList.Add(New CLS_Tab97BAL().GetBookStructure(m_AssemblyName))
 
             'Impresion de Cheques...-->> sin BOOK!!
 

@@ -127,6 +127,7 @@ Public Class CLS_ChkSINFbal
 
                 Dim lScriptSinfBal As New CLS__ScriptsSINFbal()
                 lScriptSinfBal.ExecuteScript_fnt_SaldoInicial_CveCtaContable_ESALDO()
+                lScriptSinfBal.ExecuteScript_usp_RPT_CXCBALANZADECOMPROBACION()
                 lScriptSinfBal.ExecuteScript_GeneraEdosCta()
                 lScriptSinfBal.Execute_createIndex_Poliza_CveCtaContableNumReferencia()
                 ' CreateCuentaFlujoProcedure runs again further down. Each run loads the record by

@@ -1749,6 +1749,12 @@ Namespace My.Resources
             End Get
         End Property
         
+        Friend ReadOnly Property usp_RPT_CXCBALANZADECOMPROBACION() As String
+            Get
+                Return ResourceManager.GetString("usp_RPT_CXCBALANZADECOMPROBACION", resourceCulture)
+            End Get
+        End Property
+
         '''<summary>
         '''  Looks up a localized string.
         '''</summary>
