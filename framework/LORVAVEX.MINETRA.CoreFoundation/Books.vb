@@ -427,6 +427,7 @@ Namespace eBook.BusinessLayer
         Public Overridable Function ExecuteAssemblyBookStructure() As Integer
             Dim book As New CLS_Book
             book.VerifyBookStruct(New InternalBooks.CLS_AgendaSistema().GetBookStructure("LORVAVEX.MINETRA.CoreFoundation"))
+            book.VerifyBookStruct(New eBOOK.BusinessLayer.DefaultBooks.CLS_ProductBAL().GetBookStructure("LORVAVEX.MINETRA.CoreFoundation"))
             Dim n As Integer = 0
             For Each s In GetDefaultBookStruct()
                 If s Is Nothing Then Continue For

@@ -90,6 +90,8 @@ Namespace eBook.BusinessLayer
         ''' <summary>Saves the report (matched by Id, else by Name) and replaces its questions.</summary>
         Public Function Save(ByVal report As CLS_ReportInfo, Optional ByVal questions As List(Of CLS_ReportQuestionInfo) = Nothing) As Integer
             If report.Id = 0 Then report.Id = GetId(report.Name)
+            If report.ReportType = CLS_ReportInfo.eReportType.Existente AndAlso (String.IsNullOrEmpty(report.StoredProcedure) OrElse report.StoredProcedure = ProcName(report)) AndAlso Not String.IsNullOrEmpty(report.SQLStatement) AndAlso
+                questions IsNot Nothing AndAlso questions.All(Function(q) q.FilterName.StartsWith("@")) Then MakeProcedure(report, questions)
             Dim id As Integer = Db.Save(ConnectionString, "dbREPORTS", report)
             If questions IsNot Nothing Then
                 Exec(ConnectionString, "DELETE FROM dbREPORT_QUESTIONS WHERE ReportId = @r", "@r", id)
@@ -101,6 +103,22 @@ Namespace eBook.BusinessLayer
             End If
             Return id
         End Function
+        ''' <summary>An existing-type report runs as a procedure (callers read StoredProcedure): its statement becomes procedure rpt_<name>
+        ''' with the questions as parameters; a statement that cannot be a procedure body stays a plain statement.</summary>
+        Private Shared Function ProcName(ByVal report As CLS_ReportInfo) As String
+            Return "rpt_" & System.Text.RegularExpressions.Regex.Replace(report.Name, "\W", "_")
+        End Function
+        Private Sub MakeProcedure(ByVal report As CLS_ReportInfo, ByVal questions As List(Of CLS_ReportQuestionInfo))
+            Dim name As String = ProcName(report)
+            report.StoredProcedure = ""
+            Dim prms As String = String.Join(", ", questions.Select(Function(q) q.FilterName & " " & If(q.FieldType = "FECHA", "DATETIME", If(q.FieldType = "NUMERO", "FLOAT", "NVARCHAR(4000)"))))
+            Try
+                Exec(ConnectionString, "IF OBJECT_ID('" & name & "') IS NOT NULL DROP PROCEDURE " & name)
+                Exec(ConnectionString, "CREATE PROCEDURE " & name & " " & prms & " AS " & report.SQLStatement)
+                report.StoredProcedure = name
+            Catch ex As SqlClient.SqlException
+            End Try
+        End Sub
         Public Function Delete(ByVal reportId As Integer) As Integer
             Exec(ConnectionString, "DELETE FROM dbREPORT_QUESTIONS WHERE ReportId = @r", "@r", reportId)
             Return Exec(ConnectionString, "DELETE FROM dbREPORTS WHERE Id = @r", "@r", reportId)

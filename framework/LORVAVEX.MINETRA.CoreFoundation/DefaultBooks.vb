@@ -362,11 +362,11 @@ Namespace eBook.BusinessLayer.DefaultBooks
         End Function
     End Class
 
-    ''' <summary>The company's own data (eCompania, one row).</summary>
+    ''' <summary>The company's own data (eFact_CompanyInfo, one row: the book name its callers look up).</summary>
     Public Class CLS_CompaniaBAL
         Inherits CLS_BookCatalogBAL
         Public Sub New()
-            MyBase.New("eCompania")
+            MyBase.New("eFact_CompanyInfo")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
             Return Coll(Fld("RazonSocial", "TEXTO", 200), Fld("NombreComercial", "TEXTO", 200), Fld("Rfc", "CLAVE", 15), Fld("Calle", "TEXTO", 100), Fld("CodigoPostal", "TEXTO", 10), Fld("RegimenFiscal", "TEXTO", 100))
@@ -477,11 +477,13 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
             MyBase.New("eProduct")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("Code", "CLAVE", 50), Fld("Name", "TEXTO", 200), Fld("Description", "TEXTO", 500))
+            ' Clave is the key the posting jobs look products up by; the account/department fields under the names their callers read
+            Return Coll(Fld("Code", "CLAVE", 50), Fld("Name", "TEXTO", 200), Fld("Description", "TEXTO", 500), Fld("Clave", "CLAVE", 50),
+                        Fld("CveCtaContable", "CLAVE", 20, "Cuenta"), Fld("CveDepto", "CLAVE", 20), Fld("Departamento", "CLAVE", 20), Fld("CveDeptoContable", "CLAVE", 20))
         End Function
         ''' <summary>Inserts the product or updates the one with the same Code.</summary>
         Public Function Save(ByVal product As eBOOK.EntityObjects.DefaultBooks.CLS_ProductInfo) As Integer
-            Dim l = New List(Of CLS_FieldValues) From {New CLS_FieldValues("Code", product.Code), New CLS_FieldValues("Name", product.Name), New CLS_FieldValues("Description", product.Description)}
+            Dim l = New List(Of CLS_FieldValues) From {New CLS_FieldValues("Code", product.Code), New CLS_FieldValues("Clave", product.Code), New CLS_FieldValues("Name", product.Name), New CLS_FieldValues("Description", product.Description)}
             Dim dt = Rows("Code = @c", , {"@c", product.Code})
             If dt.Rows.Count > 0 Then
                 eBOOK.DataLayer.Functions.UpdateinBook(BookName, l, Nothing, ToInt(dt.Rows(0)("NUM_DOC")), ConnectionString)

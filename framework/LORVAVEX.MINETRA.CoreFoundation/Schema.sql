@@ -191,8 +191,13 @@ CREATE TABLE dbAccountingSystem (
     [IdCatalogoDeptos] INT NULL,
     [IdPolizasPorFecha] INT NULL,
     [IdPolizasXFechaResumen] INT NULL,
-    [Nombre] NVARCHAR(255) NULL
+    [Nombre] NVARCHAR(255) NULL,
+    [EsEmpresaConsolidadora] NVARCHAR(1) NULL
 );
+-- ...read by 002 frmConsolidaPresupuesto as table eAccountingSystem (num_Doc, Clave, Nombre, EsEmpresaConsolidadora 'S')
+GO
+CREATE VIEW eAccountingSystem AS SELECT Id AS NUM_DOC, * FROM dbAccountingSystem;
+GO
 -- tree views of books
 CREATE TABLE dbBookTreeStructCfg (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -273,6 +278,12 @@ CREATE TABLE dbProjectVariable (
     [SectionName] NVARCHAR(255) NULL,
     [Name] NVARCHAR(255) NULL
 );
+-- ...read as the internal book iProjectVariables (NUM_DOC, VariableName), as 002's process-month lookups do
+GO
+CREATE VIEW viProjectVariables AS SELECT Id AS NUM_DOC, ProgramName, SectionName, Name AS VariableName, NumeroValue FROM dbProjectVariable;
+GO
+INSERT INTO dbCONF_BLOQ (DES_BLOQ, DESCRIPCION, ESTATUS, INTERNO) VALUES ('iProjectVariables', 'Variables del proyecto', 'A', 1);
+INSERT INTO dbMAESTRA (CVE_BLOQ, TAB_ENC) SELECT CVE_BLOQ, 'viProjectVariables' FROM dbCONF_BLOQ WHERE DES_BLOQ = 'iProjectVariables';
 -- agendas
 CREATE TABLE dbScheduleConfig (
     Id INT IDENTITY(1,1) NOT NULL PRIMARY KEY,

@@ -50,6 +50,7 @@ CREATE TEMP VIEW IF NOT EXISTS sys_columns AS SELECT m.rowid AS object_id, p.nam
   FROM main.sqlite_master m JOIN pragma_table_info(m.name) p WHERE m.type = 'table';
 CREATE TEMP VIEW IF NOT EXISTS sys_indexes AS SELECT substr(i.name, length(i.tbl_name) + 2) COLLATE CI AS name, t.rowid AS object_id, 2 AS type
   FROM main.sqlite_master i JOIN main.sqlite_master t ON t.name = i.tbl_name AND t.type = 'table' WHERE i.type = 'index' AND i.sql IS NOT NULL;
+CREATE TEMP VIEW IF NOT EXISTS sysindexes AS SELECT name, object_id AS id, 2 AS indid FROM sys_indexes;
 CREATE TEMP VIEW IF NOT EXISTS sys_types AS SELECT name COLLATE CI AS name, 3000000 + rowid AS user_type_id, 1 AS schema_id, 1 AS is_user_defined, 1 AS is_table_type FROM __procs WHERE type = 'TT';
 CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_TABLES AS SELECT 'dbo' AS TABLE_SCHEMA, name COLLATE CI AS TABLE_NAME, CASE xtype WHEN 'U' THEN 'BASE TABLE' ELSE 'VIEW' END AS TABLE_TYPE FROM sysobjects WHERE xtype IN ('U','V');
 CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_ROUTINES AS SELECT 'dbo' AS ROUTINE_SCHEMA, name COLLATE CI AS ROUTINE_NAME, CASE type WHEN 'P' THEN 'PROCEDURE' ELSE 'FUNCTION' END AS ROUTINE_TYPE, body AS ROUTINE_DEFINITION FROM __procs;
@@ -294,6 +295,7 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
                 break;
             case DropIndexStatement di:
                 foreach (var c in di.DropIndexClauses.OfType<DropIndexClause>()) Run($"DROP INDEX IF EXISTS {Translator.Quote(c.Object.BaseIdentifier.Value + "$" + c.Index.Value)}", sc);
+                foreach (var c in di.DropIndexClauses.OfType<BackwardsCompatibleDropIndexClause>()) Run($"DROP INDEX IF EXISTS {Translator.Quote(c.Index.BaseIdentifier.Value + "$" + c.Index.ChildIdentifier.Value)}", sc);
                 break;
             case TruncateTableStatement tt: Run($"DELETE FROM {tr.ObjectName(tt.TableName)}", sc); break;
             case ProcedureStatementBody pb when pb is CreateProcedureStatement or AlterProcedureStatement or CreateOrAlterProcedureStatement:
