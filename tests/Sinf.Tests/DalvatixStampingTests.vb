@@ -25,7 +25,7 @@ Public Class DalvatixStampingTests
         Dim company As New CLS_CompaniaBAL
         Call New CLS_Book().VerifyBookStruct(company.GetCompanyInfoBookStructure("Dalvatix"))
         If company.GetCompaniaInfo() Is Nothing Then
-            LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("eCompania", New List(Of CLS_FieldValues) From {
+            LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("eFact_CompanyInfo", New List(Of CLS_FieldValues) From {
                 New CLS_FieldValues("RazonSocial", "EMPRESA DE PRUEBA"), New CLS_FieldValues("Rfc", "AAA010101AAA"), New CLS_FieldValues("CodigoPostal", "64000"),
                 New CLS_FieldValues("RegimenFiscal", "601")}, Nothing, Cs())
         End If
