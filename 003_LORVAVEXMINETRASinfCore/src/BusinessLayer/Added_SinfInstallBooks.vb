@@ -1,5 +1,5 @@
-' Stand-in: books of the CHK_SINF/CHK_CXP installers and a report wrapper that no copy of the program holds, written from their
-' callers (CLS_ChkSINFbal, CLS_ChkCxP_BAL, 002 frmImportaSINF for the PO14 fields, 002 frmChequesEmision02/03).
+﻿' Stand-in: books of the CHK_SINF/CHK_CXP installers and a report wrapper that no copy of the program holds, written from their
+' callers (CLS_ChkSINFbal, CLS_ChkCxP_BAL, SinfCore's cheque classes for the PO14 fields, 002 frmChequesEmision02/03).
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 
@@ -47,12 +47,14 @@ Namespace BusinessLayer
         End Function
     End Class
 
-    ''' <summary>Detail lines of the received documents (PO14 of the DBF system: folio, account, department, amounts).</summary>
+    ''' <summary>Journal lines of a cheque (cxpDB00pt18 folio in Folio14): the fields CLS_GeneracChequesBAL writes and CLS_ImprimeContabilizChequeDAL reads.</summary>
     Public Class CLS_DB00po14BAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = "cxpDB00po14"
-        Protected Overrides ReadOnly Property FieldList As String() = {"FOLIO14:NUMERICO:10", "NUMDEP14:TEXTO:20", "STATUS14:TEXTO:2", "CVECON14:TEXTO:30", "TPOPAG14:TEXTO:10",
-            "NUMMOV14:TEXTO:20", "REFMOV14:TEXTO:50", "FHADOC14:FECHA:10", "NUREES14:TEXTO:20", "SALCAR14:NUMERICO:18", "SALCRE14:NUMERICO:18"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"Folio14:NUMERICO:10", "NumPol14:NUMERICO:10", "CveBu114:TEXTO:50", "CveBu214:TEXTO:50", "NumMov14:TEXTO:20",
+            "CveCon14:TEXTO:30", "DescripCuenta14:TEXTO:200", "isEditable14:TEXTO:1", "NumDep14:TEXTO:20", "CveServicio14:TEXTO:20", "SalCar14:NUMERICO:18",
+            "SalCre14:NUMERICO:18", "RefMov14:TEXTO:200", "FhaMov14:FECHA:10", "FhaDoc14:FECHA:10", "ReferPoliza14:TEXTO:200", "IdSupplier:NUMERICO:10",
+            "NumRes14:NUMERICO:18", "UUIDxml:TEXTO:50", "CveFlujo:TEXTO:20"}
     End Class
 
     ''' <summary>Yearly data books of the financial statements (R, P, H by company), sharing the template of SubirDatosPHR.</summary>
