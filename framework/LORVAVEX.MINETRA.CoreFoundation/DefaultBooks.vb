@@ -10,7 +10,8 @@ Imports R = LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL
 Namespace eBook.BusinessLayer.DefaultBooks
 
     ''' <summary>Chart of accounts (eCuentaContable). NivelSum 8 marks an account that takes entries; TipoCuenta is
-    ''' 1 activo, 2 pasivo, 3 capital, 4 ingresos, 5 costos, 6 gastos, 8 orden; CveTipoCuenta is the caller's kind (C client, N other).</summary>
+    ''' 1 activo, 2 pasivo, 3 capital, 4 ingresos, 5 costos, 6 gastos, 8 orden; CveTipoCuenta is the caller's kind (C client, N other);
+    ''' CategoriaCuenta is C for client and supplier accounts (entries by invoice), B for banks, N for the rest.</summary>
     Public Class CLS_CuentaContableBAL
         Inherits CLS_BookCatalogBAL
         Public Property ApplicationPath As String = ""
@@ -22,7 +23,8 @@ Namespace eBook.BusinessLayer.DefaultBooks
 
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
             Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Cuenta"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("TipoCuenta", "TEXTO", 2), Fld("CveTipoCuenta", "CLAVE", 10),
-                        Fld("CveCuentaPadre", "CLAVE", 20), Fld("Naturaleza", "TEXTO", 1), Fld("CodigoAgrupadorSAT", "TEXTO", 20), Fld("CodigoBancoSAT", "TEXTO", 10), Fld("Moneda", "TEXTO", 3))
+                        Fld("CveCuentaPadre", "CLAVE", 20), Fld("Naturaleza", "TEXTO", 1), Fld("CodigoAgrupadorSAT", "TEXTO", 20), Fld("CodigoBancoSAT", "TEXTO", 10), Fld("Moneda", "TEXTO", 3),
+                        Fld("CategoriaCuenta", "TEXTO", 1))
         End Function
         Protected Overrides Function DefaultRows() As Object()()
             Return {New Object() {"1000000000", "ACTIVO", 1D, "1", "", "", "D"}, New Object() {"2000000000", "PASIVO", 1D, "2", "", "", "A"},
@@ -388,7 +390,8 @@ Namespace eBook.BusinessLayer.DefaultBooks
             MyBase.New("eSupplier")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("Codigo", "CLAVE", 20), Fld("RazonSocial", "TEXTO", 200), Fld("NombreComercial", "TEXTO", 200), Fld("RFC", "CLAVE", 15), Fld("CveCtaContable", "CLAVE", 20), Fld("Email", "TEXTO", 200), Fld("DiasCredito", "NUMERO"))
+            Return Coll(Fld("Codigo", "CLAVE", 20), Fld("RazonSocial", "TEXTO", 200), Fld("NombreComercial", "TEXTO", 200), Fld("RFC", "CLAVE", 15), Fld("CveCtaContable", "CLAVE", 20), Fld("Email", "TEXTO", 200), Fld("DiasCredito", "NUMERO"),
+                        Fld("DescCtaContable", "TEXTO", 100), Fld("cxpFormaPago", "CLAVE", 20), Fld("CveFlujoPagosProv", "CLAVE", 20))
         End Function
         Public Function GetBookStructureSupplierUsers(ByVal assemblyName As String) As CLS_BookStructure
             Return Structure_(assemblyName, "eSupplierUsers", "Usuarios de proveedores", Coll(Fld("CodigoProveedor", "CLAVE", 20), Fld("Usuario", "TEXTO", 50), Fld("Email", "TEXTO", 200)))
