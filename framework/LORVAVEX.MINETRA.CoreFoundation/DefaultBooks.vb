@@ -478,7 +478,7 @@ Namespace eBOOK.BusinessLayer.DefaultBooks
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
             ' Clave is the key the posting jobs look products up by; the account/department fields under the names their callers read
-            Return Coll(Fld("Code", "CLAVE", 50), Fld("Name", "TEXTO", 200), Fld("Description", "TEXTO", 500), Fld("Clave", "CLAVE", 50),
+            Return Coll(Fld("Code", "CLAVE", 50), Fld("Name", "TEXTO", 200), Fld("Description", "TEXTO", 500), Fld("Clave", "CLAVE", 50), Fld("Descripcion", "TEXTO", 500),
                         Fld("CveCtaContable", "CLAVE", 20, "Cuenta"), Fld("CveDepto", "CLAVE", 20), Fld("Departamento", "CLAVE", 20), Fld("CveDeptoContable", "CLAVE", 20))
         End Function
         ''' <summary>Inserts the product or updates the one with the same Code.</summary>

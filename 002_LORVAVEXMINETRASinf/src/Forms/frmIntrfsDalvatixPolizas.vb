@@ -25,8 +25,8 @@ Public Class frmIntrfsDalvatixPolizas
         Book = New CLS_Book().GetBook(Serie.Text.Trim)
         If Book Is Nothing Then Throw New Exception("No existe el book de la serie " & Serie.Text)
         Dim dt = CLS_MenuOption.Consulta(String.Format("SELECT * FROM [{0}] WHERE isGenerated = 1 AND num_doc > 0 AND InvoiceDate >= @p0 AND InvoiceDate < @p1 ORDER BY FolioNumber", Book.HeaderTableName), Desde.DateTime.Date, Hasta.DateTime.Date.AddDays(1))
-        If lPend_Conta_Mostrar AndAlso dt.Columns.Contains("FolioPoliza") Then
-            For Each r In dt.Select("FolioPoliza IS NOT NULL AND FolioPoliza <> 0") : r.Delete() : Next
+        If lPend_Conta_Mostrar AndAlso dt.Columns.Contains("cxcFolioPoliza") Then
+            For Each r In dt.Select("cxcFolioPoliza IS NOT NULL AND cxcFolioPoliza <> ''") : r.Delete() : Next
             dt.AcceptChanges()
         End If
         Muestra(dt)
@@ -37,7 +37,7 @@ Public Class frmIntrfsDalvatixPolizas
         Dim bal As New CLS_ContabilizaDalvatixBAL()
         Dim n = 0
         For Each r As DataRow In Tabla.Rows
-            bal.ContabilizaFactura(r("num_doc").ToString, Book.Id) : n += 1
+            bal.ContabilizaFactura(r("FolioNumber").ToString, Book.Id) : n += 1
         Next
         MessageBox.Show(String.Format("Facturas contabilizadas: {0}", n), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Carga()

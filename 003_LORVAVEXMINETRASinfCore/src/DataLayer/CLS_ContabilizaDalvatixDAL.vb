@@ -42,6 +42,9 @@ Public Class CLS_ContabilizaDalvatixDAL
             tableData = SqlHelper.ExecuteDatatable("SELECT * FROM " & PFHeaderTableName & " WHERE FolioNumber = '" + Replace(FolioFactura, "'", "''") + "' AND isGenerated = 1 AND num_doc>0", CONFIG.SystemConnectionString)
             'Obtiene el DataRow
             If Not tableData Is Nothing AndAlso tableData.Rows.Count > 0 Then
+                ' The posting marks the row as the invoice screens' grids do.
+                If Not tableData.Columns.Contains("EstatusImportacion") Then tableData.Columns.Add("EstatusImportacion", GetType(Boolean))
+                If Not tableData.Columns.Contains("Mensaje") Then tableData.Columns.Add("Mensaje", GetType(String))
                 returnRow = tableData.Rows(0)
             End If
             'Retorna
@@ -110,6 +113,9 @@ Public Class CLS_ContabilizaDalvatixDAL
             tableData = SqlHelper.ExecuteDatatable("SELECT * FROM " & PFHeaderTableName & " WHERE FolioNumber = '" + Replace(FolioFactura, "'", "''") + "' AND isGenerated = 1 and isCancelled = 1 AND num_doc>0 ", CONFIG.SystemConnectionString)
             'Obtiene el DataRow
             If Not tableData Is Nothing AndAlso tableData.Rows.Count > 0 Then
+                ' The posting marks the row as the invoice screens' grids do.
+                If Not tableData.Columns.Contains("EstatusImportacion") Then tableData.Columns.Add("EstatusImportacion", GetType(Boolean))
+                If Not tableData.Columns.Contains("Mensaje") Then tableData.Columns.Add("Mensaje", GetType(String))
                 returnRow = tableData.Rows(0)
             End If
             'Retorna
@@ -411,6 +417,9 @@ Public Class CLS_ContabilizaDalvatixDAL
             End If
 
             tableData = SqlHelper.ExecuteDatatable("SELECT * FROM " & PFDetailTableName & " WHERE NUM_DOC > 0" & " AND NUM_DOC = " & CStr(idEncabezadoFactura) + " AND ISNULL([ExcluirDelCFD],0) = 0", CONFIG.SystemConnectionString)
+            ' The lines' retained taxes, as the operation book names them.
+            If Not tableData.Columns.Contains("IsrRetImporteDET") Then tableData.Columns.Add("IsrRetImporteDET", GetType(Decimal), "ISRRetImporte")
+            If Not tableData.Columns.Contains("IvaRetImporteDET") Then tableData.Columns.Add("IvaRetImporteDET", GetType(Decimal), "IVARetImporte")
             'Obtiene el DataRow
             If Not tableData Is Nothing AndAlso tableData.Rows.Count > 0 Then
                 returnArrayRow = tableData.Select

@@ -7,7 +7,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 
 Partial Public Class CLS_OperacionDAO
     ''' <summary>Header columns (name:kind[:length]; N number, F date, T text).</summary>
-    Private Shared ReadOnly HeaderFields As String() = ("FHA_ALTA:F USUARIO:T:10 ULTIMOUSR:T:10 NoControl:T:50 FolioNumber:N Version:T:5 FormaDePago:T:100 CondicionesPago:T:250 MotivoDescuento:T:250 " &
+    Private Shared ReadOnly HeaderFields As String() = ("FHA_ALTA:F USUARIO:T:10 ULTIMOUSR:T:10 NoControl:T:50 FolioSerie:T:25 FolioNumber:N InvoiceDate:F FHAFacturaOriginalRefact:F Version:T:5 FormaDePago:T:100 CondicionesPago:T:250 MotivoDescuento:T:250 " &
         "MetodoDePago:T:100 NumCtaPago:T:50 Moneda:T:10 Paridad:N UsoCFDI:T:5 ResidenciaFiscal:T:5 NumRegIdTrib:T:40 ExpedidoEn:T:100 ExpCalle:T:100 ExpNoExterior:T:50 ExpNoInterior:T:50 " &
         "ExpReferencia:T:100 ExpColonia:T:100 ExpLocalidad:T:100 ExpMunicipio:T:100 ExpEstado:T:100 ExpPais:T:100 ExpCodigoPostal:T:10 ExpLugarExpedicion:T:100 IDCliente:N ClaveCliente:T:50 " &
         "RFC:T:13 NombreComercial:T:250 RazonSocial:T:250 Calle:T:100 noExterior:T:50 noInterior:T:50 Referencia:T:100 Colonia:T:100 Localidad:T:100 Municipio:T:100 Estado:T:100 Pais:T:100 " &
@@ -171,7 +171,7 @@ Partial Public Class CLS_OperacionDAO
         Dim d = Function(x As Date) If(x = Date.MinValue, CObj(DBNull.Value), x)
         Dim b = Function(x As Boolean) If(x, 1, 0)
         Dim f As New List(Of CLS_FieldValues) From {
-            New CLS_FieldValues("fha_alta", d(o.FechaFactura)), New CLS_FieldValues("NoControl", o.NumeroControl), New CLS_FieldValues("FolioNumber", o.FolioNumber), New CLS_FieldValues("Version", o.Version),
+            New CLS_FieldValues("fha_alta", d(o.FechaFactura)), New CLS_FieldValues("NoControl", o.NumeroControl), New CLS_FieldValues("FolioSerie", o.FolioSerie), New CLS_FieldValues("FolioNumber", o.FolioNumber), New CLS_FieldValues("InvoiceDate", d(o.InvoiceDate)), New CLS_FieldValues("Version", o.Version),
             New CLS_FieldValues("FormaDePago", o.FormaPago), New CLS_FieldValues("CondicionesPago", o.CondicionesPago), New CLS_FieldValues("MotivoDescuento", o.MotivoDescuento),
             New CLS_FieldValues("MetodoDePago", o.MetodoPago), New CLS_FieldValues("NumCtaPago", o.NumCtaPago), New CLS_FieldValues("Moneda", o.Moneda), New CLS_FieldValues("Paridad", o.Paridad),
             New CLS_FieldValues("UsoCFDI", o.UsoCFDI), New CLS_FieldValues("ResidenciaFiscal", o.ResidenciaFiscal), New CLS_FieldValues("NumRegIdTrib", o.NumRegIdTrib), New CLS_FieldValues("IDCliente", o.IDCliente),

@@ -149,6 +149,7 @@ Public Class CLS_OperacionDetalleInfo
     Public Property Unidades As String = ""
     Public Property ClaveUnidad As String = ""
     Public Property ClaveProdServ As String = ""
+    Public Property ClaveProducto As String = ""
     Public Property Identificacion As String = ""
     Public Property Codigo As String = ""
     Public Property Descripcion As String = ""

@@ -1,0 +1,73 @@
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
+Imports LORVAVEX.MINETRA.Satelites.Dalvatix
+Imports LORVAVEX.PROCNASA.DataAccess
+
+''' <summary>Posting of Dalvatix invoices, credit notes and receipts into the journal (ePoliza), as Sinf calls it, on
+''' the database the installers leave.</summary>
+Public Class SinfCorePostingTests
+
+    Private Shared Function Cs() As String
+        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
+    End Function
+
+    Private Shared Function Scalar(sql As String) As Object
+        Return SqlHelper.ExecuteScalar(sql, Cs())
+    End Function
+
+    Private Shared Sub Insert(book As String, ParamArray values As Object())
+        Dim f As New List(Of CLS_FieldValues)
+        For i = 0 To values.Length - 1 Step 2
+            f.Add(New CLS_FieldValues(CStr(values(i)), values(i + 1)))
+        Next
+        LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, f, Nothing, Cs())
+    End Sub
+
+    Private Shared Function Cuenta(prefijo As String) As String
+        Dim c = prefijo & "-" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Insert("eCuentaContable", "CveCtaContable", c, "Descripcion", "Cuenta " & c, "NivelSum", 8, "TipoCuenta", "1")
+        Return c
+    End Function
+
+    ''' <summary>Installers, the accounts of the general configuration, a client and a product with their accounts, and a
+    ''' stamped invoice of series <paramref name="serie"/> (the Dalvatix operation book) for 100 + 16% VAT.</summary>
+    Private Shared Function Factura(serie As String, ByRef cliente As String, ByRef ingresos As String, ByRef iva As String) As (Folio As Integer, BookId As Integer, NumDoc As Integer)
+        Dim s = DalvatixStampingTests.Setup(serie)
+        Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
+        Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
+        cliente = Cuenta("105") : ingresos = Cuenta("401") : iva = Cuenta("208")
+        SqlHelper.ExecuteNonQuery("DELETE FROM eConfigGral", Cs())
+        Insert("eConfigGral", "CveCtaIva16", iva, "CveCtaIva11", iva, "CveCtaAjuste", ingresos)
+        Dim rfc = "T" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper()
+        Insert("eClient", "RFC", rfc, "RazonSocial", "CLIENTE " & rfc, "CveCtaContable", cliente)
+        Dim prod = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Insert("eProduct", "Code", prod, "Clave", prod, "Descripcion", "Servicio", "CveCtaContable", ingresos)
+
+        Dim o = DalvatixStampingTests.NewOperacion(s)
+        Dim book = New CLS_Book().GetBook(s.BookId)
+        Dim folio = CInt(Scalar("SELECT COALESCE(MAX(FolioNumber), 0) + 1 FROM [" & book.HeaderTableName & "]"))
+        ' What stamping leaves on the operation: generated, with its folio, the receiver and the line's product.
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, TotalAPagar = 116, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
+            book.HeaderTableName, folio, serie, rfc, Today, o.Id), Cs())
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}' WHERE NUM_DOC = {2}", book.DetailTableName, prod, o.Id), Cs())
+        Return (folio, s.BookId, o.Id)
+    End Function
+
+    <Fact>
+    Public Sub Invoice_IsPostedAsABalancedEntry_AndOnlyOnce()
+        Dim cliente = "", ingresos = "", iva = ""
+        Dim f = Factura("PST", cliente, ingresos, iva)
+
+        Dim msg = New CLS_ContabilizaDalvatixBAL().ContabilizaFactura(f.Folio.ToString(), f.BookId)
+
+        Assert.StartsWith("<SI> Importada Folio: ", msg)
+        Dim header = New CLS_Book().GetBook(f.BookId).HeaderTableName
+        Assert.Equal(msg.Substring(22), Scalar("SELECT cxcFolioPoliza FROM [" & header & "] WHERE NUM_DOC = " & f.NumDoc).ToString())
+        Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito FROM ePoliza WHERE NumPoliza = {0} AND SerieReferencia = 'PST' AND num_doc > 0 ORDER BY CveCtaContable", f.Folio), Cs())
+        Assert.Equal({cliente & ":116:0", ingresos & ":0:100", iva & ":0:16"}.OrderBy(Function(x) x).ToArray(),
+            t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).OrderBy(Function(x) x).ToArray())
+        Assert.Contains("Factura ya existe", New CLS_ContabilizaDalvatixBAL().ContabilizaFactura(f.Folio.ToString(), f.BookId))
+    End Sub
+
+End Class
