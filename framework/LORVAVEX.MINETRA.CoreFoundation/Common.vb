@@ -46,6 +46,7 @@ Namespace Common.DataLayer
         Friend Function DbValue() As Object
             Dim v As Object = FieldValue
             If v Is Nothing OrElse v Is DBNull.Value Then Return DBNull.Value
+            If TypeOf v Is [Enum] Then v = Convert.ToInt64(v)
             Select Case Type
                 Case eBOOK.DataLayer.ModEnums.FieldType.Numeric
                     If TypeOf v Is Boolean Then Return If(CBool(v), 1D, 0D)

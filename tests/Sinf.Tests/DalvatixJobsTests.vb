@@ -36,6 +36,83 @@ Public Class DalvatixJobsTests
         Assert.True(New CLS_OperacionBAL With {.ConnectionString = Cs()}.GetOperacion(s, c.OperationId).IsCancelled)
     End Sub
 
+    ''' <summary>In production the PAC cancels (its acuse is kept), the operation is flagged cancelled at SAT and the folio's reservation is freed;
+    ''' without PAC credentials the cancellation stays local and the caller is told to cancel at SAT by hand.</summary>
+    <Fact>
+    Public Sub CancelaComprobante_InProduction_CancelsAtThePacAndFreesTheFolio()
+        Dim s = DalvatixStampingTests.Setup("DCPR")
+        Dim bal As New CLS_ComprobanteBAL With {.ConnectionString = Cs()}
+        Dim control As New BusinessLayer.Interfaces.CLS_InvoiceControlBAL With {.ConnectionString = Cs()}
+        MOD_General.gGeneralConfig.CFDIEnProduccion = True
+        Dim c = Issued(s)
+        control.Insert(c.FolioSeries, CInt(c.FolioNumber), c.EmisorRFC)
+
+        MOD_General.gGeneralConfig.UserName = "usuario-pac"
+        Assert.Equal(1, bal.CancelaComprobante(c))
+
+        Dim stored = bal.GetComprobante(c.UUID)
+        Assert.True(stored.IsCancelled AndAlso stored.isCancelledSAT)
+        Assert.Contains(c.UUID, stored.AcuseCancelado)
+        Assert.Equal(1, CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT IsCancelledOnSAT FROM " & New CLS_Book().GetBook(s.BookId).HeaderTableName & " WHERE NUM_DOC = " & c.OperationId, Cs())))
+        Assert.False(control.Delete(c.FolioSeries, CInt(c.FolioNumber), c.EmisorRFC))
+
+        MOD_General.gGeneralConfig.UserName = ""
+        Dim c2 = Issued(s)
+        Dim ex = Assert.ThrowsAny(Of Exception)(Function() bal.CancelaComprobante(c2))
+        Assert.Contains("cancelar manualmente", ex.Message)
+        Assert.True(bal.GetComprobante(c2.UUID).IsCancelled)
+        Assert.False(bal.GetComprobante(c2.UUID).isCancelledSAT)
+    End Sub
+
+    ''' <summary>An invoice with a payment receipt in force that names it can't be cancelled; once the receipt is cancelled it can. SAT knows
+    ''' no CFDI that its PAC never stamped.</summary>
+    <Fact>
+    Public Sub EsCancelable_IsFalseWhileAPaymentReceiptOfTheInvoiceIsInForce()
+        Dim s = DalvatixStampingTests.Setup("DPAG")
+        Dim factura = Issued(s)
+        Dim pago = Issued(s)
+        pago.CFDXML = "<cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3""><cfdi:Complemento><pago10:Pagos xmlns:pago10=""http://www.sat.gob.mx/Pagos""><pago10:Pago><pago10:DoctoRelacionado IdDocumento=""" &
+            factura.UUID & """/></pago10:Pago></pago10:Pagos></cfdi:Complemento></cfdi:Comprobante>"
+        Dim bal As New CLS_ComprobanteBAL With {.ConnectionString = Cs()}
+        bal.Save(pago)
+        Dim cancelacion As New CLS_CancelacionCFDI With {.ConnectionString = Cs()}
+
+        Assert.Equal({pago.UUID}, New BusinessLayer.Complementos.CLS_RecepcionPagosBAL With {.ConnectionString = Cs()}.GetComprobantesByUUID(factura.UUID).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("PUUID"))))
+        Assert.False(cancelacion.EsCancelable(factura))
+        Assert.ThrowsAny(Of Exception)(Function() bal.CancelaComprobante(pago))
+        Assert.True(cancelacion.EsCancelable(factura))
+        Assert.Equal("NO ENCONTRADO", bal.EstatusAnteSAT(factura.EmisorRFC, factura.ReceptorRfc, 116, factura.UUID))
+    End Sub
+
+    ''' <summary>PrintAndSendByMail mails the CFDI's XML to its address through the configured SMTP server and marks it sent.</summary>
+    <Fact>
+    Public Sub PrintAndSendByMail_MailsTheXmlToTheCustomerAndMarksItSent()
+        Dim s = DalvatixStampingTests.Setup("DMAI")
+        Dim c = Issued(s)
+        c.Email = "cliente@example.com"
+        c.CFDXML = "<?xml version=""1.0""?><cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" Serie=""DMAI"" Folio=""7""/>"
+        Dim root = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
+        Dim mail = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "mail_" & c.UUID)).FullName
+        Dim port = 20000 + New Random().Next(20000)
+        Dim cfgBal As New LORVAVEX.MINETRA.CoreFoundation.Estuder.BusinessLayer.CLS_ClientConfiguration
+        Dim cfg = cfgBal.GetConfig()
+        cfg.SmtpServer = "127.0.0.1" : cfg.SmtpPort = port : cfg.SmtpLogin = "facturas@empresa.example" : cfg.SmtpPass = "clave" : cfg.SmtpSSL = False
+        cfgBal.Save(cfg)
+        Using sink = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(root, "stubs", "Smtp", "bin", "Debug", "SmtpSink.exe") & """ " & port & " """ & mail & """") With {.UseShellExecute = False})
+            Try
+                Threading.Thread.Sleep(1500)
+                Call New CLS_ComprobanteBAL With {.ConnectionString = Cs()}.PrintAndSendByMail(c, False, True)
+            Finally
+                sink.Kill()
+            End Try
+        End Using
+
+        Dim eml = File.ReadAllText(Directory.GetFiles(mail, "*.eml").Single())
+        Assert.Contains("cliente@example.com", eml)
+        Assert.Contains("DMAI7", eml)
+        Assert.True(New CLS_ComprobanteBAL With {.ConnectionString = Cs()}.GetComprobante(c.UUID).IsSent)
+    End Sub
+
     <Fact>
     Public Sub ImportCFD_KeepsEachReceivedCfdiOnceAndFilesItInTheImportedFolder()
         Database.SignIn()
@@ -123,18 +200,26 @@ Public Class DalvatixJobsTests
     End Sub
 
     <Fact>
-    Public Sub Paises_AreSeededOnceFromTheirWorkbook()
+    Public Sub PaisesYEstados_AreSeededOnceFromTheirWorkbooks()
         Database.SignIn()
         Dim bal As New CLS_Pais_BAL
         Call New CLS_Book().VerifyBookStruct(bal.GetBookStructure("Dalvatix"))
+        Dim estados As New CLS_Estado_BAL
+        Call New CLS_Book().VerifyBookStruct(estados.GetBookStructure("Dalvatix"))
 
         bal.InsertarRegistrosDefault()
         Dim n = bal.GetSimpleHelpTable().Rows.Count
         bal.InsertarRegistrosDefault()
+        estados.InsertarRegistrosDefault()
+        Dim m = estados.GetSimpleHelpTable().Rows.Count
+        estados.InsertarRegistrosDefault()
 
         Assert.True(n > 0)
         Assert.Equal(n, bal.GetSimpleHelpTable().Rows.Count)
         Assert.True(bal.ExisteCodigoPais("MEX"))
+        Assert.True(m > 0)
+        Assert.Equal(m, estados.GetSimpleHelpTable().Rows.Count)
+        Assert.True(estados.ExisteClaveEstado("NLE"))
     End Sub
 
 End Class

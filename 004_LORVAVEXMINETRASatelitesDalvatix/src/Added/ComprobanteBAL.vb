@@ -147,7 +147,7 @@ Namespace BusinessLayer
                                        If(tpl.DisplayName = "", ComprobanteInfo.EmisorName, tpl.DisplayName), recipients, String.Format("{0} {1}{2}", tpl.Subject, ComprobanteInfo.FolioSeries, ComprobanteInfo.FolioNumber),
                                        tpl.Body, False, True, attach, GeneralCfg.SmtpSSL)
             ComprobanteInfo.IsSent = True
-            m_ComprobanteDAO.UpdateStatusComprobante(ComprobanteInfo)
+            m_ComprobanteDAO.UpdateinBook(ComprobanteInfo.ComprobanteBookId, New List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues) From {New LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues("IsSent", 1)}, Nothing, ComprobanteInfo.Id)
             Return 1
         End Function
 

@@ -290,7 +290,7 @@ Partial Public Class CLS_ComprobanteInfo
     Public Property EstatusRelacion As String = ""
     Public Property Sucursal As String = ""
     Public Property LugarExpedicion As String = ""
-    Public Property PSECFDICAN As String = ""
+    Public Property PSECFDICAN As Integer
     Public Property FolioCancelacion As String = ""
     Public Property NumeroOrden As String = ""
     Public Property NumeroRemision As String = ""

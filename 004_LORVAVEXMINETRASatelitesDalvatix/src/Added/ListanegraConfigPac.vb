@@ -72,7 +72,9 @@ Namespace DataLayer
         Inherits CLS_BaseDataObject
 
         Private Function Row() As DataRow
-            Dim dt = ExecuteDatatable("SELECT TOP 1 * FROM [" & Functions.GetHeaderTableName("eFact_ConfigPAC", ConnectionString) & "] WHERE NUM_DOC > 0 ORDER BY NUM_DOC")
+            Dim t = Functions.GetHeaderTableName("eFact_ConfigPAC", ConnectionString)
+            If String.IsNullOrEmpty(t) Then Return Nothing
+            Dim dt = ExecuteDatatable("SELECT TOP 1 * FROM [" & t & "] WHERE NUM_DOC > 0 ORDER BY NUM_DOC")
             Return If(dt.Rows.Count > 0, dt.Rows(0), Nothing)
         End Function
 
