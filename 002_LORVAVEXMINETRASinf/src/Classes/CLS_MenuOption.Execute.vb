@@ -123,9 +123,11 @@ Namespace Classes
             End Using
         End Sub
 
-        ''' <summary>CIERRES APERTURA / CIERRE / RECALCULO: the word after CIERRES names the month process.</summary>
+        ''' <summary>CIERRES APERTURA / CIERRE / RECALCULO: the word after CIERRES names the month process (on the command
+        ''' line, as the menus send it, it comes as the one parameter); a number there is the month.</summary>
         Private Sub Execute_Cierres(ByVal Mes As String)
             Dim proceso = Me.OptionKeys.Trim.ToUpper.Replace("CIERRES", "").Trim
+            If proceso = "" AndAlso Not IsNumeric(Mes) Then proceso = Mes.Trim.ToUpper
             Using frm As New frmCierres With {.Proceso = If(proceso = "", "CIERRE", proceso)}
                 If IsNumeric(Mes) Then frm.Mes = CInt(Mes)
                 frm.ShowDialog()
@@ -215,8 +217,7 @@ Namespace Classes
             Dim cta = Consulta(String.Format("SELECT CveCtaContable FROM [{0}] WHERE num_doc = @p0", tabla), Id)
             If cta.Rows.Count = 0 Then Return
             Dim poliza = New CLS_Book().GetBook("ePoliza")
-            If poliza IsNot Nothing AndAlso Not String.IsNullOrEmpty(poliza.DetailTableName) AndAlso
-               Consulta(String.Format("SELECT COUNT(*) FROM [{0}] WHERE CveCtaContable = @p0", poliza.DetailTableName), cta.Rows(0)(0)).Rows(0)(0) > 0 Then
+            If poliza IsNot Nothing AndAlso Consulta(String.Format("SELECT COUNT(*) FROM [{0}] WHERE CveCtaContable = @p0", poliza.HeaderTableName), cta.Rows(0)(0)).Rows(0)(0) > 0 Then
                 MessageBox.Show("La cuenta tiene movimientos en pólizas; no se borró.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return
             End If
@@ -233,7 +234,7 @@ Namespace Classes
         End Sub
 
         Private Sub Execute_ReporteMinetra()
-            Muestra(New LORVAVEX.MINETRA.WinForms.eBook.Forms.xEBC860010())
+            Muestra(New frmReportes())
         End Sub
 
         Private Sub Execute_EstadosCta()

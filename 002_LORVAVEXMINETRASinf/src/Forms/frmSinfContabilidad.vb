@@ -253,3 +253,18 @@ Public Class frmEstadosCta
         Estado.Text = "Estados de cuenta enviados."
     End Sub
 End Class
+
+''' <summary>REPORTE: the system's reports (dbREPORTS); the focused one runs, asking for its questions.</summary>
+Public Class frmReportes
+    Inherits frmSinfProceso
+
+    Public Sub New()
+        MyBase.New("Reportes")
+        AgregaBoton("Ejecutar", Sub()
+                                    Dim r = View.GetFocusedDataRow()
+                                    If r Is Nothing Then Throw New Exception("Elija un reporte.")
+                                    Call New LORVAVEX.MINETRA.WinForms.eBook.CLS_Report().PerformReport(CInt(r("Id")), 0)
+                                End Sub)
+        Muestra(New CLS_ReportBAL().GetSimpleHelpTable())
+    End Sub
+End Class

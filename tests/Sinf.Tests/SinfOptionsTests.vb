@@ -1,0 +1,196 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.Sinf.Classes
+Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
+Imports LORVAVEX.PROCNASA.DataAccess
+
+''' <summary>Sinf's options started as the main window starts them (CLS_MenuOption.PerformOption), their dialogs answered.</summary>
+Public Class SinfOptionsTests
+
+    ''' <summary>Answers the modal windows an option opens on this thread: a message box gets Respuesta (OK when it has
+    ''' one button) and its text is kept; any other window is handed to AlAbrir once it shows, then closed.</summary>
+    Private NotInheritable Class Dialogos
+        Implements IDisposable
+        Public ReadOnly Mensajes As New List(Of String)
+        Public Respuesta As DialogResult = DialogResult.Yes
+        Public AlAbrir As Action(Of Form) = Sub(f)
+                                            End Sub
+        Private ReadOnly Reloj As New Timer With {.Interval = 100}
+        Private ReadOnly Vistos As New HashSet(Of Form)
+
+        Public Sub New()
+            AddHandler Reloj.Tick, AddressOf Atiende
+            Reloj.Start()
+        End Sub
+
+        Private Sub Atiende(sender As Object, e As EventArgs)
+            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                Dim texto = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                If texto IsNot Nothing Then
+                    If Not Vistos.Add(f) Then Continue For
+                    Mensajes.Add(CStr(texto.GetValue(f)))
+                    Dim botones = DirectCast(f.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
+                    f.DialogResult = If(botones.Count(Function(b) b IsNot Nothing) = 1, DialogResult.OK, Respuesta)
+                ElseIf Vistos.Add(f) Then
+                    ' Run after this tick, so that the message boxes AlAbrir brings up are answered too.
+                    f.BeginInvoke(Sub()
+                                      AlAbrir(f)
+                                      f.Close()
+                                  End Sub)
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Reloj.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function Ejecuta(clave As String, alAbrir As Action(Of Form), ParamArray parametros() As String) As List(Of String)
+        Using d As New Dialogos
+            If alAbrir IsNot Nothing Then d.AlAbrir = alAbrir
+            Dim o As New CLS_MenuOption(clave)
+            o.ParameterList.AddRange(parametros)
+            o.PerformOption()
+            Return d.Mensajes
+        End Using
+    End Function
+
+    Private Shared Function Controles(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Controles(x)))
+    End Function
+
+    Private Shared Sub Pulsa(f As Form, boton As String)
+        Controles(f).OfType(Of Button)().First(Function(b) b.Text = boton).PerformClick()
+    End Sub
+
+    Private Shared Function Cs() As String
+        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
+    End Function
+
+    Private Shared Function Scalar(sql As String) As Object
+        Return SqlHelper.ExecuteScalar(sql, Cs())
+    End Function
+
+    Private Shared Sub Install()
+        Database.SignIn()
+        Call New CLS_ChkSINFbal().ExecuteAssemblyBookStructure()
+    End Sub
+
+    ''' <summary>A new account that takes entries, with journal lines on the given dates (debit when positive).</summary>
+    Private Shared Function Cuenta(ParamArray lineas() As KeyValuePair(Of Date, Double)) As String
+        Dim cta = "120-" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("eCuentaContable", New List(Of CLS_FieldValues) From {
+            New CLS_FieldValues("CveCtaContable", cta), New CLS_FieldValues("Descripcion", "Caja"), New CLS_FieldValues("NivelSum", 8), New CLS_FieldValues("TipoCuenta", "1")}, Nothing, Cs())
+        For Each l In lineas
+            LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("ePoliza", New List(Of CLS_FieldValues) From {
+                New CLS_FieldValues("CveCtaContable", cta), New CLS_FieldValues("NumReferencia", 1), New CLS_FieldValues("Cargo", Math.Max(l.Value, 0)),
+                New CLS_FieldValues("Credito", Math.Max(-l.Value, 0)), New CLS_FieldValues("FechaPoliza", l.Key), New CLS_FieldValues("FechaDocumento", l.Key),
+                New CLS_FieldValues("NumPoliza", 1), New CLS_FieldValues("ReferenciaMovto", "T")}, Nothing, Cs())
+        Next
+        Return cta
+    End Function
+
+    Private Shared Function Linea(fecha As Date, importe As Double) As KeyValuePair(Of Date, Double)
+        Return New KeyValuePair(Of Date, Double)(fecha, importe)
+    End Function
+
+    Private Shared Function Saldo(cta As String, anio As Integer, campo As String) As Double
+        Return CDbl(Scalar(String.Format("SELECT {0} FROM eSaldo WHERE CveCtaContable = '{1}' AND CveAnioEjer = {2} AND TipoInfo = 1 AND NUM_DOC > 0", campo, cta, anio)))
+    End Function
+
+    <Theory>
+    <InlineData("CHK_SINF", "SELECT COUNT(*) FROM dbCONF_BLOQ WHERE DES_BLOQ = 'ePoliza'")>
+    <InlineData("CHK_CXC", "SELECT COUNT(*) FROM dbRIBBON WHERE Descripcion = 'CxC'")>
+    <InlineData("CHK_CXP", "SELECT COUNT(*) FROM dbCONF_BLOQ WHERE DES_BLOQ = 'cxpDB00po14'")>
+    Public Sub Installers_AskThenCreateTheirBooksAndRibbon(clave As String, comprobacion As String)
+        Database.SignIn()
+        Dim mensajes = Ejecuta(clave, Nothing)
+        Assert.Equal("Proceso de verificación terminado correctamente.", mensajes.Last())
+        Assert.True(CInt(Scalar(comprobacion)) > 0)
+    End Sub
+
+    <Fact>
+    Public Sub MonthClose_FromTheRibbon_StoresTheMonthsBalance()
+        Install()
+        Dim anio = Today.Year
+        Dim cta = Cuenta(Linea(New Date(anio, 1, 10), 1000), Linea(New Date(anio, 1, 20), -400))
+        Dim mensajes = Ejecuta("CIERRES CIERRE", Sub(f) Pulsa(f, "Ejecutar"), "1")
+        Assert.Equal("Proceso terminado.", mensajes.Last())
+        Assert.Equal(600.0, Saldo(cta, anio, "Saldo01"))
+    End Sub
+
+    <Fact>
+    Public Sub Recalculation_AsTheMenusSendIt_CarriesTheBalanceToDecember()
+        Install()
+        Dim anio = Today.Year
+        Dim cta = Cuenta(Linea(New Date(anio, 1, 10), 1000), Linea(New Date(anio, 2, 5), 50))
+        ' The installed menus run "CIERRES RECALCULO" as the key CIERRES with the parameter RECALCULO.
+        Ejecuta("CIERRES", Sub(f)
+                               Assert.Equal("Cierres: RECALCULO", f.Text)
+                               Controles(f).OfType(Of NumericUpDown)().First().Value = 1
+                               Pulsa(f, "Ejecutar")
+                           End Sub, "RECALCULO")
+        Assert.Equal({1000.0, 1050.0, 1050.0}, {Saldo(cta, anio, "Saldo01"), Saldo(cta, anio, "Saldo02"), Saldo(cta, anio, "Saldo12")})
+    End Sub
+
+    <Fact>
+    Public Sub YearOpening_CarriesLastDecemberIntoTheOpeningBalance()
+        Install()
+        Dim anio = Today.Year
+        Dim cta = Cuenta(Linea(New Date(anio - 1, 12, 15), 700))
+        Ejecuta("CIERRES APERTURA", Sub(f) Pulsa(f, "Ejecutar"))
+        Assert.Equal(700.0, Saldo(cta, anio - 1, "Saldo12"))
+        Assert.Equal(700.0, Saldo(cta, anio, "Saldo00"))
+    End Sub
+
+    <Fact>
+    Public Sub TrialClose_ClosesFebruary2013()
+        Install()
+        Dim cta = Cuenta(Linea(#2/5/2013#, 250))
+        Assert.Equal({"Terminado..."}, Ejecuta("CIERRE_PRUEBA", Nothing))
+        Assert.Equal(250.0, Saldo(cta, 2013, "Saldo02"))
+    End Sub
+
+    <Fact>
+    Public Sub FillLevel_WritesEachAccountsAncestorsIntoItsLevelColumns()
+        Install()
+        Dim padre = Cuenta()
+        Dim hija = padre & "-01"
+        LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("eCuentaContable", New List(Of CLS_FieldValues) From {
+            New CLS_FieldValues("CveCtaContable", hija), New CLS_FieldValues("Descripcion", "Caja chica"), New CLS_FieldValues("CveCuentaPadre", padre)}, Nothing, Cs())
+        Assert.StartsWith("Columnas de nivel actualizadas", Ejecuta("FILLLEVEL", Nothing).Single())
+        Dim t = SqlHelper.ExecuteDatatable("SELECT Nivel1, TextoNivel1, Nivel2, TextoNivel2, Nivel3 FROM eCuentaContable WHERE CveCtaContable = '" & hija & "'", Cs())
+        Assert.Equal({padre, "Caja", hija, "Caja chica", ""}, t.Rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub GeneralConfig_StoresItsDefaultsAndOpensTheBook()
+        Install()
+        Dim abierto As String = Nothing
+        Ejecuta("CONFIG", Sub(f) abierto = f.Text)
+        Assert.True(CInt(Scalar("SELECT COUNT(*) FROM eConfigGral WHERE NUM_DOC > 0")) > 0)
+        Assert.NotNull(abierto)
+    End Sub
+
+    <Fact>
+    Public Sub Reports_ListsTheInstalledReportsAndRunsTheFocusedOne()
+        Install()
+        Dim reportes As DataTable = Nothing, corrio As String = Nothing
+        Using d As New Dialogos
+            d.AlAbrir = Sub(f)
+                            If TypeOf f Is LORVAVEX.MINETRA.Sinf.frmReportes Then
+                                reportes = DirectCast(Controles(f).OfType(Of DevExpress.XtraGrid.GridControl)().First().DataSource, DataTable)
+                                Pulsa(f, "Ejecutar")
+                            ElseIf TypeOf f Is LORVAVEX.MINETRA.WinForms.eBook.xEBCScreenBase Then
+                                corrio = f.Text
+                            End If
+                        End Sub
+            Call New CLS_MenuOption("REPORTE").PerformOption()
+        End Using
+        Assert.Contains(reportes.Rows.Cast(Of DataRow)(), Function(r) r("Name").ToString() = "cxcBalanzaDeComprobacion")
+        Assert.NotNull(corrio)
+    End Sub
+
+End Class
