@@ -136,8 +136,9 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Dim c = New eBook.BusinessLayer.Sinf.CLS_GeneralConfigBAL With {.ConnectionString = ConnectionString}.GetEntityObject()
             Return If(c Is Nothing, 0, ToInt(c.idProyectoGuardata))
         End Function
-        ''' <summary>The project's connection comes from the licence service.</summary>
+        ''' <summary>The project's connection comes from the licence service; no project configured (0) has none.</summary>
         Public Function GetStringConexionGuardata(ByVal projectId As Integer, Optional ByVal database As String = "EBOOK") As String
+            If projectId = 0 Then Return ""
             Dim p = New Chk_Net.BusinessLayer.CLS_LicenseServiceProxy().GetProject(projectId)
             Return LORVAVEX.PROCNASA.DataAccess.SqlHelper.BuildSQLConnectionString(p.EbookServer, p.EbookUser, p.EbookPassword, p.EbookDatabase)
         End Function

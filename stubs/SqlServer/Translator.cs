@@ -176,6 +176,9 @@ class Translator
             case TSqlTokenType.Insert:
                 int j = i + 1; while (j < toks.Count && toks[j].TokenType is TSqlTokenType.WhiteSpace or TSqlTokenType.MultilineComment or TSqlTokenType.SingleLineComment) j++;
                 return j < toks.Count && toks[j].TokenType != TSqlTokenType.Into ? "INSERT INTO" : t.Text;
+            case TSqlTokenType.Integer: // SQL Server reads "2026AND" as a number and a keyword; SQLite needs a space between them
+            case TSqlTokenType.Numeric:
+                return i + 1 < toks.Count && toks[i + 1].Text?.Length > 0 && char.IsLetter(toks[i + 1].Text[0]) ? t.Text + " " : t.Text;
             default: return t.Text;
         }
     }
