@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
+using LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer;
 using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer;
 using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer;
 using Xunit;
@@ -46,6 +47,23 @@ namespace ContaNET.Tests
             Assert.Contains("CodAgrup de la cuenta 1000", ex.Message);
             Assert.Contains("La Descripción de la cuenta 1000", ex.Message);
             Assert.Contains("RFC", ex.Message);
+        }
+
+        // GENERAXML's journal file reads the month's folios and lines of ePoliza through these two calls.
+        [Fact]
+        public void JournalFileReadsTheMonthsEntries()
+        {
+            Database.SignIn();
+            new LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.CLS_Book().VerifyBookStruct(
+                new LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL().GetBookStructure("SINF"), false);
+            foreach (var (cta, cargo, credito) in new[] { ("1101000000", 1160.0, 0.0), ("4101000000", 0.0, 1160.0) })
+                LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("ePoliza", new List<CLS_FieldValues> {
+                    new CLS_FieldValues("FolioPoliza", 9100), new CLS_FieldValues("AnioProceso", 2031), new CLS_FieldValues("MesProceso", 7),
+                    new CLS_FieldValues("CveCtaContable", cta), new CLS_FieldValues("Cargo", cargo), new CLS_FieldValues("Credito", credito) });
+            var bal = new CLS_ContabilidadElectronicaBAL();
+            Assert.Equal(new[] { 9100m }, bal.ObtenerFoliosPolizas(7, 2031).Rows.Cast<System.Data.DataRow>().Select(r => Convert.ToDecimal(r["FolioPoliza"])));
+            Assert.Equal(new[] { "1101000000", "4101000000" },
+                bal.ObtenerPolizas(7, 2031).Rows.Cast<System.Data.DataRow>().Select(r => (string)r["CveCtaContable"]).OrderBy(c => c));
         }
     }
 }
