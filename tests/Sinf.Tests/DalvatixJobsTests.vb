@@ -64,6 +64,26 @@ Public Class DalvatixJobsTests
         Assert.False(bal.GetComprobante(c2.UUID).isCancelledSAT)
     End Sub
 
+    ''' <summary>A cancellation awaiting the customer's answer is recorded once per CFDI; each new request adds a detail to it.</summary>
+    <Fact>
+    Public Sub RegistrarCancelacionPendiente_KeepsOneRequestPerCfdiWithADetailPerAttempt()
+        Dim s = DalvatixStampingTests.Setup("DSOL")
+        Dim c = Issued(s)
+        c.EstatusCancelacion = CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso
+        Dim o As New CLS_OperacionInfo With {.Id = c.OperationId, .BookId = c.OperationBookId}
+        Dim bal As New CLS_ComprobanteBAL With {.ConnectionString = Cs()}
+
+        For i = 1 To 2
+            bal.RegistrarCancelacionPendiente(c, "emisor@example.com", "cliente@example.com", "I", o, New CFDLib.Bussines.FacturaHandler.CfdiStatusInfo With {.PAC = "Edicom"}, s, 7)
+        Next
+
+        Dim r = New CLS_FacturasCancelacion_BAL().GetCancelacionInfo(c.UUID)
+        Assert.Equal(CInt(CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteDeCliente), r.Tipo)
+        Assert.Equal("cliente@example.com", r.EmailReceptor)
+        Assert.Equal(2, r.Details.Count)
+        Assert.All(r.Details, Sub(d) Assert.Equal(CInt(LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Dalvatix.CLS_GeneralConfigInfo.ePSECFDI.Edicom), d.PSECFDI_))
+    End Sub
+
     ''' <summary>An invoice with a payment receipt in force that names it can't be cancelled; once the receipt is cancelled it can. SAT knows
     ''' no CFDI that its PAC never stamped.</summary>
     <Fact>

@@ -151,7 +151,19 @@ Namespace BusinessLayer
                     New CLS_EstatusCobranzaBAL().GetEstatusCobranzaBookStructure(Name), New CLS_Pais_BAL().GetBookStructure(Name),
                     New CLS_Estado_BAL().GetBookStructure(Name), New CLS_TipoNacionalidad_BAL().GetBookStructure(Name),
                     catalogos.GetFormaPagoBookStructure(), catalogos.GetMetodoPagoBookStructure(),
-                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name), FoliosControlStructure()}).ToList()
+                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name), FoliosControlStructure(), CancelacionStructure()}).ToList()
+            End Function
+            ' The cancellation requests that CLS_FacturasCancelacion_DAL writes: the properties of its Info (header) and DetailsInfo (detail).
+            Private Shared Function CancelacionStructure() As CLS_BookStructure
+                Dim tpl As New CLS_Template With {.Description = DataLayer.CLS_FacturasCancelacion_DAL.BookName}
+                For Each sec In {New With {.S = "E", .T = GetType(CLS_FacturasCancelacion_Info)}, New With {.S = "D", .T = GetType(CLS_FacturasCancelacion_Info.DetailsInfo)}}
+                    For Each p In sec.T.GetProperties().Where(Function(x) x.Name <> "Id" AndAlso x.Name <> "Details")
+                        tpl.Fields.Add(New CLS_Template_Fields With {.FieldName = p.Name, .Description = p.Name, .SectionType = sec.S, .TabIndex = tpl.Fields.Count,
+                            .FieldType = If(p.PropertyType Is GetType(String), "TEXTO", If(p.PropertyType Is GetType(Date), "FECHA", "NUMERO")), .Length = If(p.PropertyType Is GetType(String), 1000, 0)})
+                    Next
+                Next
+                Return New CLS_BookStructure(Name, New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_BookInfo With {.Name = DataLayer.CLS_FacturasCancelacion_DAL.BookName, .Description = "Solicitudes de cancelación", .ModuleName = Name, .IsForModule = True, .IsInternalBook = True},
+                                             "Solicitudes de cancelación de CFDI", tpl)
             End Function
             ' The purchased folio pool (header: counts and key; detail: purchases) that CLS_FoliosControlDAO reads.
             Private Shared Function FoliosControlStructure() As CLS_BookStructure

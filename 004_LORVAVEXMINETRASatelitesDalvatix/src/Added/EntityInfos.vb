@@ -135,7 +135,7 @@ Public Class CLS_FacturasCancelacion_Info
     Public Property RFCEmisor As String = ""
     Public Property RFCReceptor As String = ""
     Public Property UUID As String = ""
-    Public Property Total As Decimal
+    Public Property Total As Double
     Public Property FechaSolicitud As Date
     Public Property FechaCancelacion As Date
     Public Property EstatusCancelacion As Integer
