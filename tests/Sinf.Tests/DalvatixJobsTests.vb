@@ -153,6 +153,21 @@ Public Class DalvatixJobsTests
         Assert.True(File.Exists(Path.Combine(imported, "f1.xml")))
     End Sub
 
+    ''' <summary>A received printed (CBB) invoice is kept once and the accounting window's "Cargar" lists it while unpaid.</summary>
+    <Fact>
+    Public Sub GetPendingCFD_ListsTheReceivedInvoiceNotYetPaid()
+        DalvatixStampingTests.Setup("DREC")
+        Dim folio = New Random().Next(100000, 999999)
+        Dim bal As New CLS_ReceivedComprobanteBAL
+        Dim c As New CLS_ComprobanteInfo With {.EmisorRFC = "PRO010101AAA", .EmisorName = "PROVEEDOR", .ReceptorRfc = "AAA010101AAA", .FolioSeries = "R", .FolioNumber = folio,
+            .InvoiceDate = Now, .SubTotal = 100, .IVA = 16, .Total = 116, .Moneda = "MXN", .Paridad = 1}
+
+        Assert.True(bal.SaveComprobanteCBB(c) > 0)
+        Assert.Equal(-100, bal.SaveComprobanteCBB(c))
+
+        Assert.Single(bal.GetPendingCFD().Rows.Cast(Of DataRow).Where(Function(r) CInt(r("FolioNumber")) = folio AndAlso CStr(r("EmisorRFC")) = "PRO010101AAA"))
+    End Sub
+
     ''' <summary>The five lists as the SAT publishes them (RFC, name) in the ListasSAT folder beside the program (SatListasUrl's default).</summary>
     Private Shared Function WriteSatLists() As String
         Dim dir = Directory.CreateDirectory(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ListasSAT")).FullName

@@ -279,7 +279,7 @@ Partial Public Class CLS_ComprobanteDAO
     End Function
 
     ''' <summary>Columns of the comprobante books and the CLS_ComprobanteInfo values they hold.</summary>
-    Private Shared Function Values(c As CLS_ComprobanteInfo) As List(Of CLS_FieldValues)
+    Friend Shared Function Values(c As CLS_ComprobanteInfo) As List(Of CLS_FieldValues)
         Dim d = Function(x As Date) If(x = Date.MinValue, CObj(DBNull.Value), x)
         Dim b = Function(x As Boolean) If(x, 1, 0)
         Return New List(Of CLS_FieldValues) From {

@@ -165,6 +165,15 @@ Namespace BusinessLayer
                 Return New CLS_BookStructure(Name, New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_BookInfo With {.Name = DataLayer.CLS_FacturasCancelacion_DAL.BookName, .Description = "Solicitudes de cancelación", .ModuleName = Name, .IsForModule = True, .IsInternalBook = True},
                                              "Solicitudes de cancelación de CFDI", tpl)
             End Function
+            ' The received CFDIs' book (eFact_ReceivedCFD) takes the columns of a CFDI book, as CLS_ComprobanteDAO.Insert gives the issued ones.
+            Public Overrides Function ExecuteAssemblyBookStructure() As Integer
+                Dim n = MyBase.ExecuteAssemblyBookStructure()
+                If Not New CLS_Book().ChkifBookExists(CLS_ReceivedComprobanteBAL.BookName) Then
+                    MOD_Funciones.CreateBook(CLS_ReceivedComprobanteBAL.BookName, "Comprobantes recibidos", True, False, 0)
+                    Call New CLS_ComprobanteDAO().CheckFields(CLS_ReceivedComprobanteBAL.BookName)
+                End If
+                Return n
+            End Function
             ' The purchased folio pool (header: counts and key; detail: purchases) that CLS_FoliosControlDAO reads.
             Private Shared Function FoliosControlStructure() As CLS_BookStructure
                 Dim tpl As New CLS_Template With {.Description = DataLayer.CLS_FoliosControlDAO.BookName}

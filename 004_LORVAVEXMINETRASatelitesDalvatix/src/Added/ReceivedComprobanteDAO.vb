@@ -63,15 +63,10 @@ Namespace DataLayer
                 "] WHERE NUM_DOC > 0 AND (IsCancelled IS NULL OR IsCancelled = 0) AND (IsPaid IS NULL OR IsPaid = 0) ORDER BY InvoiceDate")
         End Function
 
-        Private Shared ReadOnly CbbFields As String() = {"Version", "EmisorRFC", "EmisorName", "ReceptorRFC", "ReceptorName", "FolioSeries", "FolioNumber", "FolioApprovalNumber",
-            "FolioApprovalYear", "InvoiceDate", "SubTotal", "IVA", "IvaRetenido", "IsrRetenido", "Total", "Moneda", "Paridad", "Email", "Departamento", "Sucursal"}
-
-        ''' <summary>Stores a CBB (printed, bar-coded) invoice; returns its NUM_DOC.</summary>
+        ''' <summary>Stores a CBB (printed, bar-coded) invoice with the columns of a CFDI book; returns its NUM_DOC.</summary>
         Public Function InsertCBB(ComprobanteInfo As CLS_ComprobanteInfo) As Integer
-            Dim f As New List(Of CLS_FieldValues) From {New CLS_FieldValues("FHA_ALTA", Now), New CLS_FieldValues("USUARIO", LORVAVEX.PROCNASA.GLOBAL.gUsuario?.Iniciales)}
-            For Each n In CbbFields
-                f.Add(New CLS_FieldValues(n, GetType(CLS_ComprobanteInfo).GetProperty(n, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase).GetValue(ComprobanteInfo, Nothing)))
-            Next
+            Dim f = CLS_ComprobanteDAO.Values(ComprobanteInfo)
+            f.AddRange({New CLS_FieldValues("FHA_ALTA", Now), New CLS_FieldValues("USUARIO", LORVAVEX.PROCNASA.GLOBAL.gUsuario?.Iniciales), New CLS_FieldValues("Sucursal", ComprobanteInfo.Sucursal)})
             Return Functions.InsertinBook(BookName, f, Nothing, ConnectionString)
         End Function
 
