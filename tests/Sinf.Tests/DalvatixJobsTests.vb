@@ -64,6 +64,26 @@ Public Class DalvatixJobsTests
         Assert.False(bal.GetComprobante(c2.UUID).isCancelledSAT)
     End Sub
 
+    ''' <summary>A cancellation awaiting the customer's answer is recorded once per CFDI; each new request adds a detail to it.</summary>
+    <Fact>
+    Public Sub RegistrarCancelacionPendiente_KeepsOneRequestPerCfdiWithADetailPerAttempt()
+        Dim s = DalvatixStampingTests.Setup("DSOL")
+        Dim c = Issued(s)
+        c.EstatusCancelacion = CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso
+        Dim o As New CLS_OperacionInfo With {.Id = c.OperationId, .BookId = c.OperationBookId}
+        Dim bal As New CLS_ComprobanteBAL With {.ConnectionString = Cs()}
+
+        For i = 1 To 2
+            bal.RegistrarCancelacionPendiente(c, "emisor@example.com", "cliente@example.com", "I", o, New CFDLib.Bussines.FacturaHandler.CfdiStatusInfo With {.PAC = "Edicom"}, s, 7)
+        Next
+
+        Dim r = New CLS_FacturasCancelacion_BAL().GetCancelacionInfo(c.UUID)
+        Assert.Equal(CInt(CLS_FacturasCancelacion_Info.eTipoCancelacion.RespuestaPendienteDeCliente), r.Tipo)
+        Assert.Equal("cliente@example.com", r.EmailReceptor)
+        Assert.Equal(2, r.Details.Count)
+        Assert.All(r.Details, Sub(d) Assert.Equal(CInt(LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Dalvatix.CLS_GeneralConfigInfo.ePSECFDI.Edicom), d.PSECFDI_))
+    End Sub
+
     ''' <summary>An invoice with a payment receipt in force that names it can't be cancelled; once the receipt is cancelled it can. SAT knows
     ''' no CFDI that its PAC never stamped.</summary>
     <Fact>
@@ -131,6 +151,21 @@ Public Class DalvatixJobsTests
         Assert.False(bal.ImportCFD("f1.xml", "3.3", row, "1", False, Nothing))
         Assert.Equal(1, BusinessLayer.Interfaces.CLS_ImportCFDBAL.GetImportCFDXMLTableByUUID(uuid).Rows.Count)
         Assert.True(File.Exists(Path.Combine(imported, "f1.xml")))
+    End Sub
+
+    ''' <summary>A received printed (CBB) invoice is kept once and the accounting window's "Cargar" lists it while unpaid.</summary>
+    <Fact>
+    Public Sub GetPendingCFD_ListsTheReceivedInvoiceNotYetPaid()
+        DalvatixStampingTests.Setup("DREC")
+        Dim folio = New Random().Next(100000, 999999)
+        Dim bal As New CLS_ReceivedComprobanteBAL
+        Dim c As New CLS_ComprobanteInfo With {.EmisorRFC = "PRO010101AAA", .EmisorName = "PROVEEDOR", .ReceptorRfc = "AAA010101AAA", .FolioSeries = "R", .FolioNumber = folio,
+            .InvoiceDate = Now, .SubTotal = 100, .IVA = 16, .Total = 116, .Moneda = "MXN", .Paridad = 1}
+
+        Assert.True(bal.SaveComprobanteCBB(c) > 0)
+        Assert.Equal(-100, bal.SaveComprobanteCBB(c))
+
+        Assert.Single(bal.GetPendingCFD().Rows.Cast(Of DataRow).Where(Function(r) CInt(r("FolioNumber")) = folio AndAlso CStr(r("EmisorRFC")) = "PRO010101AAA"))
     End Sub
 
     ''' <summary>The five lists as the SAT publishes them (RFC, name) in the ListasSAT folder beside the program (SatListasUrl's default).</summary>
