@@ -227,28 +227,27 @@ Public Class frmEstadosCta
         If Cuentas.Length > 0 Then
             Cuenta.Text = Cuentas(0).Trim
             Muestra(New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(Cuenta.Text))
-            If Correos.Length > 0 Then Envia()
+            Try
+                If Correos.Length > 0 Then Envia()
+            Catch ex As Exception
+                MessageBox.Show("Enviar por correo: " & ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End Try
         End If
     End Sub
 
     Private Sub Envia()
         Dim para = If(Correos.Length > 0, Correos, {InputBox("Correo del cliente:", Text)})
+        ' The outgoing mail server is the one of MINETRA's general configuration, as Dalvatix sends its mail.
+        Dim cfg = New CoreFoundation.Estuder.BusinessLayer.CLS_ClientConfiguration().GetConfig()
+        If String.IsNullOrEmpty(cfg.SmtpServer) Then Throw New Exception("No se encontró el correo de salida en la configuración general de MINETRA (F5)")
         For Each cta In If(Cuentas.Length > 0, Cuentas, {Cuenta.Text})
             Dim dt = New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(cta.Trim)
             Dim sb As New Text.StringBuilder(String.Join(",", dt.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName)) & vbCrLf)
             For Each r As DataRow In dt.Rows
                 sb.AppendLine(String.Join(",", r.ItemArray.Select(Function(v) Convert.ToString(v))))
             Next
-            Using msg As New Net.Mail.MailMessage()
-                For Each c In para.Where(Function(x) x.Trim <> "")
-                    msg.To.Add(c.Trim)
-                Next
-                msg.Subject = "Estado de cuenta " & cta.Trim
-                msg.Body = sb.ToString
-                Using smtp As New Net.Mail.SmtpClient()
-                    smtp.Send(msg)
-                End Using
-            End Using
+            Satelites.Dalvatix.CLS_Email.SendEmailMessage(cfg.SmtpServer, cfg.SmtpPort, cfg.SmtpLogin, cfg.SmtpPass, cfg.AdministratorEmail, "Sinf",
+                para.Select(Function(x) x.Trim).Where(Function(x) x <> "").ToList(), "Estado de cuenta " & cta.Trim, sb.ToString, False, False, Nothing, cfg.SmtpSSL)
         Next
         Estado.Text = "Estados de cuenta enviados."
     End Sub
