@@ -370,14 +370,22 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool IsFindPanelVisible { get; private set; }
         public void ShowFindPanel() => IsFindPanelVisible = true;
         public void ExpandAllGroups() { }
-        public void BestFitColumns() => GridControl?.Grid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.DisplayedCells);
+        public void BestFitColumns() => GridControl?.Grid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells);
         public void PopulateColumns() => PopulateColumns(DataSource);
         public void PopulateColumns(object dataSource)
         {
-            Columns.Clear();
-            int i = 0;
-            if (dataSource == null) return;
-            foreach (PropertyDescriptor p in ListBindingHelper.GetListItemProperties(dataSource)) Columns.Add(new GridColumn { FieldName = p.Name, Name = "col" + p.Name, VisibleIndex = i++ });
+            // No rebinding while the columns are rebuilt: the emptied list would be populated a second time.
+            var was = binding;
+            binding = true;
+            try
+            {
+                Columns.Clear();
+                int i = 0;
+                if (dataSource != null)
+                    foreach (PropertyDescriptor p in ListBindingHelper.GetListItemProperties(dataSource)) Columns.Add(new GridColumn { FieldName = p.Name, Name = "col" + p.Name, VisibleIndex = i++ });
+            }
+            finally { binding = was; }
+            ColumnsChanged();
         }
 
         public event FocusedRowChangedEventHandler FocusedRowChanged;
