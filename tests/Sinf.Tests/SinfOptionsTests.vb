@@ -1,6 +1,8 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.Sinf.Classes
 Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
@@ -191,6 +193,27 @@ Public Class SinfOptionsTests
         End Using
         Assert.Contains(reportes.Rows.Cast(Of DataRow)(), Function(r) r("Name").ToString() = "cxcBalanzaDeComprobacion")
         Assert.NotNull(corrio)
+    End Sub
+
+    <Fact>
+    Public Sub EcuadorClientAdvance_PostsTheBankDebitAndTheClientCreditInTheProcessPeriod()
+        Install()
+        ' The Ecuador books are the user's own (no installer makes them); this one holds what the posting reads.
+        Dim campos As New CLS_Template_Field_Collection
+        campos.AddRange({"FechaPoliza:FECHA", "MesPoliza:NUMERO", "AnioPoliza:NUMERO", "FolioPoliza:NUMERO", "CveCtaCliente:CLAVE", "CveCtaBanco:CLAVE", "numRefer:NUMERO", "Descripcion:TEXTO", "MontoAnticipo:NUMERO"}.Select(
+            Function(c, i) New CLS_Template_Fields With {.FieldName = c.Split(":"c)(0), .FieldType = c.Split(":"c)(1), .Length = 50, .Description = c.Split(":"c)(0), .SectionType = "E", .TabIndex = i + 1}))
+        Call New CLS_Book().VerifyBookStruct(New CLS_BookStructure("Sinf.Tests", New CLS_BookInfo With {.Name = "cxcAnticipos", .HeaderTableName = "cxcAnticipos", .Description = "Anticipos de clientes"}, "",
+                                                                   New CLS_Template With {.Description = "cxcAnticipos", .Fields = campos}))
+        Dim cliente = Cuenta(), banco = Cuenta()
+        Dim doc = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("cxcAnticipos", New List(Of CLS_FieldValues) From {
+            New CLS_FieldValues("FechaPoliza", Today), New CLS_FieldValues("CveCtaCliente", cliente), New CLS_FieldValues("CveCtaBanco", banco),
+            New CLS_FieldValues("numRefer", 77), New CLS_FieldValues("Descripcion", "Anticipo"), New CLS_FieldValues("MontoAnticipo", 500)}, Nothing, Cs())
+
+        Dim aviso = Ejecuta("SINFECUA_CXCANTICIPOS", Nothing, doc.ToString()).Last()
+        Assert.True(aviso.StartsWith("Asiento contable registrado correctamente"), aviso)
+        Dim folio = CInt(Scalar("SELECT FolioPoliza FROM cxcAnticipos WHERE NUM_DOC = " & doc))
+        Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito, FolioPoliza FROM ePoliza WHERE CveCtaContable IN ('{0}', '{1}') ORDER BY Cargo DESC", banco, cliente), Cs())
+        Assert.Equal({banco & ":500:0:" & folio, cliente & ":0:500:" & folio}, t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)), CInt(r(3)))).ToArray())
     End Sub
 
 End Class

@@ -19,8 +19,8 @@ Partial Public Class CLS_MenuOption
     ''' with the document's period before building lines.
     ''' </summary>
     Private MesProceso As Integer, AnioProceso As Integer
-    Private ProgramName As String
-    Private SectionName As String
+    Private ProgramName As String = "Polizas"
+    Private SectionName As String = "Polizas"
 
     ''' <summary>
     ''' Posts the entry for one supplier credit note. It validates the document, checks its period
