@@ -74,4 +74,46 @@ Public Class SinfCoreChequesTests
         Assert.Equal({101.0, CDbl(poliza)}, {CDbl(posted(0)), CDbl(posted(1))})
     End Sub
 
+    <Fact>
+    Public Sub ChequeForm_IssuesAChequeForTheGridLines_RewritesIt_ThenPostsItAndAdvancesTheCheckbook()
+        Install()
+        Dim p = Proveedor(88)
+        Dim cuenta = p(0), banco = p(1)
+        Dim chequeras As New CLS_ChequerasBAL()
+        Dim info = chequeras.GetChequeraInfo(banco)
+        ' As frmChequesEmision02/03 do: the grid holds the cheque's detail lines (book cxpDB00pt18_det) of folio 0.
+        Dim detalle As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookDataset("cxpDB00pt18_det", "Folio18=0 AND num_doc > 0")
+        Dim r = detalle.HeaderTable.NewRow()
+        r("CveBen18") = cuenta : r("DesBen18") = "PROVEEDOR" : r("IdSupplier") = 0 : r("RFCSupplier") = "" : r("NumFactura") = 88
+        r("CantPagarProv") = 1000 : r("IVAacreditable") = 0 : r("ConceptoDet") = "PAGO FACTURA 88"
+        r("RetIVA") = 0 : r("RetISR") = 0 : r("Ret4Fletes") = 0 : r("RetIVAxArren") = 0 : r("RetISRxArren") = 0
+        detalle.HeaderTable.Rows.Add(r)
+        Assert.True(New CLS_GeneracChequesBAL().EmisionCheque(banco, info.Id.ToString, "0", "7", cuenta, "CHE", "PAGO A PROVEEDOR", 88, 1000, 0, "REF 88", 0, "",
+                                                              "PROVEEDOR", "BANCO", detalle, "S", Nothing, "", ""))
+        Dim folio = CInt(New CLS_ImprimeContabilizChequeBAL().GetChequesSinContabilizarDeChequeraByVal(banco, info.Id, 1000, 7))
+        Dim lineas = Function() Table("SELECT CveCon14, SalCar14, SalCre14 FROM " & Header("cxpDB00PO14") & " WHERE Folio14 = " & folio & " AND num_doc > 0 ORDER BY SalCar14").Rows.Cast(Of DataRow)().
+            Select(Function(x) String.Join(":", x(0), CDbl(x(1)), CDbl(x(2)))).ToArray()
+        Assert.Equal({banco & ":0:1000", cuenta & ":1000:0"}, lineas())
+
+        ' Saved again under its folio (a corrected amount): the header and the lines are replaced, not added.
+        detalle = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookDataset("cxpDB00pt18_det", "Folio18=" & folio & " AND num_doc > 0")
+        detalle.HeaderTable.Rows(0)("CantPagarProv") = 900
+        Assert.True(New CLS_GeneracChequesBAL().EmisionCheque(banco, info.Id.ToString, folio.ToString, "7", cuenta, "CHE", "PAGO A PROVEEDOR", 88, 900, 0, "REF 88", 0, "",
+                                                              "PROVEEDOR", "BANCO", detalle, "S", Nothing, "", ""))
+        Assert.Equal({banco & ":0:900", cuenta & ":900:0"}, lineas())
+        Dim cheque = Table("SELECT Import18, Leyend18, Leyend_SN, IdChequera18 FROM " & Header("cxpDB00PT18") & " WHERE num_doc = " & folio).Rows(0)
+        Assert.Equal({"900", "PAGO A PROVEEDOR", "S", info.Id.ToString}, {CDbl(cheque(0)).ToString, cheque(1).ToString, cheque(2).ToString, CDbl(cheque(3)).ToString})
+
+        ' AceptaFechaPoliza: posted with the checkbook's next cheque number, which the checkbook then keeps.
+        Dim mes = CInt(Table("SELECT NumeroValue FROM dbProjectVariable WHERE Name = 'MesProceso'").Rows(0)(0))
+        Dim anio = CInt(Table("SELECT NumeroValue FROM dbProjectVariable WHERE Name = 'AnioProceso'").Rows(0)(0))
+        Dim conta As New CLS_ImprimeContabilizChequeBAL()
+        Dim poliza = conta.ContabilizaCheque(CInt(conta.GetChequesSinContabilizarDeChequeraByVal(banco, info.Id, 900, 7)), info.FolChe20 + 1, New Date(anio, mes, 6), info.esTransferencia, "", Nothing)
+        chequeras.GrabaFolioCheque(info.FolChe20 + 1, banco, info.Id)
+        Assert.Equal(101, chequeras.GetChequeraInfo(banco, info.Id).FolChe20)
+        Dim asiento = Table("SELECT CveCtaContable, Cargo, Credito, NumPoliza FROM ePoliza WHERE FolioPoliza = " & poliza & " AND num_doc > 0 ORDER BY Cargo").Rows.Cast(Of DataRow)()
+        Assert.Equal({banco & ":0:900:7", cuenta & ":900:0:7"}, asiento.Select(Function(x) String.Join(":", x(0), CDbl(x(1)), CDbl(x(2)), CDbl(x(3)))).ToArray())
+        Assert.Equal("", conta.GetChequesSinContabilizarDeChequeraByVal(banco, info.Id, 900, 7))
+    End Sub
+
 End Class
