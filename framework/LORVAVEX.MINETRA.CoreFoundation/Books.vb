@@ -332,7 +332,8 @@ Namespace eBook.BusinessLayer
             Return dt
         End Function
 
-        ''' <summary>Writes the added, changed and deleted rows (key NUM_DOC, plus NUM_REN in the detail).</summary>
+        ''' <summary>Writes the added, changed and deleted rows, found by their original key (NUM_DOC, plus NUM_REN in the detail);
+        ''' a changed NUM_DOC is written too (the program cancels a row by negating it).</summary>
         Private Sub Write(ByVal dt As DataTable)
             If dt Is Nothing Then Return
             Dim keys = If(dt.Columns.Contains("NUM_REN"), {"NUM_DOC", "NUM_REN"}, {"NUM_DOC"})
@@ -361,7 +362,7 @@ Namespace eBook.BusinessLayer
                             If dt.Columns.Contains("ULTIMOUSR") Then r("ULTIMOUSR") = If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, "")
                             Dim sets As New List(Of String)
                             For Each c As DataColumn In dt.Columns
-                                If keys.Contains(c.ColumnName) OrElse c.ColumnName.Equals("CVE_ENC", StringComparison.OrdinalIgnoreCase) Then Continue For
+                                If c.ColumnName.Equals("CVE_ENC", StringComparison.OrdinalIgnoreCase) Then Continue For
                                 sets.Add(String.Format("[{0}] = @v{1}", c.ColumnName, c.Ordinal)) : args.Add("@v" & c.Ordinal) : args.Add(r(c, version))
                             Next
                             Exec(m_Cs, "UPDATE [" & dt.TableName & "] SET " & String.Join(", ", sets) & " WHERE " & where, args.ToArray())

@@ -116,4 +116,36 @@ Public Class SinfCoreChequesTests
         Assert.Equal("", conta.GetChequesSinContabilizarDeChequeraByVal(banco, info.Id, 900, 7))
     End Sub
 
+    <Fact>
+    Public Sub PostedCheque_IsMarkedCashed_ReportedInTheDIOT_AndCancelledWithItsEntry()
+        Install()
+        Dim p = Proveedor(99)
+        Dim cuenta = p(0), banco = p(1)
+        Dim info = New CLS_ChequerasBAL().GetChequeraInfo(banco)
+        Assert.True(New CLS_GeneracChequesBAL().EmisionCheque(banco, info.Id.ToString, "0", "8", cuenta, "CHE", "", 99, 500, 0, "REF 99", 0, "", "PROVEEDOR", "BANCO", Nothing, ""))
+        Dim conta As New CLS_ImprimeContabilizChequeBAL()
+        Dim folio = CInt(conta.GetChequesSinContabilizarDeChequeraByVal(banco, info.Id, 500, 8))
+        Dim mes = CInt(Table("SELECT NumeroValue FROM dbProjectVariable WHERE Name = 'MesProceso'").Rows(0)(0))
+        Dim anio = CInt(Table("SELECT NumeroValue FROM dbProjectVariable WHERE Name = 'AnioProceso'").Rows(0)(0))
+        Dim poliza = conta.ContabilizaCheque(folio, 101, New Date(anio, mes, 7), False)
+        Dim estado = Function(c As String) Table("SELECT " & c & " FROM " & Header("cxpDB00PT18") & " WHERE num_doc = " & folio).Rows(0)(0).ToString
+        Dim lista = Function(t As DataTable) t.Rows.Cast(Of DataRow)().Any(Function(x) CInt(x("num_doc")) = folio)
+
+        ' CXP#6: cashed.
+        Assert.True(lista(conta.GetChequesContabilizadosTodasLasChequeras()))
+        conta.CambiaStatusCheque_EfectivamenteCobradoTransito(folio, "S")
+        Assert.Equal("S", estado("EfecCobrado"))
+        Assert.NotEqual("", estado("FechaMarcaCobro"))
+        ' GENDIOT: reported, it leaves the list of cheques still to report.
+        Assert.True(lista(conta.GetChequesContabilizados_NoReportadosDIOT_TodasChequeras()))
+        conta.Cheque_ReportadoDIOT(folio, mes, anio)
+        Assert.Equal({"S", mes.ToString}, {estado("ReportadoDIOT"), CInt(estado("MesDIOT")).ToString})
+        Assert.False(lista(conta.GetChequesContabilizados_NoReportadosDIOT_TodasChequeras()))
+        ' CXP#8: cancelled, and its journal entry with it.
+        conta.CancelaCheque(folio)
+        conta.CancelaPolizaDeCheques(poliza)
+        Assert.Equal("CANCE", estado("States18"))
+        Assert.Equal(0, CInt(Table("SELECT COUNT(*) FROM ePoliza WHERE FolioPoliza = " & poliza & " AND num_doc > 0").Rows(0)(0)))
+    End Sub
+
 End Class

@@ -14,7 +14,7 @@ Public Class CLS_DB00pt18BAL
     ''' it must change whenever a field is added to GetTemplateFieldCollection, so the field list
     ''' and the version always travel together.
     ''' </summary>
-    Const Version As String = "4.4.5.9"
+    Const Version As String = "4.4.6.0"
 
     ''' <summary>
     ''' Regresa la estructura para la creacion del libro y sus campos.
@@ -549,6 +549,11 @@ Public Class CLS_DB00pt18BAL
             .Width = 112
         End With
         mTemplate_Field_Collection.Add(mTemplate_Fields)
+        ' The period that Cheque_ReportadoDIOT stamps on a cheque reported in the DIOT.
+        For Each campo In {"MesDIOT", "AnioDIOT"}
+            mTemplate_Field_Collection.Add(New CLS_Template_Fields With {.Coord_X = 250, .Coord_Y = 125, .Description = campo, .FieldName = campo, .FieldType = "NUMERO",
+                .Length = 50, .Letter = "", .SectionType = "E", .TabIndex = 25, .Width = 112})
+        Next
 
         mTemplate_Fields = New CLS_Template_Fields
         With mTemplate_Fields
