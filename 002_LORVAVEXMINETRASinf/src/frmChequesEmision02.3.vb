@@ -11,7 +11,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Sinf
 Partial Public Class frmChequesEmision02
     Inherits WinForms.eBookGeneralRibbonForm
 
-    Private PolizasCHEQUESbal As CLS_PolizasCHEQUESbal
+    Private PolizasCHEQUESbal As New CLS_PolizasCHEQUESbal
     Private dtMovtos_NoSaldados As DataTable
 
     ''' <summary>

@@ -14,7 +14,7 @@ Partial Public Class frmChequesEmision03
     Friend WithEvents FacturaTextBox As TextBox
     Friend WithEvents CveCuentaTextBox As TextBox
 
-    Dim PolizasCHEQUESbal As CLS_PolizasCHEQUESbal
+    Dim PolizasCHEQUESbal As New CLS_PolizasCHEQUESbal
     Dim dtMovtos_NoSaldados As DataTable
     Dim ChequeDet_DataSet As CoreFoundation.eBook.BusinessLayer.CLS_BookDataset
     Dim ConfigGralInfo As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Sinf.CLS_GeneralConfigInfo

@@ -72,9 +72,9 @@ Partial Public Class frmChequesEmision03
     '
 
     Private Sub CalculaIvaAcreeditbale_Leave(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' Fills the tax only when the field reads zero, so a value the user typed is kept.
+        ' Fills the tax only when the field reads zero or is empty (as the detail's clear leaves it), so a value the user typed is kept.
         ' IsNumeric on the amount guards the string-to-number conversion below.
-        If Not CantidadPagoTextBox.Text = "" AndAlso (IsNumeric(CantidadPagoTextBox.Text) And IVAacreeditableTextBox.Text.ToString.Trim = 0) Then
+        If Not CantidadPagoTextBox.Text = "" AndAlso (IsNumeric(CantidadPagoTextBox.Text) And Val(IVAacreeditableTextBox.Text) = 0) Then
             ' Extracts the 16% VAT already contained in a gross amount: gross minus gross/1.16,
             ' rounded to 2 decimals. For example, 116 gives 116 - 100 = 16.00, and 50 gives 50 -
             ' 43.10 = 6.90.

@@ -329,6 +329,8 @@ Namespace eBook.BusinessLayer
             ' The filter is the caller's own SQL condition, as in every book query of the program.
             Dim dt = Db.Table(m_Cs, "SELECT * FROM [" & table & "]" & If(String.IsNullOrEmpty(filter), "", " WHERE " & filter))
             dt.TableName = table
+            ' Columns a caller adds in memory (frmChequesEmision03's CveFlujo) are not the table's and are not written.
+            For Each c As DataColumn In dt.Columns : c.ExtendedProperties("Db") = True : Next
             Return dt
         End Function
 
@@ -342,7 +344,7 @@ Namespace eBook.BusinessLayer
                     Case DataRowState.Added
                         Dim v As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
                         For Each c As DataColumn In dt.Columns
-                            If r(c) IsNot DBNull.Value Then v(c.ColumnName) = r(c)
+                            If r(c) IsNot DBNull.Value AndAlso c.ExtendedProperties.ContainsKey("Db") Then v(c.ColumnName) = r(c)
                         Next
                         For Each kv In {New KeyValuePair(Of String, Object)("CVE_BLOQ", m_Book.Id), New KeyValuePair(Of String, Object)("FHA_ALTA", Now), New KeyValuePair(Of String, Object)("USUARIO", If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, ""))}
                             If dt.Columns.Contains(kv.Key) AndAlso Not v.ContainsKey(kv.Key) Then v(kv.Key) = kv.Value
@@ -362,7 +364,7 @@ Namespace eBook.BusinessLayer
                             If dt.Columns.Contains("ULTIMOUSR") Then r("ULTIMOUSR") = If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, "")
                             Dim sets As New List(Of String)
                             For Each c As DataColumn In dt.Columns
-                                If c.ColumnName.Equals("CVE_ENC", StringComparison.OrdinalIgnoreCase) Then Continue For
+                                If c.ColumnName.Equals("CVE_ENC", StringComparison.OrdinalIgnoreCase) OrElse Not c.ExtendedProperties.ContainsKey("Db") Then Continue For
                                 sets.Add(String.Format("[{0}] = @v{1}", c.ColumnName, c.Ordinal)) : args.Add("@v" & c.Ordinal) : args.Add(r(c, version))
                             Next
                             Exec(m_Cs, "UPDATE [" & dt.TableName & "] SET " & String.Join(", ", sets) & " WHERE " & where, args.ToArray())

@@ -81,12 +81,13 @@ Public Class SinfCoreChequesTests
         Dim cuenta = p(0), banco = p(1)
         Dim chequeras As New CLS_ChequerasBAL()
         Dim info = chequeras.GetChequeraInfo(banco)
-        ' As frmChequesEmision02/03 do: the grid holds the cheque's detail lines (book cxpDB00pt18_det) of folio 0.
+        ' As frmChequesEmision03 does: the grid holds the cheque's detail lines (book cxpDB00pt18_det) of folio 0, plus its own column CveFlujo.
         Dim detalle As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookDataset("cxpDB00pt18_det", "Folio18=0 AND num_doc > 0")
+        detalle.HeaderTable.Columns.Add("CveFlujo")
         Dim r = detalle.HeaderTable.NewRow()
         r("CveBen18") = cuenta : r("DesBen18") = "PROVEEDOR" : r("IdSupplier") = 0 : r("RFCSupplier") = "" : r("NumFactura") = 88
         r("CantPagarProv") = 1000 : r("IVAacreditable") = 0 : r("ConceptoDet") = "PAGO FACTURA 88"
-        r("RetIVA") = 0 : r("RetISR") = 0 : r("Ret4Fletes") = 0 : r("RetIVAxArren") = 0 : r("RetISRxArren") = 0
+        r("RetIVA") = 0 : r("RetISR") = 0 : r("Ret4Fletes") = 0 : r("RetIVAxArren") = 0 : r("RetISRxArren") = 0 : r("CveFlujo") = ""
         detalle.HeaderTable.Rows.Add(r)
         Assert.True(New CLS_GeneracChequesBAL().EmisionCheque(banco, info.Id.ToString, "0", "7", cuenta, "CHE", "PAGO A PROVEEDOR", 88, 1000, 0, "REF 88", 0, "",
                                                               "PROVEEDOR", "BANCO", detalle, "S", Nothing, "", ""))
