@@ -472,9 +472,12 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         if (name.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase))
         {
             var inner = new Scope();
-            foreach (var a in args.Skip(2)) inner.Vars[a.Name] = a.Item2;
+            // A value given by position takes the name at that place in the parameter definition (the second argument).
+            var declared = args.Count > 1 ? Regex.Matches(Values.ToText(args[1].Item2) ?? "", @"@\w+").Select(m => m.Value).ToList() : new List<string>();
+            string Named(string name, int i) => name ?? declared[i - 2];
+            foreach (var (a, i) in args.Select((a, i) => (a, i)).Skip(2)) inner.Vars[Named(a.Name, i)] = a.Item2;
             ExecScript(Values.ToText(args[0].Item2), inner);
-            foreach (var (a, i) in pr.Parameters.Select((a, i) => (a, i)).Skip(2)) if (a.IsOutput && a.ParameterValue is VariableReference vr) sc.Set(vr.Name, inner.Vars.GetValueOrDefault(a.Variable.Name));
+            foreach (var (a, i) in pr.Parameters.Select((a, i) => (a, i)).Skip(2)) if (a.IsOutput && a.ParameterValue is VariableReference vr) sc.Set(vr.Name, inner.Vars.GetValueOrDefault(Named(a.Variable?.Name, i)));
             return;
         }
         int status = CallProcedure(name, args, out var inner2);

@@ -70,8 +70,18 @@ Public Class SinfCoreChequesTests
         Assert.True(poliza > 0)
         Dim asiento = Table("SELECT CveCtaContable, Cargo, Credito FROM ePoliza WHERE FolioPoliza = " & poliza & " AND num_doc > 0 ORDER BY Cargo").Rows.Cast(Of DataRow)()
         Assert.Equal({banco & ":0:1160", cuenta & ":1160:0"}, asiento.Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).ToArray())
-        Dim posted = Table("SELECT NumCheque, FolioPoliza FROM " & Header("cxpDB00PT18") & " WHERE num_doc = " & folio).Rows(0)
+        Dim posted = Table("SELECT NumCheque, FolioPoliza, IdChequera18 FROM " & Header("cxpDB00PT18") & " WHERE num_doc = " & folio).Rows(0)
         Assert.Equal({101.0, CDbl(poliza)}, {CDbl(posted(0)), CDbl(posted(1))})
+
+        ' CXP#5's print: the cheque report (cxpCheque1, as CHK_CXP installs it) finds the posted cheque by its number and checkbook.
+        Dim reporte = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL().GetReport("cxpCheque1")
+        Using cn As New System.Data.SqlClient.SqlConnection(LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
+            Dim cmd As New System.Data.SqlClient.SqlCommand(reporte.SQLStatement, cn)
+            cmd.Parameters.AddWithValue("@CHEQUEINICIAL", 101) : cmd.Parameters.AddWithValue("@CHEQUEFINAL", 101) : cmd.Parameters.AddWithValue("@CVECHEQUERA", CInt(posted(2)))
+            Dim impreso As New DataTable()
+            Call New System.Data.SqlClient.SqlDataAdapter(cmd).Fill(impreso)
+            Assert.Equal(folio, CInt(Assert.Single(impreso.Rows.Cast(Of DataRow)())("num_doc")))
+        End Using
     End Sub
 
     <Fact>

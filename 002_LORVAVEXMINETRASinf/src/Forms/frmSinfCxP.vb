@@ -58,11 +58,15 @@ Public Class xSIP140010
         AgregaBoton("Cargar", Sub() Muestra(New CLS_DB00pt18BAL().GetChequesTransferenciasTable()))
         AgregaBoton("Imprimir", Sub()
                                     Dim r = Fila()
-                                    ImprimeChequePoliza(CInt(r("NumCheque")), CInt(r("NumCheque")), r("idChequera").ToString, r("CveCtaChequera").ToString)
+                                    ImprimeChequePoliza(CInt(r("NumCheque")), CInt(r("NumCheque")), r("IdChequera18").ToString, r("CveBan18").ToString)
                                 End Sub)
         AgregaBoton("Contabilizar", Sub()
                                         Dim r = Fila()
-                                        Dim folio = New CLS_ImprimeContabilizChequeBAL().ContabilizaCheque(CInt(r("num_doc")), CInt(r("NumCheque")), Fecha.DateTime, False)
+                                        ' As CLS_MenuOption's supplier advance does: the checkbook's next number, which a cheque (not a transfer) then uses up.
+                                        Dim chequeras As New CLS_ChequerasBAL()
+                                        Dim info = chequeras.GetChequeraInfo(r("CveBan18").ToString, CInt(r("IdChequera18")))
+                                        Dim folio = New CLS_ImprimeContabilizChequeBAL().ContabilizaCheque(CInt(r("num_doc")), info.FolChe20 + 1, Fecha.DateTime, info.esTransferencia)
+                                        If Not info.esTransferencia Then chequeras.GrabaFolioCheque(info.FolChe20 + 1, info.CveCon20, info.Id)
                                         MessageBox.Show("Póliza del cheque: " & folio, Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
                                     End Sub)
     End Sub
