@@ -329,10 +329,13 @@ Namespace eBook.BusinessLayer
             ' The filter is the caller's own SQL condition, as in every book query of the program.
             Dim dt = Db.Table(m_Cs, "SELECT * FROM [" & table & "]" & If(String.IsNullOrEmpty(filter), "", " WHERE " & filter))
             dt.TableName = table
+            ' Columns a caller adds in memory (frmChequesEmision03's CveFlujo) are not the table's and are not written.
+            For Each c As DataColumn In dt.Columns : c.ExtendedProperties("Db") = True : Next
             Return dt
         End Function
 
-        ''' <summary>Writes the added, changed and deleted rows (key NUM_DOC, plus NUM_REN in the detail).</summary>
+        ''' <summary>Writes the added, changed and deleted rows, found by their original key (NUM_DOC, plus NUM_REN in the detail);
+        ''' a changed NUM_DOC is written too (the program cancels a row by negating it).</summary>
         Private Sub Write(ByVal dt As DataTable)
             If dt Is Nothing Then Return
             Dim keys = If(dt.Columns.Contains("NUM_REN"), {"NUM_DOC", "NUM_REN"}, {"NUM_DOC"})
@@ -341,7 +344,7 @@ Namespace eBook.BusinessLayer
                     Case DataRowState.Added
                         Dim v As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
                         For Each c As DataColumn In dt.Columns
-                            If r(c) IsNot DBNull.Value Then v(c.ColumnName) = r(c)
+                            If r(c) IsNot DBNull.Value AndAlso c.ExtendedProperties.ContainsKey("Db") Then v(c.ColumnName) = r(c)
                         Next
                         For Each kv In {New KeyValuePair(Of String, Object)("CVE_BLOQ", m_Book.Id), New KeyValuePair(Of String, Object)("FHA_ALTA", Now), New KeyValuePair(Of String, Object)("USUARIO", If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, ""))}
                             If dt.Columns.Contains(kv.Key) AndAlso Not v.ContainsKey(kv.Key) Then v(kv.Key) = kv.Value
@@ -361,7 +364,7 @@ Namespace eBook.BusinessLayer
                             If dt.Columns.Contains("ULTIMOUSR") Then r("ULTIMOUSR") = If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, "")
                             Dim sets As New List(Of String)
                             For Each c As DataColumn In dt.Columns
-                                If keys.Contains(c.ColumnName) OrElse c.ColumnName.Equals("CVE_ENC", StringComparison.OrdinalIgnoreCase) Then Continue For
+                                If c.ColumnName.Equals("CVE_ENC", StringComparison.OrdinalIgnoreCase) OrElse Not c.ExtendedProperties.ContainsKey("Db") Then Continue For
                                 sets.Add(String.Format("[{0}] = @v{1}", c.ColumnName, c.Ordinal)) : args.Add("@v" & c.Ordinal) : args.Add(r(c, version))
                             Next
                             Exec(m_Cs, "UPDATE [" & dt.TableName & "] SET " & String.Join(", ", sets) & " WHERE " & where, args.ToArray())
