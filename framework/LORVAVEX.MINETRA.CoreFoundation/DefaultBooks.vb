@@ -281,6 +281,12 @@ Namespace eBook.BusinessLayer.DefaultBooks
         ''' <summary>Writes the movements of one entry; returns the entry's folio.</summary>
         Public Function Save(ByVal movements As List(Of CLS_PolizaInfo), ByVal unused As Object) As Integer
             Dim folio As Integer = 0
+            ' Movements without a folio take the entry's next folio of their month.
+            If movements.Count > 0 AndAlso movements(0).FolioPoliza = 0 Then
+                Dim f = movements(0).FechaPoliza
+                Dim n = ToInt(Scalar(ConnectionString, "SELECT MAX(FolioPoliza) FROM [" & HeaderTableName() & "] WHERE AnioProceso = @a AND MesProceso = @m", "@a", f.Year, "@m", f.Month)) + 1
+                movements.ForEach(Sub(m) m.FolioPoliza = n)
+            End If
             For Each p In movements
                 Dim v = Db.Values(p, Nothing)
                 Dim l = v.Select(Function(kv) New CLS_FieldValues(kv.Key, kv.Value, If(TypeOf kv.Value Is Date, eBOOK.DataLayer.ModEnums.FieldType.Fecha,

@@ -248,7 +248,7 @@ Namespace eBook.BusinessLayer.InternalBooks
             Return FindOne(Of CLS_PolicyConfigInfo)(ConnectionString, "dbPolicyConfig", "Id", id)
         End Function
         Public Function GetSimpleHelpTable() As DataTable
-            Return Table(ConnectionString, "SELECT * FROM dbPolicyConfig ORDER BY Id")
+            Return Table(ConnectionString, "SELECT *, Id AS num_doc FROM dbPolicyConfig ORDER BY Id")
         End Function
         ''' <summary>Next entry folio of the capture's book in that year and month (last + 1).</summary>
         Public Function GetNextFolio_Serie_AnioMesProceso(ByVal anio As Integer, ByVal mes As Integer, ByVal idCaptura As Integer) As Integer

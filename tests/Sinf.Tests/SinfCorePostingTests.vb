@@ -62,12 +62,29 @@ Public Class SinfCorePostingTests
         Dim msg = New CLS_ContabilizaDalvatixBAL().ContabilizaFactura(f.Folio.ToString(), f.BookId)
 
         Assert.StartsWith("<SI> Importada Folio: ", msg)
+        Dim folio = CInt(msg.Substring(22))
+        Assert.True(folio > 0)
         Dim header = New CLS_Book().GetBook(f.BookId).HeaderTableName
         Assert.Equal(msg.Substring(22), Scalar("SELECT cxcFolioPoliza FROM [" & header & "] WHERE NUM_DOC = " & f.NumDoc).ToString())
-        Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito FROM ePoliza WHERE NumPoliza = {0} AND SerieReferencia = 'PST' AND num_doc > 0 ORDER BY CveCtaContable", f.Folio), Cs())
+        Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito FROM ePoliza WHERE NumPoliza = {0} AND FolioPoliza = {1} AND num_doc > 0", f.Folio, folio), Cs())
         Assert.Equal({cliente & ":116:0", ingresos & ":0:100", iva & ":0:16"}.OrderBy(Function(x) x).ToArray(),
             t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).OrderBy(Function(x) x).ToArray())
         Assert.Contains("Factura ya existe", New CLS_ContabilizaDalvatixBAL().ContabilizaFactura(f.Folio.ToString(), f.BookId))
+    End Sub
+
+    <Fact>
+    Public Sub CreditNote_ReversesTheInvoiceLines()
+        Dim cliente = "", ingresos = "", iva = ""
+        Dim f = Factura("PSN", cliente, ingresos, iva)
+
+        ' SEMANOTAFACTURA: the note of series PSN by its folio.
+        Dim msg = New CLS_ContabilizaDalvatixBAL().ContabilizaNotaDeCredito(f.Folio, f.BookId)
+
+        Assert.StartsWith("<SI> Importada Folio: ", msg)
+        Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito FROM ePoliza WHERE NumPoliza = {0} AND FolioPoliza = {1} AND num_doc > 0", f.Folio, msg.Substring(22)), Cs())
+        Assert.Equal({cliente & ":0:116", ingresos & ":100:0", iva & ":16:0"}.OrderBy(Function(x) x).ToArray(),
+            t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).OrderBy(Function(x) x).ToArray())
+        Assert.NotEqual("<SI>", New CLS_ContabilizaDalvatixBAL().ContabilizaNotaDeCredito(f.Folio, f.BookId).Substring(0, 4))
     End Sub
 
 End Class
