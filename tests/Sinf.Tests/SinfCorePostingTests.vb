@@ -87,4 +87,22 @@ Public Class SinfCorePostingTests
         Assert.NotEqual("<SI>", New CLS_ContabilizaDalvatixBAL().ContabilizaNotaDeCredito(f.Folio, f.BookId).Substring(0, 4))
     End Sub
 
+    <Fact>
+    Public Sub Receipt_OfAPostedInvoice_ChargesTheBankAndSettlesTheClient()
+        Dim cliente = "", ingresos = "", iva = ""
+        Dim f = Factura("PSP", cliente, ingresos, iva)
+        Assert.StartsWith("<SI>", New CLS_ContabilizaDalvatixBAL().ContabilizaFactura(f.Folio.ToString(), f.BookId))
+        Dim banco = Cuenta("102")
+
+        ' frmPagosPolizasCxC (PAGOS_CXC_SEMAFORO): the invoice picked from the client's open invoices, paid in full today.
+        Dim abierta = New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(cliente).Rows.Cast(Of DataRow)().First()
+        Dim folio = New CLS_ContabilizaPagoCxCbal().ContabilizaPagoCxC("", cliente, CInt(abierta("numReferencia")), banco, 116, 16, Today)
+
+        Assert.True(folio > 0)
+        Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito FROM ePoliza WHERE FolioPoliza = {0} AND CveBusqueda1 = 'PAGO' AND num_doc > 0", folio), Cs())
+        Assert.Equal({banco & ":116:0", cliente & ":0:116"}.OrderBy(Function(x) x).ToArray(),
+            t.Rows.Cast(Of DataRow)().Where(Function(r) CStr(r(0)) <> iva).Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).OrderBy(Function(x) x).ToArray())
+        Assert.Equal(0, New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(cliente).Rows.Count)
+    End Sub
+
 End Class
