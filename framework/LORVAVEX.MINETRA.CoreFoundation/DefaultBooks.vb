@@ -22,7 +22,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
 
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
             Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Cuenta"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("TipoCuenta", "TEXTO", 2), Fld("CveTipoCuenta", "CLAVE", 10),
-                        Fld("CveCuentaPadre", "CLAVE", 20), Fld("Naturaleza", "TEXTO", 1), Fld("CodigoAgrupadorSAT", "TEXTO", 20), Fld("CodigoBancoSAT", "TEXTO", 10), Fld("Moneda", "TEXTO", 3))
+                        Fld("CveCuentaPadre", "CLAVE", 20), Fld("Naturaleza", "TEXTO", 1), Fld("CodigoAgrupadorSAT", "TEXTO", 20), Fld("CodigoBancoSAT", "TEXTO", 10), Fld("Moneda", "TEXTO", 3), Fld("CategoriaCuenta", "TEXTO", 1))
         End Function
         Protected Overrides Function DefaultRows() As Object()()
             Return {New Object() {"1000000000", "ACTIVO", 1D, "1", "", "", "D"}, New Object() {"2000000000", "PASIVO", 1D, "2", "", "", "A"},

@@ -105,4 +105,51 @@ Public Class SinfCorePostingTests
         Assert.Equal(0, New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(cliente).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub JournalImport_FromTheExcelLayout_PostsOneBalancedEntry_AndRefusesAnUnbalancedOne()
+        Database.SignIn()
+        Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
+        Call New CLS_ChkCxP_BAL().ExecuteAssemblyBookStructure()
+        Dim caja = Cuenta("101"), proveedor = Cuenta("201")
+        If CInt(Scalar("SELECT COUNT(*) FROM eDepartamentoContable WHERE CveDepartamento = '50' AND num_doc > 0")) = 0 Then
+            Insert("eDepartamentoContable", "CveDepartamento", "50", "Descripcion", "GENERAL", "NivelSum", 8)
+        End If
+        ' SINF#3: the import process, on the journal capture of ePoliza.
+        Dim captura = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza").GetOrCreateCapturaPoliza("PolizaCxC")
+        Dim proceso = New Random().Next(1000, 9999)
+        Call New LORVAVEX.MINETRA.SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL With {.ConnectionString = Cs()}.Insert(New LORVAVEX.MINETRA.SinfCore.EntityObjects.CLS_ConfigImportaPolizaInfo With {
+            .NumProceso = proceso, .NombreProceso = "Layout", .BookTemporal = "ePoliza", .IdCapturaPoliza = captura.Id, .ImportaLayoutXLS = True})
+        Dim xlsx = IO.Path.Combine(IO.Path.GetTempPath(), "poliza_" & Guid.NewGuid().ToString("N") & ".xlsx")
+        Using wb As New ClosedXML.Excel.XLWorkbook()
+            Dim ws = wb.AddWorksheet("Poliza")
+            Dim rows = {New Object() {"Fecha", "Cuenta", "Depto", "Cargos", "Creditos", "ReferC", "ReferN", "SerieReferencia", "UUID", "TipoDoc", "NoDoc", "IdSupplier", "Idgrupo"},
+                        New Object() {Today, caja, "50", 250.5, 0, "COMPRA", 77, "A", "", "", "", "", ""},
+                        New Object() {Today, proveedor, "50", 0, 250.5, "COMPRA", 77, "A", "", "", "", "", ""}}
+            For r = 0 To rows.Length - 1
+                For c = 0 To rows(r).Length - 1
+                    ws.Cell(r + 1, c + 1).Value = rows(r)(c)
+                Next
+            Next
+            wb.SaveAs(xlsx)
+        End Using
+        Try
+            ' SINF#4V2 (frmImportaPolizas from a file): the sheet as the program reads it, accounts mapped, then posted.
+            Dim cfg = LORVAVEX.MINETRA.SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL.GetEntityObject(proceso)
+            Assert.NotNull(cfg)
+            Dim tabla = LORVAVEX.PROCNASA.BusinessLayer.CLS_Excel.GetExcelData(xlsx).Tables(0)
+            Dim bal As New CLS_ImportaPolizaBAL()
+            If New CLS_ConfigGralBAL().GetEntityObject()?.IsCuentaEquivalencia Then bal.SetCuentaEquivalenciaToPoliza(tabla)
+            Dim folio = bal.ContabilizaPoliza(cfg, tabla)
+
+            Assert.True(folio > 0)
+            Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito, NumMovimiento FROM ePoliza WHERE FolioPoliza = {0} AND IdProcesoImportacion = {1} AND num_doc > 0 ORDER BY NumMovimiento", folio, cfg.Id), Cs())
+            Assert.Equal({caja & ":250.5:0:1", proveedor & ":0:250.5:2"}, t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)), CInt(r(3)))).ToArray())
+
+            tabla.Rows(1)("Creditos") = 250
+            Assert.Equal(-1, bal.ContabilizaPoliza(cfg, tabla))
+        Finally
+            IO.File.Delete(xlsx)
+        End Try
+    End Sub
+
 End Class

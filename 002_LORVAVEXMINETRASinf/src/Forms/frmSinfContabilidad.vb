@@ -92,7 +92,7 @@ Public Class frmImportaPolizas
     Private Sub Contabiliza()
         If Cfg Is Nothing OrElse Tabla Is Nothing OrElse Tabla.Rows.Count = 0 Then Throw New Exception("No hay movimientos cargados.")
         Dim bal As New CLS_ImportaPolizaBAL()
-        bal.SetCuentaEquivalenciaToPoliza(Tabla)
+        If New CLS_ConfigGralBAL().GetEntityObject()?.IsCuentaEquivalencia Then bal.SetCuentaEquivalenciaToPoliza(Tabla)
         Dim folio = bal.ContabilizaPoliza(Cfg, Tabla)
         MessageBox.Show("Póliza generada. Folio: " & folio, Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub

@@ -39,7 +39,7 @@ Public Class frmImportaArchivoPoliza
     Private Sub Contabiliza()
         If Tabla Is Nothing OrElse Tabla.Rows.Count = 0 Then Throw New Exception("No hay movimientos cargados.")
         Dim bal As New CLS_ImportaPolizaBAL()
-        bal.SetCuentaEquivalenciaToPoliza(Tabla)
+        If New CLS_ConfigGralBAL().GetEntityObject()?.IsCuentaEquivalencia Then bal.SetCuentaEquivalenciaToPoliza(Tabla)
         MessageBox.Show("Póliza generada. Folio: " & bal.ContabilizaPoliza(Configuracion(), Tabla), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 End Class

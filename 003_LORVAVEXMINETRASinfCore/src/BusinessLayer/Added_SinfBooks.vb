@@ -127,7 +127,7 @@ Namespace BusinessLayer
     Public Class CLS__AniosBAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = CLS__AniosDAL.BookName
-        Protected Overrides ReadOnly Property FieldList As String() = {"NumeroAnio:NUMERICO:4"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"NumeroAnio:NUMERO:4"}
         Public Shared Function GetHelp_Anios() As Integer
             Return New CLS__AniosBAL().GetHelpId()
         End Function
@@ -136,7 +136,7 @@ Namespace BusinessLayer
     Public Class CLS__MesesBAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = CLS__MesesDAL.BookName
-        Protected Overrides ReadOnly Property FieldList As String() = {"NumeroMes:NUMERICO:2", "NombreMes:TEXTO:20"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"NumeroMes:NUMERO:2", "NombreMes:TEXTO:20"}
         Protected Overrides ReadOnly Property DefaultRows As Object()()
             Get
                 Return Enumerable.Range(1, 12).Select(Function(m) New Object() {m, StrConv(Globalization.CultureInfo.GetCultureInfo("es-MX").DateTimeFormat.GetMonthName(m), VbStrConv.ProperCase)}).ToArray()
@@ -153,7 +153,7 @@ Namespace BusinessLayer
     Public Class CLS_DiasCreditoBAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = CLS_DiasCreditoDAL.BookName
-        Protected Overrides ReadOnly Property FieldList As String() = {"Dias:NUMERICO:4", "Descripcion:TEXTO:100"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"Dias:NUMERO:4", "Descripcion:TEXTO:100"}
         Protected Overrides ReadOnly Property DefaultRows As Object()()
             Get
                 Return New Object()() {New Object() {0, "Contado"}, New Object() {15, "15 días"}, New Object() {30, "30 días"}, New Object() {60, "60 días"}, New Object() {90, "90 días"}}
@@ -204,25 +204,25 @@ Namespace BusinessLayer
     Public Class CLS_TipoCambioDiarioBAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = "eTipoCambioDiario"
-        Protected Overrides ReadOnly Property FieldList As String() = {"FechaTipoDeCambio:FECHA:10", "TipoDeCambio:NUMERICO:18"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"FechaTipoDeCambio:FECHA:10", "TipoDeCambio:NUMERO:18"}
     End Class
 
     Public Class CLS_PrivemexMT101BAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = CLS_PrivemexMT101DAL.BookName
-        Protected Overrides ReadOnly Property FieldList As String() = {"Referencia:CLAVE:50", "Fecha:FECHA:10", "Importe:NUMERICO:18", "CuentaOrigen:TEXTO:50", "CuentaDestino:TEXTO:50", "Beneficiario:TEXTO:100"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"Referencia:CLAVE:50", "Fecha:FECHA:10", "Importe:NUMERO:18", "CuentaOrigen:TEXTO:50", "CuentaDestino:TEXTO:50", "Beneficiario:TEXTO:100"}
     End Class
 
     Public Class CLS_PrivemexEstadoDeCuentaBAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = "ePrivemexEstadoDeCuenta"
-        Protected Overrides ReadOnly Property FieldList As String() = {"Fecha:FECHA:10", "Referencia:TEXTO:50", "Concepto:TEXTO:200", "Cargo:NUMERICO:18", "Abono:NUMERICO:18", "Saldo:NUMERICO:18"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"Fecha:FECHA:10", "Referencia:TEXTO:50", "Concepto:TEXTO:200", "Cargo:NUMERO:18", "Abono:NUMERO:18", "Saldo:NUMERO:18"}
     End Class
 
     Public Class CLS_PrivemexDepositantesBAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = "ePrivemexDepositantes"
-        Protected Overrides ReadOnly Property FieldList As String() = {"ClientId:CLAVE:20", "RFC:TEXTO:13", "Nombre:TEXTO:200", "Correo:TEXTO:100", "CLABE:TEXTO:18", "ResponseId:NUMERICO:10"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"ClientId:CLAVE:20", "RFC:TEXTO:13", "Nombre:TEXTO:200", "Correo:TEXTO:100", "CLABE:TEXTO:18", "ResponseId:NUMERO:10"}
 
         ''' <summary>Clients of eClient: 0 not yet registered as depositors (by RFC), 1 registered, any other value all.</summary>
         Public Function GetTableClients(ByVal Filtro As Integer) As DataTable
@@ -240,8 +240,8 @@ Namespace BusinessLayer
     Public Class CLS_ConfigImportaPolizaBAL
         Inherits CLS_SinfBookBase
         Protected Overrides ReadOnly Property Book As String = CLS_ConfigImportaPolizaDAL.BookName
-        Protected Overrides ReadOnly Property FieldList As String() = {"NumProceso:NUMERICO:10", "NombreProceso:TEXTO:100", "CveBusqueda1:TEXTO:50", "CveBusqueda2:TEXTO:50", "BookTemporal:TEXTO:100",
-            "ClaveSistemaContable:TEXTO:20", "IdCapturaPoliza:NUMERICO:10", "CveFlujo:TEXTO:50", "ImportaLayoutXLS:TEXTO:1", "TipoImportaLayoutXLS:TEXTO:20", "ImportaPorFecha:TEXTO:1"}
+        Protected Overrides ReadOnly Property FieldList As String() = {"NumProceso:NUMERO:10", "NombreProceso:TEXTO:100", "CveBusqueda1:TEXTO:50", "CveBusqueda2:TEXTO:50", "BookTemporal:TEXTO:100",
+            "ClaveSistemaContable:TEXTO:20", "IdCapturaPoliza:NUMERO:10", "CveFlujo:TEXTO:50", "ImportaLayoutXLS:TEXTO:1", "TipoImportaLayoutXLS:TEXTO:20", "ImportaPorFecha:TEXTO:1"}
         ''' <summary>An import process for the journal capture configuration of that key, when it has none.</summary>
         Public Overloads Sub InsertaRegistrosDefault(ByVal ClaveCaptura As String)
             Dim cfg = New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza").GetOrCreateCapturaPoliza(ClaveCaptura)
