@@ -201,16 +201,16 @@ Namespace eBook.BusinessLayer.DefaultBooks
             MyBase.New(bookName)
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("CveDepartamento", "CLAVE", 20, "Departamento"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveDeptoPadre", "CLAVE", 20))
+            Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Departamento"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveDeptoPadre", "CLAVE", 20))
         End Function
         Protected Overrides Function DefaultRows() As Object()()
             Return {New Object() {"0", "SIN DEPARTAMENTO", 8D, ""}}
         End Function
         Public Function GetHelp_DepartamentoNivel8() As Integer
-            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eDepartamentoContable-Nivel8", "Ayuda de departamentos de nivel 8", BookName, "CveDepartamento", "Departamento", "Descripcion", "Descripción", "NivelSum", "Nivel")
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eDepartamentoContable-Nivel8", "Ayuda de departamentos de nivel 8", BookName, "CveCtaContable", "Departamento", "Descripcion", "Descripción", "NivelSum", "Nivel")
         End Function
         Public Function GetOrCreateDeptoContableTreeConfig() As CLS_BookTreeStructCfgInfo
-            Return InternalBooks.CLS_BookTreeStructCfg.GetOrCreate(BookName, "CveDepartamento", "CveDeptoPadre", "Descripcion", ConnectionString)
+            Return InternalBooks.CLS_BookTreeStructCfg.GetOrCreate(BookName, "CveCtaContable", "CveDeptoPadre", "Descripcion", ConnectionString)
         End Function
     End Class
 

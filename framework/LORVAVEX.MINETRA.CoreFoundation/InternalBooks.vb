@@ -89,7 +89,7 @@ Namespace eBook.BusinessLayer.InternalBooks
             LinkHelp("CveDepartamento", New DefaultBooks.CLS_DepartamentoBAL().GetHelp_DepartamentoNivel8())
         End Sub
         Public Sub ImportacionDescripDepto()
-            ImportDescription("CveDepartamento", "DescripDepto", "eDepartamentoContable", "CveDepartamento", "Descripcion")
+            ImportDescription("CveDepartamento", "DescripDepto", "eDepartamentoContable", "CveCtaContable", "Descripcion")
         End Sub
     End Class
 

@@ -111,8 +111,8 @@ Public Class SinfCorePostingTests
         Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
         Call New CLS_ChkCxP_BAL().ExecuteAssemblyBookStructure()
         Dim caja = Cuenta("101"), proveedor = Cuenta("201")
-        If CInt(Scalar("SELECT COUNT(*) FROM eDepartamentoContable WHERE CveDepartamento = '50' AND num_doc > 0")) = 0 Then
-            Insert("eDepartamentoContable", "CveDepartamento", "50", "Descripcion", "GENERAL", "NivelSum", 8)
+        If CInt(Scalar("SELECT COUNT(*) FROM eDepartamentoContable WHERE CveCtaContable = '50' AND num_doc > 0")) = 0 Then
+            Insert("eDepartamentoContable", "CveCtaContable", "50", "Descripcion", "GENERAL", "NivelSum", 8)
         End If
         ' SINF#3: the import process, on the journal capture of ePoliza.
         Dim captura = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza").GetOrCreateCapturaPoliza("PolizaCxC")

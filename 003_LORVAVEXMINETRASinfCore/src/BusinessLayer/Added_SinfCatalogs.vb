@@ -106,7 +106,7 @@ Namespace BusinessLayer
             ImportDescription("CveCtaContable", "DescripCuenta", "eCuentaContable", "CveCtaContable", "Descripcion")
         End Sub
         Public Sub ImportacionDescripDepto()
-            ImportDescription("CveDepartamento", "DescripDepto", "eDepartamentoContable", "CveDepartamento", "Descripcion")
+            ImportDescription("CveDepartamento", "DescripDepto", "eDepartamentoContable", "CveCtaContable", "Descripcion")
         End Sub
     End Class
 

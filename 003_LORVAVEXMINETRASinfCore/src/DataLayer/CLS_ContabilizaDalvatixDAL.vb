@@ -342,7 +342,7 @@ Public Class CLS_ContabilizaDalvatixDAL
             Dim returnArrayRow As DataRow() = Nothing
 
             'Obtiene el DataTable
-            tableData = SqlHelper.ExecuteDatatable("SELECT * FROM eDepartamentoContable" & " WHERE CveDepartamento = '" + Replace(CveDeptoContable, "'", "''") + "'" & " AND num_doc>0", CONFIG.SystemConnectionString)
+            tableData = SqlHelper.ExecuteDatatable("SELECT * FROM eDepartamentoContable" & " WHERE CveCtaContable = '" + Replace(CveDeptoContable, "'", "''") + "'" & " AND num_doc>0", CONFIG.SystemConnectionString)
             'Obtiene el DataRow
             If Not tableData Is Nothing AndAlso tableData.Rows.Count > 0 Then
                 returnArrayRow = tableData.Select
