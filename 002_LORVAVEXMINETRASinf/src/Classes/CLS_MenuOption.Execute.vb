@@ -263,7 +263,8 @@ Namespace Classes
 
         Private Sub Perform_SemaforoNotasFactura(ByVal SerieFactura As String, ByVal IdPreFactura As String)
             Dim bal As New CLS_ContabilizaDalvatixBAL()
-            Dim bk = New CLS_Book().GetBook(SerieFactura)
+            Dim serie = New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_SerieBAL With {.ConnectionString = LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString}.GetSeriesBySerie(SerieFactura)
+            Dim bk = If(serie Is Nothing, Nothing, New CLS_Book().GetBook(serie.BookId))
             If bk Is Nothing Then
                 MessageBox.Show(String.Format("No existe el book de la serie [{0}].", SerieFactura), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return
