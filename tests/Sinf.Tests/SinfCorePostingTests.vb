@@ -55,7 +55,7 @@ Public Class SinfCorePostingTests
     End Function
 
     <Fact>
-    Public Sub Invoice_IsPostedAsABalancedEntry_AndOnlyOnce()
+    Public Sub Invoice_IsPostedAsABalancedEntry_AndItsCancellationReversesIt_EachOnce()
         Dim cliente = "", ingresos = "", iva = ""
         Dim f = Factura("PST", cliente, ingresos, iva)
 
@@ -70,6 +70,15 @@ Public Class SinfCorePostingTests
         Assert.Equal({cliente & ":116:0", ingresos & ":0:100", iva & ":0:16"}.OrderBy(Function(x) x).ToArray(),
             t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).OrderBy(Function(x) x).ToArray())
         Assert.Contains("Factura ya existe", New CLS_ContabilizaDalvatixBAL().ContabilizaFactura(f.Folio.ToString(), f.BookId))
+
+        ' Cancelled on SAT: the cancellation reverses every line under the CAN keys, once.
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsCancelled = 1, CancelledOn = '{1:yyyy-MM-dd}' WHERE NUM_DOC = {2}", header, Today, f.NumDoc), Cs())
+        Dim can = New CLS_ContabilizaDalvatixBAL().ContabilizaFacturaCancelacion(f.Folio, f.BookId)
+        Assert.StartsWith("<SI> Importada Folio: ", can)
+        t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito FROM ePoliza WHERE NumPoliza = {0} AND FolioPoliza = {1} AND CveBusqueda1 = 'CAN' AND num_doc > 0", f.Folio, can.Substring(22)), Cs())
+        Assert.Equal({cliente & ":0:116", ingresos & ":100:0", iva & ":16:0"}.OrderBy(Function(x) x).ToArray(),
+            t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).OrderBy(Function(x) x).ToArray())
+        Assert.StartsWith("Cancelación ya existe", New CLS_ContabilizaDalvatixBAL().ContabilizaFacturaCancelacion(f.Folio, f.BookId))
     End Sub
 
     <Fact>
