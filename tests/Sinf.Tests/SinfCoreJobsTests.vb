@@ -88,6 +88,14 @@ Public Class SinfCoreJobsTests
     End Sub
 
     <Fact>
+    Public Sub PostingAnotherProjectsPurchaseLines_IsRefusedByTheLicenceService()
+        Install()
+        ' CXP#9 (frmImportaPolizasOC): the project of the lines is looked up through the licence service first.
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Call New CLS_PolizasPartidasBAL().GenerarPoliza(New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack(), New DataTable, 7, "RFTR", 1))
+        Assert.Contains("servicio de licencias", ex.Message)
+    End Sub
+
+    <Fact>
     Public Sub MonthClose_CarriesTheClosingBalanceIntoTheNextMonth()
         Install()
         Dim cuenta = "110-" & Guid.NewGuid().ToString("N").Substring(0, 6)
