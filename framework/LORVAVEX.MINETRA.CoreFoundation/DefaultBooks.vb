@@ -203,16 +203,16 @@ Namespace eBook.BusinessLayer.DefaultBooks
             MyBase.New(bookName)
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("CveDepartamento", "CLAVE", 20, "Departamento"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveDeptoPadre", "CLAVE", 20))
+            Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Departamento"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveDeptoPadre", "CLAVE", 20))
         End Function
         Protected Overrides Function DefaultRows() As Object()()
             Return {New Object() {"0", "SIN DEPARTAMENTO", 8D, ""}}
         End Function
         Public Function GetHelp_DepartamentoNivel8() As Integer
-            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eDepartamentoContable-Nivel8", "Ayuda de departamentos de nivel 8", BookName, "CveDepartamento", "Departamento", "Descripcion", "Descripción", "NivelSum", "Nivel")
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eDepartamentoContable-Nivel8", "Ayuda de departamentos de nivel 8", BookName, "CveCtaContable", "Departamento", "Descripcion", "Descripción", "NivelSum", "Nivel")
         End Function
         Public Function GetOrCreateDeptoContableTreeConfig() As CLS_BookTreeStructCfgInfo
-            Return InternalBooks.CLS_BookTreeStructCfg.GetOrCreate(BookName, "CveDepartamento", "CveDeptoPadre", "Descripcion", ConnectionString)
+            Return InternalBooks.CLS_BookTreeStructCfg.GetOrCreate(BookName, "CveCtaContable", "CveDeptoPadre", "Descripcion", ConnectionString)
         End Function
     End Class
 
@@ -283,6 +283,12 @@ Namespace eBook.BusinessLayer.DefaultBooks
         ''' <summary>Writes the movements of one entry; returns the entry's folio.</summary>
         Public Function Save(ByVal movements As List(Of CLS_PolizaInfo), ByVal unused As Object) As Integer
             Dim folio As Integer = 0
+            ' Movements without a folio take the entry's next folio of their month.
+            If movements.Count > 0 AndAlso movements(0).FolioPoliza = 0 Then
+                Dim f = movements(0).FechaPoliza
+                Dim n = ToInt(Scalar(ConnectionString, "SELECT MAX(FolioPoliza) FROM [" & HeaderTableName() & "] WHERE AnioProceso = @a AND MesProceso = @m", "@a", f.Year, "@m", f.Month)) + 1
+                movements.ForEach(Sub(m) m.FolioPoliza = n)
+            End If
             For Each p In movements
                 Dim v = Db.Values(p, Nothing)
                 Dim l = v.Select(Function(kv) New CLS_FieldValues(kv.Key, kv.Value, If(TypeOf kv.Value Is Date, eBOOK.DataLayer.ModEnums.FieldType.Fecha,
