@@ -41,7 +41,10 @@ Namespace LORVAVEX.PROCNASA.BusinessLayer
 
         ''' <summary>Opens the file with the program the desktop associates with it.</summary>
         Public Shared Sub OpenExcelFile(ByVal fileName As String)
-            Process.Start(New ProcessStartInfo(fileName) With {.UseShellExecute = True})
+            Try
+                Process.Start(New ProcessStartInfo(fileName) With {.UseShellExecute = True})
+            Catch ex As System.ComponentModel.Win32Exception ' no program here opens it: the file stays written
+            End Try
         End Sub
 
         ''' <summary>Writes the grid's data source to a temporary .xlsx and opens it.</summary>

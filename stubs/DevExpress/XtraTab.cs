@@ -7,7 +7,7 @@ namespace DevExpress.XtraTab
 {
     public class XtraTabControl : TabControl, ISupportInitialize
     {
-        public XtraTabPage SelectedTabPage { get => SelectedTab as XtraTabPage; set => SelectedTab = value; }
+        public XtraTabPage SelectedTabPage { get => SelectedTab as XtraTabPage; set { if (TabPages.Contains(value)) SelectedTab = value; } } // a hidden page is not selected
         public void BeginInit() { }
         public void EndInit() { }
     }
