@@ -435,6 +435,10 @@ Namespace eBook.BusinessLayer
                 book.VerifyBookStruct(s, False)
                 n += 1
             Next
+            ' The installed module is a satellite of the project (dbSatellites), which the options that need it ask for.
+            If ToInt(Scalar("", "SELECT COUNT(*) FROM dbSatellites WHERE ProgramCode = @p", "@p", GetAssemblyName())) = 0 Then
+                Exec("", "INSERT INTO dbSatellites (IsActive, ProgramCode, Version) VALUES (1, @p, @v)", "@p", GetAssemblyName(), "@v", Me.GetType().Assembly.GetName().Version.ToString())
+            End If
             Return n
         End Function
     End Class

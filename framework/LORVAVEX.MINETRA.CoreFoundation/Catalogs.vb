@@ -90,7 +90,7 @@ Namespace eBook.BusinessLayer
         ''' <summary>Saves the report (matched by Id, else by Name) and replaces its questions.</summary>
         Public Function Save(ByVal report As CLS_ReportInfo, Optional ByVal questions As List(Of CLS_ReportQuestionInfo) = Nothing) As Integer
             If report.Id = 0 Then report.Id = GetId(report.Name)
-            If report.ReportType = CLS_ReportInfo.eReportType.Existente AndAlso (String.IsNullOrEmpty(report.StoredProcedure) OrElse report.StoredProcedure = ProcName(report)) AndAlso Not String.IsNullOrEmpty(report.SQLStatement) AndAlso
+            If (report.ReportType = CLS_ReportInfo.eReportType.Existente OrElse report.ReportType = CLS_ReportInfo.eReportType.StoredProcedure) AndAlso (String.IsNullOrEmpty(report.StoredProcedure) OrElse report.StoredProcedure = ProcName(report)) AndAlso Not String.IsNullOrEmpty(report.SQLStatement) AndAlso
                 questions IsNot Nothing AndAlso questions.All(Function(q) q.FilterName.StartsWith("@")) Then MakeProcedure(report, questions)
             Dim id As Integer = Db.Save(ConnectionString, "dbREPORTS", report)
             If questions IsNot Nothing Then
@@ -103,10 +103,10 @@ Namespace eBook.BusinessLayer
             End If
             Return id
         End Function
-        ''' <summary>An existing-type report runs as a procedure (callers read StoredProcedure): its statement becomes procedure rpt_<name>
+        ''' <summary>An existing-type or procedure report runs as a procedure (callers read StoredProcedure or EXECUTE usp_RPT_<name>): its statement becomes procedure usp_RPT_<name>
         ''' with the questions as parameters; a statement that cannot be a procedure body stays a plain statement.</summary>
         Private Shared Function ProcName(ByVal report As CLS_ReportInfo) As String
-            Return "rpt_" & System.Text.RegularExpressions.Regex.Replace(report.Name, "\W", "_")
+            Return "usp_RPT_" & System.Text.RegularExpressions.Regex.Replace(report.Name, "\W", "_")
         End Function
         Private Sub MakeProcedure(ByVal report As CLS_ReportInfo, ByVal questions As List(Of CLS_ReportQuestionInfo))
             Dim name As String = ProcName(report)
