@@ -49,6 +49,14 @@ namespace ContaNET.Tests
             Assert.Contains("RFC", ex.Message);
         }
 
+        // GENERAXML runs only when ContaNet is an active satellite of the project: CHK_CONTANET registers it.
+        [Fact]
+        public void ChkContaNetRegistersTheSatelliteGeneraXmlAsksFor()
+        {
+            Database.Install();
+            Assert.True(new LORVAVEX.MINETRA.CoreFoundation.Chk_Net.BusinessLayer.CLS_SatelliteBAL().GetSatellite("ContaNet")?.IsActive);
+        }
+
         // GENERAXML's journal file reads the month's folios and lines of ePoliza through these two calls.
         [Fact]
         public void JournalFileReadsTheMonthsEntries()
