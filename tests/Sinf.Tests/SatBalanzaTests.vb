@@ -13,7 +13,7 @@ Public Class SatBalanzaTests
 
     Private Shared Sub Partida(cve As String, mes As Integer, depto As String, cargo As Double, credito As Double)
         LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("ePoliza", New List(Of CLS_FieldValues) From {
-            New CLS_FieldValues("FolioPoliza", mes), New CLS_FieldValues("AnioProceso", 2041), New CLS_FieldValues("MesProceso", mes),
+            New CLS_FieldValues("AnioProceso", 2041), New CLS_FieldValues("MesProceso", mes),
             New CLS_FieldValues("CveCtaContable", cve), New CLS_FieldValues("CveDepartamento", depto), New CLS_FieldValues("Cargo", cargo), New CLS_FieldValues("Credito", credito)})
     End Sub
 
