@@ -39,7 +39,8 @@ Public MustInherit Class xFECBookScreen
     Protected Overrides Sub OnLoad(e As EventArgs)
         If BookId = 0 Then
             Try
-                BookId = New CLS_Book().GetId(BookNames(Name))
+                ' The issued CFDIs are kept in a book per month (eFact_CfdsYYYYMM): these screens show this month's.
+                BookId = New CLS_Book().GetId(If(BookNames(Name) = "eFact_Cfds", "eFact_Cfds" & Today.ToString("yyyyMM"), BookNames(Name)))
             Catch ex As Exception
                 MessageBox.Show(String.Format("{0}: {1}", Name, ex.Message))
             End Try

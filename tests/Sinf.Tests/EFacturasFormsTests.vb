@@ -57,6 +57,10 @@ Public Class EFacturasFormsTests
         Assert.True(rows > 0)
         Assert.Contains("xFEC240012", ClosingDialogs(Sub() r = New CLS_Execute().ExecuteOption("", "ADMIN ADMIN AE", AppDomain.CurrentDomain.BaseDirectory)))
         Assert.True(r.OK)
+        Cfdis()
+        Assert.Equal({"xFEC550010"}, ClosingDialogs(Sub() r = New CLS_Execute().ExecuteOption("", "ADMIN ADMIN CCC", AppDomain.CurrentDomain.BaseDirectory),
+                                                    Sub(f) rows = Grid(f).Rows.Count))
+        Assert.True(rows >= 2)
 
         r = New CLS_Execute().ExecuteOption("", "ADMIN ADMIN ZZ", AppDomain.CurrentDomain.BaseDirectory)
         Assert.False(r.OK)
