@@ -151,40 +151,44 @@ Namespace BusinessLayer
                     New CLS_EstatusCobranzaBAL().GetEstatusCobranzaBookStructure(Name), New CLS_Pais_BAL().GetBookStructure(Name),
                     New CLS_Estado_BAL().GetBookStructure(Name), New CLS_TipoNacionalidad_BAL().GetBookStructure(Name),
                     catalogos.GetFormaPagoBookStructure(), catalogos.GetMetodoPagoBookStructure(),
-                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name), FoliosControlStructure(), CancelacionStructure()}).ToList()
+                    New Complementos.CLS_CuentaPagoBAL().GetBookStructure(Name), CLS_ConfiguracionPacBAL.GetBookStructure(Name),
+                    Struct(DataLayer.CLS_FoliosControlDAO.BookName, "Control de folios comprados", {"FoliosConsumidos|NUMERO|0|E", "FoliosComprados|NUMERO|0|E", "SerialKeyENC|TEXTO|500|E", "FechaCompra|FECHA|0|D", "Cantidad|NUMERO|0|D", "SerialKeyDET|TEXTO|500|D"}),
+                    Struct(DataLayer.CLS_FacturasCancelacion_DAL.BookName, "Solicitudes de cancelación de CFDI", Props(GetType(CLS_FacturasCancelacion_Info), "E").Concat(Props(GetType(CLS_FacturasCancelacion_Info.DetailsInfo), "D"))),
+                    Struct("eFact_GralConfig", "Configuración general", Props(GetType(LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Dalvatix.CLS_GeneralConfigInfo), "E")),
+                    Struct(CLS_AddendaBAL.BookName, "Addendas", Props(GetType(CLS_AddendaInfo), "E")),
+                    Struct(CLS_TipoComprobanteDAO.BookName, "Tipos de operación", Props(GetType(CLS_TipoComprobanteInfo), "E").Concat({"CFDType|NUMERO|0|E", "TypeDescription|TEXTO|100|E"})),
+                    Struct(CLS_PrintRuleDAO.m_BookNamePrefix, "Reglas de impresión", {"RuleName|TEXTO|100|E", "PrinterName|TEXTO|250|E", "TemplateId|NUMERO|0|E", "Copies|NUMERO|0|E", "OrderRule|NUMERO|0|E", "Prioridad|NUMERO|0|E", "FieldName|TEXTO|100|D", "FieldValue|TEXTO|250|D"}),
+                    Struct("eFact_FacturasFijas", "Facturas fijas", {"idEmpresa|NUMERO|0|E", "RFC|TEXTO|13|E", "RazonSocial|TEXTO|250|E", "Email|TEXTO|250|E", "quienvende|TEXTO|20|E", "equipo|TEXTO|100|E", "fechainstala|FECHA|0|E", "FormadePago|TEXTO|50|E",
+                        "ExpedidoEn|TEXTO|100|E", "Observaciones9|TEXTO|500|E", "TOT_Importe|NUMERO|0|E", "ClaveProducto|TEXTO|50|D", "Descripcion|TEXTO|500|D", "Medida|TEXTO|50|D", "Cantidad|NUMERO|0|D", "ValorUnitario|NUMERO|0|D", "Importe|NUMERO|0|D"}),
+                    Struct("eFact_Restricciones", "Restricciones de facturación", New String() {})}).ToList()
             End Function
-            ' The cancellation requests that CLS_FacturasCancelacion_DAL writes: the properties of its Info (header) and DetailsInfo (detail).
-            Private Shared Function CancelacionStructure() As CLS_BookStructure
-                Dim tpl As New CLS_Template With {.Description = DataLayer.CLS_FacturasCancelacion_DAL.BookName}
-                For Each sec In {New With {.S = "E", .T = GetType(CLS_FacturasCancelacion_Info)}, New With {.S = "D", .T = GetType(CLS_FacturasCancelacion_Info.DetailsInfo)}}
-                    For Each p In sec.T.GetProperties().Where(Function(x) x.Name <> "Id" AndAlso x.Name <> "Details")
-                        tpl.Fields.Add(New CLS_Template_Fields With {.FieldName = p.Name, .Description = p.Name, .SectionType = sec.S, .TabIndex = tpl.Fields.Count,
-                            .FieldType = If(p.PropertyType Is GetType(String), "TEXTO", If(p.PropertyType Is GetType(Date), "FECHA", "NUMERO")), .Length = If(p.PropertyType Is GetType(String), 1000, 0)})
-                    Next
+            ' The fields "name|type|length|section" of an Info class's simple properties (NUM_DOC holds its Id).
+            Private Shared Function Props(t As Type, section As String) As IEnumerable(Of String)
+                Return t.GetProperties().Where(Function(p) p.Name <> "Id" AndAlso (p.PropertyType.IsValueType OrElse p.PropertyType Is GetType(String))).
+                    Select(Function(p) p.Name & If(p.PropertyType Is GetType(String), "|TEXTO|0|", If(p.PropertyType Is GetType(Date), "|FECHA|0|", "|NUMERO|0|")) & section)
+            End Function
+            ' A book of the module whose fields are given as "name|type|length|section" (E header, D detail), as its DAO reads and writes them
+            ' (no caller names the fields of eFact_Restricciones, which only its screen xFER130010 shows).
+            Private Shared Function Struct(book As String, description As String, fields As IEnumerable(Of String)) As CLS_BookStructure
+                Dim tpl As New CLS_Template With {.Description = book}
+                For Each f In fields
+                    Dim p = f.Split("|"c)
+                    tpl.Fields.Add(New CLS_Template_Fields With {.FieldName = p(0), .Description = p(0), .FieldType = p(1), .Length = CInt(p(2)), .SectionType = p(3), .TabIndex = tpl.Fields.Count})
                 Next
-                Return New CLS_BookStructure(Name, New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_BookInfo With {.Name = DataLayer.CLS_FacturasCancelacion_DAL.BookName, .Description = "Solicitudes de cancelación", .ModuleName = Name, .IsForModule = True, .IsInternalBook = True},
-                                             "Solicitudes de cancelación de CFDI", tpl)
+                Return New CLS_BookStructure(Name, New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_BookInfo With {.Name = book, .Description = description, .ModuleName = Name, .IsForModule = True, .IsInternalBook = True}, description, tpl)
             End Function
-            ' The received CFDIs' book (eFact_ReceivedCFD) takes the columns of a CFDI book, as CLS_ComprobanteDAO.Insert gives the issued ones.
+            ' The received CFDIs' book (eFact_ReceivedCFD) takes the columns of a CFDI book, as CLS_ComprobanteDAO.Insert gives the issued ones;
+            ' the branches' book (eFact_Sucursales) and the mail templates' book the fields of their DAO's CheckFields.
             Public Overrides Function ExecuteAssemblyBookStructure() As Integer
                 Dim n = MyBase.ExecuteAssemblyBookStructure()
                 If Not New CLS_Book().ChkifBookExists(CLS_ReceivedComprobanteBAL.BookName) Then
                     MOD_Funciones.CreateBook(CLS_ReceivedComprobanteBAL.BookName, "Comprobantes recibidos", True, False, 0)
                     Call New CLS_ComprobanteDAO().CheckFields(CLS_ReceivedComprobanteBAL.BookName)
                 End If
+                If Not New CLS_Book().ChkifBookExists(CLS_SucursalDAO.BookName) Then MOD_Funciones.CreateBook(CLS_SucursalDAO.BookName, "Sucursales", True, True, 0)
+                Call New CLS_SucursalDAO().CheckFields()
+                Call New CLS_MailTemplateBAL().CheckFields()
                 Return n
-            End Function
-            ' The purchased folio pool (header: counts and key; detail: purchases) that CLS_FoliosControlDAO reads.
-            Private Shared Function FoliosControlStructure() As CLS_BookStructure
-                Dim tpl As New CLS_Template With {.Description = DataLayer.CLS_FoliosControlDAO.BookName}
-                Dim i As Integer = 0
-                For Each f In {"FoliosConsumidos|NUMERO|0|E", "FoliosComprados|NUMERO|0|E", "SerialKeyENC|TEXTO|500|E", "FechaCompra|FECHA|0|D", "Cantidad|NUMERO|0|D", "SerialKeyDET|TEXTO|500|D"}
-                    Dim p = f.Split("|"c)
-                    tpl.Fields.Add(New CLS_Template_Fields With {.FieldName = p(0), .Description = p(0), .FieldType = p(1), .Length = CInt(p(2)), .SectionType = p(3), .TabIndex = i})
-                    i += 1
-                Next
-                Return New CLS_BookStructure(Name, New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.CLS_BookInfo With {.Name = DataLayer.CLS_FoliosControlDAO.BookName, .Description = "Control de folios", .ModuleName = Name, .IsForModule = True, .IsInternalBook = True},
-                                             "Control de folios comprados", tpl)
             End Function
         End Class
     End Namespace
