@@ -85,20 +85,17 @@ namespace DevExpress.XtraEditors
         public object EditValue
         {
             get => editValue;
-            set
-            {
-                if (Equals(editValue, value)) return;
-                editValue = value;
-                settingText = true;
-                Text = props.DisplayFormat.Format(value);
-                settingText = false;
-                OnEditValueChanged();
-            }
+            set { if (Equals(editValue, value)) return; editValue = value; ShowValue(); OnEditValueChanged(); }
         }
+        internal void ShowValue() { settingText = true; Text = props.DisplayFormat.Format(editValue); settingText = false; }
+        /// <summary>The value the typed text stands for.</summary>
+        internal virtual object Parse(string text) => Equals(Convert.ToString(editValue), text) ? editValue : text;
         protected override void OnTextChanged(EventArgs e)
         {
             base.OnTextChanged(e);
-            if (!settingText && !Equals(Convert.ToString(editValue), Text)) { editValue = Text; OnEditValueChanged(); }
+            if (settingText) return;
+            var v = Parse(Text);
+            if (!Equals(editValue, v)) { editValue = v; OnEditValueChanged(); }
         }
         protected virtual void OnEditValueChanged() => EditValueChanged?.Invoke(this, EventArgs.Empty);
         public event EventHandler EditValueChanged;
@@ -116,11 +113,25 @@ namespace DevExpress.XtraEditors
         public MemoEdit() { Multiline = true; ScrollBars = ScrollBars.Vertical; }
     }
 
-    /// <summary>Text editor with buttons at its right; a click raises ButtonClick.</summary>
+    /// <summary>Text editor with buttons at its right (over its right end, in its parent: Mono paints no child of a TextBox);
+    /// a click raises ButtonClick.</summary>
     public class ButtonEdit : TextEdit
     {
-        readonly FlowLayoutPanel strip = new FlowLayoutPanel { Dock = DockStyle.Right, AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, WrapContents = false, Margin = Padding.Empty, Padding = Padding.Empty };
-        public ButtonEdit() { Controls.Add(strip); Properties.Buttons.Changed += (s, e) => BuildButtons(); }
+        readonly FlowLayoutPanel strip = new FlowLayoutPanel { WrapContents = false, Margin = Padding.Empty, Padding = Padding.Empty, Size = Size.Empty };
+        public ButtonEdit() { Properties.Buttons.Changed += (s, e) => BuildButtons(); }
+        void PlaceStrip()
+        {
+            if (Parent == null || Parent is TableLayoutPanel || Parent is FlowLayoutPanel) return;
+            if (strip.Parent != Parent) Parent.Controls.Add(strip);
+            strip.Location = new Point(Right - strip.Width - 2, Top + Math.Max(0, (Height - strip.Height) / 2));
+            strip.Visible = Visible; strip.Enabled = Enabled;
+            strip.BringToFront();
+        }
+        protected override void OnParentChanged(EventArgs e) { base.OnParentChanged(e); PlaceStrip(); }
+        protected override void OnLocationChanged(EventArgs e) { base.OnLocationChanged(e); PlaceStrip(); }
+        protected override void OnSizeChanged(EventArgs e) { base.OnSizeChanged(e); PlaceStrip(); }
+        protected override void OnVisibleChanged(EventArgs e) { base.OnVisibleChanged(e); PlaceStrip(); }
+        protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); PlaceStrip(); }
         internal override RepositoryItemTextEdit CreateProperties() => new RepositoryItemButtonEdit();
         public new RepositoryItemButtonEdit Properties => (RepositoryItemButtonEdit)props;
         public event ButtonPressedEventHandler ButtonClick;
@@ -131,55 +142,62 @@ namespace DevExpress.XtraEditors
             foreach (var eb in Properties.Buttons)
             {
                 if (!eb.Visible) continue;
-                var b = new Button { Text = string.IsNullOrEmpty(eb.Caption) ? "…" : eb.Caption, Width = 22, Height = 18, Margin = Padding.Empty, Enabled = eb.Enabled, TabStop = false };
+                var b = new Button { Text = !string.IsNullOrEmpty(eb.Caption) ? eb.Caption : eb.Kind == ButtonPredefines.Combo ? "▼" : "…", Width = 22, Height = 18, Font = new Font(FontFamily.GenericSansSerif, 6f), Margin = Padding.Empty, Enabled = eb.Enabled, TabStop = false };
                 var btn = eb;
                 b.Click += (s, e) => PerformClick(btn);
                 strip.Controls.Add(b);
             }
+            strip.Size = new Size(22 * strip.Controls.Count, 18);
+            PlaceStrip();
         }
     }
 
-    /// <summary>Date editor on a DateTimePicker; an empty EditValue (Nothing) shows a blank box.</summary>
-    public class DateEdit : DateTimePicker, ISupportInitialize
+    /// <summary>Date editor: typed text in the culture's short date, or a day picked in the calendar its button opens;
+    /// EditValue is the Date, or Nothing while the box holds no valid date.</summary>
+    public class DateEdit : ButtonEdit
     {
-        object editValue;
-        bool setting;
-        public DateEdit() { Format = DateTimePickerFormat.Short; ShowBlank(); }
-        public RepositoryItemDateEdit Properties { get; } = new RepositoryItemDateEdit();
-        public object EditValue
+        public DateEdit() { ButtonClick += (s, e) => ShowCalendar(); }
+        internal override RepositoryItemTextEdit CreateProperties() => new RepositoryItemDateEdit();
+        public new RepositoryItemDateEdit Properties => (RepositoryItemDateEdit)props;
+        public new object EditValue
         {
-            get => editValue;
-            set
+            get => base.EditValue;
+            set => base.EditValue = value is DBNull || (value is string s && s.Trim().Length == 0) ? null : value == null || value is DateTime ? value : Convert.ToDateTime(value);
+        }
+        public DateTime DateTime { get => base.EditValue is DateTime d ? d : DateTime.MinValue; set => EditValue = value; }
+        internal override object Parse(string text) => DateTime.TryParse(text, out var d) ? (object)d : null;
+        protected override void OnHandleCreated(EventArgs e) { if (Properties.Buttons.Count == 0) Properties.Buttons.Add(new EditorButton(ButtonPredefines.Combo)); base.OnHandleCreated(e); }
+        protected override void OnLeave(EventArgs e) { base.OnLeave(e); if (EditValue != null) ShowValue(); }
+        protected override void OnKeyDown(KeyEventArgs e) { base.OnKeyDown(e); if (e.KeyCode == Keys.F4 || (e.Alt && e.KeyCode == Keys.Down)) ShowCalendar(); }
+        /// <summary>A month of days to click (Mono's MonthCalendar draws no days), its arrows and Hoy.</summary>
+        void ShowCalendar()
+        {
+            if (ReadOnly || !Enabled) return;
+            var month = EditValue is DateTime d ? new DateTime(d.Year, d.Month, 1) : new DateTime(DateTime.Today.Year, DateTime.Today.Month, 1);
+            var fmt = System.Globalization.DateTimeFormatInfo.CurrentInfo;
+            using (var f = new Form { FormBorderStyle = FormBorderStyle.FixedToolWindow, StartPosition = FormStartPosition.Manual, ShowInTaskbar = false, KeyPreview = true, Location = PointToScreen(new Point(0, Height)), ClientSize = new Size(7 * 28, 9 * 20) })
             {
-                if (value is DBNull || (value is string s && s.Length == 0)) value = null;
-                if (value != null && !(value is DateTime)) value = Convert.ToDateTime(value);
-                editValue = value;
-                setting = true;
-                if (value == null) ShowBlank();
-                else { Format = DateTimePickerFormat.Short; Value = Clamp((DateTime)value); }
-                setting = false;
-                EditValueChanged?.Invoke(this, EventArgs.Empty);
+                Func<string, int, int, int, Label> cell = (t, x, y, w) => { var l = new Label { Text = t, Bounds = new Rectangle(x * 28, y * 20, w * 28, 20), TextAlign = ContentAlignment.MiddleCenter }; f.Controls.Add(l); return l; };
+                var title = cell("", 1, 0, 5);
+                var days = new Label[42];
+                Action show = () =>
+                {
+                    title.Text = month.ToString("MMMM yyyy");
+                    var first = month.AddDays(-(((int)month.DayOfWeek - (int)fmt.FirstDayOfWeek + 7) % 7));
+                    for (int i = 0; i < 42; i++) { days[i].Tag = first.AddDays(i); days[i].Text = first.AddDays(i).Day.ToString(); days[i].ForeColor = first.AddDays(i).Month == month.Month ? SystemColors.ControlText : SystemColors.GrayText; }
+                };
+                Action<DateTime> pick = x => { EditValue = x; f.Close(); };
+                cell("<", 0, 0, 1).Click += (s, e) => { month = month.AddMonths(-1); show(); };
+                cell(">", 6, 0, 1).Click += (s, e) => { month = month.AddMonths(1); show(); };
+                for (int i = 0; i < 7; i++) cell(fmt.ShortestDayNames[((int)fmt.FirstDayOfWeek + i) % 7], i, 1, 1);
+                for (int i = 0; i < 42; i++) { days[i] = cell("", i % 7, 2 + i / 7, 1); days[i].Click += (s, e) => pick((DateTime)((Label)s).Tag); }
+                cell("Hoy: " + DateTime.Today.ToString("d"), 0, 8, 7).Click += (s, e) => pick(DateTime.Today);
+                show();
+                f.KeyDown += (s, e) => { if (e.KeyCode == Keys.Escape) f.Close(); };
+                f.ShowDialog(FindForm());
             }
+            Focus();
         }
-        public DateTime DateTime { get => editValue is DateTime d ? d : DateTime.MinValue; set => EditValue = value; }
-        void ShowBlank() { Format = DateTimePickerFormat.Custom; CustomFormat = " "; }
-        DateTime Clamp(DateTime d) => d < MinDate ? MinDate : d > MaxDate ? MaxDate : d;
-        protected override void OnValueChanged(EventArgs e)
-        {
-            base.OnValueChanged(e);
-            if (setting) return;
-            Format = DateTimePickerFormat.Short;
-            editValue = Value;
-            EditValueChanged?.Invoke(this, EventArgs.Empty);
-        }
-        public override string Text { get => editValue == null ? "" : base.Text; set => base.Text = value; }
-        public event EventHandler EditValueChanged;
-        public object MenuManager { get; set; }
-        public object StyleController { get; set; }
-        public SuperToolTip SuperTip { get; set; }
-        public string ToolTip { get; set; }
-        public void BeginInit() { }
-        public void EndInit() { Enabled = Enabled && !Properties.ReadOnly; }
     }
 
     /// <summary>Drop-down editor on a ComboBox; Properties.Items are its items.</summary>
@@ -472,6 +490,7 @@ namespace DevExpress.XtraEditors.Repository
 
     public class RepositoryItemDateEdit : RepositoryItemButtonEdit
     {
+        public RepositoryItemDateEdit() { DisplayFormat.FormatType = FormatType.DateTime; DisplayFormat.FormatString = "d"; }
         public RepositoryItemButtonEdit VistaTimeProperties { get; } = new RepositoryItemButtonEdit();
         public RepositoryItemButtonEdit CalendarTimeProperties { get; } = new RepositoryItemButtonEdit();
     }
