@@ -290,10 +290,10 @@ Partial Public Class frmChequesEmision03
 
                         'Seguimiento para buscar y contabilizar el cheque generado
                         Dim ChequeraBAL As New CLS_ChequerasBAL
-                        Dim ChequeraInfo As New CLS_ChequeraInfo
 
                         ' The chequera is read again after EmisionCheque so the folio comes from
                         ' its current FolChe20. A value of 120 gives cheque folio 121.
+                        ' It goes to the form's ChequeraInfo, which ImprimeChequePoliza reads.
                         ChequeraInfo = ChequeraBAL.GetChequeraInfo(Chequera, ChequeraId)
 
                         Dim FolioCheque As Integer = ChequeraInfo.FolChe20 + 1

@@ -121,10 +121,12 @@ namespace DevExpress.XtraEditors
         public ButtonEdit() { Properties.Buttons.Changed += (s, e) => BuildButtons(); }
         void PlaceStrip()
         {
-            if (Parent == null || Parent is TableLayoutPanel || Parent is FlowLayoutPanel) return;
+            if (Parent == null || Parent is TableLayoutPanel) return;
             if (strip.Parent != Parent) Parent.Controls.Add(strip);
-            strip.Location = new Point(Right - strip.Width - 2, Top + Math.Max(0, (Height - strip.Height) / 2));
             strip.Visible = Visible; strip.Enabled = Enabled;
+            // In a flow the buttons follow the box.
+            if (Parent is FlowLayoutPanel) { Parent.Controls.SetChildIndex(strip, Parent.Controls.GetChildIndex(this) + 1); return; }
+            strip.Location = new Point(Right - strip.Width - 2, Top + Math.Max(0, (Height - strip.Height) / 2));
             strip.BringToFront();
         }
         protected override void OnParentChanged(EventArgs e) { base.OnParentChanged(e); PlaceStrip(); }
