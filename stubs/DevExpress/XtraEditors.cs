@@ -125,7 +125,7 @@ namespace DevExpress.XtraEditors
             if (strip.Parent != Parent) Parent.Controls.Add(strip);
             strip.Visible = Visible; strip.Enabled = Enabled;
             // In a flow the buttons follow the box.
-            if (Parent is FlowLayoutPanel) { Parent.Controls.SetChildIndex(strip, Parent.Controls.GetChildIndex(this) + 1); return; }
+            if (Parent is FlowLayoutPanel) { strip.Margin = new Padding(0, Margin.Top + 1, Margin.Right, 0); Parent.Controls.SetChildIndex(strip, Parent.Controls.GetChildIndex(this) + 1); return; }
             strip.Location = new Point(Right - strip.Width - 2, Top + Math.Max(0, (Height - strip.Height) / 2));
             strip.BringToFront();
         }
