@@ -43,11 +43,11 @@ Public Class DalvatixJobsTests
         Dim s = DalvatixStampingTests.Setup("DCPR")
         Dim bal As New CLS_ComprobanteBAL With {.ConnectionString = Cs()}
         Dim control As New BusinessLayer.Interfaces.CLS_InvoiceControlBAL With {.ConnectionString = Cs()}
-        MOD_General.gGeneralConfig.CFDIEnProduccion = True
+        DalvatixStampingTests.StoreGeneralConfig(Sub(r) r("CFDIEnProduccion") = 1)
         Dim c = Issued(s)
         control.Insert(c.FolioSeries, CInt(c.FolioNumber), c.EmisorRFC)
 
-        MOD_General.gGeneralConfig.UserName = "usuario-pac"
+        DalvatixStampingTests.StoreGeneralConfig(Sub(r) r("UserName") = "usuario-pac")
         Assert.Equal(1, bal.CancelaComprobante(c))
 
         Dim stored = bal.GetComprobante(c.UUID)
@@ -56,12 +56,13 @@ Public Class DalvatixJobsTests
         Assert.Equal(1, CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT IsCancelledOnSAT FROM " & New CLS_Book().GetBook(s.BookId).HeaderTableName & " WHERE NUM_DOC = " & c.OperationId, Cs())))
         Assert.False(control.Delete(c.FolioSeries, CInt(c.FolioNumber), c.EmisorRFC))
 
-        MOD_General.gGeneralConfig.UserName = ""
+        DalvatixStampingTests.StoreGeneralConfig(Sub(r) r("UserName") = "")
         Dim c2 = Issued(s)
         Dim ex = Assert.ThrowsAny(Of Exception)(Function() bal.CancelaComprobante(c2))
         Assert.Contains("cancelar manualmente", ex.Message)
         Assert.True(bal.GetComprobante(c2.UUID).IsCancelled)
         Assert.False(bal.GetComprobante(c2.UUID).isCancelledSAT)
+        DalvatixStampingTests.StoreGeneralConfig(Sub(r) r("CFDIEnProduccion") = 0)
     End Sub
 
     ''' <summary>A cancellation awaiting the customer's answer is recorded once per CFDI; each new request adds a detail to it.</summary>

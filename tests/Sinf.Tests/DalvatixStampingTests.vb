@@ -50,9 +50,23 @@ Public Class DalvatixStampingTests
             s = New CLS_SerieInfo With {.Serie = serie, .Rfc = "AAA010101AAA", .FirstFolio = 1, .LastFolio = 100, .NextFolio = 1}
             serieBal.Save(s, True)
         End If
-        MOD_General.gGeneralConfig = New CLS_GeneralConfigInfo With {.CFDVersion = CLS_GeneralConfigInfo.eCFDVersion.v33, .PSECFDI = CLS_GeneralConfigInfo.ePSECFDI.Edicom}
+        StoreGeneralConfig(Sub(r)
+                               r("CFDVersion") = CLS_GeneralConfigInfo.eCFDVersion.v33 : r("PSECFDI") = CLS_GeneralConfigInfo.ePSECFDI.Edicom
+                               r("CFDIEnProduccion") = 0 : r("UserName") = ""
+                           End Sub)
         Return s
     End Function
+
+    ''' <summary>Changes the stored general configuration (its first document in eFact_GralConfig, written as the setup wizard writes it;
+    ''' added when none is stored) and reloads it as the program's options do.</summary>
+    Friend Shared Sub StoreGeneralConfig(change As Action(Of DataRow))
+        Dim doc As New CLS_Book_Document("eFact_GralConfig", Cs())
+        doc.SetNumDocto(If(New CLS_GeneralConfigBAL With {.ConnectionString = Cs()}.LoadGeneralConfiguracion()?.Id, 0))
+        If doc.dtEnc.Rows.Count = 0 Then doc.dtEnc.Rows.Add(doc.dtEnc.NewRow())
+        change(doc.dtEnc.Rows(0))
+        doc.Save()
+        MOD_General.gGeneralConfig = New CLS_GeneralConfigBAL With {.ConnectionString = Cs()}.LoadGeneralConfiguracion()
+    End Sub
 
     Friend Shared Function NewOperacion(s As CLS_SerieInfo) As CLS_OperacionInfo
         Dim o As New CLS_OperacionInfo With {.FolioSerie = s.Serie, .Serie = s, .BookId = s.BookId, .FormaPago = "01", .MetodoPago = "PUE", .Moneda = "MXN", .UsoCFDI = "G03",

@@ -145,7 +145,7 @@ Public Class EFacturasFormsTests
         Assert.Equal("H6", New CLS_ConfiguracionBAL().LoadConfiguracionInterfase().SucursalPrefix)
     End Sub
     ''' <summary>The installer leaves the books of CLS_Execute's screens; the general configuration saved on AAK's screen is the one AE
-    ''' (series) reads, with nothing held in memory.</summary>
+    ''' (series) reads.</summary>
     <Fact>
     Public Sub Installer_LeavesTheScreensBooks_AndSeriesOpenOnAFreshGeneralConfiguration()
         Database.SignIn()
@@ -153,22 +153,17 @@ Public Class EFacturasFormsTests
         Dim bk As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_Book
         Assert.All({"eFact_OperType", "eFact_Sucursales", "eFact_PrintRules", "eFact_ConfigPAC", "eFact_FacturasFijas", "eFact_Restricciones", "eFact_GralConfig", "eFact_Addendas"},
                    Sub(b) Assert.True(bk.ChkifBookExists(b), b))
-        Dim h = bk.GetBook("eFact_GralConfig").HeaderTableName
-        MOD_General.gGeneralConfig = Nothing
+        ' A fresh configuration: none stored before AAK saves one (the Dalvatix tests store theirs again in their Setup).
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM [" & bk.GetBook("eFact_GralConfig").HeaderTableName & "] WHERE NUM_DOC > 0", DalvatixStampingTests.Cs())
         Dim r As Object = Nothing
-        Try
-            Assert.Equal({"xFEC670011"}, ClosingDialogs(Sub() r = New CLS_Execute().ExecuteOption("", "ADMIN ADMIN AAK", AppDomain.CurrentDomain.BaseDirectory),
-                                                        Sub(f)
-                                                            Dim g = Find(Of LORVAVEX.MINETRA.WinForms.eBook.Controls.CTRL_BookGrid)(f)
-                                                            g.Table.Rows.Add(g.Table.NewRow())
-                                                            g.SaveBook()
-                                                        End Sub))
-            Assert.Equal(CInt(LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Dalvatix.CLS_GeneralConfigInfo.eCFDVersion.CFDI33), CInt(New BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion().CFDVersion))
-            Assert.Equal({"xFEC240012"}, ClosingDialogs(Sub() r = New CLS_Execute().ExecuteOption("", "ADMIN ADMIN AE", AppDomain.CurrentDomain.BaseDirectory)))
-            Assert.True(r.OK)
-        Finally
-            ' The other tests hold their general configuration in memory.
-            LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM [" & h & "] WHERE NUM_DOC > 0", DalvatixStampingTests.Cs())
-        End Try
+        Assert.Equal({"xFEC670011"}, ClosingDialogs(Sub() r = New CLS_Execute().ExecuteOption("", "ADMIN ADMIN AAK", AppDomain.CurrentDomain.BaseDirectory),
+                                                    Sub(f)
+                                                        Dim g = Find(Of LORVAVEX.MINETRA.WinForms.eBook.Controls.CTRL_BookGrid)(f)
+                                                        g.Table.Rows.Add(g.Table.NewRow())
+                                                        g.SaveBook()
+                                                    End Sub))
+        Assert.Equal(CInt(LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Dalvatix.CLS_GeneralConfigInfo.eCFDVersion.CFDI33), CInt(New BusinessLayer.CLS_GeneralConfigBAL().LoadGeneralConfiguracion().CFDVersion))
+        Assert.Equal({"xFEC240012"}, ClosingDialogs(Sub() r = New CLS_Execute().ExecuteOption("", "ADMIN ADMIN AE", AppDomain.CurrentDomain.BaseDirectory)))
+        Assert.True(r.OK)
     End Sub
 End Class

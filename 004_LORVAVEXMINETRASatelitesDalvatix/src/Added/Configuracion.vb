@@ -89,10 +89,6 @@ End Class
 Namespace BusinessLayer
     Public Class CLS_GeneralConfigBAL
         Inherits LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.Dalvatix.CLS_GeneralConfigBAL
-        ''' <summary>The stored configuration; when none is stored, the one the program holds (MOD_General.gGeneralConfig).</summary>
-        Public Shadows Function LoadGeneralConfiguracion() As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Dalvatix.CLS_GeneralConfigInfo
-            Return If(MyBase.LoadGeneralConfiguracion(), MOD_General.gGeneralConfig)
-        End Function
     End Class
 
     Public Class CLS_TipoComprobanteBAL
