@@ -126,10 +126,13 @@ Namespace eBook.BusinessLayer
 
         ''' <summary>Id of the SQL report of that name, created with the statement and questions when missing.</summary>
         Friend Shared Function GetOrCreate(ByVal name As String, ByVal description As String, ByVal sql As String, ByVal ParamArray questions() As CLS_ReportQuestionInfo) As CLS_ReportInfo
+            Return GetOrCreate(CLS_ReportInfo.eReportType.SQL, name, description, sql, questions)
+        End Function
+        Friend Shared Function GetOrCreate(ByVal type As CLS_ReportInfo.eReportType, ByVal name As String, ByVal description As String, ByVal sql As String, ByVal ParamArray questions() As CLS_ReportQuestionInfo) As CLS_ReportInfo
             Dim bal As New CLS_ReportBAL
             Dim r = bal.GetReport(name)
             If r IsNot Nothing Then Return r
-            r = New CLS_ReportInfo With {.Name = name, .Description = description, .ReportType = CLS_ReportInfo.eReportType.SQL, .SQLStatement = sql}
+            r = New CLS_ReportInfo With {.Name = name, .Description = description, .ReportType = type, .SQLStatement = sql}
             bal.Save(r, questions.ToList())
             Return r
         End Function

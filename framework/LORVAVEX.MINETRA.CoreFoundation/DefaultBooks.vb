@@ -235,16 +235,17 @@ Namespace eBook.BusinessLayer.DefaultBooks
         Private Shared Function ByMonth(ByVal prefix As String, ByVal offset As Integer) As String
             Return "ISNULL(CASE @MES " & String.Join(" ", Enumerable.Range(1, 12).Select(Function(m) String.Format("WHEN {0} THEN s.{1}{2:00}", m, prefix, m + offset))) & " END, 0)"
         End Function
-        Private Function Report(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal saldoBook As String, ByVal where As String, ByVal mensual As Boolean, ByVal depto As Boolean) As CLS_ReportInfo
+        Private Function Report(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal saldoBook As String, ByVal where As String, ByVal mensual As Boolean, ByVal depto As Boolean, Optional ByVal type As CLS_ReportInfo.eReportType = CLS_ReportInfo.eReportType.SQL) As CLS_ReportInfo
             Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
             Dim cols = If(mensual, {ByMonth("Saldo", -1), ByMonth("MovMes", 0), ByMonth("Saldo", 0)},
                           {"ISNULL(s.Saldo00, 0)", String.Join(" + ", Enumerable.Range(1, 12).Select(Function(i) "ISNULL(s.MovMes" & i.ToString("00") & ", 0)")), "ISNULL(s.Saldo12, 0)"})
             Dim sql = String.Format("SELECT s.CveCtaContable, c.Descripcion, {3}SUM({5}) AS SaldoInicial, SUM({6}) AS Movimientos, SUM({7}) AS SaldoFinal " &
                 "FROM [{0}] s INNER JOIN [{1}] c ON c.CveCtaContable = s.CveCtaContable WHERE s.CveAnioEjer = @ANIO AND s.TipoInfo = 1{2} GROUP BY s.CveCtaContable, c.Descripcion{4} ORDER BY s.CveCtaContable",
                 m.GetHeaderTableName(saldoBook), m.GetHeaderTableName(cuentaBook), where, If(depto, "s.CveDepartamento, ", ""), If(depto, ", s.CveDepartamento", ""), cols(0), cols(1), cols(2))
+            ' Month before year, as the callers give them (EXECUTE USP_RPT_sinfEstadoDeResultados @MES, @YEAR; the balance of the opening entry).
             Dim qs As New List(Of CLS_ReportQuestionInfo) From {R.Ask("@ANIO", "Año", "NUMERO")}
-            If mensual Then qs.Add(R.Ask("@MES", "Mes", "NUMERO"))
-            Return R.GetOrCreate(name, desc, sql, qs.ToArray())
+            If mensual Then qs.Insert(0, R.Ask("@MES", "Mes", "NUMERO"))
+            Return R.GetOrCreate(type, name, desc, sql, qs.ToArray())
         End Function
         Public Function GetOrCreateBalanzaComprobacionReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Report(name, "Balanza de comprobación", cuentaBook, saldoBook, "", True, False)
@@ -256,7 +257,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Return Report(name, "Balance general", cuentaBook, saldoBook, " AND c.TipoCuenta IN ('1', '2', '3')", True, False)
         End Function
         Public Function GetOrCreateEstadoResultadosReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
-            Return Report(name, "Estado de resultados", cuentaBook, saldoBook, " AND c.TipoCuenta IN ('4', '5', '6')", True, False)
+            Return Report(name, "Estado de resultados", cuentaBook, saldoBook, " AND c.TipoCuenta IN ('4', '5', '6')", True, False, CLS_ReportInfo.eReportType.StoredProcedure)
         End Function
         Public Function GetOrCreateEstadoResultadosPorDeptoReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
             Return Report(name, "Estado de resultados por departamento", cuentaBook, saldoBook, " AND c.TipoCuenta IN ('4', '5', '6')", True, True)
@@ -333,14 +334,14 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Return FindOne(Of CLS_PolicyConfigInfo)(ConnectionString, "dbPolicyConfig", "Code", key)
         End Function
 
-        Private Function PorFecha(ByVal name As String, ByVal desc As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal select_ As String, ByVal groupBy As String) As CLS_ReportInfo
+        Private Function PorFecha(ByVal name As String, ByVal desc As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal select_ As String, ByVal groupBy As String, Optional ByVal type As CLS_ReportInfo.eReportType = CLS_ReportInfo.eReportType.SQL) As CLS_ReportInfo
             Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
             Dim sql = String.Format("SELECT {2} FROM [{0}] p LEFT OUTER JOIN [{1}] c ON c.CveCtaContable = p.CveCtaContable WHERE p.FechaPoliza BETWEEN @FECHAINI AND @FECHAFIN{3}",
                 m.GetHeaderTableName(polizaBook), m.GetHeaderTableName(cuentaBook), select_, groupBy)
-            Return R.GetOrCreate(name, desc, sql, R.Ask("@FECHAINI", "Fecha inicial", "FECHA"), R.Ask("@FECHAFIN", "Fecha final", "FECHA"))
+            Return R.GetOrCreate(type, name, desc, sql, R.Ask("@FECHAINI", "Fecha inicial", "FECHA"), R.Ask("@FECHAFIN", "Fecha final", "FECHA"))
         End Function
         Public Function GetOrCreatePolizasPorFechaReport(ByVal name As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal polizaBook2 As String, ByVal claveBook As String) As CLS_ReportInfo
-            Return PorFecha(name, "Pólizas por fecha", polizaBook, cuentaBook, "p.*, c.Descripcion AS DescripcionCuenta", " ORDER BY p.FechaPoliza, p.FolioPoliza, p.NumMovimiento")
+            Return PorFecha(name, "Pólizas por fecha", polizaBook, cuentaBook, "p.*, c.Descripcion AS DescripcionCuenta", " ORDER BY p.FechaPoliza, p.FolioPoliza, p.NumMovimiento", CLS_ReportInfo.eReportType.StoredProcedure)
         End Function
         Public Function GetOrCreatePolizasPorFechaResumenDeptoReport(ByVal name As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal polizaBook2 As String, ByVal claveBook As String) As CLS_ReportInfo
             Return PorFecha(name, "Pólizas por fecha resumidas por departamento", polizaBook, cuentaBook, "p.CveCtaContable, c.Descripcion, p.CveDepartamento, SUM(p.Cargo) AS Cargo, SUM(p.Credito) AS Credito",

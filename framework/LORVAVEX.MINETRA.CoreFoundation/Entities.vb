@@ -23,6 +23,7 @@ Namespace eBook.EntityObjects.InternalBooks
         Public Property IdPolizasPorFecha As Integer
         Public Property IdPolizasXFechaResumen As Integer
         Public Property Nombre As String = ""
+        Public Property EsEmpresaConsolidadora As String = ""
     End Class
     Public Class CLS_BookTreeStructCfgInfo
         Public Property Id As Integer
