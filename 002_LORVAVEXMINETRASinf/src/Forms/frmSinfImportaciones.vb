@@ -33,7 +33,7 @@ Public Class frmImportaArchivoPoliza
         Dim r = SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL.GetSimpleHelpTable().Rows.Cast(Of DataRow)().
             FirstOrDefault(Function(x) String.Equals(x("NombreProceso").ToString.Trim, Proceso, StringComparison.OrdinalIgnoreCase))
         If r Is Nothing Then Throw New Exception(String.Format("No existe el proceso de importación [{0}] en la configuración de importación de pólizas.", Proceso))
-        Return SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL.GetEntityObject(r)
+        Return SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL.GetEntityObject(CInt(r("NumProceso")))
     End Function
 
     Private Sub Contabiliza()
