@@ -25,7 +25,7 @@ Public Class frmCatalogoMaestroBackMinetra
     ''' whenever the window regains focus, such as after a message box closes.
     ''' </summary>
     Dim primera As Boolean = False
-    Private Sub frmCatalogoMaestro_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub frmCatalogoMaestro_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.Shown
         Try
             If primera Then
                 primera = False

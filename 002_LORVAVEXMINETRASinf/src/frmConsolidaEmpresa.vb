@@ -81,7 +81,7 @@ Public Class frmConsolidaEmpresa
         End Try
     End Sub
 
-    Private Sub frmConsolidaEmpresa_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub frmConsolidaEmpresa_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.Shown
         Try
             ' lActivate is set only at the end of Load, so this block runs on the first activation
             ' only.
