@@ -114,14 +114,15 @@ Namespace eBook.BusinessLayer.InternalBooks
         End Function
     End Class
 
-    ''' <summary>Companies whose books are consolidated (EmpresasConsolida: a row per member company, a "True" column per consolidating company).</summary>
+    ''' <summary>Companies whose books are consolidated (EmpresasConsolida: a row per member company, a "True" column per consolidating company, the month last sent).</summary>
     Public Class CLS_EmpresasConsolidaBAL
         Inherits CLS_BookCatalogBAL
         Public Sub New()
             MyBase.New("EmpresasConsolida")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("ClaveSINF", "CLAVE", 20), Fld("Nombre", "TEXTO", 200), Fld("Servidor", "TEXTO", 100), Fld("BaseDatos", "TEXTO", 100), Fld("Usuario", "TEXTO", 50), Fld("Password", "TEXTO", 50))
+            Return Coll(Fld("ClaveSINF", "CLAVE", 20), Fld("Nombre", "TEXTO", 200), Fld("Servidor", "TEXTO", 100), Fld("BaseDatos", "TEXTO", 100), Fld("Usuario", "TEXTO", 50), Fld("Password", "TEXTO", 50),
+                        Fld("ConsolidaMesNum", "NUMERO"), Fld("ConsolidaMesEnv", "TEXTO", 20), Fld("ConsolidaAnioEn", "NUMERO"))
         End Function
     End Class
 

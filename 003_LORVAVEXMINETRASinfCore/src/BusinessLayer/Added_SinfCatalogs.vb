@@ -81,14 +81,14 @@ Namespace BusinessLayer
         End Function
     End Class
 
-    ''' <summary>Yearly budget by account and department (ePresupuesto: CveAnioEjer, account, department, Saldo00-Saldo12), as frmImportaSINF fills it.</summary>
+    ''' <summary>Yearly budget by account and department (ePresupuesto: CveAnioEjer, TipoInfo, account, department, Saldo00-Saldo12), as frmImportaSINF and frmConsolidaPresupuesto fill it.</summary>
     Public Class CLS_PresupuestoBAL
         Inherits CLS_BookCatalogBAL
         Public Sub New()
             MyBase.New("ePresupuesto")
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Dim l As New List(Of CLS_Template_Fields) From {Fld("CveAnioEjer", "NUMERICO", 4), Fld("CveCtaContable", "TEXTO", 50), Fld("DescripCuenta", "TEXTO", 100),
+            Dim l As New List(Of CLS_Template_Fields) From {Fld("CveAnioEjer", "NUMERICO", 4), Fld("TipoInfo", "NUMERICO", 4), Fld("CveCtaContable", "TEXTO", 50), Fld("DescripCuenta", "TEXTO", 100),
                 Fld("CveDepartamento", "TEXTO", 50), Fld("DescripDepto", "TEXTO", 100)}
             l.AddRange(Enumerable.Range(0, 13).Select(Function(m) Fld("Saldo" & m.ToString("00"), "NUMERICO", 18)))
             Return Coll(l.ToArray())

@@ -1,0 +1,238 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks
+Imports LORVAVEX.MINETRA.Sinf.Classes
+Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
+Imports LORVAVEX.PROCNASA.DataAccess
+
+''' <summary>Sinf's processing screens (journal imports, financial statements, consolidation) run as a user runs them.</summary>
+Public Class SinfProcessTests
+
+    ''' <summary>Answers the modal windows on this thread: a message box gets Yes (OK when it has one button) and its
+    ''' text is kept; another window is handed once to AlAbrir and closed when it is still open.</summary>
+    Private NotInheritable Class Dialogos
+        Implements IDisposable
+        Public ReadOnly Mensajes As New List(Of String)
+        Public AlAbrir As Action(Of Form) = Sub(f)
+                                            End Sub
+        Private ReadOnly Reloj As New Timer With {.Interval = 100}
+        Private ReadOnly Vistos As New HashSet(Of Form)
+
+        Public Sub New()
+            AddHandler Reloj.Tick, AddressOf Atiende
+            Reloj.Start()
+        End Sub
+
+        Private Sub Atiende(sender As Object, e As EventArgs)
+            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+                If Not Vistos.Add(f) Then Continue For
+                Dim texto = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                If texto IsNot Nothing Then
+                    Mensajes.Add(CStr(texto.GetValue(f)))
+                    Dim botones = DirectCast(f.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
+                    f.DialogResult = If(botones.Count(Function(b) b IsNot Nothing) = 1, DialogResult.OK, DialogResult.Yes)
+                Else
+                    f.BeginInvoke(Sub()
+                                      AlAbrir(f)
+                                      If Not f.IsDisposed Then f.Close()
+                                  End Sub)
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Reloj.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function Ejecuta(clave As String, alAbrir As Action(Of Form), ParamArray parametros() As String) As List(Of String)
+        Using d As New Dialogos
+            If alAbrir IsNot Nothing Then d.AlAbrir = alAbrir
+            Dim o As New CLS_MenuOption(clave)
+            o.ParameterList.AddRange(parametros)
+            o.PerformOption()
+            Return d.Mensajes
+        End Using
+    End Function
+
+    Private Shared Function Miembro(o As Object, nombre As String) As Object
+        Return o.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(o)
+    End Function
+
+    Private Shared Function Cs() As String
+        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
+    End Function
+
+    Private Shared Function Tabla(sql As String) As String()
+        Return SqlHelper.ExecuteDatatable(sql, Cs()).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Double, CDbl(v).ToString("0.##"), v.ToString())))).ToArray()
+    End Function
+
+    Private Shared Function Inserta(libro As String, ParamArray nombreValor() As Object) As Integer
+        Dim l As New List(Of CLS_FieldValues)
+        For i = 0 To nombreValor.Length - 2 Step 2
+            l.Add(New CLS_FieldValues(CStr(nombreValor(i)), nombreValor(i + 1)))
+        Next
+        Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(libro, l, Nothing, Cs())
+    End Function
+
+    Private Shared Function Cuenta(tipo As String) As String
+        Dim cta = tipo & New Random(Guid.NewGuid().GetHashCode()).Next(1000000, 9999999)
+        Inserta("eCuentaContable", "CveCtaContable", cta, "Descripcion", "Cuenta " & cta, "NivelSum", 8, "TipoCuenta", tipo)
+        Return cta
+    End Function
+
+    Private Shared Sub Install()
+        Database.SignIn()
+        Call New CLS_ChkSINFbal().ExecuteAssemblyBookStructure()
+        Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
+    End Sub
+
+    <Fact>
+    Public Sub OpeningEntry_FromTheFilledTemplate_PostsEachInvoiceAndItsPaidPart()
+        Install()
+        ' APERTURA: "Otener Formato de Excel de Ejemplo" writes the template, the user fills it in and imports it.
+        Dim carpeta = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Call New CLS_ImportaPolizaAperturaBAL With {.ApplicationPath = carpeta}.AbreFormatoExcelPolizaApertura()
+        Dim archivo = IO.Directory.GetFiles(IO.Path.Combine(carpeta, "CXCtmp")).Single()
+        Dim cliente = Cuenta("1"), factura = New Random().Next(10000, 99999)
+        Using fs = IO.File.Open(archivo, IO.FileMode.Open), wb As New ClosedXML.Excel.XLWorkbook(fs)
+            Dim ws = wb.Worksheet(1)
+            Dim encabezado = ws.Row(1).CellsUsed().ToDictionary(Function(c) c.GetString(), Function(c) c.Address.ColumnNumber)
+            ws.Cell(2, encabezado("#CuentaCliente")).Value = cliente
+            ws.Cell(2, encabezado("#Factura")).Value = factura
+            ws.Cell(2, encabezado("Fecha Factura")).Value = Today
+            ws.Cell(2, encabezado("Monto Factura")).Value = 1000
+            ws.Cell(2, encabezado("Saldo Pendiente")).Value = 250
+            wb.Save()
+        End Using
+        Dim ctrl As New LORVAVEX.MINETRA.Sinf.CTRL_PolizaApertura
+        ctrl.ImportacionXLSButtonEdit.Text = archivo
+        Using d As New Dialogos With {.AlAbrir = Sub(f) DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarButtonItem).PerformClick()}
+            ctrl.btnExcelImportar()
+            Assert.Contains("Proceso terminado, favor de ver la columna de Mensaje para ver las acciones realizadas.", d.Mensajes)
+        End Using
+        Dim ingreso = New CLS_ConfigGralBAL().GetEntityObject().CveCtaIngresoPolizaApertura
+        Assert.Equal({cliente & ":1000:0:F", ingreso & ":0:1000:", cliente & ":0:750:P"},
+                     Tabla(String.Format("SELECT CveCtaContable, Cargo, Credito, TipoMovimiento FROM ePoliza WHERE ReferenciaMovto LIKE '%FACTURA/{0} %' AND CveBusqueda1 = 'APE' AND Credito + Cargo > 0 AND CveCtaContable <> (SELECT CveCtaPagoPolizaApertura FROM eConfigGral WHERE num_doc > 0) ORDER BY NUM_DOC", factura)))
+    End Sub
+
+    <Fact>
+    Public Sub JournalFile_QR_EXCEL_PostsThroughItsImportProcess()
+        Install()
+        Dim captura = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza").GetOrCreateCapturaPoliza("PolizaCxC")
+        If LORVAVEX.MINETRA.SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL.GetSimpleHelpTable().Select("NombreProceso = 'QR_EXCEL'").Length = 0 Then
+            Call New LORVAVEX.MINETRA.SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL With {.ConnectionString = Cs()}.Insert(New LORVAVEX.MINETRA.SinfCore.EntityObjects.CLS_ConfigImportaPolizaInfo With {
+                .NumProceso = New Random().Next(1000, 9999), .NombreProceso = "QR_EXCEL", .BookTemporal = "ePoliza", .IdCapturaPoliza = captura.Id, .ImportaLayoutXLS = True})
+        End If
+        If SqlHelper.ExecuteDatatable("SELECT 1 FROM eDepartamentoContable WHERE CveCtaContable = '50' AND num_doc > 0", Cs()).Rows.Count = 0 Then
+            Inserta("eDepartamentoContable", "CveCtaContable", "50", "Descripcion", "GENERAL", "NivelSum", 8)
+        End If
+        Dim caja = Cuenta("1"), banco = Cuenta("1")
+        Dim archivo = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
+        IO.File.WriteAllLines(archivo, {"Fecha,Cuenta,Depto,Cargos,Creditos,ReferC,ReferN,SerieReferencia,UUID,TipoDoc,NoDoc,IdSupplier,Idgrupo",
+                                        Today.ToString("yyyy-MM-dd") & "," & caja & ",50,80,0,QR,5,A,,,,,", Today.ToString("yyyy-MM-dd") & "," & banco & ",50,0,80,QR,5,A,,,,,"})
+        Dim mensajes = Ejecuta("QR_EXCEL", Sub(f)
+                                               Dim lee = GetType(LORVAVEX.MINETRA.Sinf.frmSinfProceso).GetMethod("LeeArchivo", BindingFlags.NonPublic Or BindingFlags.Static)
+                                               GetType(LORVAVEX.MINETRA.Sinf.frmSinfProceso).GetMethod("Muestra", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {lee.Invoke(Nothing, {archivo})})
+                                               f.Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.Cast(Of Control)()).OfType(Of Button)().First(Function(b) b.Text = "Contabilizar").PerformClick()
+                                           End Sub)
+        IO.File.Delete(archivo)
+        Dim folio = mensajes.Single().Replace("Póliza generada. Folio: ", "")
+        Assert.Equal({caja & ":80:0:1", banco & ":0:80:2"}, Tabla("SELECT CveCtaContable, Cargo, Credito, NumMovimiento FROM ePoliza WHERE FolioPoliza = " & CInt(folio) & " AND CveCtaContable IN ('" & caja & "', '" & banco & "') ORDER BY NumMovimiento"))
+    End Sub
+
+    <Fact>
+    Public Sub MasterCatalog_EF_CATMAESTR_WritesBalanceAccountsUnderDepartment50()
+        Install()
+        Dim activo = Cuenta("1")
+        Dim mensajes = Ejecuta("EF_CATMAESTR", Nothing)
+        Assert.Equal("Proceso terminado con éxito.", mensajes.Last())
+        Assert.Equal({activo & ":" & activo & "50:50"}, Tabla("SELECT Cuenta, CuentaDepto, Depto FROM CatalogoMaestro WHERE Cuenta = '" & activo & "'"))
+    End Sub
+
+    ''' <summary>A consolidating accounting system CONS with its own journal and budget books, and the member SINF
+    ''' marked under the column CONS of EmpresasConsolida (a field the user adds to that book).</summary>
+    Private Shared Function Consolidadora() As CLS_AccountingSystemInfo
+        Dim libros As New CLS_Book
+        Dim polizas = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePolizaCons")
+        libros.VerifyBookStruct(polizas.GetBookStructure("Sinf.Tests"))
+        libros.VerifyBookStruct(New CLS_PresupuestoBAL With {.BookName = "ePresupuestoCons"}.GetBookStructure("Sinf.Tests"))
+        Dim empresas = New CLS_EmpresasConsolidaBAL().GetBookStructure("Sinf.Tests")
+        empresas.Template.Fields.Add(New CLS_Template_Fields With {.FieldName = "CONS", .FieldType = "TEXTO", .Length = 5, .Description = "CONS", .SectionType = "E"})
+        libros.VerifyBookStruct(empresas)
+        If SqlHelper.ExecuteDatatable("SELECT 1 FROM EmpresasConsolida WHERE ClaveSINF = 'SINF' AND num_doc > 0", Cs()).Rows.Count = 0 Then
+            Inserta("EmpresasConsolida", "ClaveSINF", "SINF", "Nombre", "Sistema de SINF", "CONS", "True")
+        End If
+        Dim sistemas As New CLS_AccountingSystemBAL
+        Dim sinf = sistemas.GetEntityObjects("SINF")
+        sinf.IdBookPresupuestos = libros.GetBookId("ePresupuesto")
+        sistemas.Save(sinf)
+        Dim cons = If(sistemas.GetEntityObjects("CONS"), New CLS_AccountingSystemInfo With {.Clave = "CONS", .Nombre = "Consolidado"})
+        cons.IdBookPolizas = libros.GetBookId("ePolizaCons")
+        cons.IdBookPresupuestos = libros.GetBookId("ePresupuestoCons")
+        cons.IdCapturaContable = polizas.GetOrCreateCapturaPoliza("PolizaCons").Id
+        cons.EsEmpresaConsolidadora = "S"
+        sistemas.Save(cons)
+        Return sistemas.GetEntityObjects("CONS")
+    End Function
+
+    <Fact>
+    Public Sub CompanyConsolidation_CopiesLastMonthsEntriesIntoTheConsolidatorsJournal()
+        Install()
+        Dim cons = Consolidadora()
+        Dim mes = Today.AddMonths(-1)
+        Dim cta = Cuenta("1")
+        Inserta("ePoliza", "CveCtaContable", cta, "Cargo", 400, "Credito", 0, "FolioPoliza", 900, "NumMovimiento", 1, "FechaPoliza", mes, "MesProceso", mes.Month, "AnioProceso", mes.Year, "NumReferencia", 1, "ReferenciaMovto", "C")
+        ' CONSOLIDA_EMPRESA with the member's key runs at once and closes (as EF_CIERRE_COMPLETO starts it).
+        Dim mensajes = Ejecuta("CONSOLIDA_EMPRESA", Nothing, "SINF")
+        Assert.Equal("Proceso de Consolidación terminado con éxito.", mensajes.Last())
+        Assert.Equal({cta & ":400:900:" & cons.IdCapturaContable}, Tabla("SELECT CveCtaContable, Cargo, FolioPolizaOriginal, IdCapturaContable FROM ePolizaCons WHERE CveCtaContable = '" & cta & "' AND num_doc > 0"))
+        Assert.Equal({mes.Month & ":" & mes.Year}, Tabla("SELECT ConsolidaMesNum, ConsolidaAnioEn FROM EmpresasConsolida WHERE ClaveSINF = 'SINF' AND num_doc > 0"))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetConsolidation_SumsTheMembersBudgetsIntoTheConsolidatorOfTheList()
+        Install()
+        Consolidadora()
+        Dim cta = Cuenta("4")
+        Inserta("ePresupuesto", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", cta, "CveDepartamento", "50", "Saldo01", 120, "Saldo12", 30)
+        Dim lista As String() = Nothing
+        Dim mensajes = Ejecuta("CONSOLIDA_PRESUPUESTO", Sub(f)
+                                                            Dim combo = DirectCast(Miembro(f, "EmpresaComboBox"), ComboBox)
+                                                            lista = DirectCast(combo.DataSource, DataTable).Rows.Cast(Of DataRow)().Select(Function(r) r("Clave").ToString()).ToArray()
+                                                            combo.SelectedValue = "CONS"
+                                                            DirectCast(Miembro(f, "btnConsolidaEmpresa"), DevExpress.XtraBars.BarButtonItem).PerformClick()
+                                                        End Sub)
+        Assert.Equal({"CONS"}, lista)
+        Assert.Equal("Proceso de Consolidación terminado con éxito.", mensajes.Last())
+        Assert.Equal({"120:30"}, Tabla("SELECT Saldo01, Saldo12 FROM ePresupuestoCons WHERE CveCtaContable = '" & cta & "' AND CveAnioEjer = " & Today.Year & " AND num_doc > 0"))
+    End Sub
+
+    Private Shared Function Corre(sql As String, ParamArray p() As Object) As DataTable
+        Using cn As New SqlClient.SqlConnection(Cs()), cmd As New SqlClient.SqlCommand(sql, cn)
+            For i = 0 To p.Length - 2 Step 2
+                cmd.Parameters.AddWithValue(CStr(p(i)), p(i + 1))
+            Next
+            Dim t As New DataTable
+            Call New SqlClient.SqlDataAdapter(cmd).Fill(t)
+            Return t
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ReportProcedures_RunAsTheSummaryScriptsExecuteThem()
+        Install()
+        Dim dal As New LORVAVEX.MINETRA.SinfCore.DataLayer.CLS_BasicCxCReportDAL
+        Dim ingreso = Cuenta("4")
+        Inserta("eSaldo", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", ingreso, "CveDepartamento", "50", "Saldo02", 70, "MovMes03", 5, "Saldo03", 75)
+        Inserta("ePoliza", "CveCtaContable", ingreso, "Cargo", 0, "Credito", 33, "FechaPoliza", #3/9/2001#, "NumReferencia", 1, "ReferenciaMovto", "R")
+        Dim resultados = Corre(dal.GetEstadodeResultadosXdeptoScript(), "@MES", 3, "@YEAR", Today.Year, "@DEPTO", "50").Select("CveCtaContable = '" & ingreso & "'").Single()
+        Assert.Equal({70.0, 5.0, 75.0}, {CDbl(resultados("SaldoInicial")), CDbl(resultados("Movimientos")), CDbl(resultados("SaldoFinal"))})
+        Dim polizas = Corre(dal.GetPolizasXFechaResumenScript(), "@INITIALDATE", #3/1/2001#, "@FINALDATE", #3/31/2001#)
+        Assert.Equal(33.0, CDbl(polizas.Select("CveCtaContable = '" & ingreso & "'").Single()("Credito")))
+    End Sub
+
+End Class
