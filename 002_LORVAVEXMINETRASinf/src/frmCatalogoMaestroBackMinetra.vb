@@ -39,7 +39,7 @@ Public Class frmCatalogoMaestroBackMinetra
                 End If
 
                 ' The window closes after one run, whether it succeeded, failed or was skipped.
-                Me.Dispose()
+                Me.Close()
 
 
             End If
