@@ -37,8 +37,10 @@ Public Class SinfCorePostingTests
         Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
         Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
         cliente = Cuenta("105") : ingresos = Cuenta("401") : iva = Cuenta("208")
-        SqlHelper.ExecuteNonQuery("DELETE FROM eConfigGral", Cs())
-        Insert("eConfigGral", "CveCtaIva16", iva, "CveCtaIva11", iva, "CveCtaAjuste", ingresos)
+        Call New CLS_ConfigGralBAL().InsertaRegistrosDefault()
+        Dim cfg As New CLS_BookDataset("eConfigGral", "num_doc > 0")
+        cfg.HeaderTable.Rows(0)("CveCtaIva16") = iva : cfg.HeaderTable.Rows(0)("CveCtaIva11") = iva : cfg.HeaderTable.Rows(0)("CveCtaAjuste") = ingresos
+        cfg.Update()
         Dim rfc = "T" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper()
         Insert("eClient", "RFC", rfc, "RazonSocial", "CLIENTE " & rfc, "CveCtaContable", cliente)
         Dim prod = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)
