@@ -105,10 +105,18 @@ namespace DevExpress.XtraWizard
             index = i;
             var page = Pages[i];
             page.Visible = true;
-            string body = page is WelcomeWizardPage w ? w.IntroductionText : page is CompletionWizardPage c ? c.FinishText : page.DescriptionText;
-            title.Text = page.Text + (string.IsNullOrEmpty(body) ? "" : Environment.NewLine + body);
+            ShowTitle();
             UpdateButtons();
             SelectedPageChanged?.Invoke(this, EventArgs.Empty);
+        }
+
+        // The form's Load may still change the page texts: they are read again when the wizard is shown.
+        protected override void OnVisibleChanged(EventArgs e) { base.OnVisibleChanged(e); if (SelectedPage != null) ShowTitle(); }
+        void ShowTitle()
+        {
+            var page = SelectedPage;
+            string body = page is WelcomeWizardPage w ? w.IntroductionText : page is CompletionWizardPage c ? c.FinishText : page.DescriptionText;
+            title.Text = page.Text + (string.IsNullOrEmpty(body) ? "" : Environment.NewLine + body);
         }
 
         void UpdateButtons()

@@ -221,14 +221,15 @@ Namespace BusinessLayer
 
     Public Class CLS_PrivemexDepositantesBAL
         Inherits CLS_SinfBookBase
-        Protected Overrides ReadOnly Property Book As String = "ePrivemexDepositantes"
-        Protected Overrides ReadOnly Property FieldList As String() = {"ClientId:CLAVE:20", "RFC:TEXTO:13", "Nombre:TEXTO:200", "Correo:TEXTO:100", "CLABE:TEXTO:18", "ResponseId:NUMERO:10"}
+        Public Const BookName As String = "ePrivemexDepositantes"
+        Protected Overrides ReadOnly Property Book As String = BookName
+        Protected Overrides ReadOnly Property FieldList As String() = {"ClientId:CLAVE:20", "RFC:TEXTO:13", "Nombre:TEXTO:200", "Correo:TEXTO:100", "CLABE:TEXTO:18", "ResponseId:NUMERO:10", "Codigo:NUMERO:10", "Mensaje:TEXTO:255"}
 
-        ''' <summary>Clients of eClient: 0 not yet registered as depositors (by RFC), 1 registered, any other value all.</summary>
+        ''' <summary>Clients of eClient: 0 not yet registered as depositors (the bank answers each by its alias, the client's num_doc), 1 registered, any other value all.</summary>
         Public Function GetTableClients(ByVal Filtro As Integer) As DataTable
             Dim cli = HeaderTable("eClient"), dep = HeaderTable(Book)
             Dim sql = "SELECT c.* FROM " & cli & " c WHERE c.num_doc > 0"
-            If Filtro = 0 Or Filtro = 1 Then sql &= " AND " & If(Filtro = 0, "NOT ", "") & "EXISTS (SELECT 1 FROM " & dep & " d WHERE d.num_doc > 0 AND d.RFC = c.RFC)"
+            If Filtro = 0 Or Filtro = 1 Then sql &= " AND " & If(Filtro = 0, "NOT ", "") & "EXISTS (SELECT 1 FROM " & dep & " d WHERE d.num_doc > 0 AND d.ClientId = c.num_doc)"
             Return Table("", sql)
         End Function
 

@@ -41,9 +41,12 @@ Namespace DataLayer
             Return If(t.Rows.Count = 0, Nothing, GetEntityObject(t.Rows(0)))
         End Function
 
+        ''' <summary>A copy of the stored row, not yet in its table (the answer screen adds it to the table itself).</summary>
         Public Function GetEntityRow(ByVal Id As Integer) As DataRow
             Dim t = Rows(" AND num_doc = @p0", Id)
-            Return If(t.Rows.Count = 0, Nothing, t.Rows(0))
+            If t.Rows.Count = 0 Then Return Nothing
+            Dim r = t.NewRow() : r.ItemArray = t.Rows(0).ItemArray : t.Rows.Clear()
+            Return r
         End Function
 
         Public Function GetEntityRow(ByVal EntityObject As CLS_PrivemexRespuestasInfo) As DataRow
@@ -62,12 +65,24 @@ Namespace DataLayer
         End Function
 
         Public Function Insert(ByVal EntityObject As CLS_PrivemexRespuestasInfo) As Integer
+            SaveDepositantes(EntityObject)
             Return CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(BookName, Values(EntityObject), Nothing, SinfSql.Conn(ConnectionString))
         End Function
 
         Public Function Update(ByVal EntityObject As CLS_PrivemexRespuestasInfo) As Integer
+            SaveDepositantes(EntityObject)
             Return CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(BookName, Values(EntityObject), Nothing, EntityObject.Id, SinfSql.Conn(ConnectionString))
         End Function
+
+        ''' <summary>The depositors of the answer go to ePrivemexDepositantes under its ResponseId (replacing those stored before).</summary>
+        Private Sub SaveDepositantes(ByVal EntityObject As CLS_PrivemexRespuestasInfo)
+            If EntityObject.Depositantes Is Nothing Then Return
+            Dim book = CLS_PrivemexDepositantesBAL.BookName
+            SinfSql.Exec(ConnectionString, "DELETE FROM " & SinfSql.HeaderTable(book, ConnectionString) & " WHERE num_doc > 0 AND ResponseId = @p0", EntityObject.ResponseId)
+            For Each d In EntityObject.Depositantes
+                CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, GetType(CLS_PrivemexDepositantesInfo.FieldName).GetFields().Where(Function(f) f.Name <> "Id").Select(Function(f) New CLS_FieldValues(CStr(f.GetValue(Nothing)), GetType(CLS_PrivemexDepositantesInfo).GetProperty(f.Name).GetValue(d, Nothing))).ToList(), Nothing, SinfSql.Conn(ConnectionString))
+            Next
+        End Sub
 
         Public Function Delete(ByVal Id As Integer) As Integer
             Return SinfSql.Exec(ConnectionString, "DELETE FROM " & SinfSql.HeaderTable(BookName, ConnectionString) & " WHERE num_doc = @p0", Id)
