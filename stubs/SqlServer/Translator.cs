@@ -38,6 +38,7 @@ class Translator
                 QuerySpecification q => q.TopRowFilter != null,
                 SelectScalarExpression s => s.ColumnName != null && s.ColumnName.FirstTokenIndex < s.Expression.FirstTokenIndex,
                 UpdateSpecification u => u.FromClause != null,
+                BooleanComparisonExpression bc => IsNullWithNumber(bc),
                 _ => false
             };
             if (want) Add(n);
@@ -230,9 +231,14 @@ class Translator
             case UpdateSpecification u: return UpdateFrom(u);
             case QueryParenthesisExpression p: return "SELECT * FROM " + Render(p.FirstTokenIndex, p.LastTokenIndex);
             case FunctionCall f: return Function(f);
+            // ISNULL(nvarchar column, 0) = 0: SQL Server compares the text as a number; SQLite's ifnull has no affinity
+            case BooleanComparisonExpression bc: return $"CAST({Render(bc.FirstExpression)} AS NUMERIC)" + Render(bc.FirstExpression.LastTokenIndex + 1, bc.LastTokenIndex);
         }
         return Render(n.FirstTokenIndex, n.LastTokenIndex);
     }
+
+    static bool IsNullWithNumber(BooleanComparisonExpression bc) => bc.SecondExpression is IntegerLiteral or NumericLiteral
+        && bc.FirstExpression is FunctionCall f && f.FunctionName.Value.Equals("isnull", StringComparison.OrdinalIgnoreCase);
 
     string Function(FunctionCall f)
     {

@@ -64,6 +64,10 @@ Public Class xSIP110010
                 Reloj.Stop()
                 Dim bal As New CLS_PrivemexRespuestasBAL()
                 ResponseInfo = bal.GetEntityObject(archivo, ResponseInfo)
+                ' The bank answers each depositor by its alias (the client's num_doc); its RFC comes from the clients sent.
+                For Each d In If(ResponseInfo.Depositantes, New List(Of CLS_PrivemexDepositantesInfo))
+                    d.RFC = SelectedClients.Select("num_doc = " & d.ClientId).Select(Function(r) r("RFC").ToString).FirstOrDefault()
+                Next
                 bal.Save(ResponseInfo)
                 WasProcessed = True
                 Close()
