@@ -9,6 +9,7 @@ Public Class SinfCoreTests
         Database.SignIn()
         Dim bal As New CLS_PrivemexRespuestasBAL()
         Call New CLS_Book().VerifyBookStruct(bal.GetBookStructure("SinfCore"))
+        Call New CLS_Book().VerifyBookStruct(New CLS_PrivemexDepositantesBAL().GetBookStructure("SinfCore"))
         Dim xml = IO.Path.Combine(IO.Path.GetTempPath(), "privemex_" & Guid.NewGuid().ToString("N") & ".xml")
         IO.File.WriteAllText(xml,
             "<HubResponse><HubResult id=""4711"" estado=""terminado"" codigo=""3"" />" &
