@@ -161,7 +161,7 @@ Public Class SinfOptionsTests
         Dim padre = Cuenta()
         Dim hija = padre & "-01"
         LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("eCuentaContable", New List(Of CLS_FieldValues) From {
-            New CLS_FieldValues("CveCtaContable", hija), New CLS_FieldValues("Descripcion", "Caja chica"), New CLS_FieldValues("CveCuentaPadre", padre)}, Nothing, Cs())
+            New CLS_FieldValues("CveCtaContable", hija), New CLS_FieldValues("Descripcion", "Caja chica"), New CLS_FieldValues("TipoCuenta", "1"), New CLS_FieldValues("CveCuentaPadre", padre)}, Nothing, Cs())
         Assert.StartsWith("Columnas de nivel actualizadas", Ejecuta("FILLLEVEL", Nothing).Single())
         Dim t = SqlHelper.ExecuteDatatable("SELECT Nivel1, TextoNivel1, Nivel2, TextoNivel2, Nivel3 FROM eCuentaContable WHERE CveCtaContable = '" & hija & "'", Cs())
         Assert.Equal({padre, "Caja", hija, "Caja chica", ""}, t.Rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray())
