@@ -36,7 +36,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
     ''' Counts errors caught during a run. It is reset to 0 when processing starts.
     ''' </summary>
     Dim HasAnError As Integer
-    Dim ConfigBAL As CLS_ConfigGralBAL
+    Dim ConfigBAL As New CLS_ConfigGralBAL
     Dim ConfigInfo As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Sinf.CLS_GeneralConfigInfo
     Dim ePoliza_Dataset As LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookDataset
 

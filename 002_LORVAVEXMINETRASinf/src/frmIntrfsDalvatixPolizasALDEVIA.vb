@@ -64,7 +64,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
         End Set
     End Property
 
-    Private Sub frmIntrfsDalvatixPolizas_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmIntrfsDalvatixPolizas_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             FormNameBarStaticItem.Caption = "frmIntrfsDalvatixPolizasCOPA"
             FhaInicial.DateTime = Now

@@ -235,9 +235,9 @@ Namespace eBook.BusinessLayer.InternalBooks
             If info.Id = 0 Then info.Id = If(GetMatriculas(info.Serie)?.Id, 0)
             Return Db.Save(ConnectionString, "dbMatricula", info)
         End Function
-        ''' <summary>Consumes one folio of the series.</summary>
+        ''' <summary>Hands back the last folio drawn from the series (an entry that was not saved).</summary>
         Public Sub DescuentaFolio(ByVal serie As String)
-            Exec(ConnectionString, "UPDATE dbMatricula SET NextFol = NextFol + 1 WHERE Serie = @s", "@s", serie)
+            Exec(ConnectionString, "UPDATE dbMatricula SET NextFol = NextFol - 1 WHERE Serie = @s", "@s", serie)
         End Sub
     End Class
 
@@ -250,12 +250,20 @@ Namespace eBook.BusinessLayer.InternalBooks
         Public Function GetSimpleHelpTable() As DataTable
             Return Table(ConnectionString, "SELECT Id AS NUM_DOC, * FROM dbPolicyConfig ORDER BY Id")
         End Function
-        ''' <summary>Next entry folio of the capture's book in that year and month (last + 1).</summary>
+        ''' <summary>Draws the next entry folio of that year and month from its folio series (dbMatricula, key yymm), never
+        ''' below the last folio of the capture's book + 1: entries built before they are saved each get their own.</summary>
         Public Function GetNextFolio_Serie_AnioMesProceso(ByVal anio As Integer, ByVal mes As Integer, ByVal idCaptura As Integer) As Integer
             Dim p = GetPolicyInfo(idCaptura)
             If p Is Nothing Then Throw New Exception("No existe la captura de pólizas " & idCaptura)
             Dim b = New eBOOK.DataLayer.CLS_Conf_Bloq With {.ConnectionString = ConnectionString}.GetBook(p.BookId)
-            Return ToInt(Scalar(ConnectionString, "SELECT MAX(FolioPoliza) FROM [" & b.HeaderTableName & "] WHERE AnioProceso = @a AND MesProceso = @m", "@a", anio, "@m", mes)) + 1
+            Dim ultimo = ToInt(Scalar(ConnectionString, "SELECT MAX(FolioPoliza) FROM [" & b.HeaderTableName & "] WHERE AnioProceso = @a AND MesProceso = @m", "@a", anio, "@m", mes))
+            Dim serie = (anio Mod 100).ToString("00") & mes.ToString("00")
+            Dim m As New CLS_MatriculaBAL With {.ConnectionString = ConnectionString}
+            Dim info = If(m.GetMatriculas(serie), New CLS_MatriculaInfo With {.Serie = serie, .Descripcion = "Polizas: " & serie})
+            Dim folio = Math.Max(info.NextFol, ultimo + 1)
+            info.NextFol = folio + 1
+            m.Update(info)
+            Return folio
         End Function
     End Class
 

@@ -712,7 +712,7 @@ Namespace BusinessLayer
                 End If
                 If Not String.IsNullOrWhiteSpace(Estatus) AndAlso Estatus = "C" Then
                     row_Ins("ReferenciaMovto") = "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, "")
-                Else
+                ElseIf EsCancelacion Then
                     row_Ins("ReferenciaMovto") = If(Estatus = "P", "CANCELA PAG/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""), "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""))
                 End If
 
@@ -800,7 +800,7 @@ Namespace BusinessLayer
                 End If
                 If Not String.IsNullOrWhiteSpace(Estatus) AndAlso Estatus = "C" Then
                     row_Ins("ReferenciaMovto") = "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, "")
-                Else
+                ElseIf EsCancelacion Then
                     row_Ins("ReferenciaMovto") = If(Estatus = "P", "CANCELA PAG/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""), "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""))
                 End If
 
