@@ -7,7 +7,8 @@ Imports LORVAVEX.MINETRA.Sinf.Classes
 Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>The posting variants of SinfCore (ALDEVIA), run as Sinf runs them.</summary>
+''' <summary>The site variants of SinfCore's invoice and receipt postings (ALDEVIA, DorlaTix): ALDEVIA's invoices as Sinf
+''' posts them (COPA_INTFACT), the others through their library entries (no caller in the program).</summary>
 Public Class SinfCoreVariantsTests
 
     Private Shared Function Cs() As String
@@ -28,14 +29,84 @@ Public Class SinfCoreVariantsTests
         Return c
     End Function
 
-    ''' <summary>A book of the site's own (no installer makes it) with text fields, emptied; its table is <paramref name="tabla"/>.</summary>
+    ''' <summary>A book of the site's own (no installer makes it) with text fields; its table is <paramref name="tabla"/>.</summary>
     Private Shared Sub LibroPropio(nombre As String, tabla As String, ParamArray campos() As String)
         Dim c As New CLS_Template_Field_Collection
         c.AddRange(campos.Select(Function(x, i) New CLS_Template_Fields With {.FieldName = x, .FieldType = "TEXTO", .Length = 50, .Description = x, .SectionType = "E", .TabIndex = i + 1}))
         Call New CLS_Book().VerifyBookStruct(New CLS_BookStructure("Sinf.Tests", New CLS_BookInfo With {.Name = nombre, .HeaderTableName = tabla, .Description = nombre}, "",
                                                                    New CLS_Template With {.Description = nombre, .Fields = c}))
-        SqlHelper.ExecuteNonQuery("DELETE FROM [" & tabla & "]", Cs())
     End Sub
+
+    ''' <summary>The site's own text fields added to an installed book, when missing.</summary>
+    Private Shared Sub Campos(libro As String, ParamArray nombres() As String)
+        Dim b = New CLS_Book().GetBook(libro)
+        Dim t As New CLS_Template(b.TemplateId)
+        Dim nuevos = nombres.Where(Function(n) Not t.Fields.Any(Function(x) x.FieldName = n)).ToList()
+        If nuevos.Count = 0 Then Return
+        Dim i = t.Fields.Count
+        For Each n In nuevos
+            i += 1
+            t.Fields.Add(New CLS_Template_Fields With {.FieldName = n, .FieldType = "TEXTO", .Length = 50, .Description = n, .SectionType = "E", .TabIndex = i})
+        Next
+        Call New CLS_Book().VerifyBookStruct(b, t)
+    End Sub
+
+    Private Class Caso
+        Public S As LORVAVEX.MINETRA.Satelites.Dalvatix.CLS_SerieInfo, Book As CLS_BookInfo, NumDoc, Folio As Integer, Fecha As Date, Rfc As String
+        Public Cliente, Iva, IvaCobrado, Ingresos, Cobrado, Pendientes, Banco As String
+    End Class
+
+    ''' <summary>Installers, accounts, the general configuration, a client and a product with their accounts, and a stamped
+    ''' invoice of series <paramref name="serie"/> for 100 + 16% VAT in the process month. The series and document types as
+    ''' Sinf reads them (books eFact_Folios, eFact_OperType), and the sites' own books and fields: ALDEVIA's
+    ''' configCOPAcontabiliz, dbENC217 and the service of each journal line, DorlaTix's client and product accounts.</summary>
+    Private Shared Function Factura(serie As String) As Caso
+        Dim c As New Caso With {.S = DalvatixStampingTests.Setup(serie)}
+        Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
+        Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
+        c.Cliente = Cuenta("105") : c.Iva = Cuenta("208") : c.Pendientes = Cuenta("107") : c.Ingresos = Cuenta("401") : c.Cobrado = Cuenta("402") : c.Banco = Cuenta("102") : c.IvaCobrado = Cuenta("209")
+        SqlHelper.ExecuteNonQuery("DELETE FROM eConfigGral", Cs())
+        Insert("eConfigGral", "CveCtaIva16", c.Iva, "CveCtaIva11", c.Iva, "SOLBENOCtaBancosCom", c.Banco, "CveCtaAjuste", c.Ingresos,
+               "AfectaIVAenPagosCxC", "S", "CveCtaIvaTrasladado16", c.IvaCobrado)
+        Campos("ePoliza", "CopaConceptoSer")
+        Campos("eClient", "CtaMonedaExtran", "CtaComplementar")
+        Campos("eProduct", "CveCtaEfectivam")
+        c.Rfc = "A" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper()
+        Insert("eClient", "RFC", c.Rfc, "RazonSocial", "CLIENTE " & c.Rfc, "NombreComercial", "CLIENTE", "CveCtaContable", c.Cliente)
+        Dim prod = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Insert("eProduct", "Code", prod, "Clave", prod, "Descripcion", "Cuota", "CveCtaContable", c.Ingresos, "CveDepto", "07", "Departamento", "07", "CveDeptoContable", "50", "CveCtaEfectivam", c.Cobrado)
+        LibroPropio("eFact_OperType", "eFact_OperType", "CFDType", "CFDdirection", "TypeDescription")
+        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM eFact_OperType WHERE NUM_DOC > 0", Cs())) = 0 Then Insert("eFact_OperType", "CFDType", "1", "CFDdirection", "0", "TypeDescription", "Factura")
+        LibroPropio("eFact_Folios", "eFact_Folios", "Series", "OperationType", "BookId", "Active")
+        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM eFact_Folios WHERE Series = '" & serie & "' AND NUM_DOC > 0", Cs())) = 0 Then Insert("eFact_Folios", "Series", serie, "OperationType", "1", "BookId", c.S.BookId.ToString(), "Active", "1")
+        LibroPropio("configCOPAcontabiliz", "configCOPAcontabiliz", "CuentaFctPendCb")
+        SqlHelper.ExecuteNonQuery("DELETE FROM configCOPAcontabiliz", Cs())
+        Insert("configCOPAcontabiliz", "CuentaFctPendCb", c.Pendientes)
+        LibroPropio("DeptosCOPA", "dbENC217", "CveDepto", "CveDepartamento")
+
+        Dim vars As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProjectVariableBAL With {.ConnectionString = Cs()}
+        c.Fecha = New Date(CInt(vars.GetProjectVariable("Polizas", "Polizas", "AnioProceso").NumeroValue), CInt(vars.GetProjectVariable("Polizas", "Polizas", "MesProceso").NumeroValue), 15)
+        c.NumDoc = DalvatixStampingTests.NewOperacion(c.S).Id
+        c.Book = New CLS_Book().GetBook(c.S.BookId)
+        c.Folio = CInt(SqlHelper.ExecuteScalar("SELECT COALESCE(MAX(FolioNumber), 0) + 1 FROM [" & c.Book.HeaderTableName & "]", Cs()))
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, IsCancelled = 0, TotalAPagar = 116, IvaCalculado = 16, numIVA = 16, Descuento = 0, ISHImporte = 0, Propina = 0, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', NombreComercial = 'CLIENTE', Moneda = 'MXN', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
+            c.Book.HeaderTableName, c.Folio, serie, c.Rfc, c.Fecha, c.NumDoc), Cs())
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}' WHERE NUM_DOC = {2}", c.Book.DetailTableName, prod, c.NumDoc), Cs())
+        Return c
+    End Function
+
+    ''' <summary>The invoice's journal lines on the case's accounts under the search keys <paramref name="claves"/>, as
+    ''' key:account:debit:credit:P (in entry <paramref name="poliza"/>) or A (another entry); a CAN key goes with a CANCELA text.</summary>
+    Private Shared Function Lineas(c As Caso, poliza As Integer, claves As String) As String()
+        Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito, CveBusqueda1, FolioPoliza, ReferenciaMovto FROM ePoliza WHERE NumPoliza = {0} AND CveCtaContable IN ('{1}', '{2}', '{3}', '{4}', '{5}', '{6}', '{7}') AND CveBusqueda1 IN ({8}) AND num_doc > 0",
+                                                         c.Folio, c.Cliente, c.Iva, c.Pendientes, c.Ingresos, c.Cobrado, c.Banco, c.IvaCobrado, claves), Cs())
+        Assert.All(t.Rows.Cast(Of DataRow)(), Sub(r) Assert.Equal(r(3).ToString().StartsWith("CAN"), r(5).ToString().StartsWith("CANCELA")))
+        Return t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(3), r(0), CDbl(r(1)), CDbl(r(2)), If(CInt(r(4)) = poliza, "P", "A"))).OrderBy(Function(x) x).ToArray()
+    End Function
+
+    Private Shared Function Orden(ParamArray l() As String) As String()
+        Return l.OrderBy(Function(x) x).ToArray()
+    End Function
 
     ''' <summary>Runs a Sinf option as the main window does: message boxes are answered (and their text kept), the
     ''' option's own window is handed to <paramref name="alAbrir"/> once it shows, then closed.</summary>
@@ -68,79 +139,77 @@ Public Class SinfCoreVariantsTests
 
     <Fact>
     Public Sub AldeviaInvoice_FromCOPA_INTFACT_ChargesTheClient_AndPassesTheIncomeThroughPendingCollection()
-        Dim s = DalvatixStampingTests.Setup("ALD")
-        Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
-        Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
-        Dim cliente = Cuenta("105"), iva = Cuenta("208"), pendientes = Cuenta("107"), ingresos = Cuenta("401")
-        SqlHelper.ExecuteNonQuery("DELETE FROM eConfigGral", Cs())
-        Insert("eConfigGral", "CveCtaIva16", iva, "CveCtaIva11", iva)
-        Dim rfc = "A" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper()
-        Insert("eClient", "RFC", rfc, "RazonSocial", "CLIENTE " & rfc, "CveCtaContable", cliente)
-        Dim prod = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Insert("eProduct", "Code", prod, "Clave", prod, "Descripcion", "Cuota", "CveCtaContable", ingresos, "CveDepto", "07", "Departamento", "07")
-        ' The Dalvatix series and document types as Sinf reads them, and the ALDEVIA site's own configuration books.
-        LibroPropio("eFact_OperType", "eFact_OperType", "CFDType", "CFDdirection", "TypeDescription")
-        Insert("eFact_OperType", "CFDType", "1", "CFDdirection", "0", "TypeDescription", "Factura")
-        LibroPropio("eFact_Folios", "eFact_Folios", "Series", "OperationType", "BookId", "Active")
-        Insert("eFact_Folios", "Series", s.Serie, "OperationType", "1", "BookId", s.BookId.ToString(), "Active", "1")
-        LibroPropio("configCOPAcontabiliz", "configCOPAcontabiliz", "CuentaFctPendCb")
-        Insert("configCOPAcontabiliz", "CuentaFctPendCb", pendientes)
-        LibroPropio("DeptosCOPA", "dbENC217", "CveDepto", "CveDepartamento")
-        ' The site's journal carries the service of each line (the ALDEVIA posting writes it).
-        Dim diario = New CLS_Book().GetBook("ePoliza")
-        Dim plantilla As New CLS_Template(diario.TemplateId)
-        If Not plantilla.Fields.Any(Function(x) x.FieldName = "CopaConceptoSer") Then
-            plantilla.Fields.Add(New CLS_Template_Fields With {.FieldName = "CopaConceptoSer", .FieldType = "TEXTO", .Length = 50, .Description = "Servicio", .SectionType = "E", .TabIndex = plantilla.Fields.Count + 1})
-            Call New CLS_Book().VerifyBookStruct(diario, plantilla)
-        End If
-
-        ' A stamped invoice of 100 + 16% VAT inside the process month.
-        Dim vars As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProjectVariableBAL With {.ConnectionString = Cs()}
-        Dim fecha = New Date(CInt(vars.GetProjectVariable("Polizas", "Polizas", "AnioProceso").NumeroValue), CInt(vars.GetProjectVariable("Polizas", "Polizas", "MesProceso").NumeroValue), 15)
-        Dim o = DalvatixStampingTests.NewOperacion(s)
-        Dim book = New CLS_Book().GetBook(s.BookId)
-        Dim folio = CInt(SqlHelper.ExecuteScalar("SELECT COALESCE(MAX(FolioNumber), 0) + 1 FROM [" & book.HeaderTableName & "]", Cs()))
-        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, IsCancelled = 0, TotalAPagar = 116, IvaCalculado = 16, numIVA = 16, Descuento = 0, ISHImporte = 0, Propina = 0, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', NombreComercial = 'CLIENTE', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
-            book.HeaderTableName, folio, s.Serie, rfc, fecha, o.Id), Cs())
-        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}' WHERE NUM_DOC = {2}", book.DetailTableName, prod, o.Id), Cs())
-
+        Dim c = Factura("ALD")
         ' COPA_INTFACT: the day's invoices (or cancellations) of the series shown, then processed; the grid row of the invoice.
         Dim procesa = Function(boton As String) As DataRow
                           Dim filas As DataTable = Nothing
                           Dim mensajes = Ejecuta("COPA_INTFACT", Sub(f)
-                                                                     DirectCast(Ctl(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
-                                                                     DirectCast(Ctl(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
+                                                                     DirectCast(Ctl(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                                     DirectCast(Ctl(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
                                                                      Dim series = DirectCast(Ctl(f, "SerieFacturas"), ComboBox)
-                                                                     series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = s.Serie)
+                                                                     series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = c.S.Serie)
                                                                      DirectCast(Ctl(f, boton), DevExpress.XtraBars.BarItem).PerformClick()
                                                                      DirectCast(Ctl(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
                                                                      filas = DirectCast(DirectCast(Ctl(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
                                                                  End Sub)
-                          Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = folio)
+                          Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = c.Folio)
                           Assert.True(fila("Mensaje").ToString().StartsWith("<SI> Importada Folio: "), String.Join(" | ", mensajes) & " / " & fila("Mensaje").ToString())
                           Return fila
                       End Function
-        ' Lines of the invoice on its accounts: key:account:debit:credit, P in the entry <paramref name="poliza"/>, A in its auxiliary.
-        Dim lineas = Function(poliza As Integer, claves As String)
-                         Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito, CveBusqueda1, FolioPoliza, ReferenciaMovto FROM ePoliza WHERE NumReferencia = {0} AND CveCtaContable IN ('{1}', '{2}', '{3}', '{4}') AND CveBusqueda1 IN ({5}) AND num_doc > 0",
-                                                                          folio, cliente, iva, pendientes, ingresos, claves), Cs())
-                         Assert.All(t.Rows.Cast(Of DataRow)(), Sub(r) Assert.Equal(r(3).ToString().StartsWith("CAN"), r(5).ToString().StartsWith("CANCELA")))
-                         Return t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(3), r(0), CDbl(r(1)), CDbl(r(2)), If(CInt(r(4)) = poliza, "P", "A"))).OrderBy(Function(x) x).ToArray()
-                     End Function
 
         Dim emitida = CInt(procesa("btnViewInvoices")("cxcFolioPoliza"))
-        Assert.Equal(emitida.ToString(), SqlHelper.ExecuteScalar("SELECT cxcFolioPoliza FROM [" & book.HeaderTableName & "] WHERE NUM_DOC = " & o.Id, Cs()).ToString())
+        Assert.Equal(emitida.ToString(), SqlHelper.ExecuteScalar("SELECT cxcFolioPoliza FROM [" & c.Book.HeaderTableName & "] WHERE NUM_DOC = " & c.NumDoc, Cs()).ToString())
         ' The invoice's entry: client charged 116, VAT credited 16, 100 credited to pending collection; its auxiliary entry
         ' (a folio of its own) moves the 100 from pending collection to the product's income account.
-        Assert.Equal({"FAC:" & cliente & ":116:0:P", "FAC:" & iva & ":0:16:P", "FAC:" & pendientes & ":0:100:P",
-                      "FAC_AUX:" & ingresos & ":0:100:A", "FAC_AUX:" & pendientes & ":100:0:A"}.OrderBy(Function(x) x).ToArray(), lineas(emitida, "'FAC', 'FAC_AUX'"))
+        Assert.Equal(Orden("FAC:" & c.Cliente & ":116:0:P", "FAC:" & c.Iva & ":0:16:P", "FAC:" & c.Pendientes & ":0:100:P",
+                           "FAC_AUX:" & c.Ingresos & ":0:100:A", "FAC_AUX:" & c.Pendientes & ":100:0:A"), Lineas(c, emitida, "'FAC', 'FAC_AUX'"))
 
         ' Cancelled the same day: the cancellation reverses both entries; the invoice is not posted again.
-        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsCancelled = 1, CancelledOn = '{1:yyyy-MM-dd}' WHERE NUM_DOC = {2}", book.HeaderTableName, fecha, o.Id), Cs())
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsCancelled = 1, CancelledOn = '{1:yyyy-MM-dd}' WHERE NUM_DOC = {2}", c.Book.HeaderTableName, c.Fecha, c.NumDoc), Cs())
         Dim cancelada = CInt(procesa("btnViewCancelInvoices")("cxcFolioPolizaCanc"))
-        Assert.Equal({"CAN:" & cliente & ":0:116:P", "CAN:" & iva & ":16:0:P", "CAN:" & pendientes & ":100:0:P",
-                      "CAN_AUX:" & ingresos & ":100:0:A", "CAN_AUX:" & pendientes & ":0:100:A"}.OrderBy(Function(x) x).ToArray(), lineas(cancelada, "'CAN', 'CAN_AUX'"))
-        Assert.Equal(5, lineas(emitida, "'FAC', 'FAC_AUX'").Length)
+        Assert.Equal(Orden("CAN:" & c.Cliente & ":0:116:P", "CAN:" & c.Iva & ":16:0:P", "CAN:" & c.Pendientes & ":100:0:P",
+                           "CAN_AUX:" & c.Ingresos & ":100:0:A", "CAN_AUX:" & c.Pendientes & ":0:100:A"), Lineas(c, cancelada, "'CAN', 'CAN_AUX'"))
+        Assert.Equal(5, Lineas(c, emitida, "'FAC', 'FAC_AUX'").Length)
+    End Sub
+
+    <Fact>
+    Public Sub DorlaTixInvoice_ThroughItsEntry_PostsOnce()
+        Dim c = Factura("DTX")
+        Dim bal As New LORVAVEX.MINETRA.SinfCore.BusinessLayer.CLS_ContabilizaDalvatix_DorlaTixBAL()
+        Dim msg = bal.ContabilizaFactura(c.Folio, c.S.BookId)
+        Assert.StartsWith("<SI> Importada Folio: ", msg)
+        Dim poliza = CInt(msg.Substring(22))
+        Assert.Equal(Orden("FAC:" & c.Cliente & ":116:0:P", "FAC:" & c.Iva & ":0:16:P", "FAC:" & c.Ingresos & ":0:100:P"), Lineas(c, poliza, "'FAC'"))
+        Assert.DoesNotContain("<SI>", New LORVAVEX.MINETRA.SinfCore.BusinessLayer.CLS_ContabilizaDalvatix_DorlaTixBAL().ContabilizaFactura(c.Folio, c.S.BookId))
+    End Sub
+
+    ''' <summary>The invoice paid in full on the 15th of the process month, as a receipt screen hands it to the posting: one
+    ''' journal-shaped row per invoice paid (its series, folio, client account and the amount paid as Credito).</summary>
+    Private Shared Function Pago(c As Caso) As CLS_BookDataset
+        Dim d As New CLS_BookDataset("ePoliza", "1 > 2")
+        Dim r = d.HeaderTable.NewRow()
+        r("NumReferencia") = c.Folio : r("SerieReferencia") = c.S.Serie : r("CveCtaContable") = c.Cliente : r("Credito") = 116 : r("Moneda") = "MXN" : r("Paridad") = 1 : r("UUIDxml") = ""
+        d.HeaderTable.Rows.Add(r)
+        Return d
+    End Function
+
+    <Fact>
+    Public Sub AldeviaReceipt_ThroughItsEntry_ChargesTheBankCreditsTheClient_WithItsAuxiliaryEntry()
+        Dim c = Factura("ALP")
+        Dim folio = New CLS_ContabilizaPagoCxC_ALDEVIAbal().ContabilizaPagoCxC_ALDEVIA(c.Cliente, 116, c.Banco, c.Fecha, Pago(c))
+        ' The receipt's entry (bank, client, and the product's share between pending collection and income) and its
+        ' auxiliary entry, whose folio (the last drawn) the posting returns.
+        Assert.Equal(Orden("PAGO:" & c.Banco & ":116:0:A", "PAGO:" & c.Cliente & ":0:116:A", "PAGO:" & c.Pendientes & ":100:0:A", "PAGO:" & c.Ingresos & ":0:100:A",
+                           "PAGO_AUX:" & c.Pendientes & ":0:100:P", "PAGO_AUX:" & c.Ingresos & ":100:0:P"), Lineas(c, folio, "'PAGO', 'PAGO_AUX'"))
+    End Sub
+
+    <Fact>
+    Public Sub DorlaTixReceipt_ThroughItsEntry_ChargesTheBankCreditsTheClient_TheVatAndTheCollectedIncome()
+        Dim c = Factura("DTP")
+        Dim folio = New CLS_ContabilizaPagoCxC_DorlaTixBAL().ContabilizaPagoCxC(c.Rfc, c.Cliente, 116, c.Banco, c.Fecha, Pago(c))
+        ' VAT passes from "to be transferred" to "transferred"; the product's income from accrued to collected.
+        Assert.Equal(Orden("PAGO:" & c.Banco & ":116:0:P", "PAGO:" & c.Cliente & ":0:116:P", "PAGO:" & c.Iva & ":16:0:P", "PAGO:" & c.IvaCobrado & ":0:16:P",
+                           "PAGO:" & c.Ingresos & ":100:0:P", "PAGO:" & c.Cobrado & ":0:100:P"), Lineas(c, folio, "'PAGO'"))
     End Sub
 
 End Class
