@@ -8,7 +8,8 @@ Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
 ''' <summary>The site variants of SinfCore's invoice and receipt postings (ALDEVIA, DorlaTix): ALDEVIA's invoices as Sinf
-''' posts them (COPA_INTFACT), the others through their library entries (no caller in the program).</summary>
+''' posts them (COPA_INTFACT), the others through their library entries (no caller in the program); the overdue-invoice
+''' semaphore of receivables.</summary>
 Public Class SinfCoreVariantsTests
 
     Private Shared Function Cs() As String
@@ -108,9 +109,9 @@ Public Class SinfCoreVariantsTests
         Return l.OrderBy(Function(x) x).ToArray()
     End Function
 
-    ''' <summary>Runs a Sinf option as the main window does: message boxes are answered (and their text kept), the
-    ''' option's own window is handed to <paramref name="alAbrir"/> once it shows, then closed.</summary>
-    Private Shared Function Ejecuta(clave As String, alAbrir As Action(Of Form)) As List(Of String)
+    ''' <summary>Runs a Sinf option as the main window does: message boxes are answered (and their text kept); each other
+    ''' window is handed to <paramref name="alAbrir"/> once it shows, and closed when that says it is done (else offered again).</summary>
+    Private Shared Function Ejecuta(clave As String, alAbrir As Func(Of Form, Boolean)) As List(Of String)
         Dim mensajes As New List(Of String), vistos As New HashSet(Of Form)
         Using reloj As New Timer With {.Interval = 100}
             AddHandler reloj.Tick, Sub()
@@ -121,8 +122,7 @@ Public Class SinfCoreVariantsTests
                                                f.DialogResult = DialogResult.OK
                                            Else
                                                f.BeginInvoke(Sub()
-                                                                 alAbrir(f)
-                                                                 f.Close()
+                                                                 If alAbrir(f) Then f.Close() Else vistos.Remove(f)
                                                              End Sub)
                                            End If
                                        Next
@@ -131,6 +131,10 @@ Public Class SinfCoreVariantsTests
             Call New CLS_MenuOption(clave).PerformOption()
         End Using
         Return mensajes
+    End Function
+
+    Private Shared Function Controles(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Controles(x)))
     End Function
 
     Private Shared Function Ctl(f As Form, nombre As String) As Object
@@ -143,7 +147,7 @@ Public Class SinfCoreVariantsTests
         ' COPA_INTFACT: the day's invoices (or cancellations) of the series shown, then processed; the grid row of the invoice.
         Dim procesa = Function(boton As String) As DataRow
                           Dim filas As DataTable = Nothing
-                          Dim mensajes = Ejecuta("COPA_INTFACT", Sub(f)
+                          Dim mensajes = Ejecuta("COPA_INTFACT", Function(f)
                                                                      DirectCast(Ctl(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
                                                                      DirectCast(Ctl(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
                                                                      Dim series = DirectCast(Ctl(f, "SerieFacturas"), ComboBox)
@@ -151,7 +155,8 @@ Public Class SinfCoreVariantsTests
                                                                      DirectCast(Ctl(f, boton), DevExpress.XtraBars.BarItem).PerformClick()
                                                                      DirectCast(Ctl(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
                                                                      filas = DirectCast(DirectCast(Ctl(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
-                                                                 End Sub)
+                                                                     Return True
+                                                                 End Function)
                           Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = c.Folio)
                           Assert.True(fila("Mensaje").ToString().StartsWith("<SI> Importada Folio: "), String.Join(" | ", mensajes) & " / " & fila("Mensaje").ToString())
                           Return fila
@@ -210,6 +215,28 @@ Public Class SinfCoreVariantsTests
         ' VAT passes from "to be transferred" to "transferred"; the product's income from accrued to collected.
         Assert.Equal(Orden("PAGO:" & c.Banco & ":116:0:P", "PAGO:" & c.Cliente & ":0:116:P", "PAGO:" & c.Iva & ":16:0:P", "PAGO:" & c.IvaCobrado & ":0:16:P",
                            "PAGO:" & c.Ingresos & ":100:0:P", "PAGO:" & c.Cobrado & ":0:100:P"), Lineas(c, folio, "'PAGO'"))
+    End Sub
+
+    <Fact>
+    Public Sub OverdueInvoicesSemaphore_ListsThePostedInvoiceWithItsBalanceAndDays()
+        Dim c = Factura("SMF")
+        Assert.StartsWith("<SI>", New CLS_ContabilizaDalvatixBAL().ContabilizaFactura(c.Folio.ToString(), c.S.BookId))
+        Dim corte = c.Fecha.AddDays(40)
+        Dim filas As DataTable = Nothing
+        ' PG (as the CxC ribbon's "Semáforo de Facturas VENCIDAS"): the CxC semaphore's screen asks its report's cut-off date.
+        Dim mensajes = Ejecuta("PG", Function(f)
+                                         Dim caja = Controles(f).OfType(Of TextBox)().FirstOrDefault()
+                                         If caja IsNot Nothing Then
+                                             caja.Text = corte.ToString("yyyy-MM-dd")
+                                             Controles(f).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+                                             Return False
+                                         End If
+                                         filas = TryCast(Controles(f).OfType(Of DevExpress.XtraGrid.GridControl)().First().DataSource, DataTable)
+                                         Return filas IsNot Nothing
+                                     End Function)
+        Assert.Empty(mensajes)
+        Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) r("CveCtaContable").ToString() = c.Cliente)
+        Assert.Equal({CStr(c.Folio), "116", "40"}, {CStr(CInt(fila("#FACTURA"))), CStr(CDbl(fila("SALDO_PENDIENTE"))), CStr(CInt(fila("DIAS")))})
     End Sub
 
 End Class
