@@ -7,8 +7,8 @@ Imports LORVAVEX.MINETRA.Sinf.Classes
 Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>The site variants of SinfCore's invoice and receipt postings (ALDEVIA, DorlaTix): ALDEVIA's invoices as Sinf
-''' posts them (COPA_INTFACT), the others through their library entries (no caller in the program); the overdue-invoice
+''' <summary>The site variants of SinfCore's invoice and receipt postings (ALDEVIA, DorlaTix): ALDEVIA's invoices and credit notes as
+''' Sinf posts them (COPA_INTFACT), the others through their library entries (no caller in the program); the overdue-invoice
 ''' semaphore of receivables.</summary>
 Public Class SinfCoreVariantsTests
 
@@ -61,7 +61,7 @@ Public Class SinfCoreVariantsTests
     ''' invoice of series <paramref name="serie"/> for 100 + 16% VAT in the process month. The series and document types as
     ''' Sinf reads them (books eFact_Folios, eFact_OperType), and the sites' own books and fields: ALDEVIA's
     ''' configCOPAcontabiliz, dbENC217 and the service of each journal line, DorlaTix's client and product accounts.</summary>
-    Private Shared Function Factura(serie As String) As Caso
+    Private Shared Function Factura(serie As String, Optional tipo As Integer = 1) As Caso
         Dim c As New Caso With {.S = DalvatixStampingTests.Setup(serie)}
         Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
         Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
@@ -77,9 +77,12 @@ Public Class SinfCoreVariantsTests
         Dim prod = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Insert("eProduct", "Code", prod, "Clave", prod, "Descripcion", "Cuota", "CveCtaContable", c.Ingresos, "CveDepto", "07", "Departamento", "07", "CveDeptoContable", "50", "CveCtaEfectivam", c.Cobrado)
         LibroPropio("eFact_OperType", "eFact_OperType", "CFDType", "CFDdirection", "TypeDescription")
-        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM eFact_OperType WHERE NUM_DOC > 0", Cs())) = 0 Then Insert("eFact_OperType", "CFDType", "1", "CFDdirection", "0", "TypeDescription", "Factura")
+        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM eFact_OperType WHERE NUM_DOC > 0", Cs())) = 0 Then
+            Insert("eFact_OperType", "CFDType", "1", "CFDdirection", "0", "TypeDescription", "Factura")
+            Insert("eFact_OperType", "CFDType", "2", "CFDdirection", "0", "TypeDescription", "Nota de crédito")
+        End If
         LibroPropio("eFact_Folios", "eFact_Folios", "Series", "OperationType", "BookId", "Active")
-        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM eFact_Folios WHERE Series = '" & serie & "' AND NUM_DOC > 0", Cs())) = 0 Then Insert("eFact_Folios", "Series", serie, "OperationType", "1", "BookId", c.S.BookId.ToString(), "Active", "1")
+        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM eFact_Folios WHERE Series = '" & serie & "' AND NUM_DOC > 0", Cs())) = 0 Then Insert("eFact_Folios", "Series", serie, "OperationType", CStr(tipo), "BookId", c.S.BookId.ToString(), "Active", "1")
         LibroPropio("configCOPAcontabiliz", "configCOPAcontabiliz", "CuentaFctPendCb")
         SqlHelper.ExecuteNonQuery("DELETE FROM configCOPAcontabiliz", Cs())
         Insert("configCOPAcontabiliz", "CuentaFctPendCb", c.Pendientes)
@@ -141,28 +144,31 @@ Public Class SinfCoreVariantsTests
         Return f.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(f)
     End Function
 
+    ''' <summary>COPA_INTFACT as a user runs it: the documents of type <paramref name="tipo"/> (1 invoices, 2 credit notes) of the
+    ''' case's series and date shown by <paramref name="boton"/> (invoices or cancellations), then processed; the document's grid row.</summary>
+    Private Shared Function Interfase(c As Caso, boton As String, tipo As Integer) As DataRow
+        Dim filas As DataTable = Nothing
+        Dim mensajes = Ejecuta("COPA_INTFACT", Function(f)
+                                                   DirectCast(Ctl(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                   DirectCast(Ctl(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                   Dim tipos = DirectCast(Ctl(f, "TiposOperacion"), ComboBox)
+                                                   tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = tipo)
+                                                   Dim series = DirectCast(Ctl(f, "SerieFacturas"), ComboBox)
+                                                   series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = c.S.Serie)
+                                                   DirectCast(Ctl(f, boton), DevExpress.XtraBars.BarItem).PerformClick()
+                                                   DirectCast(Ctl(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                   filas = DirectCast(DirectCast(Ctl(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                   Return True
+                                               End Function)
+        Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = c.Folio)
+        Assert.True(fila("Mensaje").ToString().StartsWith("<SI> Importada Folio: "), String.Join(" | ", mensajes) & " / " & fila("Mensaje").ToString())
+        Return fila
+    End Function
+
     <Fact>
     Public Sub AldeviaInvoice_FromCOPA_INTFACT_ChargesTheClient_AndPassesTheIncomeThroughPendingCollection()
         Dim c = Factura("ALD")
-        ' COPA_INTFACT: the day's invoices (or cancellations) of the series shown, then processed; the grid row of the invoice.
-        Dim procesa = Function(boton As String) As DataRow
-                          Dim filas As DataTable = Nothing
-                          Dim mensajes = Ejecuta("COPA_INTFACT", Function(f)
-                                                                     DirectCast(Ctl(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
-                                                                     DirectCast(Ctl(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
-                                                                     Dim series = DirectCast(Ctl(f, "SerieFacturas"), ComboBox)
-                                                                     series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = c.S.Serie)
-                                                                     DirectCast(Ctl(f, boton), DevExpress.XtraBars.BarItem).PerformClick()
-                                                                     DirectCast(Ctl(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
-                                                                     filas = DirectCast(DirectCast(Ctl(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
-                                                                     Return True
-                                                                 End Function)
-                          Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = c.Folio)
-                          Assert.True(fila("Mensaje").ToString().StartsWith("<SI> Importada Folio: "), String.Join(" | ", mensajes) & " / " & fila("Mensaje").ToString())
-                          Return fila
-                      End Function
-
-        Dim emitida = CInt(procesa("btnViewInvoices")("cxcFolioPoliza"))
+        Dim emitida = CInt(Interfase(c, "btnViewInvoices", 1)("cxcFolioPoliza"))
         Assert.Equal(emitida.ToString(), SqlHelper.ExecuteScalar("SELECT cxcFolioPoliza FROM [" & c.Book.HeaderTableName & "] WHERE NUM_DOC = " & c.NumDoc, Cs()).ToString())
         ' The invoice's entry: client charged 116, VAT credited 16, 100 credited to pending collection; its auxiliary entry
         ' (a folio of its own) moves the 100 from pending collection to the product's income account.
@@ -171,21 +177,27 @@ Public Class SinfCoreVariantsTests
 
         ' Cancelled the same day: the cancellation reverses both entries; the invoice is not posted again.
         SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsCancelled = 1, CancelledOn = '{1:yyyy-MM-dd}' WHERE NUM_DOC = {2}", c.Book.HeaderTableName, c.Fecha, c.NumDoc), Cs())
-        Dim cancelada = CInt(procesa("btnViewCancelInvoices")("cxcFolioPolizaCanc"))
+        Dim cancelada = CInt(Interfase(c, "btnViewCancelInvoices", 1)("cxcFolioPolizaCanc"))
         Assert.Equal(Orden("CAN:" & c.Cliente & ":0:116:P", "CAN:" & c.Iva & ":16:0:P", "CAN:" & c.Pendientes & ":100:0:P",
                            "CAN_AUX:" & c.Ingresos & ":100:0:A", "CAN_AUX:" & c.Pendientes & ":0:100:A"), Lineas(c, cancelada, "'CAN', 'CAN_AUX'"))
         Assert.Equal(5, Lineas(c, emitida, "'FAC', 'FAC_AUX'").Length)
     End Sub
 
     <Fact>
-    Public Sub DorlaTixInvoice_ThroughItsEntry_PostsOnce()
+    Public Sub DorlaTixInvoice_ThroughItsEntry_ChargesTheClient_AndPostsOnce()
         Dim c = Factura("DTX")
-        Dim bal As New LORVAVEX.MINETRA.SinfCore.BusinessLayer.CLS_ContabilizaDalvatix_DorlaTixBAL()
-        Dim msg = bal.ContabilizaFactura(c.Folio, c.S.BookId)
+        Dim msg = New CLS_ContabilizaDalvatix_DorlaTixBAL().ContabilizaFactura(c.Folio, c.S.BookId)
         Assert.StartsWith("<SI> Importada Folio: ", msg)
         Dim poliza = CInt(msg.Substring(22))
         Assert.Equal(Orden("FAC:" & c.Cliente & ":116:0:P", "FAC:" & c.Iva & ":0:16:P", "FAC:" & c.Ingresos & ":0:100:P"), Lineas(c, poliza, "'FAC'"))
-        Assert.DoesNotContain("<SI>", New LORVAVEX.MINETRA.SinfCore.BusinessLayer.CLS_ContabilizaDalvatix_DorlaTixBAL().ContabilizaFactura(c.Folio, c.S.BookId))
+        Assert.DoesNotContain("<SI>", New CLS_ContabilizaDalvatix_DorlaTixBAL().ContabilizaFactura(c.Folio, c.S.BookId))
+    End Sub
+
+    <Fact>
+    Public Sub AldeviaCreditNote_FromCOPA_INTFACT_CreditsTheClient_AndChargesVatAndIncome()
+        Dim c = Factura("ALN", 2)
+        Dim nota = CInt(Interfase(c, "btnViewInvoices", 2)("cxcFolioPoliza"))
+        Assert.Equal(Orden("FAC:" & c.Cliente & ":0:116:P", "FAC:" & c.Iva & ":16:0:P", "FAC:" & c.Ingresos & ":100:0:P"), Lineas(c, nota, "'FAC'"))
     End Sub
 
     ''' <summary>The invoice paid in full on the 15th of the process month, as a receipt screen hands it to the posting: one
