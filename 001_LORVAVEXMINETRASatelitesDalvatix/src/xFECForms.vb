@@ -11,8 +11,8 @@ Public MustInherit Class xFECBookScreen
     Private Shared ReadOnly BookNames As New Dictionary(Of String, String) From {
         {"xFEC220012", "eFact_EmailCfg"},
         {"xFEC230011", "eFact_Certificates"},
-        {"xFEC240011", "eFact_Series"},
-        {"xFEC240012", "eFact_Series"},
+        {"xFEC240011", "eFact_Folios"},
+        {"xFEC240012", "eFact_Folios"},
         {"xFEC260010", "eFact_FoliosControl"},
         {"xFEC790010", "eFact_FoliosControl"},
         {"xFEC530011", "eFact_PrintRules"},

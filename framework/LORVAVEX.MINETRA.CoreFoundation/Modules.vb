@@ -121,9 +121,9 @@ End Namespace
 Namespace eBook.DataLayer.Dalvatix
     Public Class CLS_SerieDAL
         Inherits CLS_BaseDataObject
-        ''' <summary>The series of payment receipts (OperationType PAG) of book eFact_Series.</summary>
+        ''' <summary>The series of payment receipts (OperationType PAG) of book eFact_Folios.</summary>
         Public Function GetSeriesPAG() As DataTable
-            Return Table(ConnectionString, "SELECT * FROM [" & eBOOK.DataLayer.Functions.GetHeaderTableName("eFact_Series", ConnectionString) & "] WHERE OperationType = @t", "@t", "PAG")
+            Return Table(ConnectionString, "SELECT * FROM [" & eBOOK.DataLayer.Functions.GetHeaderTableName("eFact_Folios", ConnectionString) & "] WHERE OperationType = @t", "@t", "PAG")
         End Function
     End Class
 End Namespace

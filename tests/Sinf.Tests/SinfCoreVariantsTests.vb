@@ -66,9 +66,10 @@ Public Class SinfCoreVariantsTests
         Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
         Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
         c.Cliente = Cuenta("105") : c.Iva = Cuenta("208") : c.Pendientes = Cuenta("107") : c.Ingresos = Cuenta("401") : c.Cobrado = Cuenta("402") : c.Banco = Cuenta("102") : c.IvaCobrado = Cuenta("209")
-        SqlHelper.ExecuteNonQuery("DELETE FROM eConfigGral", Cs())
-        Insert("eConfigGral", "CveCtaIva16", c.Iva, "CveCtaIva11", c.Iva, "SOLBENOCtaBancosCom", c.Banco, "CveCtaAjuste", c.Ingresos,
-               "AfectaIVAenPagosCxC", "S", "CveCtaIvaTrasladado16", c.IvaCobrado)
+        Call New CLS_ConfigGralBAL().InsertaRegistrosDefault()
+        Dim cfg As New CLS_BookDataset("eConfigGral", "num_doc > 0"), r = cfg.HeaderTable.Rows(0)
+        r("CveCtaIva16") = c.Iva : r("CveCtaIva11") = c.Iva : r("SOLBENOCtaBancosCom") = c.Banco : r("CveCtaAjuste") = c.Ingresos : r("AfectaIVAenPagosCxC") = "S" : r("CveCtaIvaTrasladado16") = c.IvaCobrado
+        cfg.Update()
         Campos("ePoliza", "CopaConceptoSer")
         Campos("eClient", "CtaMonedaExtran", "CtaComplementar")
         Campos("eProduct", "CveCtaEfectivam")
@@ -76,13 +77,11 @@ Public Class SinfCoreVariantsTests
         Insert("eClient", "RFC", c.Rfc, "RazonSocial", "CLIENTE " & c.Rfc, "NombreComercial", "CLIENTE", "CveCtaContable", c.Cliente)
         Dim prod = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Insert("eProduct", "Code", prod, "Clave", prod, "Descripcion", "Cuota", "CveCtaContable", c.Ingresos, "CveDepto", "07", "Departamento", "07", "CveDeptoContable", "50", "CveCtaEfectivam", c.Cobrado)
-        LibroPropio("eFact_OperType", "eFact_OperType", "CFDType", "CFDdirection", "TypeDescription")
-        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM eFact_OperType WHERE NUM_DOC > 0", Cs())) = 0 Then
+        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM [" & New CLS_Book().GetBook("eFact_OperType").HeaderTableName & "] WHERE NUM_DOC > 0", Cs())) = 0 Then
             Insert("eFact_OperType", "CFDType", "1", "CFDdirection", "0", "TypeDescription", "Factura")
             Insert("eFact_OperType", "CFDType", "2", "CFDdirection", "0", "TypeDescription", "Nota de crédito")
         End If
-        LibroPropio("eFact_Folios", "eFact_Folios", "Series", "OperationType", "BookId", "Active")
-        If CInt(SqlHelper.ExecuteScalar("SELECT COUNT(*) FROM eFact_Folios WHERE Series = '" & serie & "' AND NUM_DOC > 0", Cs())) = 0 Then Insert("eFact_Folios", "Series", serie, "OperationType", CStr(tipo), "BookId", c.S.BookId.ToString(), "Active", "1")
+        c.S.OperationType = tipo : Call New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_SerieBAL With {.ConnectionString = Cs()}.Save(c.S, False)
         LibroPropio("configCOPAcontabiliz", "configCOPAcontabiliz", "CuentaFctPendCb")
         SqlHelper.ExecuteNonQuery("DELETE FROM configCOPAcontabiliz", Cs())
         Insert("configCOPAcontabiliz", "CuentaFctPendCb", c.Pendientes)

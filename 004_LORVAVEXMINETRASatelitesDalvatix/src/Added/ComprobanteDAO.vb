@@ -255,7 +255,7 @@ Partial Public Class CLS_ComprobanteDAO
 
     ''' <summary>The folio series called FolioSerie.</summary>
     Public Function ValidFolioSerie(FolioSerie As String) As DataTable
-        Return ExecuteDatatable("SELECT * FROM [" & BookTable(DataLayer.CLS_SerieDAO.BookName) & "] WHERE NUM_DOC > 0 AND Serie = @s", {"@s"}, {FolioSerie})
+        Return ExecuteDatatable("SELECT * FROM [" & BookTable(DataLayer.CLS_SerieDAO.BookName) & "] WHERE NUM_DOC > 0 AND Series = @s", {"@s"}, {FolioSerie})
     End Function
 
     ''' <summary>How many CFDIs carry the purchase order.</summary>

@@ -48,7 +48,7 @@ Namespace BusinessLayer
         ''' <summary>The series read on the transaction's connection.</summary>
         Public Function GetSeriesBySerieWithTransact(Serie As String, Transaction As CLS_SqlCommandWithTransaction) As CLS_SerieInfo
             Dim id As Object
-            Using cmd As New SqlClient.SqlCommand("SELECT NUM_DOC FROM [" & MOD_Funciones.GetHeaderTableName(CLS_SerieDAO.BookName, ConnectionString) & "] WHERE NUM_DOC > 0 AND Serie = @s", Transaction.Connection, Transaction.Transaction)
+            Using cmd As New SqlClient.SqlCommand("SELECT NUM_DOC FROM [" & MOD_Funciones.GetHeaderTableName(CLS_SerieDAO.BookName, ConnectionString) & "] WHERE NUM_DOC > 0 AND Series = @s", Transaction.Connection, Transaction.Transaction)
                 cmd.Parameters.AddWithValue("@s", If(Serie, ""))
                 id = cmd.ExecuteScalar()
             End Using

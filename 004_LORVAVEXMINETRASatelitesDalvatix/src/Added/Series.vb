@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): folio series (book eFact_Series, folio ranges in its detail) and document types (book eFact_OperType).
+' Written from the callers (issue 9): folio series (book eFact_Folios, folio ranges in its detail) and document types (book eFact_OperType).
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.Dalvatix.DataLayer
@@ -37,13 +37,13 @@ End Class
 Namespace DataLayer
 Public Class CLS_SerieDAO
     Inherits CLS_BaseDataObject
-    Public Const BookName As String = "eFact_Series"
+    Public Const BookName As String = "eFact_Folios"
 
     Public Function GetSeries(Optional where As String = "", Optional values As Object() = Nothing) As List(Of CLS_SerieInfo)
         Dim table As String = GetHeaderTableName(BookName, ConnectionString)
         Dim l As New List(Of CLS_SerieInfo)
         Dim cols As String() = If(values Is Nothing, Nothing, {"@p"})
-        For Each r As DataRow In ExecuteDatatable("SELECT * FROM [" & table & "] WHERE NUM_DOC > 0" & where & " ORDER BY NUM_DOC", cols, values).Rows
+        For Each r As DataRow In ExecuteDatatable("SELECT *, Series AS Serie FROM [" & table & "] WHERE NUM_DOC > 0" & where & " ORDER BY NUM_DOC", cols, values).Rows
             Dim s As New CLS_SerieInfo With {.Id = CInt(r("NUM_DOC"))}
             For Each p In GetType(CLS_SerieInfo).GetProperties()
                 If p.Name <> "Id" AndAlso p.CanWrite AndAlso r.Table.Columns.Contains(p.Name) AndAlso Not IsDBNull(r(p.Name)) AndAlso p.PropertyType IsNot GetType(List(Of CLS_FoliosInfo)) Then p.SetValue(s, CTypeDynamic(r(p.Name), p.PropertyType), Nothing)
@@ -54,13 +54,13 @@ Public Class CLS_SerieDAO
     End Function
 
     Public Function GetSerieBySerie(serie As String) As CLS_SerieInfo
-        Return GetSeries(" AND Serie = @p", {serie}).FirstOrDefault()
+        Return GetSeries(" AND Series = @p", {serie}).FirstOrDefault()
     End Function
 
     ''' <summary>The invoice (not retention) series; filter is a condition on the user-series book (alias us), e.g. us.AsignadoAUsuario='X'.</summary>
     Public Function GetSeriesComprobantes(Optional filter As String = "") As List(Of CLS_SerieInfo)
         Dim w As String = " AND (IsRetencion IS NULL OR IsRetencion = 0)"
-        If filter <> "" Then w &= " AND Serie IN (SELECT us.Serie FROM [" & GetHeaderTableName("eFact_UserSerie", ConnectionString) & "] us WHERE " & filter & ")"
+        If filter <> "" Then w &= " AND Series IN (SELECT us.Serie FROM [" & GetHeaderTableName("eFact_UserSerie", ConnectionString) & "] us WHERE " & filter & ")"
         Return GetSeries(w)
     End Function
 End Class
@@ -120,7 +120,7 @@ Namespace BusinessLayer
             Dim f As New List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)
             For Each p In GetType(CLS_SerieInfo).GetProperties().Where(Function(x) x.Name <> "Id" AndAlso x.Name <> "Folios")
                 Dim v = p.GetValue(SerieInfo, Nothing)
-                f.Add(New LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues(p.Name, If(TypeOf v Is Boolean, If(CBool(v), 1, 0), v)))
+                f.Add(New LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues(If(p.Name = "Serie", "Series", p.Name), If(TypeOf v Is Boolean, If(CBool(v), 1, 0), v)))
             Next
             If SerieInfo.Id > 0 Then
                 LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.UpdateinBook(CLS_SerieDAO.BookName, f, Nothing, SerieInfo.Id, ConnectionString)
@@ -139,7 +139,7 @@ Namespace BusinessLayer
             Dim book As New CLS_BookInfo With {.Name = CLS_SerieDAO.BookName, .Description = "Series y folios", .ModuleName = AssemblyName, .IsForModule = True}
             Dim tpl As New CLS_Template With {.Description = CLS_SerieDAO.BookName, .Version = TemplateVersion}
             Dim i As Integer = 0
-            For Each f In {"Serie|TEXTO|25", "Rfc|TEXTO|13", "OperationType|NUMERO|0", "BookId|NUMERO|0", "NextFolio|NUMERO|0", "FirstFolio|NUMERO|0", "LastFolio|NUMERO|0",
+            For Each f In {"Series|TEXTO|25", "Rfc|TEXTO|13", "OperationType|NUMERO|0", "BookId|NUMERO|0", "NextFolio|NUMERO|0", "FirstFolio|NUMERO|0", "LastFolio|NUMERO|0",
                            "ApprovalNumber|NUMERO|0", "ApprovalYear|NUMERO|0", "SerialKey|TEXTO|200", "Active|NUMERO|0", "TimbraFactura|NUMERO|0", "OmitirFactura|NUMERO|0", "IsRetencion|NUMERO|0"}
                 Dim p = f.Split("|"c)
                 tpl.Fields.Add(New CLS_Template_Fields With {.FieldName = p(0), .Description = p(0), .FieldType = p(1), .Length = CInt(p(2)), .SectionType = "E", .TabIndex = i})
