@@ -10,55 +10,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>Sinf's options started as the main window starts them (CLS_MenuOption.PerformOption), their dialogs answered.</summary>
 Public Class SinfOptionsTests
 
-    ''' <summary>Answers the modal windows an option opens on this thread: a message box gets Respuesta (OK when it has
-    ''' one button) and its text is kept; any other window is handed to AlAbrir once it shows, then closed.</summary>
-    Private NotInheritable Class Dialogos
-        Implements IDisposable
-        Public ReadOnly Mensajes As New List(Of String)
-        Public Respuesta As DialogResult = DialogResult.Yes
-        Public AlAbrir As Action(Of Form) = Sub(f)
-                                            End Sub
-        Private ReadOnly Reloj As New Timer With {.Interval = 100}
-        Private ReadOnly Vistos As New HashSet(Of Form)
-
-        Public Sub New()
-            AddHandler Reloj.Tick, AddressOf Atiende
-            Reloj.Start()
-        End Sub
-
-        Private Sub Atiende(sender As Object, e As EventArgs)
-            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
-                Dim texto = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                If texto IsNot Nothing Then
-                    If Not Vistos.Add(f) Then Continue For
-                    Mensajes.Add(CStr(texto.GetValue(f)))
-                    Dim botones = DirectCast(f.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
-                    f.DialogResult = If(botones.Count(Function(b) b IsNot Nothing) = 1, DialogResult.OK, Respuesta)
-                ElseIf Vistos.Add(f) Then
-                    ' Run after this tick, so that the message boxes AlAbrir brings up are answered too.
-                    f.BeginInvoke(Sub()
-                                      AlAbrir(f)
-                                      f.Close()
-                                  End Sub)
-                End If
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Reloj.Dispose()
-        End Sub
-    End Class
-
-    Private Shared Function Ejecuta(clave As String, alAbrir As Action(Of Form), ParamArray parametros() As String) As List(Of String)
-        Using d As New Dialogos
-            If alAbrir IsNot Nothing Then d.AlAbrir = alAbrir
-            Dim o As New CLS_MenuOption(clave)
-            o.ParameterList.AddRange(parametros)
-            o.PerformOption()
-            Return d.Mensajes
-        End Using
-    End Function
-
     Private Shared Function Controles(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Controles(x)))
     End Function
@@ -108,7 +59,7 @@ Public Class SinfOptionsTests
     <InlineData("CHK_CXP", "SELECT COUNT(*) FROM dbCONF_BLOQ WHERE DES_BLOQ = 'cxpDB00po14'")>
     Public Sub Installers_AskThenCreateTheirBooksAndRibbon(clave As String, comprobacion As String)
         Database.SignIn()
-        Dim mensajes = Ejecuta(clave, Nothing)
+        Dim mensajes = Dialogos.Ejecuta(clave, Nothing)
         Assert.Equal("Proceso de verificación terminado correctamente.", mensajes.Last())
         Assert.True(CInt(Scalar(comprobacion)) > 0)
     End Sub
@@ -118,7 +69,7 @@ Public Class SinfOptionsTests
         Install()
         Dim anio = Today.Year
         Dim cta = Cuenta(Linea(New Date(anio, 1, 10), 1000), Linea(New Date(anio, 1, 20), -400))
-        Dim mensajes = Ejecuta("CIERRES CIERRE", Sub(f) Pulsa(f, "Ejecutar"), "1")
+        Dim mensajes = Dialogos.Ejecuta("CIERRES CIERRE", Sub(f) Pulsa(f, "Ejecutar"), "1")
         Assert.Equal("Proceso terminado.", mensajes.Last())
         Assert.Equal(600.0, Saldo(cta, anio, "Saldo01"))
     End Sub
@@ -129,7 +80,7 @@ Public Class SinfOptionsTests
         Dim anio = Today.Year
         Dim cta = Cuenta(Linea(New Date(anio, 1, 10), 1000), Linea(New Date(anio, 2, 5), 50))
         ' The installed menus run "CIERRES RECALCULO" as the key CIERRES with the parameter RECALCULO.
-        Ejecuta("CIERRES", Sub(f)
+        Dialogos.Ejecuta("CIERRES", Sub(f)
                                Assert.Equal("Cierres: RECALCULO", f.Text)
                                Controles(f).OfType(Of NumericUpDown)().First().Value = 1
                                Pulsa(f, "Ejecutar")
@@ -142,7 +93,7 @@ Public Class SinfOptionsTests
         Install()
         Dim anio = Today.Year
         Dim cta = Cuenta(Linea(New Date(anio - 1, 12, 15), 700))
-        Ejecuta("CIERRES APERTURA", Sub(f) Pulsa(f, "Ejecutar"))
+        Dialogos.Ejecuta("CIERRES APERTURA", Sub(f) Pulsa(f, "Ejecutar"))
         Assert.Equal(700.0, Saldo(cta, anio - 1, "Saldo12"))
         Assert.Equal(700.0, Saldo(cta, anio, "Saldo00"))
     End Sub
@@ -151,7 +102,7 @@ Public Class SinfOptionsTests
     Public Sub TrialClose_ClosesFebruary2013()
         Install()
         Dim cta = Cuenta(Linea(#2/5/2013#, 250))
-        Assert.Equal({"Terminado..."}, Ejecuta("CIERRE_PRUEBA", Nothing))
+        Assert.Equal({"Terminado..."}, Dialogos.Ejecuta("CIERRE_PRUEBA", Nothing))
         Assert.Equal(250.0, Saldo(cta, 2013, "Saldo02"))
     End Sub
 
@@ -162,7 +113,7 @@ Public Class SinfOptionsTests
         Dim hija = padre & "-01"
         LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("eCuentaContable", New List(Of CLS_FieldValues) From {
             New CLS_FieldValues("CveCtaContable", hija), New CLS_FieldValues("Descripcion", "Caja chica"), New CLS_FieldValues("TipoCuenta", "1"), New CLS_FieldValues("CveCuentaPadre", padre)}, Nothing, Cs())
-        Assert.StartsWith("Columnas de nivel actualizadas", Ejecuta("FILLLEVEL", Nothing).Single())
+        Assert.StartsWith("Columnas de nivel actualizadas", Dialogos.Ejecuta("FILLLEVEL", Nothing).Single())
         Dim t = SqlHelper.ExecuteDatatable("SELECT Nivel1, TextoNivel1, Nivel2, TextoNivel2, Nivel3 FROM eCuentaContable WHERE CveCtaContable = '" & hija & "'", Cs())
         Assert.Equal({padre, "Caja", hija, "Caja chica", ""}, t.Rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray())
     End Sub
@@ -171,7 +122,7 @@ Public Class SinfOptionsTests
     Public Sub GeneralConfig_StoresItsDefaultsAndOpensTheBook()
         Install()
         Dim abierto As String = Nothing
-        Ejecuta("CONFIG", Sub(f) abierto = f.Text)
+        Dialogos.Ejecuta("CONFIG", Sub(f) abierto = f.Text)
         Assert.True(CInt(Scalar("SELECT COUNT(*) FROM eConfigGral WHERE NUM_DOC > 0")) > 0)
         Assert.NotNull(abierto)
     End Sub
@@ -209,7 +160,7 @@ Public Class SinfOptionsTests
             New CLS_FieldValues("FechaPoliza", Today), New CLS_FieldValues("CveCtaCliente", cliente), New CLS_FieldValues("CveCtaBanco", banco),
             New CLS_FieldValues("numRefer", 77), New CLS_FieldValues("Descripcion", "Anticipo"), New CLS_FieldValues("MontoAnticipo", 500)}, Nothing, Cs())
 
-        Dim aviso = Ejecuta("SINFECUA_CXCANTICIPOS", Nothing, doc.ToString()).Last()
+        Dim aviso = Dialogos.Ejecuta("SINFECUA_CXCANTICIPOS", Nothing, doc.ToString()).Last()
         Assert.True(aviso.StartsWith("Asiento contable registrado correctamente"), aviso)
         Dim folio = CInt(Scalar("SELECT FolioPoliza FROM cxcAnticipos WHERE NUM_DOC = " & doc))
         Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito, FolioPoliza FROM ePoliza WHERE CveCtaContable IN ('{0}', '{1}') ORDER BY Cargo DESC", banco, cliente), Cs())

@@ -11,53 +11,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>Sinf's processing screens (journal imports, financial statements, consolidation) run as a user runs them.</summary>
 Public Class SinfProcessTests
 
-    ''' <summary>Answers the modal windows on this thread: a message box gets Yes (OK when it has one button) and its
-    ''' text is kept; another window is handed once to AlAbrir and closed when it is still open.</summary>
-    Private NotInheritable Class Dialogos
-        Implements IDisposable
-        Public ReadOnly Mensajes As New List(Of String)
-        Public AlAbrir As Action(Of Form) = Sub(f)
-                                            End Sub
-        Private ReadOnly Reloj As New Timer With {.Interval = 100}
-        Private ReadOnly Vistos As New HashSet(Of Form)
-
-        Public Sub New()
-            AddHandler Reloj.Tick, AddressOf Atiende
-            Reloj.Start()
-        End Sub
-
-        Private Sub Atiende(sender As Object, e As EventArgs)
-            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
-                If Not Vistos.Add(f) Then Continue For
-                Dim texto = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                If texto IsNot Nothing Then
-                    Mensajes.Add(CStr(texto.GetValue(f)))
-                    Dim botones = DirectCast(f.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
-                    f.DialogResult = If(botones.Count(Function(b) b IsNot Nothing) = 1, DialogResult.OK, DialogResult.Yes)
-                Else
-                    f.BeginInvoke(Sub()
-                                      AlAbrir(f)
-                                      If Not f.IsDisposed Then f.Close()
-                                  End Sub)
-                End If
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Reloj.Dispose()
-        End Sub
-    End Class
-
-    Private Shared Function Ejecuta(clave As String, alAbrir As Action(Of Form), ParamArray parametros() As String) As List(Of String)
-        Using d As New Dialogos
-            If alAbrir IsNot Nothing Then d.AlAbrir = alAbrir
-            Dim o As New CLS_MenuOption(clave)
-            o.ParameterList.AddRange(parametros)
-            o.PerformOption()
-            Return d.Mensajes
-        End Using
-    End Function
-
     Private Shared Function Miembro(o As Object, nombre As String) As Object
         Return o.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(o)
     End Function
@@ -134,7 +87,7 @@ Public Class SinfProcessTests
         Dim archivo = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
         IO.File.WriteAllLines(archivo, {"Fecha,Cuenta,Depto,Cargos,Creditos,ReferC,ReferN,SerieReferencia,UUID,TipoDoc,NoDoc,IdSupplier,Idgrupo",
                                         Today.ToString("yyyy-MM-dd") & "," & caja & ",50,80,0,QR,5,A,,,,,", Today.ToString("yyyy-MM-dd") & "," & banco & ",50,0,80,QR,5,A,,,,,"})
-        Dim mensajes = Ejecuta("QR_EXCEL", Sub(f)
+        Dim mensajes = Dialogos.Ejecuta("QR_EXCEL", Sub(f)
                                                Dim lee = GetType(LORVAVEX.MINETRA.Sinf.frmSinfProceso).GetMethod("LeeArchivo", BindingFlags.NonPublic Or BindingFlags.Static)
                                                GetType(LORVAVEX.MINETRA.Sinf.frmSinfProceso).GetMethod("Muestra", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {lee.Invoke(Nothing, {archivo})})
                                                f.Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.Cast(Of Control)()).OfType(Of Button)().First(Function(b) b.Text = "Contabilizar").PerformClick()
@@ -148,7 +101,7 @@ Public Class SinfProcessTests
     Public Sub MasterCatalog_EF_CATMAESTR_WritesBalanceAccountsUnderDepartment50()
         Install()
         Dim activo = Cuenta("1")
-        Dim mensajes = Ejecuta("EF_CATMAESTR", Nothing)
+        Dim mensajes = Dialogos.Ejecuta("EF_CATMAESTR", Nothing)
         Assert.Equal("Proceso terminado con éxito.", mensajes.Last())
         Assert.Equal({activo & ":" & activo & "50:50"}, Tabla("SELECT Cuenta, CuentaDepto, Depto FROM CatalogoMaestro WHERE Cuenta = '" & activo & "'"))
     End Sub
@@ -187,7 +140,7 @@ Public Class SinfProcessTests
         Dim cta = Cuenta("1")
         Inserta("ePoliza", "CveCtaContable", cta, "Cargo", 400, "Credito", 0, "FolioPoliza", 900, "NumMovimiento", 1, "FechaPoliza", mes, "MesProceso", mes.Month, "AnioProceso", mes.Year, "NumReferencia", 1, "ReferenciaMovto", "C")
         ' CONSOLIDA_EMPRESA with the member's key runs at once and closes (as EF_CIERRE_COMPLETO starts it).
-        Dim mensajes = Ejecuta("CONSOLIDA_EMPRESA", Nothing, "SINF")
+        Dim mensajes = Dialogos.Ejecuta("CONSOLIDA_EMPRESA", Nothing, "SINF")
         Assert.Equal("Proceso de Consolidación terminado con éxito.", mensajes.Last())
         Assert.Equal({cta & ":400:900:" & cons.IdCapturaContable}, Tabla("SELECT CveCtaContable, Cargo, FolioPolizaOriginal, IdCapturaContable FROM ePolizaCons WHERE CveCtaContable = '" & cta & "' AND num_doc > 0"))
         Assert.Equal({mes.Month & ":" & mes.Year}, Tabla("SELECT ConsolidaMesNum, ConsolidaAnioEn FROM EmpresasConsolida WHERE ClaveSINF = 'SINF' AND num_doc > 0"))
@@ -200,7 +153,7 @@ Public Class SinfProcessTests
         Dim cta = Cuenta("4")
         Inserta("ePresupuesto", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", cta, "CveDepartamento", "50", "Saldo01", 120, "Saldo12", 30)
         Dim lista As String() = Nothing
-        Dim mensajes = Ejecuta("CONSOLIDA_PRESUPUESTO", Sub(f)
+        Dim mensajes = Dialogos.Ejecuta("CONSOLIDA_PRESUPUESTO", Sub(f)
                                                             Dim combo = DirectCast(Miembro(f, "EmpresaComboBox"), ComboBox)
                                                             lista = DirectCast(combo.DataSource, DataTable).Rows.Cast(Of DataRow)().Select(Function(r) r("Clave").ToString()).ToArray()
                                                             combo.SelectedValue = "CONS"

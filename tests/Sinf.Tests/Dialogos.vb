@@ -1,0 +1,52 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports LORVAVEX.MINETRA.Sinf.Classes
+
+''' <summary>Answers the modal windows on this thread: a message box gets Yes (OK when it has one button) and its
+''' text is kept; another window is handed once to AlAbrir (after this tick, so that the message boxes it brings up
+''' are answered too) and closed when it is still open.</summary>
+Friend NotInheritable Class Dialogos
+    Implements IDisposable
+    Public ReadOnly Mensajes As New List(Of String)
+    Public AlAbrir As Action(Of Form) = Sub(f)
+                                        End Sub
+    Private ReadOnly Reloj As New Timer With {.Interval = 100}
+    Private ReadOnly Vistos As New HashSet(Of Form)
+
+    Public Sub New()
+        AddHandler Reloj.Tick, AddressOf Atiende
+        Reloj.Start()
+    End Sub
+
+    Private Sub Atiende(sender As Object, e As EventArgs)
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal).ToList()
+            If Not Vistos.Add(f) Then Continue For
+            Dim texto = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            If texto IsNot Nothing Then
+                Mensajes.Add(CStr(texto.GetValue(f)))
+                Dim botones = DirectCast(f.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
+                f.DialogResult = If(botones.Count(Function(b) b IsNot Nothing) = 1, DialogResult.OK, DialogResult.Yes)
+            Else
+                f.BeginInvoke(Sub()
+                                  AlAbrir(f)
+                                  If Not f.IsDisposed Then f.Close()
+                              End Sub)
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Reloj.Dispose()
+    End Sub
+
+    ''' <summary>Starts the option as the main window does (CLS_MenuOption.PerformOption) and returns the messages it showed.</summary>
+    Public Shared Function Ejecuta(clave As String, alAbrir As Action(Of Form), ParamArray parametros() As String) As List(Of String)
+        Using d As New Dialogos
+            If alAbrir IsNot Nothing Then d.AlAbrir = alAbrir
+            Dim o As New CLS_MenuOption(clave)
+            o.ParameterList.AddRange(parametros)
+            o.PerformOption()
+            Return d.Mensajes
+        End Using
+    End Function
+End Class
