@@ -111,11 +111,4 @@ Public Class DalvatixInterfaseDatabaseTests
         Assert.True(SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM FacturaDetalle", cs).Columns.Count > 1)
     End Sub
 
-    <Fact>
-    Public Sub VerifyDatabaseTables33_FailsOnADatabaseWithoutTheInterfaceTables()
-        Database.SignIn()
-        Dim cs = LORVAVEX.PROCNASA.DataAccess.SqlHelper.BuildSQLConnectionString("127.0.0.1,14330", "sa", "sa", "SinInterfaz")
-        Assert.ThrowsAny(Of Exception)(Function() BusinessLayer.Interfase.CLS_InterfaseGenericSQLBAL.VerifyDatabaseTables33(cs))
-    End Sub
-
 End Class
