@@ -26,6 +26,21 @@ namespace DevExpress.XtraEditors
     {
         public XtraForm() { IconOptions = new FormIconOptions(this); }
         public FormIconOptions IconOptions { get; }
+
+        /// <summary>Several screens close and dispose themselves from their own handlers while shown as dialogs; Mono's
+        /// ShowDialog then fails and leaves the disposed form as the thread's main form, so the dispose waits until the
+        /// dialog has ended.</summary>
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                Application.Idle -= DisposeWhenIdle;
+                if (Modal) { Application.Idle += DisposeWhenIdle; return; }
+            }
+            base.Dispose(disposing);
+        }
+
+        void DisposeWhenIdle(object sender, EventArgs e) { if (!Modal) Dispose(); }
     }
 
     public class StyleController : Component { }

@@ -164,6 +164,27 @@ Public Class SinfProcessTests
         Assert.Equal({"120:30"}, Tabla("SELECT Saldo01, Saldo12 FROM ePresupuestoCons WHERE CveCtaContable = '" & cta & "' AND CveAnioEjer = " & Today.Year & " AND num_doc > 0"))
     End Sub
 
+    <Fact>
+    Public Sub FullClose_EF_CIERRE_COMPLETO_ConsolidatesTheCompanyAndThenItsBudget()
+        Install()
+        Consolidadora()
+        Dim mes = Today.AddMonths(-1)
+        Dim cta = Cuenta("1"), ingreso = Cuenta("4")
+        Inserta("ePoliza", "CveCtaContable", cta, "Cargo", 250, "Credito", 0, "FolioPoliza", 901, "NumMovimiento", 1, "FechaPoliza", mes, "MesProceso", mes.Month, "AnioProceso", mes.Year, "NumReferencia", 1, "ReferenciaMovto", "C")
+        Inserta("ePresupuesto", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", ingreso, "CveDepartamento", "50", "Saldo01", 60)
+        Dim mensajes = Dialogos.Ejecuta("EF_CIERRE_COMPLETO", Sub(f)
+                                                         If TypeOf f Is LORVAVEX.MINETRA.Sinf.frmEFcierreCompleto Then
+                                                             f.Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.Cast(Of Control)()).OfType(Of Button)().First(Function(b) b.Text = "Preparar").PerformClick()
+                                                         ElseIf TypeOf f Is LORVAVEX.MINETRA.Sinf.frmConsolidaPresupuesto Then
+                                                             DirectCast(Miembro(f, "EmpresaComboBox"), ComboBox).SelectedValue = "CONS"
+                                                             DirectCast(Miembro(f, "btnConsolidaEmpresa"), DevExpress.XtraBars.BarButtonItem).PerformClick()
+                                                         End If
+                                                     End Sub, "SINF")
+        Assert.Equal(2, mensajes.Where(Function(m) m = "Proceso de Consolidación terminado con éxito.").Count())
+        Assert.Equal({cta & ":250"}, Tabla("SELECT CveCtaContable, Cargo FROM ePolizaCons WHERE CveCtaContable = '" & cta & "' AND num_doc > 0"))
+        Assert.Equal({"60"}, Tabla("SELECT Saldo01 FROM ePresupuestoCons WHERE CveCtaContable = '" & ingreso & "' AND num_doc > 0"))
+    End Sub
+
     Private Shared Function Corre(sql As String, ParamArray p() As Object) As DataTable
         Using cn As New SqlClient.SqlConnection(Cs()), cmd As New SqlClient.SqlCommand(sql, cn)
             For i = 0 To p.Length - 2 Step 2
