@@ -137,8 +137,8 @@ Namespace eBook.BusinessLayer
             Return r
         End Function
 
-        Friend Shared Function Ask(ByVal name As String, ByVal prompt As String, ByVal fieldType As String, Optional ByVal helpId As Integer = 0) As CLS_ReportQuestionInfo
-            Return New CLS_ReportQuestionInfo With {.FilterName = name, .FilterPrompt = prompt, .FieldType = fieldType, .CompareOperator = "=", .HelpId = helpId, .Obligatorio = True}
+        Friend Shared Function Ask(ByVal name As String, ByVal prompt As String, ByVal fieldType As String, Optional ByVal helpId As Integer = 0, Optional ByVal obligatorio As Boolean = True) As CLS_ReportQuestionInfo
+            Return New CLS_ReportQuestionInfo With {.FilterName = name, .FilterPrompt = prompt, .FieldType = fieldType, .CompareOperator = "=", .HelpId = helpId, .Obligatorio = obligatorio}
         End Function
     End Class
 

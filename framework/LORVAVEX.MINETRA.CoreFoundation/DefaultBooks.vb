@@ -237,6 +237,9 @@ Namespace eBook.BusinessLayer.DefaultBooks
         End Function
         Private Function Report(ByVal name As String, ByVal desc As String, ByVal cuentaBook As String, ByVal saldoBook As String, ByVal where As String, ByVal mensual As Boolean, ByVal depto As Boolean, Optional ByVal type As CLS_ReportInfo.eReportType = CLS_ReportInfo.eReportType.SQL) As CLS_ReportInfo
             Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
+            ' The procedure also takes department and level (EXECUTE USP_RPT_sinfEstadoDeResultados @MES, @YEAR, @DEPTO, NULL).
+            Dim proc = type = CLS_ReportInfo.eReportType.StoredProcedure
+            If proc Then where &= " AND (@DEPTO IS NULL OR s.CveDepartamento = @DEPTO) AND (@NIVEL IS NULL OR c.NivelSum <= @NIVEL)"
             Dim cols = If(mensual, {ByMonth("Saldo", -1), ByMonth("MovMes", 0), ByMonth("Saldo", 0)},
                           {"ISNULL(s.Saldo00, 0)", String.Join(" + ", Enumerable.Range(1, 12).Select(Function(i) "ISNULL(s.MovMes" & i.ToString("00") & ", 0)")), "ISNULL(s.Saldo12, 0)"})
             Dim sql = String.Format("SELECT s.CveCtaContable, c.Descripcion, {3}SUM({5}) AS SaldoInicial, SUM({6}) AS Movimientos, SUM({7}) AS SaldoFinal " &
@@ -245,6 +248,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
             ' Month before year, as the callers give them (EXECUTE USP_RPT_sinfEstadoDeResultados @MES, @YEAR; the balance of the opening entry).
             Dim qs As New List(Of CLS_ReportQuestionInfo) From {R.Ask("@ANIO", "Año", "NUMERO")}
             If mensual Then qs.Insert(0, R.Ask("@MES", "Mes", "NUMERO"))
+            If proc Then qs.AddRange({R.Ask("@DEPTO", "Departamento", "CLAVE", obligatorio:=False), R.Ask("@NIVEL", "Nivel", "NUMERO", obligatorio:=False)})
             Return R.GetOrCreate(type, name, desc, sql, qs.ToArray())
         End Function
         Public Function GetOrCreateBalanzaComprobacionReport(ByVal name As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal saldoBook As String, ByVal polizaBook As String) As CLS_ReportInfo
@@ -336,9 +340,18 @@ Namespace eBook.BusinessLayer.DefaultBooks
 
         Private Function PorFecha(ByVal name As String, ByVal desc As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal select_ As String, ByVal groupBy As String, Optional ByVal type As CLS_ReportInfo.eReportType = CLS_ReportInfo.eReportType.SQL) As CLS_ReportInfo
             Dim m As New eBOOK.DataLayer.CLS_MAESTRA With {.ConnectionString = ConnectionString}
+            Dim qs As New List(Of CLS_ReportQuestionInfo) From {R.Ask("@FECHAINI", "Fecha inicial", "FECHA"), R.Ask("@FECHAFIN", "Fecha final", "FECHA")}
+            ' The procedure also takes entry type, one entry per page, folio range and entry number
+            ' (EXECUTE USP_RPT_CXCPOLIZASXFECHA @INITIALDATE, @FINALDATE, NULL, NULL, NULL, NULL, NULL).
+            If type = CLS_ReportInfo.eReportType.StoredProcedure Then
+                groupBy = " AND (@TIPOPOLIZA IS NULL OR p.CveBusqueda1 = @TIPOPOLIZA) AND (@FOLINICIAL IS NULL OR p.FolioPoliza >= @FOLINICIAL)" &
+                    " AND (@FOLFINAL IS NULL OR p.FolioPoliza <= @FOLFINAL) AND (@NUMPOLIZA IS NULL OR p.NumPoliza >= @NUMPOLIZA)" & groupBy
+                qs.AddRange({R.Ask("@TIPOPOLIZA", "Tipo de póliza", "CLAVE", obligatorio:=False), R.Ask("@POLIZAXHOJA", "Póliza por hoja", "CLAVE", obligatorio:=False), R.Ask("@FOLINICIAL", "Folio inicial", "NUMERO", obligatorio:=False),
+                             R.Ask("@FOLFINAL", "Folio final", "NUMERO", obligatorio:=False), R.Ask("@NUMPOLIZA", "Número de póliza", "NUMERO", obligatorio:=False)})
+            End If
             Dim sql = String.Format("SELECT {2} FROM [{0}] p LEFT OUTER JOIN [{1}] c ON c.CveCtaContable = p.CveCtaContable WHERE p.FechaPoliza BETWEEN @FECHAINI AND @FECHAFIN{3}",
                 m.GetHeaderTableName(polizaBook), m.GetHeaderTableName(cuentaBook), select_, groupBy)
-            Return R.GetOrCreate(type, name, desc, sql, R.Ask("@FECHAINI", "Fecha inicial", "FECHA"), R.Ask("@FECHAFIN", "Fecha final", "FECHA"))
+            Return R.GetOrCreate(type, name, desc, sql, qs.ToArray())
         End Function
         Public Function GetOrCreatePolizasPorFechaReport(ByVal name As String, ByVal polizaBook As String, ByVal cuentaBook As String, ByVal deptoBook As String, ByVal polizaBook2 As String, ByVal claveBook As String) As CLS_ReportInfo
             Return PorFecha(name, "Pólizas por fecha", polizaBook, cuentaBook, "p.*, c.Descripcion AS DescripcionCuenta", " ORDER BY p.FechaPoliza, p.FolioPoliza, p.NumMovimiento", CLS_ReportInfo.eReportType.StoredProcedure)

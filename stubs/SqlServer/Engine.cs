@@ -401,6 +401,7 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
             return 0;
         }
         var p = (ProcedureStatementBody)Load(name, "P", out var tr);
+        if (args.Count > p.Parameters.Count) throw new SqlError(8144, $"Procedure or function {name} has too many arguments specified.");
         sc = new Scope();
         for (int i = 0; i < p.Parameters.Count; i++)
         {
