@@ -42,6 +42,14 @@ Public Class SinfCoreChequesTests
     End Function
 
     <Fact>
+    Public Sub ChequeGeneration_1254_WithNothingSelected_SaysSo_AndTheProgramGoesOn()
+        Install()
+        Call New CLS_GenDoctosPagoBAL().BorraDocumentosTab17()
+        Dim mensajes = Dialogos.Ejecuta("1254", Nothing)
+        Assert.StartsWith("Execute_GeneracCheques: No existen movimientos a Generar.", mensajes.Single())
+    End Sub
+
+    <Fact>
     Public Sub DocumentsToPay_SelectedOnes_BecomeACheque_ThatIsPosted()
         Install()
         Dim p = Proveedor(77)

@@ -289,8 +289,12 @@ Namespace Classes
         End Sub
 
         Private Sub Execute_GeneracCheques()
-            Dim r = New CLS_GeneracChequesBAL().GeneracionCheques()
-            MessageBox.Show("Generación de cheques terminada. " & Convert.ToString(r), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Try
+                Dim r = New CLS_GeneracChequesBAL().GeneracionCheques()
+                MessageBox.Show("Generación de cheques terminada. " & Convert.ToString(r), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Catch ex As Exception
+                MessageBox.Show("Execute_GeneracCheques: " & ex.Message)
+            End Try
         End Sub
 
         Private Sub Execute_EmisionCrearCheques(ByVal IdChequera As Integer, ByVal CveChequera As String, ByVal Cantidad As Double, ByVal FolioPoliza As Integer)
