@@ -8,10 +8,6 @@ Imports LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer
 ''' country/state catalogues, each through the program's own classes on the shared database.</summary>
 Public Class DalvatixJobsTests
 
-    Private Shared Function Cs() As String
-        Return DalvatixStampingTests.Cs()
-    End Function
-
     ''' <summary>An issued CFDI record as the program writes it after stamping (CLS_ComprobanteBAL.Save).</summary>
     Private Shared Function Issued(s As CLS_SerieInfo) As CLS_ComprobanteInfo
         Dim o = DalvatixStampingTests.NewOperacion(s)

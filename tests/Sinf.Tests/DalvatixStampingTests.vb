@@ -12,10 +12,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' program sets them up, then stamping. No folios can be bought (the licence service refuses), so stamping must stop.</summary>
 Public Class DalvatixStampingTests
 
-    Friend Shared Function Cs() As String
-        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
-    End Function
-
     ''' <summary>Installs the books, the issuer, a certificate valid today and series <paramref name="serie"/>.</summary>
     Friend Shared Function Setup(serie As String) As CLS_SerieInfo
         Database.SignIn()
@@ -104,11 +100,10 @@ Public Class DalvatixInterfaseDatabaseTests
     <Fact>
     Public Sub CreateDatabaseTables_MakesTheInterfaceTablesWithTheCfdi33Columns()
         Database.SignIn()
-        Dim cs = DalvatixStampingTests.Cs()
-        Assert.True(BusinessLayer.Interfase.CLS_InterfaseGenericSQLBAL.CreateDatabaseTables(cs))
-        Dim cols = SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM FacturaEncabezado", cs).Columns
+        Assert.True(BusinessLayer.Interfase.CLS_InterfaseGenericSQLBAL.CreateDatabaseTables(Cs()))
+        Dim cols = SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM FacturaEncabezado", Cs()).Columns
         Assert.True(cols.Contains("UsoCFDI") AndAlso cols.Contains("TipoRelacion"))
-        Assert.True(SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM FacturaDetalle", cs).Columns.Count > 1)
+        Assert.True(SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM FacturaDetalle", Cs()).Columns.Count > 1)
     End Sub
 
 End Class

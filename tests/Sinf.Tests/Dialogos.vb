@@ -50,3 +50,14 @@ Friend NotInheritable Class Dialogos
         End Using
     End Function
 End Class
+
+''' <summary>What the tests read of a screen: its (designer) members by name, and all its controls.</summary>
+Friend Module Pantallas
+    Public Function Miembro(o As Object, nombre As String) As Object
+        Return o.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(o)
+    End Function
+
+    Public Function Controles(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Controles(x)))
+    End Function
+End Module

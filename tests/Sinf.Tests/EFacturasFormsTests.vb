@@ -28,10 +28,6 @@ Public Class EFacturasFormsTests
         Return seen
     End Function
 
-    Private Shared Function Ctl(f As Form, name As String) As Object
-        Return f.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(f)
-    End Function
-
     Private Shared Function Find(Of T As Control)(c As Control) As T
         Return If(TryCast(c, T), c.Controls.Cast(Of Control)().Select(Function(x) Find(Of T)(x)).FirstOrDefault(Function(x) x IsNot Nothing))
     End Function
@@ -76,7 +72,7 @@ Public Class EFacturasFormsTests
             Dim xml = "<?xml version=""1.0"" encoding=""UTF-8""?><cfdi:Comprobante xmlns:cfdi=""http://www.sat.gob.mx/cfd/3"" Version=""3.3"" Serie=""H6D"" Folio=""5"" SubTotal=""100"" Total=""116"" TipoDeComprobante=""I"">" &
                 "<cfdi:Emisor Rfc=""" & rfc & """ Nombre=""EMPRESA""/><cfdi:Receptor Rfc=""XAXX010101000"" Nombre=""PUBLICO""/><cfdi:Complemento><tfd:TimbreFiscalDigital xmlns:tfd=""http://www.sat.gob.mx/TimbreFiscalDigital"" UUID=""" & u & """ FechaTimbrado=""" & Now.ToString("s") & """/></cfdi:Complemento></cfdi:Comprobante>"
             Pac.DalvatixCentral.Register(xml)
-            Call New CLS_ComprobanteBAL With {.ConnectionString = DalvatixStampingTests.Cs()}.Save(New CLS_ComprobanteInfo With {.FolioSeries = "H6D", .FolioNumber = "5",
+            Call New CLS_ComprobanteBAL With {.ConnectionString = Cs()}.Save(New CLS_ComprobanteInfo With {.FolioSeries = "H6D", .FolioNumber = "5",
                 .UUID = u, .EmisorRFC = rfc, .ReceptorRfc = "XAXX010101000", .Total = 116, .InvoiceDate = Now, .FechaTimbrado = Now, .Version = "3.3", .CFDXML = xml})
         Next
         Return uuids
@@ -88,29 +84,29 @@ Public Class EFacturasFormsTests
         Dim uuids = Cfdis()
         Using f As New xFEC580010
             Assert.Empty(ClosingDialogs(AddressOf f.Show))
-            Ctl(f, "InitialDateDateEdit").EditValue = Today.AddDays(-1)
-            Ctl(f, "FinalDateDateEdit").EditValue = Today
-            Dim g = Grid(Ctl(f, "GridControlInvoices"))
+            Miembro(f, "InitialDateDateEdit").EditValue = Today.AddDays(-1)
+            Miembro(f, "FinalDateDateEdit").EditValue = Today
+            Dim g = Grid(Miembro(f, "GridControlInvoices"))
 
-            Assert.Empty(ClosingDialogs(Sub() Ctl(f, "SearchSimpleButtonRFC").PerformClick()))
+            Assert.Empty(ClosingDialogs(Sub() Miembro(f, "SearchSimpleButtonRFC").PerformClick()))
             Assert.Equal(uuids.OrderBy(Function(u) u), g.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(CType(r.DataBoundItem, DataRowView)("UUID"))).OrderBy(Function(u) u))
 
             Dim xml As String = ""
             Check(g, 0)
-            Assert.Equal({"xFEC750010"}, ClosingDialogs(Sub() Ctl(f, "BarButtonItemVerXML").PerformClick(), Sub(v) xml = Find(Of TextBox)(v).Text))
+            Assert.Equal({"xFEC750010"}, ClosingDialogs(Sub() Miembro(f, "BarButtonItemVerXML").PerformClick(), Sub(v) xml = Find(Of TextBox)(v).Text))
             Assert.Contains(uuids, Function(u) xml.Contains(u))
             Check(g, 1)
-            ClosingDialogs(Sub() Ctl(f, "ImportCFDIsBarButtonItem").PerformClick())
+            ClosingDialogs(Sub() Miembro(f, "ImportCFDIsBarButtonItem").PerformClick())
             Assert.All(uuids, Sub(u) Assert.Equal(1, BusinessLayer.Interfaces.CLS_ImportCFDBAL.GetImportCFDXMLTableByUUID(u).Rows.Count))
 
             Dim before = Directory.GetFiles(Path.GetTempPath(), "Export_*.xlsx")
-            Assert.Empty(ClosingDialogs(Sub() Ctl(f, "Export2ExcelBarButtonItem").PerformClick()))
+            Assert.Empty(ClosingDialogs(Sub() Miembro(f, "Export2ExcelBarButtonItem").PerformClick()))
             Dim book = Directory.GetFiles(Path.GetTempPath(), "Export_*.xlsx").Except(before).Single()
             Using wb As New ClosedXML.Excel.XLWorkbook(book)
                 Assert.Equal(3, wb.Worksheet(1).RangeUsed().RowCount())
             End Using
 
-            Assert.Empty(ClosingDialogs(Sub() Ctl(f, "DuplicatedFoliosSimpleButton").PerformClick()))
+            Assert.Empty(ClosingDialogs(Sub() Miembro(f, "DuplicatedFoliosSimpleButton").PerformClick()))
             Dim dups = g.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CType(r.DataBoundItem, DataRowView)).ToList()
             Assert.All(dups, Sub(r) Assert.Equal("H6D5", CStr(r("Serie")) & CStr(r("Folio"))))
             Assert.Subset(dups.Select(Function(r) CStr(r("UUID"))).ToHashSet(), uuids.ToHashSet())
@@ -127,20 +123,20 @@ Public Class EFacturasFormsTests
                                             f.Show()
                                             GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
                                         End Sub))
-            Ctl(f, "GeneralXtraTabControl").SelectedTabPage = Ctl(f, "GenericSQLXtraTabPage")
-            Ctl(f, "InterfaseCtrL_SQLDatabaseConnectionXtraUserControl").ConnectionInfo = New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks.CLS_DatabaseConnectionInfo With {
+            Miembro(f, "GeneralXtraTabControl").SelectedTabPage = Miembro(f, "GenericSQLXtraTabPage")
+            Miembro(f, "InterfaseCtrL_SQLDatabaseConnectionXtraUserControl").ConnectionInfo = New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks.CLS_DatabaseConnectionInfo With {
                 .Server = cfg.Server, .Database = cfg.DbSystem, .UserName = cfg.Username, .Password = cfg.Password}
             Dim seen = ClosingDialogs(Sub()
-                                          Ctl(f, "ValidateDatabaseSimpleButton").PerformClick()
-                                          Ctl(f, "CreateDatabaseSimpleButton").PerformClick()
+                                          Miembro(f, "ValidateDatabaseSimpleButton").PerformClick()
+                                          Miembro(f, "CreateDatabaseSimpleButton").PerformClick()
                                           LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("ALTER TABLE FacturaDetalle DROP COLUMN ClaveUnidad", cfg.SystemConnectionString)
-                                          Ctl(f, "VerifyCFDI33SimpleButton1").PerformClick()
+                                          Miembro(f, "VerifyCFDI33SimpleButton1").PerformClick()
                                       End Sub)
             Assert.Equal(3, seen.Count)
             Assert.True(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT TOP 0 * FROM FacturaDetalle", cfg.SystemConnectionString).Columns.Contains("ClaveUnidad"))
 
-            Ctl(f, "SucursalPrefixTextEdit").Text = "H6"
-            ClosingDialogs(Sub() Ctl(f, "SaveBarLargeButtonItem").PerformClick())
+            Miembro(f, "SucursalPrefixTextEdit").Text = "H6"
+            ClosingDialogs(Sub() Miembro(f, "SaveBarLargeButtonItem").PerformClick())
         End Using
         Assert.Equal("H6", New CLS_ConfiguracionBAL().LoadConfiguracionInterfase().SucursalPrefix)
     End Sub
@@ -154,7 +150,7 @@ Public Class EFacturasFormsTests
         Assert.All({"eFact_OperType", "eFact_Sucursales", "eFact_PrintRules", "eFact_ConfigPAC", "eFact_FacturasFijas", "eFact_Restricciones", "eFact_GralConfig", "eFact_Addendas"},
                    Sub(b) Assert.True(bk.ChkifBookExists(b), b))
         ' A fresh configuration: none stored before AAK saves one (the Dalvatix tests store theirs again in their Setup).
-        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM [" & bk.GetBook("eFact_GralConfig").HeaderTableName & "] WHERE NUM_DOC > 0", DalvatixStampingTests.Cs())
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM [" & bk.GetBook("eFact_GralConfig").HeaderTableName & "] WHERE NUM_DOC > 0", Cs())
         Dim r As Object = Nothing
         Assert.Equal({"xFEC670011"}, ClosingDialogs(Sub() r = New CLS_Execute().ExecuteOption("", "ADMIN ADMIN AAK", AppDomain.CurrentDomain.BaseDirectory),
                                                     Sub(f)

@@ -7,14 +7,6 @@ Imports LORVAVEX.MINETRA.SinfCore.EntityObjects
 ''' <summary>Privemex bank jobs of Sinf: the depositors' registration (ADEP) and the deposits related to payments (MRDP).</summary>
 Public Class PrivemexTests
 
-    Private Shared Function Insert(book As String, ParamArray values As Object()) As Integer
-        Dim f As New List(Of CLS_FieldValues)
-        For i = 0 To values.Length - 1 Step 2
-            f.Add(New CLS_FieldValues(CStr(values(i)), values(i + 1)))
-        Next
-        Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, f, Nothing, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
-    End Function
-
     Private Shared Function Folios(t As DataTable) As Integer()
         Return t.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("num_doc"))).ToArray()
     End Function

@@ -6,7 +6,7 @@ Imports LORVAVEX.PROCNASA.DataAccess
 Public Class SinfCoreChequesTests
 
     Private Shared Function Table(sql As String) As DataTable
-        Return SqlHelper.ExecuteDatatable(sql, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
+        Return SqlHelper.ExecuteDatatable(sql, Cs())
     End Function
 
     Private Shared Function Header(book As String) As String
@@ -18,14 +18,6 @@ Public Class SinfCoreChequesTests
         Call New CLS_ChkSINFbal().ExecuteAssemblyBookStructure()
         Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
         Call New CLS_ChkCxP_BAL().ExecuteAssemblyBookStructure()
-    End Sub
-
-    Private Shared Sub Insert(book As String, ParamArray pairs() As Object)
-        Dim f As New List(Of CLS_FieldValues)
-        For i = 0 To pairs.Length - 1 Step 2
-            f.Add(New CLS_FieldValues(CStr(pairs(i)), pairs(i + 1)))
-        Next
-        LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, f, Nothing, LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
     End Sub
 
     ''' <summary>A supplier paid from a new checkbook (last cheque 100) with one unpaid invoice of 1,160: {supplier account, bank account}.</summary>
@@ -83,7 +75,7 @@ Public Class SinfCoreChequesTests
 
         ' CXP#5's print: the cheque report (cxpCheque1, as CHK_CXP installs it) finds the posted cheque by its number and checkbook.
         Dim reporte = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_ReportBAL().GetReport("cxpCheque1")
-        Using cn As New System.Data.SqlClient.SqlConnection(LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
+        Using cn As New System.Data.SqlClient.SqlConnection(Cs())
             Dim cmd As New System.Data.SqlClient.SqlCommand(reporte.SQLStatement, cn)
             cmd.Parameters.AddWithValue("@CHEQUEINICIAL", 101) : cmd.Parameters.AddWithValue("@CHEQUEFINAL", 101) : cmd.Parameters.AddWithValue("@CVECHEQUERA", CInt(posted(2)))
             Dim impreso As New DataTable()

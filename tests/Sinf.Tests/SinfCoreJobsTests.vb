@@ -6,14 +6,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>SinfCore's jobs as Sinf calls them, each on the database the installers (CHK_SINF, CHK_CXC) leave.</summary>
 Public Class SinfCoreJobsTests
 
-    Private Shared Function Cs() As String
-        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
-    End Function
-
-    Private Shared Function Scalar(sql As String) As Object
-        Return SqlHelper.ExecuteScalar(sql, Cs())
-    End Function
-
     Private Shared Sub Install()
         Database.SignIn()
         Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())

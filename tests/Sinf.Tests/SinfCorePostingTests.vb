@@ -8,28 +8,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' the database the installers leave.</summary>
 Public Class SinfCorePostingTests
 
-    Private Shared Function Cs() As String
-        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
-    End Function
-
-    Private Shared Function Scalar(sql As String) As Object
-        Return SqlHelper.ExecuteScalar(sql, Cs())
-    End Function
-
-    Private Shared Sub Insert(book As String, ParamArray values As Object())
-        Dim f As New List(Of CLS_FieldValues)
-        For i = 0 To values.Length - 1 Step 2
-            f.Add(New CLS_FieldValues(CStr(values(i)), values(i + 1)))
-        Next
-        LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, f, Nothing, Cs())
-    End Sub
-
-    Private Shared Function Cuenta(prefijo As String) As String
-        Dim c = prefijo & "-" & Guid.NewGuid().ToString("N").Substring(0, 6)
-        Insert("eCuentaContable", "CveCtaContable", c, "Descripcion", "Cuenta " & c, "NivelSum", 8, "TipoCuenta", "1")
-        Return c
-    End Function
-
     ''' <summary>Installers, the accounts of the general configuration, a client and a product with their accounts, and a
     ''' stamped invoice of series <paramref name="serie"/> (the Dalvatix operation book) for 100 + 16% VAT.</summary>
     Private Shared Function Factura(serie As String, ByRef cliente As String, ByRef ingresos As String, ByRef iva As String) As (Folio As Integer, BookId As Integer, NumDoc As Integer)

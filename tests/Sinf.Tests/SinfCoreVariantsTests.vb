@@ -12,24 +12,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' semaphore of receivables.</summary>
 Public Class SinfCoreVariantsTests
 
-    Private Shared Function Cs() As String
-        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
-    End Function
-
-    Private Shared Function Insert(book As String, ParamArray values As Object()) As Integer
-        Dim f As New List(Of CLS_FieldValues)
-        For i = 0 To values.Length - 1 Step 2
-            f.Add(New CLS_FieldValues(CStr(values(i)), values(i + 1)))
-        Next
-        Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(book, f, Nothing, Cs())
-    End Function
-
-    Private Shared Function Cuenta(prefijo As String) As String
-        Dim c = prefijo & "-" & Guid.NewGuid().ToString("N").Substring(0, 6)
-        Insert("eCuentaContable", "CveCtaContable", c, "Descripcion", "Cuenta " & c, "NivelSum", 8, "TipoCuenta", "1")
-        Return c
-    End Function
-
     ''' <summary>A book of the site's own (no installer makes it) with text fields; its table is <paramref name="tabla"/>.</summary>
     Private Shared Sub LibroPropio(nombre As String, tabla As String, ParamArray campos() As String)
         Dim c As New CLS_Template_Field_Collection
@@ -135,28 +117,20 @@ Public Class SinfCoreVariantsTests
         Return mensajes
     End Function
 
-    Private Shared Function Controles(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Controles(x)))
-    End Function
-
-    Private Shared Function Ctl(f As Form, nombre As String) As Object
-        Return f.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(f)
-    End Function
-
     ''' <summary>COPA_INTFACT as a user runs it: the documents of type <paramref name="tipo"/> (1 invoices, 2 credit notes) of the
     ''' case's series and date shown by <paramref name="boton"/> (invoices or cancellations), then processed; the document's grid row.</summary>
     Private Shared Function Interfase(c As Caso, boton As String, tipo As Integer) As DataRow
         Dim filas As DataTable = Nothing
         Dim mensajes = Ejecuta("COPA_INTFACT", Function(f)
-                                                   DirectCast(Ctl(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
-                                                   DirectCast(Ctl(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
-                                                   Dim tipos = DirectCast(Ctl(f, "TiposOperacion"), ComboBox)
+                                                   DirectCast(Miembro(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                   DirectCast(Miembro(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                   Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
                                                    tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = tipo)
-                                                   Dim series = DirectCast(Ctl(f, "SerieFacturas"), ComboBox)
+                                                   Dim series = DirectCast(Miembro(f, "SerieFacturas"), ComboBox)
                                                    series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = c.S.Serie)
-                                                   DirectCast(Ctl(f, boton), DevExpress.XtraBars.BarItem).PerformClick()
-                                                   DirectCast(Ctl(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
-                                                   filas = DirectCast(DirectCast(Ctl(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                   DirectCast(Miembro(f, boton), DevExpress.XtraBars.BarItem).PerformClick()
+                                                   DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                   filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
                                                    Return True
                                                End Function)
         Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = c.Folio)

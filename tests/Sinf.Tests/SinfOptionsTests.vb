@@ -10,21 +10,9 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>Sinf's options started as the main window starts them (CLS_MenuOption.PerformOption), their dialogs answered.</summary>
 Public Class SinfOptionsTests
 
-    Private Shared Function Controles(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Controles(x)))
-    End Function
-
     Private Shared Sub Pulsa(f As Form, boton As String)
         Controles(f).OfType(Of Button)().First(Function(b) b.Text = boton).PerformClick()
     End Sub
-
-    Private Shared Function Cs() As String
-        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
-    End Function
-
-    Private Shared Function Scalar(sql As String) As Object
-        Return SqlHelper.ExecuteScalar(sql, Cs())
-    End Function
 
     Private Shared Sub Install()
         Database.SignIn()

@@ -11,29 +11,13 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>Sinf's processing screens (journal imports, financial statements, consolidation) run as a user runs them.</summary>
 Public Class SinfProcessTests
 
-    Private Shared Function Miembro(o As Object, nombre As String) As Object
-        Return o.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(o)
-    End Function
-
-    Private Shared Function Cs() As String
-        Return LORVAVEX.PROCNASA.[GLOBAL].CONFIG.SystemConnectionString
-    End Function
-
     Private Shared Function Tabla(sql As String) As String()
         Return SqlHelper.ExecuteDatatable(sql, Cs()).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Double, CDbl(v).ToString("0.##"), v.ToString())))).ToArray()
     End Function
 
-    Private Shared Function Inserta(libro As String, ParamArray nombreValor() As Object) As Integer
-        Dim l As New List(Of CLS_FieldValues)
-        For i = 0 To nombreValor.Length - 2 Step 2
-            l.Add(New CLS_FieldValues(CStr(nombreValor(i)), nombreValor(i + 1)))
-        Next
-        Return LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook(libro, l, Nothing, Cs())
-    End Function
-
     Private Shared Function Cuenta(tipo As String) As String
         Dim cta = tipo & New Random(Guid.NewGuid().GetHashCode()).Next(1000000, 9999999)
-        Inserta("eCuentaContable", "CveCtaContable", cta, "Descripcion", "Cuenta " & cta, "NivelSum", 8, "TipoCuenta", tipo)
+        Insert("eCuentaContable", "CveCtaContable", cta, "Descripcion", "Cuenta " & cta, "NivelSum", 8, "TipoCuenta", tipo)
         Return cta
     End Function
 
@@ -81,7 +65,7 @@ Public Class SinfProcessTests
                 .NumProceso = New Random().Next(1000, 9999), .NombreProceso = "QR_EXCEL", .BookTemporal = "ePoliza", .IdCapturaPoliza = captura.Id, .ImportaLayoutXLS = True})
         End If
         If SqlHelper.ExecuteDatatable("SELECT 1 FROM eDepartamentoContable WHERE CveCtaContable = '50' AND num_doc > 0", Cs()).Rows.Count = 0 Then
-            Inserta("eDepartamentoContable", "CveCtaContable", "50", "Descripcion", "GENERAL", "NivelSum", 8)
+            Insert("eDepartamentoContable", "CveCtaContable", "50", "Descripcion", "GENERAL", "NivelSum", 8)
         End If
         Dim caja = Cuenta("1"), banco = Cuenta("1")
         Dim archivo = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".csv")
@@ -117,7 +101,7 @@ Public Class SinfProcessTests
         empresas.Template.Fields.Add(New CLS_Template_Fields With {.FieldName = "CONS", .FieldType = "TEXTO", .Length = 5, .Description = "CONS", .SectionType = "E"})
         libros.VerifyBookStruct(empresas)
         If SqlHelper.ExecuteDatatable("SELECT 1 FROM EmpresasConsolida WHERE ClaveSINF = 'SINF' AND num_doc > 0", Cs()).Rows.Count = 0 Then
-            Inserta("EmpresasConsolida", "ClaveSINF", "SINF", "Nombre", "Sistema de SINF", "CONS", "True")
+            Insert("EmpresasConsolida", "ClaveSINF", "SINF", "Nombre", "Sistema de SINF", "CONS", "True")
         End If
         Dim sistemas As New CLS_AccountingSystemBAL
         Dim sinf = sistemas.GetEntityObjects("SINF")
@@ -138,7 +122,7 @@ Public Class SinfProcessTests
         Dim cons = Consolidadora()
         Dim mes = Today.AddMonths(-1)
         Dim cta = Cuenta("1")
-        Inserta("ePoliza", "CveCtaContable", cta, "Cargo", 400, "Credito", 0, "FolioPoliza", 900, "NumMovimiento", 1, "FechaPoliza", mes, "MesProceso", mes.Month, "AnioProceso", mes.Year, "NumReferencia", 1, "ReferenciaMovto", "C")
+        Insert("ePoliza", "CveCtaContable", cta, "Cargo", 400, "Credito", 0, "FolioPoliza", 900, "NumMovimiento", 1, "FechaPoliza", mes, "MesProceso", mes.Month, "AnioProceso", mes.Year, "NumReferencia", 1, "ReferenciaMovto", "C")
         ' CONSOLIDA_EMPRESA with the member's key runs at once and closes (as EF_CIERRE_COMPLETO starts it).
         Dim mensajes = Dialogos.Ejecuta("CONSOLIDA_EMPRESA", Nothing, "SINF")
         Assert.Equal("Proceso de Consolidación terminado con éxito.", mensajes.Last())
@@ -151,7 +135,7 @@ Public Class SinfProcessTests
         Install()
         Consolidadora()
         Dim cta = Cuenta("4")
-        Inserta("ePresupuesto", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", cta, "CveDepartamento", "50", "Saldo01", 120, "Saldo12", 30)
+        Insert("ePresupuesto", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", cta, "CveDepartamento", "50", "Saldo01", 120, "Saldo12", 30)
         Dim lista As String() = Nothing
         Dim mensajes = Dialogos.Ejecuta("CONSOLIDA_PRESUPUESTO", Sub(f)
                                                             Dim combo = DirectCast(Miembro(f, "EmpresaComboBox"), ComboBox)
@@ -170,8 +154,8 @@ Public Class SinfProcessTests
         Consolidadora()
         Dim mes = Today.AddMonths(-1)
         Dim cta = Cuenta("1"), ingreso = Cuenta("4")
-        Inserta("ePoliza", "CveCtaContable", cta, "Cargo", 250, "Credito", 0, "FolioPoliza", 901, "NumMovimiento", 1, "FechaPoliza", mes, "MesProceso", mes.Month, "AnioProceso", mes.Year, "NumReferencia", 1, "ReferenciaMovto", "C")
-        Inserta("ePresupuesto", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", ingreso, "CveDepartamento", "50", "Saldo01", 60)
+        Insert("ePoliza", "CveCtaContable", cta, "Cargo", 250, "Credito", 0, "FolioPoliza", 901, "NumMovimiento", 1, "FechaPoliza", mes, "MesProceso", mes.Month, "AnioProceso", mes.Year, "NumReferencia", 1, "ReferenciaMovto", "C")
+        Insert("ePresupuesto", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", ingreso, "CveDepartamento", "50", "Saldo01", 60)
         Dim mensajes = Dialogos.Ejecuta("EF_CIERRE_COMPLETO", Sub(f)
                                                          If TypeOf f Is LORVAVEX.MINETRA.Sinf.frmEFcierreCompleto Then
                                                              f.Controls.Cast(Of Control)().SelectMany(Function(c) c.Controls.Cast(Of Control)()).OfType(Of Button)().First(Function(b) b.Text = "Preparar").PerformClick()
@@ -201,8 +185,8 @@ Public Class SinfProcessTests
         Install()
         Dim dal As New LORVAVEX.MINETRA.SinfCore.DataLayer.CLS_BasicCxCReportDAL
         Dim ingreso = Cuenta("4")
-        Inserta("eSaldo", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", ingreso, "CveDepartamento", "50", "Saldo02", 70, "MovMes03", 5, "Saldo03", 75)
-        Inserta("ePoliza", "CveCtaContable", ingreso, "Cargo", 0, "Credito", 33, "FechaPoliza", #3/9/2001#, "NumReferencia", 1, "ReferenciaMovto", "R")
+        Insert("eSaldo", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", ingreso, "CveDepartamento", "50", "Saldo02", 70, "MovMes03", 5, "Saldo03", 75)
+        Insert("ePoliza", "CveCtaContable", ingreso, "Cargo", 0, "Credito", 33, "FechaPoliza", #3/9/2001#, "NumReferencia", 1, "ReferenciaMovto", "R")
         Dim resultados = Corre(dal.GetEstadodeResultadosXdeptoScript(), "@MES", 3, "@YEAR", Today.Year, "@DEPTO", "50").Select("CveCtaContable = '" & ingreso & "'").Single()
         Assert.Equal({70.0, 5.0, 75.0}, {CDbl(resultados("SaldoInicial")), CDbl(resultados("Movimientos")), CDbl(resultados("SaldoFinal"))})
         Dim polizas = Corre(dal.GetPolizasXFechaResumenScript(), "@INITIALDATE", #3/1/2001#, "@FINALDATE", #3/31/2001#)
