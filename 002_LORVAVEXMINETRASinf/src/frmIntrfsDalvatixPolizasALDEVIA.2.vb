@@ -135,7 +135,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                     Dim rowsC() As DataRow = dtFacturas.Select("IsCancelled = 1")
                     CicloPrincipal_Facturas("C", rowsC)
                     ePoliza_Dataset.Update()
-                    MessageBox.Show(IIf(HasAnError > 0, "Proceso terminado con éxito. En la columna Mensaje," &
+                    MessageBox.Show(IIf(HasAnError = 0, "Proceso terminado con éxito. En la columna Mensaje," &
                                         vbCrLf & "usted puede ver el status de cada Factura procesada.", "El proceso ha terminado " &
                                         vbCrLf & "Verificar la informacion de la columna mensaje. "), "",
                                         MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -234,6 +234,9 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                         ' It applies only when the series source is a DataTable.
                         If SerieFacturas.DataSource IsNot Nothing AndAlso GetType(DataTable).Equals(SerieFacturas.DataSource.GetType) Then _
                             DirectCast(SerieFacturas.DataSource, DataTable).DefaultView.RowFilter = "OperationType = " & lCFDType
+                        ' Mono's ComboBox leaves no series selected after the filter while it still shows one: the series
+                        ' shown is the one selected (the first of the type, none when the type has none).
+                        If SerieFacturas.Items.Count > 0 Then SerieFacturas.SelectedIndex = 0 Else SerieFacturas.Text = ""
                     End If
                 End With
             End If

@@ -17,7 +17,7 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
 
 
-    Private Sub frmIntrfsDalvatixPolizas_Load(sender As System.Object, e As System.EventArgs)
+    Private Sub frmIntrfsDalvatixPolizas_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Try
             '@FormName
             FormNameBarStaticItem.Caption = "frmIntrfsDalvatixPolizas v#1Ecuador"
@@ -412,6 +412,9 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
                             ' type 2 gives "OperationType = 2".
                             DirectCast(SerieFacturas.DataSource, DataTable).DefaultView.RowFilter() = filter
                         End If
+                        ' Mono's ComboBox leaves no series selected after the filter while it still shows one: the series
+                        ' shown is the one selected (the first of the type, none when the type has none).
+                        If SerieFacturas.Items.Count > 0 Then SerieFacturas.SelectedIndex = 0 Else SerieFacturas.Text = ""
                     End If
                 End With
             End If

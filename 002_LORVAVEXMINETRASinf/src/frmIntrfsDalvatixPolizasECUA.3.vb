@@ -12,7 +12,7 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
     '+++Utilerías++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
     Dim HasAnError As Integer
 
-    Dim ConfigBAL As LORVAVEX.MINETRA.SinfCore.BusinessLayer.CLS_ConfigGralBAL
+    Dim ConfigBAL As New LORVAVEX.MINETRA.SinfCore.BusinessLayer.CLS_ConfigGralBAL
     Dim ConfigInfo As LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Sinf.CLS_GeneralConfigInfo
 
 

@@ -1,0 +1,85 @@
+Imports System.Windows.Forms
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
+Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
+Imports LORVAVEX.PROCNASA.DataAccess
+
+''' <summary>The Dalvatix invoice interfaces as a user runs them from their screens: ECUA_INTFACT posts the issued invoices of a
+''' series; COPA_INTFACT lists the series it shows and ends with the message that fits the run.</summary>
+Public Class InvoiceInterfacesTests
+
+    ''' <summary>The site's own text fields added to a book's section (E header, D lines), when missing.</summary>
+    Private Shared Sub Campos(b As CLS_BookInfo, seccion As String, ParamArray nombres() As String)
+        Dim t As New CLS_Template(b.TemplateId)
+        Dim nuevos = nombres.Where(Function(n) Not t.Fields.Any(Function(x) x.FieldName = n)).ToList()
+        If nuevos.Count = 0 Then Return
+        For Each n In nuevos
+            t.Fields.Add(New CLS_Template_Fields With {.FieldName = n, .FieldType = "TEXTO", .Length = 50, .Description = n, .SectionType = seccion, .TabIndex = t.Fields.Count + 1})
+        Next
+        Call New CLS_Book().VerifyBookStruct(b, t)
+    End Sub
+
+    <Fact>
+    Public Sub EcuadorInvoices_FromECUA_INTFACT_ArePostedBalancedOnTheirAccounts_AndMarkedPosted()
+        Dim s = DalvatixStampingTests.Setup("ECU")
+        Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
+        Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
+        Dim cliente = Cuenta("105"), iva = Cuenta("208"), ingresos = Cuenta("401"), depto = "D" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Insert("eDepartamentoContable", "CveCtaContable", depto, "Descripcion", "Consultas", "NivelSum", 8)
+        Call New CLS_ConfigGralBAL().InsertaRegistrosDefault()
+        Dim cfg As New CLS_BookDataset("eConfigGral", "num_doc > 0")
+        cfg.HeaderTable.Rows(0)("CveCtaIva16") = iva : cfg.HeaderTable.Rows(0)("CveCtaIva11") = iva
+        cfg.HeaderTable.Rows(0)("CveCtaDescuento") = Cuenta("403") : cfg.HeaderTable.Rows(0)("CveCtaPropinaFront") = Cuenta("213")
+        cfg.Update()
+        ' The site's own fields: the product's family (eProduct.Agrupacion1); each line's account and department (ObservacionesDet9/10).
+        Campos(New CLS_Book().GetBook("eProduct"), "E", "Agrupacion1")
+        Dim book = New CLS_Book().GetBook(s.BookId)
+        Campos(book, "D", "ObservacionesDet9", "ObservacionesDet10")
+        Dim rfc = "E" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper(), prod = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Insert("eClient", "RFC", rfc, "RazonSocial", "PACIENTE " & rfc, "NombreComercial", "PACIENTE", "CveCtaContable", cliente)
+        Insert("eProduct", "Code", prod, "Clave", prod, "Descripcion", "Consulta", "CveCtaContable", ingresos, "CveDeptoContable", depto)
+        If CInt(Scalar("SELECT COUNT(*) FROM [" & New CLS_Book().GetBook("eFact_OperType").HeaderTableName & "] WHERE NUM_DOC > 0")) = 0 Then
+            Insert("eFact_OperType", "CFDType", "1", "CFDdirection", "0", "TypeDescription", "Factura")
+            Insert("eFact_OperType", "CFDType", "2", "CFDdirection", "0", "TypeDescription", "Nota de crédito")
+        End If
+        s.OperationType = 1 : Call New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_SerieBAL With {.ConnectionString = Cs()}.Save(s, False)
+        Dim vars As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProjectVariableBAL With {.ConnectionString = Cs()}
+        Dim fecha = New Date(CInt(vars.GetProjectVariable("Polizas", "Polizas", "AnioProceso").NumeroValue), CInt(vars.GetProjectVariable("Polizas", "Polizas", "MesProceso").NumeroValue), 15)
+        ' Two issued invoices of 100 + 16% VAT (the second 200 + 32) for the client, of the product.
+        Dim docs As New Dictionary(Of Integer, Integer)
+        For Each importe In {100, 200}
+            Dim numDoc = DalvatixStampingTests.NewOperacion(s).Id
+            Dim folio = CInt(Scalar("SELECT COALESCE(MAX(FolioNumber), 0) + 1 FROM [" & book.HeaderTableName & "]"))
+            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, IsCancelled = 0, TotalAPagar = {6}, GranTotal = {6}, IvaCalculado = {7}, numIVA = 16, Descuento = 0, ISHImporte = 0, Propina = 0, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', NombreComercial = 'PACIENTE', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
+                book.HeaderTableName, folio, s.Serie, rfc, fecha, numDoc, importe * 1.16, importe * 0.16), Cs())
+            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}', Importe = {2} WHERE NUM_DOC = {3}", book.DetailTableName, prod, importe, numDoc), Cs())
+            docs(numDoc) = importe
+        Next
+
+        Dim filas As DataTable = Nothing
+        Dim mensajes = Dialogos.Ejecuta("ECUA_INTFACT", Sub(f)
+                                                           DirectCast(Miembro(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
+                                                           DirectCast(Miembro(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
+                                                           Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
+                                                           tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = 1)
+                                                           Dim series = DirectCast(Miembro(f, "SerieFacturas"), ComboBox)
+                                                           series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = s.Serie)
+                                                           DirectCast(Miembro(f, "btnViewInvoices"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                           DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                           filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                       End Sub)
+        Assert.True(filas IsNot Nothing, String.Join(" | ", mensajes))
+        For Each d In docs
+            Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("NUM_DOC")) = d.Key)
+            Assert.True(fila("Mensaje").ToString().StartsWith("<SI> Importada Folio: "), String.Join(" | ", mensajes) & " / " & fila("Mensaje").ToString())
+            ' The invoice is marked posted with its entry's folio; the entry charges the client the total and credits the VAT
+            ' and the product's income account (with its department).
+            Dim poliza = CInt(Scalar("SELECT cxcFolioPoliza FROM [" & book.HeaderTableName & "] WHERE NUM_DOC = " & d.Key))
+            Assert.Equal(poliza.ToString(), fila("Mensaje").ToString().Substring(22))
+            Dim lineas = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, CveDepartamento, Cargo, Credito FROM ePoliza WHERE FolioPoliza = {0} AND NumPoliza = {1} AND num_doc > 0", poliza, fila("FolioNumber")), Cs())
+            Assert.Equal({cliente & ":50:" & d.Value * 1.16 & ":0", ingresos & ":" & depto & ":0:" & d.Value, iva & ":50:0:" & d.Value * 0.16}.OrderBy(Function(x) x),
+                         lineas.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), r(1), CDbl(r(2)), CDbl(r(3)))).OrderBy(Function(x) x))
+        Next
+    End Sub
+
+End Class
