@@ -82,4 +82,31 @@ Public Class InvoiceInterfacesTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub AldeviaInvoices_FromCOPA_INTFACT_TheSeriesShownIsListedOnTheFirstView_AndACleanRunSaysSo()
+        ' Invoice series of one type besides the one shown, so that the type's filter leaves more than one.
+        SinfCoreVariantsTests.Factura("ALV")
+        Dim s = DalvatixStampingTests.Setup("ALW")
+        s.OperationType = 1 : Call New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_SerieBAL With {.ConnectionString = Cs()}.Save(s, False)
+        Dim c As SinfCoreVariantsTests.Caso = Nothing, filas As DataTable = Nothing, mostrada = ""
+        Dim mensajes = Dialogos.Ejecuta("COPA_INTFACT", Sub(f)
+                                                           Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
+                                                           tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = 1)
+                                                           ' An issued invoice of the series the screen shows; the series is not picked.
+                                                           mostrada = DirectCast(Miembro(f, "SerieFacturas"), ComboBox).Text
+                                                           c = SinfCoreVariantsTests.Factura(mostrada)
+                                                           DirectCast(Miembro(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                           DirectCast(Miembro(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                           DirectCast(Miembro(f, "btnViewInvoices"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                           filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                           If filas IsNot Nothing Then DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                       End Sub)
+        Assert.True(filas IsNot Nothing, mostrada & ": " & String.Join(" | ", mensajes))
+        Assert.All(filas.Rows.Cast(Of DataRow)(), Sub(r) Assert.Equal(mostrada, r("FolioSerie").ToString()))
+        Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = c.Folio)
+        Assert.StartsWith("<SI> Importada Folio: ", fila("Mensaje").ToString())
+        Assert.Equal(fila("cxcFolioPoliza").ToString(), Scalar("SELECT cxcFolioPoliza FROM [" & c.Book.HeaderTableName & "] WHERE NUM_DOC = " & c.NumDoc).ToString())
+        Assert.StartsWith("Proceso terminado con éxito.", mensajes.Last())
+    End Sub
+
 End Class

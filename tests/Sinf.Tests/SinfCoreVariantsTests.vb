@@ -34,7 +34,7 @@ Public Class SinfCoreVariantsTests
         Call New CLS_Book().VerifyBookStruct(b, t)
     End Sub
 
-    Private Class Caso
+    Friend Class Caso
         Public S As LORVAVEX.MINETRA.Satelites.Dalvatix.CLS_SerieInfo, Book As CLS_BookInfo, NumDoc, Folio As Integer, Fecha As Date, Rfc As String
         Public Cliente, Iva, IvaCobrado, Ingresos, Cobrado, Pendientes, Banco As String
     End Class
@@ -43,7 +43,7 @@ Public Class SinfCoreVariantsTests
     ''' invoice of series <paramref name="serie"/> for 100 + 16% VAT in the process month. The series and document types as
     ''' Sinf reads them (books eFact_Folios, eFact_OperType), and the sites' own books and fields: ALDEVIA's
     ''' configCOPAcontabiliz, dbENC217 and the service of each journal line, DorlaTix's client and product accounts.</summary>
-    Private Shared Function Factura(serie As String, Optional tipo As Integer = 1) As Caso
+    Friend Shared Function Factura(serie As String, Optional tipo As Integer = 1) As Caso
         Dim c As New Caso With {.S = DalvatixStampingTests.Setup(serie)}
         Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
         Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
