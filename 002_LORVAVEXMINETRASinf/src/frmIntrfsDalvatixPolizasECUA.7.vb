@@ -11,7 +11,7 @@ Imports DevExpress.XtraGrid.Columns
 Partial Public Class frmIntrfsDalvatixPolizasECUA
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
 
-    Dim PolicyConfigBAL As CLS_PolicyBAL
+    Dim PolicyConfigBAL As New CLS_PolicyBAL
 
 
     Private Sub btnAltaDeptoProductos_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnAltaDeptoProductos.ItemClick

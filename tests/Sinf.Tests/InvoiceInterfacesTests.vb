@@ -45,7 +45,12 @@ Public Class InvoiceInterfacesTests
         s.OperationType = 1 : Call New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_SerieBAL With {.ConnectionString = Cs()}.Save(s, False)
         Dim vars As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_ProjectVariableBAL With {.ConnectionString = Cs()}
         Dim fecha = New Date(CInt(vars.GetProjectVariable("Polizas", "Polizas", "AnioProceso").NumeroValue), CInt(vars.GetProjectVariable("Polizas", "Polizas", "MesProceso").NumeroValue), 15)
-        ' Two issued invoices of 100 + 16% VAT (the second 200 + 32) for the client, of the product.
+        ' The clinic's own: its invoices (table ecFactura, the patient of an invoice folio), its journal (book ePoliza-CLINICA) and capture 5.
+        SqlHelper.ExecuteNonQuery("IF OBJECT_ID('ecFactura') IS NULL CREATE TABLE ecFactura (Folio INT, IdPaciente VARCHAR(20), TOT_Importe DECIMAL(18, 2), FechaEmision DATETIME, DeptoContable VARCHAR(20))", Cs())
+        Call New CLS_Book().VerifyBookStruct(New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza-CLINICA").GetBookStructure("Sinf.Tests"))
+        Dim clinica = New CLS_Book().GetBook("ePoliza-CLINICA")
+        If CInt(Scalar("SELECT COUNT(*) FROM dbPolicyConfig WHERE Id = 5")) = 0 Then SqlHelper.ExecuteNonQuery("INSERT INTO dbPolicyConfig (Id, BookId, Code, Name) VALUES (5, " & clinica.Id & ", 'PolizaClinica', 'Pólizas de la clínica')", Cs())
+        ' Two issued invoices of 100 + 16% VAT (the second 200 + 32) for the client, of the product; the first is a patient's.
         Dim docs As New Dictionary(Of Integer, Integer)
         For Each importe In {100, 200}
             Dim numDoc = DalvatixStampingTests.NewOperacion(s).Id
@@ -53,6 +58,7 @@ Public Class InvoiceInterfacesTests
             SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, IsCancelled = 0, TotalAPagar = {6}, GranTotal = {6}, IvaCalculado = {7}, numIVA = 16, Descuento = 0, ISHImporte = 0, Propina = 0, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', NombreComercial = 'PACIENTE', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
                 book.HeaderTableName, folio, s.Serie, rfc, fecha, numDoc, importe * 1.16, importe * 0.16), Cs())
             SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}', Importe = {2} WHERE NUM_DOC = {3}", book.DetailTableName, prod, importe, numDoc), Cs())
+            If docs.Count = 0 Then SqlHelper.ExecuteNonQuery(String.Format("INSERT INTO ecFactura (Folio, IdPaciente, TOT_Importe, FechaEmision) VALUES ({0}, '123', 116, '{1:yyyy-MM-dd}')", folio, fecha), Cs())
             docs(numDoc) = importe
         Next
 
@@ -80,6 +86,9 @@ Public Class InvoiceInterfacesTests
             Assert.Equal({cliente & ":50:" & d.Value * 1.16 & ":0", ingresos & ":" & depto & ":0:" & d.Value, iva & ":50:0:" & d.Value * 0.16}.OrderBy(Function(x) x),
                          lineas.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), r(1), CDbl(r(2)), CDbl(r(3)))).OrderBy(Function(x) x))
         Next
+        ' The patient's invoice also moves its total from the patient's account to the patients' balance, in the clinic's journal.
+        Dim paciente = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito FROM [{0}] WHERE NumPoliza = {1} AND num_doc > 0", clinica.HeaderTableName, filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("NUM_DOC")) = docs.Keys.First())("FolioNumber")), Cs())
+        Assert.Equal({"0000123:0:116", "9999999:116:0"}, paciente.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).OrderBy(Function(x) x))
     End Sub
 
     <Fact>
