@@ -38,10 +38,14 @@ class Translator
                 QuerySpecification q => q.TopRowFilter != null,
                 SelectScalarExpression s => s.ColumnName != null && s.ColumnName.FirstTokenIndex < s.Expression.FirstTokenIndex,
                 UpdateSpecification u => u.FromClause != null,
-                BooleanComparisonExpression bc => IsNullWithNumber(bc),
                 _ => false
             };
             if (want) Add(n);
+            // SQL Server compares by data-type precedence: against a number, text (a column, a parameter, ISNULL(…)) is converted to a number
+            if (n is BooleanComparisonExpression bc) { t.NumberWins(bc.FirstExpression, bc.SecondExpression); t.NumberWins(bc.SecondExpression, bc.FirstExpression); }
+            else if (n is BooleanTernaryExpression bt) { t.NumberWins(bt.FirstExpression, bt.SecondExpression); t.NumberWins(bt.FirstExpression, bt.ThirdExpression); }
+            else if (n is InPredicate ip) foreach (var v in ip.Values) t.NumberWins(ip.Expression, v);
+            else if (n is SimpleCaseExpression sc) foreach (var w in sc.WhenClauses) { t.NumberWins(sc.InputExpression, w.WhenExpression); t.NumberWins(w.WhenExpression, sc.InputExpression); }
             // SQLite takes no parentheses around a whole query, a UNION operand or an INSERT source: each becomes SELECT * FROM (…)
             if (n is BinaryQueryExpression bq) { Wrap(bq.FirstQueryExpression); Wrap(bq.SecondQueryExpression); }
             else if (n is SelectStatement ss) Wrap(ss.QueryExpression);
@@ -118,6 +122,10 @@ class Translator
             case QueryParenthesisExpression p: WrapQuery(p.QueryExpression, types); break;
         }
     }
+
+    static bool IsNumber(ScalarExpression e) => e is IntegerLiteral or NumericLiteral or RealLiteral or MoneyLiteral || e is UnaryExpression u && IsNumber(u.Expression);
+
+    void NumberWins(ScalarExpression e, ScalarExpression other) { if (IsNumber(other) && !IsNumber(e)) Wrap(e, "NUMERIC"); }
 
     void Wrap(ScalarExpression e, string type)
     {
@@ -197,7 +205,8 @@ class Translator
 
     string Node(TSqlFragment n)
     {
-        if (dateWraps.TryGetValue(n, out var dt)) return $"tsql_convert({Lit(dt)}, {Render(n.FirstTokenIndex, n.LastTokenIndex)}, NULL)";
+        if (dateWraps.TryGetValue(n, out var dt) && dt == "NUMERIC") return $"CAST({Render(n.FirstTokenIndex, n.LastTokenIndex)} AS NUMERIC)";
+        if (dt != null) return $"tsql_convert({Lit(dt)}, {Render(n.FirstTokenIndex, n.LastTokenIndex)}, NULL)";
         switch (n)
         {
             case SchemaObjectName o: return ObjectName(o);
@@ -231,14 +240,9 @@ class Translator
             case UpdateSpecification u: return UpdateFrom(u);
             case QueryParenthesisExpression p: return "SELECT * FROM " + Render(p.FirstTokenIndex, p.LastTokenIndex);
             case FunctionCall f: return Function(f);
-            // ISNULL(nvarchar column, 0) = 0: SQL Server compares the text as a number; SQLite's ifnull has no affinity
-            case BooleanComparisonExpression bc: return $"CAST({Render(bc.FirstExpression)} AS NUMERIC)" + Render(bc.FirstExpression.LastTokenIndex + 1, bc.LastTokenIndex);
         }
         return Render(n.FirstTokenIndex, n.LastTokenIndex);
     }
-
-    static bool IsNullWithNumber(BooleanComparisonExpression bc) => bc.SecondExpression is IntegerLiteral or NumericLiteral
-        && bc.FirstExpression is FunctionCall f && f.FunctionName.Value.Equals("isnull", StringComparison.OrdinalIgnoreCase);
 
     string Function(FunctionCall f)
     {
