@@ -47,4 +47,74 @@ Public Class CxcProcessTests
         Dim r = balanza.Select("CveCtaContable = '" & cta & "'")(0)
         Assert.Equal({1000.0, 450, 1450}, {CDbl(r("SaldoInicial")), CDbl(r("Movimientos")), CDbl(r("SaldoFinal"))})
     End Sub
+
+    <Fact>
+    Public Sub ChkAuto_CountsTheOpenInvoicesOfTheClientsAccounts()
+        Install()
+        Dim antes = Dialogos.Ejecuta("CHKAUTO", Nothing).Single()
+        Dim cta = Cuenta("105")
+        Insert("eClient", "RFC", "C" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper(), "RazonSocial", "Cliente CHKAUTO", "CveCtaContable", cta)
+        Linea(cta, 2031, 5, 1160, 0, 1, "F")
+        Linea(cta, 2031, 5, 580, 0, 2, "F")
+        Linea(cta, 2031, 5, 0, 200, 2)
+        Linea(cta, 2031, 5, 300, 0, 3, "F")
+        Linea(cta, 2031, 6, 0, 300, 3)
+        Dim n = Function(m As String) CInt(m.Substring(m.LastIndexOf(":"c) + 1))
+        Assert.Equal(n(antes) + 2, n(Dialogos.Ejecuta("CHKAUTO", Nothing).Single()))
+    End Sub
+
+    <Fact>
+    Public Sub Wizard_WithoutTheInvoicingBooks_NextAndBackSkipTheProductsAndInvoicingPages()
+        Install()
+        Dim vistas As New List(Of String)
+        ' The invoicing configuration book (eFact_GralConfig) is left out for this run, as in a database without Dalvatix.
+        Scalar("UPDATE dbCONF_BLOQ SET ESTATUS = 'T' WHERE DES_BLOQ = 'eFact_GralConfig' AND ESTATUS = 'A'")
+        Try
+            Dialogos.Ejecuta("ASISTENTE", Sub(f)
+                                              Dim w = Controles(f).OfType(Of DevExpress.XtraWizard.WizardControl)().Single()
+                                              Dim boton = Function(t As String) Controles(w).OfType(Of Button)().First(Function(b) b.Text = t)
+                                              For i = 1 To 3
+                                                  boton(w.NextText).PerformClick()
+                                                  vistas.Add(w.SelectedPage.Name)
+                                              Next
+                                              boton(w.PreviousText).PerformClick()
+                                              vistas.Add(w.SelectedPage.Name)
+                                          End Sub)
+        Finally
+            Scalar("UPDATE dbCONF_BLOQ SET ESTATUS = 'A' WHERE DES_BLOQ = 'eFact_GralConfig' AND ESTATUS = 'T'")
+        End Try
+        Assert.Equal({"WizardPage1", "WizardPage2", "WizardPage3", "WizardPage2"}, vistas)
+    End Sub
+
+    <Fact>
+    Public Sub DepositRelation_PaysTheChosenOpenInvoicesOfTheDepositorsClientAndSettlesTheDeposit()
+        Install()
+        Dim cta = Cuenta("105"), banco = Cuenta("102"), rfc = "M" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper()
+        Dim cliente = Insert("eClient", "RFC", rfc, "RazonSocial", "Cliente MRDP", "CveCtaContable", cta)
+        Insert(CLS_PrivemexDepositantesBAL.BookName, "ClientId", CStr(cliente), "RFC", rfc, "ResponseId", 1)
+        Linea(cta, Today.Year, Today.Month, 1000, 0, 1, "F")
+        Linea(cta, Today.Year, Today.Month, 800, 0, 2, "F")
+        Dim clabe = Guid.NewGuid().ToString("N").Substring(0, 18), bal As New CLS_PrivemexDepositosBAL()
+        Dim dep = bal.Save(New LORVAVEX.MINETRA.SinfCore.EntityObjects.CLS_PrivemexDepositosInfo With {.NombreDepositante = "Cliente MRDP", .AliasDepositante = cliente, .CLABEDepositante = clabe,
+            .Fecha = Today, .Hora = Now, .MontoDepositado = 1500, .MontoRecibido = 1500, .Saldado = "0"})
+        Dim mensajes = Dialogos.Ejecuta("MRDP", Sub(f)
+                                                    Dim v = DirectCast(Controles(f).OfType(Of DevExpress.XtraGrid.GridControl)().First().MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+                                                    Try
+                                                        Controles(f).OfType(Of DevExpress.XtraEditors.TextEdit)().First().Text = banco
+                                                        Pulsa(f, "Cargar")
+                                                        v.FocusedRowHandle = Grid(f).Rows.IndexOf(Grid(f).Select("Folio = " & dep)(0))
+                                                        Pulsa(f, "Facturas del cliente")
+                                                        v.SelectRow(0) : v.SelectRow(1)
+                                                        Pulsa(f, "Contabilizar pago")
+                                                    Finally
+                                                        f.Close()
+                                                    End Try
+                                                End Sub)
+        Assert.StartsWith("Pago contabilizado", mensajes.Single())
+        Dim saldos = New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(cta)
+        Assert.Equal({"2:300"}, saldos.Select("Cargo > 0").Select(Function(r) r("numReferencia").ToString() & ":" & CDbl(r("SALDO_PENDIENTE"))).ToArray())
+        Assert.Equal(1500.0, CDbl(Scalar("SELECT SUM(Cargo) FROM ePoliza WHERE num_doc > 0 AND CveCtaContable = '" & banco & "'")))
+        Assert.Empty(bal.GetDepositosWithRFC(clabe).Rows)
+        Assert.Equal({"1:1000:1000:0", "2:800:500:300"}, bal.GetEntityObjectWithDetails(dep).Detalle.Select(Function(d) String.Join(":", d.Folio, d.ImpSaldoAnt, d.ImpPagado, d.SaldoActual)).ToArray())
+    End Sub
 End Class

@@ -258,8 +258,12 @@ Namespace Classes
         End Sub
 
         Private Sub ChkAuto()
-            Dim dt = New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas("")
-            MessageBox.Show(String.Format("Facturas por cobrar sin saldar: {0}", If(dt Is Nothing, 0, dt.Rows.Count)), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            ' The invoices (charges) with a balance pending on the accounts of the clients.
+            Dim n = 0
+            For Each cta In New Client().GetSimpleHelpTable().Select("NUM_DOC > 0 AND CveCtaContable <> ''").Select(Function(r) CStr(r("CveCtaContable"))).Distinct()
+                n += New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(cta).Select("Cargo > 0").Length
+            Next
+            MessageBox.Show(String.Format("Facturas por cobrar sin saldar: {0}", n), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Sub
 
         Private Sub Perform_SemaforoNotasFactura(ByVal SerieFactura As String, ByVal IdPreFactura As String)
