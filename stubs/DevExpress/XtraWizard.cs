@@ -22,7 +22,9 @@ namespace DevExpress.XtraWizard
 
     public class BaseWizardPage : Panel
     {
-        public BaseWizardPage() { Dock = DockStyle.Fill; Visible = false; }
+        public BaseWizardPage() { Dock = DockStyle.Fill; base.Visible = false; }
+        // Whether the page is one of the wizard's steps (Next and Back skip a hidden one); the wizard shows one page at a time.
+        public new bool Visible { get; set; } = true;
         public bool AllowBack { get; set; } = true;
         public bool AllowNext { get; set; } = true;
         public bool AllowCancel { get; set; } = true;
@@ -101,10 +103,10 @@ namespace DevExpress.XtraWizard
         void Show(int i)
         {
             if (i < 0 || i >= Pages.Count) return;
-            foreach (var p in Pages) p.Visible = false;
+            foreach (Control p in Pages) p.Visible = false;
             index = i;
             var page = Pages[i];
-            page.Visible = true;
+            ((Control)page).Visible = true;
             ShowTitle();
             UpdateButtons();
             SelectedPageChanged?.Invoke(this, EventArgs.Empty);
@@ -122,9 +124,9 @@ namespace DevExpress.XtraWizard
         void UpdateButtons()
         {
             var page = SelectedPage;
-            bool last = index == Pages.Count - 1;
+            bool last = Step(1) < 0;
             back.Text = PreviousText; cancel.Text = CancelText; next.Text = last ? FinishText : NextText;
-            back.Enabled = index > 0 && (page?.AllowBack ?? true);
+            back.Enabled = Step(-1) >= 0 && (page?.AllowBack ?? true);
             cancel.Enabled = page?.AllowCancel ?? true;
             next.Enabled = page == null || (last ? page.AllowFinish : page.AllowNext);
         }
@@ -134,7 +136,7 @@ namespace DevExpress.XtraWizard
             var page = SelectedPage;
             if (page == null || !page.Validate(Direction.Forward)) return;
             page.Commit();
-            if (index < Pages.Count - 1) { Show(index + 1); return; }
+            if (Step(1) >= 0) { Show(Step(1)); return; }
             var e = new CancelEventArgs();
             FinishClick?.Invoke(this, e);
             if (!e.Cancel) FindForm()?.Close();
@@ -143,9 +145,11 @@ namespace DevExpress.XtraWizard
         void Back()
         {
             var page = SelectedPage;
-            if (page == null || index == 0 || !page.Validate(Direction.Backward)) return;
-            Show(index - 1);
+            if (page == null || Step(-1) < 0 || !page.Validate(Direction.Backward)) return;
+            Show(Step(-1));
         }
+
+        int Step(int d) { for (int i = index + d; i >= 0 && i < Pages.Count; i += d) if (Pages[i].Visible) return i; return -1; }
 
         void Cancel()
         {
