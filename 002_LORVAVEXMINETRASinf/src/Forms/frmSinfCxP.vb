@@ -139,12 +139,52 @@ Public Class frmGeneraArchivoDIOT
     End Sub
 End Class
 
-''' <summary>Bank deposits (Privemex) with the client's RFC, to relate them with the payments.</summary>
+''' <summary>Bank deposits (Privemex) with the client's RFC: the chosen deposit is related to its client's open invoices
+''' and posted as their payment into the bank account.</summary>
 Public Class frmRelacionDepositos
     Inherits frmSinfProceso
+    Private ReadOnly Banco As TextEdit = AgregaEditor(Of TextEdit)("Cuenta banco")
+    Private ReadOnly Fecha As DateEdit = AgregaEditor(Of DateEdit)("Fecha")
+    Private Deposito As SinfCore.EntityObjects.CLS_PrivemexDepositosInfo
+    Private Cliente As String = ""
+
     Public Sub New()
         MyBase.New("Relación Depósitos")
         AgregaBoton("Cargar", Sub() Muestra(New CLS_PrivemexDepositosBAL().GetDepositosWithRFC()))
+        AgregaBoton("Facturas del cliente", AddressOf Facturas)
+        AgregaBoton("Contabilizar pago", AddressOf Contabiliza)
+    End Sub
+
+    ''' <summary>The focused deposit and the open invoices of its client (the depositor's alias is the client's num_doc).</summary>
+    Private Sub Facturas()
+        Dim r = View.GetFocusedDataRow()
+        If r Is Nothing OrElse Not r.Table.Columns.Contains("Folio") Then Throw New Exception("Elija un depósito.")
+        Deposito = New CLS_PrivemexDepositosBAL().GetEntityObjectWithDetails(CInt(r("Folio")))
+        Dim c = New CoreFoundation.eBook.BusinessLayer.DefaultBooks.Client().GetClient("", CInt(Deposito.AliasDepositante))
+        If c Is Nothing OrElse c.CveCtaContable = "" Then Throw New Exception("El cliente del depósito no tiene cuenta contable.")
+        Cliente = c.CveCtaContable : Fecha.DateTime = Deposito.Fecha
+        Muestra(New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(Cliente))
+    End Sub
+
+    ''' <summary>What is left of the deposit pays the chosen invoices in turn, each up to its balance; the deposit keeps
+    ''' them as its detail and is settled when nothing is left.</summary>
+    Private Sub Contabiliza()
+        If Deposito Is Nothing Then Throw New Exception("Elija un depósito y las facturas que paga.")
+        Dim resto = Deposito.MontoRecibido - Deposito.Detalle.Sum(Function(d) d.ImpPagado), polizas As New List(Of Integer)
+        For Each f In View.GetSelectedRows().Select(Function(h) View.GetDataRow(h))
+            Dim saldo = CDbl(f("SALDO_PENDIENTE")), pago = Math.Min(resto, saldo)
+            If pago <= 0 Then Continue For
+            polizas.Add(New CLS_ContabilizaPagoCxCbal().ContabilizaPagoCxC("", Cliente, CInt(f("numReferencia")), Banco.Text.Trim, pago, 0, Fecha.DateTime))
+            Deposito.Detalle.Add(New SinfCore.EntityObjects.CLS_PrivemexDepositosDETInfo With {.Serie = CStr(f("SerieReferencia")), .Folio = CStr(f("numReferencia")),
+                .InvoiceDate = CDate(f("FechaDocumento")), .Moneda = CStr(f("Moneda")), .Paridad = CDbl(f("Paridad")), .ImpSaldoAnt = saldo, .ImpPagado = pago, .SaldoActual = saldo - pago})
+            resto -= pago
+        Next
+        If polizas.Count = 0 Then Throw New Exception("Elija las facturas con saldo que paga el depósito.")
+        Deposito.Saldado = If(resto <= 0, "1", "0")
+        Call New CLS_PrivemexDepositosBAL().SaveWithDetails(Deposito)
+        Deposito = Nothing
+        MessageBox.Show("Pago contabilizado, póliza(s): " & String.Join(", ", polizas), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Muestra(New CLS_PrivemexDepositosBAL().GetDepositosWithRFC())
     End Sub
 End Class
 
