@@ -334,11 +334,11 @@ Namespace eBook.BusinessLayer
             Return dt
         End Function
 
-        ''' <summary>Writes the added, changed and deleted rows, found by their original key (NUM_DOC, plus NUM_REN in the detail);
-        ''' a changed NUM_DOC is written too (the program cancels a row by negating it).</summary>
+        ''' <summary>Writes the added, changed and deleted rows, found by their original key (the header row's own CVE_ENC, as NUM_DOC
+        ''' may repeat; NUM_DOC and NUM_REN in the detail); a changed NUM_DOC is written too (the program cancels a row by negating it).</summary>
         Private Sub Write(ByVal dt As DataTable)
             If dt Is Nothing Then Return
-            Dim keys = If(dt.Columns.Contains("NUM_REN"), {"NUM_DOC", "NUM_REN"}, {"NUM_DOC"})
+            Dim keys = If(dt.Columns.Contains("NUM_REN"), {"NUM_DOC", "NUM_REN"}, If(dt.Columns.Contains("CVE_ENC"), {"CVE_ENC"}, {"NUM_DOC"}))
             For Each r As DataRow In dt.Rows.Cast(Of DataRow).ToList()
                 Select Case r.RowState
                     Case DataRowState.Added
@@ -349,7 +349,8 @@ Namespace eBook.BusinessLayer
                         For Each kv In {New KeyValuePair(Of String, Object)("CVE_BLOQ", m_Book.Id), New KeyValuePair(Of String, Object)("FHA_ALTA", Now), New KeyValuePair(Of String, Object)("USUARIO", If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, ""))}
                             If dt.Columns.Contains(kv.Key) AndAlso Not v.ContainsKey(kv.Key) Then v(kv.Key) = kv.Value
                         Next
-                        Db.Insert(m_Cs, dt.TableName, v, Nothing)
+                        Dim id = Db.Insert(m_Cs, dt.TableName, v, If(keys(0) = "CVE_ENC", "CVE_ENC", Nothing))
+                        If keys(0) = "CVE_ENC" Then r("CVE_ENC") = id
                     Case DataRowState.Modified, DataRowState.Deleted
                         Dim version = If(r.RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Current)
                         Dim args As New List(Of Object)

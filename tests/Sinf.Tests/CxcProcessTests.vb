@@ -117,4 +117,16 @@ Public Class CxcProcessTests
         Assert.Empty(bal.GetDepositosWithRFC(clabe).Rows)
         Assert.Equal({"1:1000:1000:0", "2:800:500:300"}, bal.GetEntityObjectWithDetails(dep).Detalle.Select(Function(d) String.Join(":", d.Folio, d.ImpSaldoAnt, d.ImpPagado, d.SaldoActual)).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub JournalSave_ChangesOnlyTheRowsItRead_NotAnotherRowOfTheSameNumber()
+        Install()
+        Dim cheque = Cuenta("102"), otra = Cuenta("601"), folio = New Random().Next(100000, 999999)
+        Dim n = Insert("ePoliza", "CveCtaContable", cheque, "FolioPoliza", folio, "Credito", 500)
+        ' A row of another entry with the same number, as two saves at the same time can leave it.
+        Scalar("INSERT INTO ePoliza (NUM_DOC, CveCtaContable, FolioPoliza, Cargo) VALUES (" & n & ", '" & otra & "', " & (folio + 1) & ", 75)")
+        Assert.True(New CLS_ImprimeContabilizChequeBAL().CancelaPolizaDeCheques(folio))
+        Dim t = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("SELECT NUM_DOC, CveCtaContable, FolioPoliza FROM ePoliza WHERE CveCtaContable IN ('" & cheque & "', '" & otra & "') ORDER BY Cargo", Cs())
+        Assert.Equal({-n & ":" & cheque & ":" & folio, n & ":" & otra & ":" & (folio + 1)}, t.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r(0)) & ":" & CStr(r(1)) & ":" & CInt(r(2))).ToArray())
+    End Sub
 End Class
