@@ -17,7 +17,7 @@ Partial Public Class frmChequesEmision02
     ''' <summary>
     ''' True makes Accept add a row, and False makes it overwrite the focused row.
     ''' </summary>
-    Private bNewRow As Boolean
+    Private bNewRow As Boolean = True
 
     ''' <summary>
     ''' Taken from the invoice picked in FacturasCxP_Help.

@@ -16,6 +16,8 @@ Namespace eBook.DataLayer.Sinf
             Dim dt = Table(ConnectionString, "SELECT * FROM [" & h & "] ORDER BY NUM_DOC")
             If dt.Rows.Count = 0 Then Return Nothing
             Dim info = Fill(Of eBook.EntityObjects.Sinf.CLS_GeneralConfigInfo)(dt.Rows(0))
+            ' The property CveCtaIvaAcreeditable is kept in the column CveCtaIvaXacreeditable (as CLS_ConfigGralDAL writes it).
+            If dt.Columns.Contains("CveCtaIvaXacreeditable") Then info.CveCtaIvaAcreeditable = dt.Rows(0)("CveCtaIvaXacreeditable").ToString()
             info.Id = ToInt(dt.Rows(0)("NUM_DOC"))
             Return info
         End Function
@@ -27,7 +29,9 @@ Namespace eBook.DataLayer.Sinf
         End Function
         Private Function Fields(ByVal info As Object) As List(Of CLS_FieldValues)
             Dim cols = Columns(ConnectionString, eBOOK.DataLayer.Functions.GetHeaderTableName(BookName, ConnectionString))
-            Return Values(info, cols).Where(Function(kv) kv.Key <> "Id").Select(Function(kv) New CLS_FieldValues(kv.Key, kv.Value)).ToList()
+            Dim v = Values(info, cols)
+            If cols IsNot Nothing AndAlso cols.Contains("CveCtaIvaXacreeditable") Then v("CveCtaIvaXacreeditable") = info.CveCtaIvaAcreeditable
+            Return v.Where(Function(kv) kv.Key <> "Id").Select(Function(kv) New CLS_FieldValues(kv.Key, kv.Value)).ToList()
         End Function
     End Class
 End Namespace

@@ -217,12 +217,14 @@ namespace DevExpress.XtraEditors
         }
     }
 
-    /// <summary>Drop-down editor on a ComboBox; Properties.Items are its items.</summary>
+    /// <summary>Drop-down editor on a ComboBox; Properties.Items are its items. A value set before its items (as a designer
+    /// does) is kept and selected when they come; a selected item stays selected when items are added.</summary>
     public class ComboBoxEdit : ComboBox, ISupportInitialize
     {
+        object pending;
         public ComboBoxEdit()
         {
-            Properties.Items.Changed += (s, e) => { Items.Clear(); foreach (var i in Properties.Items) Items.Add(i); };
+            Properties.Items.Changed += (s, e) => { var v = pending ?? SelectedItem; Items.Clear(); foreach (var i in Properties.Items) Items.Add(i); if (v != null) EditValue = v; };
             Properties.OwnerChanged = () => DropDownStyle = Properties.TextEditStyle == TextEditStyles.Standard ? ComboBoxStyle.DropDown : ComboBoxStyle.DropDownList;
         }
         public RepositoryItemComboBox Properties { get; } = new RepositoryItemComboBox();
@@ -232,6 +234,7 @@ namespace DevExpress.XtraEditors
             set
             {
                 int i = value == null ? -1 : Items.IndexOf(value);
+                pending = i < 0 ? value : null;
                 if (i >= 0 || DropDownStyle == ComboBoxStyle.DropDownList) SelectedIndex = i; else Text = Convert.ToString(value);
             }
         }

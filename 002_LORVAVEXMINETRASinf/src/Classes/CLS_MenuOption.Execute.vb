@@ -298,7 +298,7 @@ Namespace Classes
         End Sub
 
         Private Sub Execute_EmisionCrearCheques(ByVal IdChequera As Integer, ByVal CveChequera As String, ByVal Cantidad As Double, ByVal FolioPoliza As Integer)
-            Using frm As New frmChequesEmision03 With {.IdChequera = IdChequera, .CveChequera = CveChequera, .FolioPolizaParametro = FolioPoliza.ToString}
+            Using frm As New frmChequesEmision02 With {.IdChequera = IdChequera, .CveChequera = CveChequera, .FolioPolizaParametro = FolioPoliza.ToString}
                 frm.ShowDialog()
             End Using
         End Sub

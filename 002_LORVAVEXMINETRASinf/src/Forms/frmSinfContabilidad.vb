@@ -188,7 +188,7 @@ Public Class frmGeneraPolizaContpaq
     Private Sub Carga()
         Dim bk = New CLS_Book().GetBook("ePoliza")
         If bk Is Nothing Then Throw New Exception("No existe el book de pólizas.")
-        Muestra(CLS_MenuOption.Consulta(String.Format("SELECT h.FolioPoliza, h.FechaPoliza, d.CveCtaContable, d.Cargo, d.Credito, d.ReferenciaMovto FROM [{0}] h INNER JOIN [{1}] d ON d.num_doc = h.num_doc WHERE h.AnioProceso = @p0 AND h.MesProceso = @p1 ORDER BY h.FolioPoliza", bk.HeaderTableName, bk.DetailTableName), CInt(AnioEdit.Value), CInt(MesEdit.Value)))
+        Muestra(CLS_MenuOption.Consulta(String.Format("SELECT FolioPoliza, FechaPoliza, CveCtaContable, Cargo, Credito, ReferenciaMovto FROM [{0}] WHERE num_doc > 0 AND AnioProceso = @p0 AND MesProceso = @p1 ORDER BY FolioPoliza", bk.HeaderTableName), CInt(AnioEdit.Value), CInt(MesEdit.Value)))
     End Sub
 
     Private Sub Genera()

@@ -40,7 +40,7 @@ Public Class frmDoctosParaPago
     Private Sub Marca()
         Dim r = View.GetFocusedDataRow()
         If r Is Nothing Then Throw New Exception("Elija un documento.")
-        Dim status = If(r.Table.Columns.Contains("Status") AndAlso r("Status").ToString = "S", "N", "S")
+        Dim status = If(r("SelPag17").ToString = "S", "N", "S")
         Bal.CambiaStatusDoctosPago(CInt(r("num_doc")), status)
         Muestra(If(status = "S", Bal.GetDocumentosTab17_NoSeleccionados(), Bal.GetDocumentosTab17_Seleccionados()))
     End Sub
@@ -110,7 +110,8 @@ Public Class frmChequesConciliac
     End Sub
 End Class
 
-''' <summary>DIOT file: the posted cheques not yet reported, written one line per cheque (pipe separated) and marked as reported.</summary>
+''' <summary>DIOT file: the cashed cheques not yet reported up to the month's end, as the installed DIOT report (cxpRerporteDIOT) selects them,
+''' written one line per cheque (pipe separated: supplier's RFC, amount) and marked as reported.</summary>
 Public Class frmGeneraArchivoDIOT
     Inherits frmSinfProceso
     Private ReadOnly Bal As New CLS_ImprimeContabilizChequeBAL()
@@ -121,16 +122,20 @@ Public Class frmGeneraArchivoDIOT
         MyBase.New("Genera archivo DIOT")
         MesEdit.DecimalPlaces = 0 : AnioEdit.DecimalPlaces = 0 : AnioEdit.ThousandsSeparator = False
         MesEdit.Value = Today.Month : AnioEdit.Value = Today.Year
-        AgregaBoton("Cargar", Sub() Muestra(Bal.GetChequesContabilizados_NoReportadosDIOT_TodasChequeras()))
+        AgregaBoton("Cargar", Sub() Muestra(Cheques()))
         AgregaBoton("Generar archivo", AddressOf Genera)
     End Sub
 
+    Private Function Cheques() As DataTable
+        Return LORVAVEX.MINETRA.WinForms.eBook.CLS_Report.GetData(New CLS_ReportBAL().GetReport("cxpRerporteDIOT"), {New Date(CInt(AnioEdit.Value), CInt(MesEdit.Value), 1).AddMonths(1).AddDays(-1)})
+    End Function
+
     Private Sub Genera()
-        If Tabla Is Nothing Then Muestra(Bal.GetChequesContabilizados_NoReportadosDIOT_TodasChequeras())
+        Muestra(Cheques())
         Using d As New SaveFileDialog With {.Filter = "Texto (*.txt)|*.txt", .FileName = String.Format("DIOT{0}{1:00}.txt", AnioEdit.Value, MesEdit.Value)}
             If d.ShowDialog(Me) <> DialogResult.OK Then Return
             Dim c = Function(r As DataRow, n As String) If(r.Table.Columns.Contains(n), Convert.ToString(r(n)), "")
-            IO.File.WriteAllLines(d.FileName, Tabla.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", "04", "85", c(r, "RFC"), "", "", "", "", c(r, "MontoCheque"))))
+            IO.File.WriteAllLines(d.FileName, Tabla.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", "04", "85", c(r, "RFCSupplier"), "", "", "", "", c(r, "Import18"))))
             For Each r As DataRow In Tabla.Rows
                 Bal.Cheque_ReportadoDIOT(CInt(r("num_doc")), CInt(MesEdit.Value), CInt(AnioEdit.Value))
             Next

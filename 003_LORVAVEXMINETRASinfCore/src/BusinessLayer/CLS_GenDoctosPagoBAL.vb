@@ -546,6 +546,7 @@ Public Class CLS_GenDoctosPagoBAL
                 Else
                     newRow("IdSupplier") = dr("INV_IdSupplier").ToString.Trim
                 End If
+                newRow("RFCSupplier") = dr("RFCSupplier").ToString.Trim
 
                 'FORMA DE PAGO
                 Dim CveCtaContable As String = dr("CveCtaContable").ToString.Trim

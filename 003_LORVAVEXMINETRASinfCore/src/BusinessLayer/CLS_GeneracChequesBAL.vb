@@ -60,8 +60,11 @@ Namespace BusinessLayer
         ''' </summary>
         Public Sub BarreRegistros(ByVal dtTAB17 As DataTable, Optional ByVal FolioChequeTmp As Integer = 0, Optional ByVal ChequeDet_DataSet As CLS_BookDataset = Nothing, Optional TransferenciaInfo As CLS_TransferenciaInfo = Nothing, Optional ByVal FolioPolizaParametro As String = "", Optional ByVal UUIDxml As String = "")
             Try
+                Dim DetalleRecibido As Boolean = ChequeDet_DataSet IsNot Nothing
                 For Each rowTAB17 As System.Data.DataRow In dtTAB17.Rows
                     If rowTAB17.Item("SelPag17").ToString.Trim = "S" Then
+                        ' Without a detail from the caller, each document builds its own detail line.
+                        If Not DetalleRecibido Then ChequeDet_DataSet = Nothing
                         Dim Num_Doc_Encabezado As Integer = 0
                         If FolioChequeTmp = 0 Then
                             Num_Doc_Encabezado = InsertaDB00PT18(rowTAB17, TransferenciaInfo, FolioPolizaParametro)

@@ -36,7 +36,7 @@ Public Class CLS_PolizasCHEQUESdal
             sql += " DBO.fnt_CXP_Iva_DeFactura(INV_IdSupplier,NumReferencia) as IVA_Factura,"
             sql += " DBO.fnt_CXP_SaldoIva_DeFactura(INV_IdSupplier,NumReferencia) as SaldoIVA_Factura,"
 
-            sql += " ISNULL(eSupplier.DiasCredito,0) AS DiasCredito,"
+            sql += " ISNULL(eSupplier.DiasCredito,0) AS DiasCredito, eSupplier.RFC AS RFCSupplier,"
             ' DIASVENCIDOS is the days from document date to cutoff, minus credit days. For
             ' example, document 1 Mar, cutoff 31 Mar and 20 credit days give 30 - 20 = 10, and a
             ' negative value means not yet due. The cutoff is sent as MM/dd/yyyy text, so SQL
