@@ -117,12 +117,14 @@ Namespace eBook.BusinessLayer.DefaultBooks
             InsertRow("CveCtaContable", cve, "Descripcion", nombre, "NivelSum", 8D, "TipoCuenta", If(tipoCuenta, ""), "CveTipoCuenta", tipo, "CveCuentaPadre", padre, "Moneda", moneda)
             Return "Cuenta " & cve & " dada de alta."
         End Function
-        ''' <summary>Creates the next sub-account of ctaMayor for a client/supplier and writes it into the
-        ''' document numDoc of the dataset's book (column CveCtaContable). Returns a message.</summary>
+        ''' <summary>Creates the next sub-account of its parent (cveCuentaPadre when the catalogue holds it, else ctaMayor) for a
+        ''' client/supplier and, when created, writes it into the document numDoc of the dataset's book (column CveCtaContable). Returns a message.</summary>
         Public Function AltaCuenta_Automatica(ByVal data As CLS_BookDataset, ByVal ctaMayor As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String, Optional ByVal cveCuentaPadre As String = "") As String
-            Dim cve = obtieneSiguienteCtaDeMayor(ctaMayor.CveCtaContable)
-            Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon), cveTipoCuenta, If(String.IsNullOrEmpty(cveCuentaPadre), ctaMayor.CveCtaContable, cveCuentaPadre), "MXN")
-            SetCuenta(data, numDoc, "CveCtaContable", cve)
+            Dim padre = If(String.IsNullOrEmpty(cveCuentaPadre) OrElse GetCuentaInfo(cveCuentaPadre) Is Nothing, ctaMayor.CveCtaContable, cveCuentaPadre)
+            Dim cve = obtieneSiguienteCtaDeMayor(padre)
+            Dim existe = GetCuentaInfo(cve) IsNot Nothing
+            Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon), cveTipoCuenta, padre, "MXN")
+            If Not existe Then SetCuenta(data, numDoc, "CveCtaContable", cve)
             Return msg
         End Function
         Public Function SOLBENO_AltaCuenta_Automatica_Dolares(ByVal data As CLS_BookDataset, ByVal cta As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String) As String

@@ -10,7 +10,7 @@ Public Class SinfCorePostingTests
 
     ''' <summary>Installers, the accounts of the general configuration, a client and a product with their accounts, and a
     ''' stamped invoice of series <paramref name="serie"/> (the Dalvatix operation book) for 100 + 16% VAT.</summary>
-    Private Shared Function Factura(serie As String, ByRef cliente As String, ByRef ingresos As String, ByRef iva As String) As (Folio As Integer, BookId As Integer, NumDoc As Integer)
+    Friend Shared Function Factura(serie As String, ByRef cliente As String, ByRef ingresos As String, ByRef iva As String) As (Folio As Integer, BookId As Integer, NumDoc As Integer)
         Dim s = DalvatixStampingTests.Setup(serie)
         Assert.Equal(0, New CLS_ChkSINFbal().ExecuteAssemblyBookStructure())
         Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()

@@ -30,7 +30,7 @@ Public Class CTRL_ClientesCtaAltaAutomatica
             Case Else : Libro = {"eClient", "NombreComercial", "RazonSocial", "C"}
         End Select
         Mayor.Properties.Items.Clear()
-        For Each r As DataRow In New CLS_CuentaContableBAL().GetCuentasContablesExt("CveCtaContable", "NivelSum = 1").Rows
+        For Each r As DataRow In New CLS_CuentaContableBAL().GetCuentasNivelX(1).Rows
             Mayor.Properties.Items.Add(r("CveCtaContable").ToString.Trim)
         Next
         If Not String.IsNullOrEmpty(CtaMayorSeleccionada) Then Mayor.Text = CtaMayorSeleccionada

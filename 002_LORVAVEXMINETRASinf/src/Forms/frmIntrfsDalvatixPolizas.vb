@@ -34,12 +34,21 @@ Public Class frmIntrfsDalvatixPolizas
 
     Private Sub Contabiliza()
         If Book Is Nothing OrElse Tabla Is Nothing Then Throw New Exception("Cargue las facturas.")
-        Dim bal As New CLS_ContabilizaDalvatixBAL()
-        Dim n = 0
-        For Each r As DataRow In Tabla.Rows
-            bal.ContabilizaFactura(r("FolioNumber").ToString, Book.Id) : n += 1
-        Next
-        MessageBox.Show(String.Format("Facturas contabilizadas: {0}", n), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+        MessageBox.Show(Contabiliza(Tabla, Function(r) Book.Id), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Carga()
     End Sub
+
+    ''' <summary>Posts the invoice (FolioNumber) of each row in the book given for the row; tells how many were posted
+    ''' (answer "&lt;SI&gt;…") and, folio by folio, every other answer.</summary>
+    Friend Shared Function Contabiliza(ByVal filas As DataTable, ByVal libro As Func(Of DataRow, Integer)) As String
+        If filas Is Nothing Then Throw New Exception("Cargue las facturas.")
+        Dim bal As New CLS_ContabilizaDalvatixBAL()
+        Dim n = 0, otras = ""
+        For Each r As DataRow In filas.Rows
+            Dim msg As String
+            Try : msg = bal.ContabilizaFactura(r("FolioNumber").ToString, libro(r)) : Catch ex As Exception : msg = ex.Message : End Try
+            If msg.StartsWith("<SI>") Then n += 1 Else otras &= String.Format("{0}{1}: {2}", vbCrLf, r("FolioNumber"), msg)
+        Next
+        Return String.Format("Facturas contabilizadas: {0}", n) & otras
+    End Function
 End Class

@@ -98,16 +98,17 @@ Public Class frmImportaPolizas
     End Sub
 End Class
 
-''' <summary>CFDIs received through ValidaNet that are still pending.</summary>
+''' <summary>CFDIs received through ValidaNet that are still pending, posted as INTERFASE posts them (in the book of their series).</summary>
 Public Class frmIntrfsValidanetPolizas
     Inherits frmSinfProceso
     Public Sub New()
         MyBase.New("Interfase ValidaNet a Pólizas")
         AgregaBoton("Cargar", Sub() Muestra(New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_ReceivedComprobanteBAL().GetPendingCFD()))
+        AgregaBoton("Contabilizar", Sub() MessageBox.Show(frmIntrfsDalvatixPolizas.Contabiliza(Tabla, Function(r) If(New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_SerieBAL().GetSeriesBySerie(r("FolioSeries").ToString)?.BookId, 0)), Text, MessageBoxButtons.OK, MessageBoxIcon.Information))
     End Sub
 End Class
 
-''' <summary>Customer payments: the client's unpaid invoices; the focused one is paid into a bank account and posted.</summary>
+''' <summary>Customer payments: the client's unpaid invoices (the one given, NumFactura, focused first); the focused one is paid into a bank account and posted.</summary>
 Public Class frmPagosPolizasCxC
     Inherits frmSinfProceso
     Public Property CveCtaCliente As String = ""
@@ -128,6 +129,7 @@ Public Class frmPagosPolizasCxC
     Private Sub frmPagosPolizasCxC_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Cliente.Text = CveCtaCliente : Importe.Value = CDec(Monto) : Fecha.DateTime = FechaPago
         If CveCtaCliente <> "" Then Carga()
+        If NumFactura > 0 AndAlso Tabla IsNot Nothing Then View.FocusedRowHandle = View.GetRowHandle(Tabla.Rows.IndexOf(Tabla.Select("numReferencia = " & NumFactura).FirstOrDefault()))
     End Sub
 
     Private Sub Carga()
@@ -138,8 +140,9 @@ Public Class frmPagosPolizasCxC
         Dim r = View.GetFocusedDataRow()
         If r Is Nothing Then Throw New Exception("Elija la factura a pagar.")
         Dim col = Function(n As String) If(r.Table.Columns.Contains(n), r(n), Nothing)
-        Dim factura = If(NumFactura > 0, NumFactura, CInt(Val(Convert.ToString(If(col("NumFactura"), col("num_doc"))))))
-        Dim iva = Val(Convert.ToString(col("IvaTrasladado")))
+        Dim factura = CInt(Val(Convert.ToString(col("numReferencia")))), total = 0.0, serie = Convert.ToString(col("SerieReferencia"))
+        ' The VAT of the payment is the invoice's VAT (its Dalvatix document, when it has a series) in the share paid of its total.
+        Dim iva = If(serie = "", 0, New SinfCore.DataLayer.CLS_ContabilizaDalvatixDAL().ObtenIvaFactura(serie, factura.ToString, total) * CDbl(Importe.Value) / total)
         Dim r2 = New CLS_ContabilizaPagoCxCbal().ContabilizaPagoCxC(Convert.ToString(col("UUID")), Cliente.Text.Trim, factura, Banco.Text.Trim, CDbl(Importe.Value), iva, Fecha.DateTime)
         MessageBox.Show("Pago contabilizado. " & Convert.ToString(r2), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Carga()
@@ -159,7 +162,7 @@ Public Class frmCtaMayorAltaAutomatica
     End Sub
 
     Private Sub frmCtaMayorAltaAutomatica_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim dt = New CLS_CuentaContableBAL().GetCuentasContablesExt("CveCtaContable", "NivelSum = 1")
+        Dim dt = New CLS_CuentaContableBAL().GetCuentasNivelX(1)
         Muestra(dt)
     End Sub
 
