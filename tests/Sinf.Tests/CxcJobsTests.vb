@@ -13,7 +13,7 @@ Public Class CxcJobsTests
     End Function
 
     Private Shared Sub Pulsa(f As Form, texto As String)
-        Controles(f).OfType(Of Button)().First(Function(b) b.Text = texto).PerformClick()
+        Controles(f).OfType(Of Button)().FirstOrDefault(Function(b) b.Text = texto)?.PerformClick()
     End Sub
 
     Private Shared Function Vista(f As Form) As DevExpress.XtraGrid.Views.Grid.GridView
