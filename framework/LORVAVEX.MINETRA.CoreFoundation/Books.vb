@@ -286,7 +286,7 @@ Namespace eBook.BusinessLayer
         ''' <summary>The SQL Server type of the column this field makes.</summary>
         Friend Function SqlType() As String
             Select Case (If(FieldType, "")).Trim().ToUpperInvariant()
-                Case "NUMERO" : Return "FLOAT"
+                Case "NUMERO", "NUMERICO" : Return "FLOAT"
                 Case "FECHA" : Return "DATETIME"
                 Case "SINO" : Return "NVARCHAR(1)"
                 Case "ARCHIVO" : Return "VARBINARY(MAX)"
@@ -381,6 +381,14 @@ Namespace eBook.BusinessLayer
                     r("NUM_DOC") = New eBOOK.DataLayer.CLS_Conf_Bloq With {.ConnectionString = m_Cs}.NextFolio(m_Book.Id, m_Book.HeaderTableName)
                 End If
             Next
+
+            ' New detail rows of a one-header document (CLS_Book_Document) take its NUM_DOC and the next NUM_REN.
+            If DetailTable IsNot Nothing AndAlso HeaderTable.Rows.Count = 1 Then
+                For Each d As DataRow In DetailTable.Select("", "", DataViewRowState.Added)
+                    If ToInt(d("NUM_DOC")) = 0 Then d("NUM_DOC") = HeaderTable.Rows(0)("NUM_DOC")
+                    If ToInt(d("NUM_REN")) = 0 Then d("NUM_REN") = ToInt(DetailTable.Compute("MAX(NUM_REN)", "NUM_DOC = " & ToInt(d("NUM_DOC")))) + 1
+                Next
+            End If
             Dim n As Integer = If(HeaderTable.GetChanges()?.Rows.Count, 0)
             Write(HeaderTable) : Write(DetailTable)
             Return n
@@ -395,15 +403,19 @@ Namespace eBook.BusinessLayer
         Private ReadOnly m_Cs As String
         Private m_Data As CLS_BookDataset
 
+        ''' <summary>A new document (empty header and detail tables, as GENERA_OC and OC_ALMACEN fill them) until SetNumDocto.</summary>
         Public Sub New(ByVal book As CLS_BookInfo, Optional ByVal connectionString As String = "")
-            m_Book = book.Id : m_Cs = connectionString
+            m_Book = book.Id : m_Cs = connectionString : Carga("1 > 2")
         End Sub
         Public Sub New(ByVal bookName As String, Optional ByVal connectionString As String = "")
-            m_Book = bookName : m_Cs = connectionString
+            m_Book = bookName : m_Cs = connectionString : Carga("1 > 2")
         End Sub
 
         Public Sub SetNumDocto(ByVal numDoc As Integer)
-            m_Data = New CLS_BookDataset(m_Book, "NUM_DOC = " & CInt(numDoc), "NUM_DOC = " & CInt(numDoc), m_Cs)
+            Carga("NUM_DOC = " & CInt(numDoc))
+        End Sub
+        Private Sub Carga(ByVal filtro As String)
+            m_Data = New CLS_BookDataset(m_Book, filtro, filtro, m_Cs)
             dtEnc = m_Data.HeaderTable : dtDet = m_Data.DetailTable
         End Sub
 

@@ -99,10 +99,11 @@ Public Class frmProcesoXLS
     End Sub
 End Class
 
+''' <summary>Budget plan layout (TXT) written into the accounting system's budget book.</summary>
 Public Class frmSubeLayoutTXTPresupuesto
-    Inherits frmImportaArchivoPoliza
+    Inherits frmImportaXLSpresupuesto
     Public Sub New()
-        MyBase.New("TXTLAYOUTPLAN")
+        Text = "Importar Presupuestos Plan/Real"
     End Sub
 End Class
 
@@ -269,8 +270,10 @@ Public Class frmConsolidaLORVAVEX
     Private Sub Consolida()
         Dim lista = Proyectos.Text.Split(","c).Select(Function(p) p.Trim).Where(Function(p) p <> "").ToList()
         Dim cb As New LORVAVEX.PROCNASA.BackgroundTask.CLS_BackgroundCallBack()
+        Dim errores As New List(Of String)
         AddHandler cb.GralCallBack, Sub(s, e)
-                                        Bitacora.Rows.Add(Convert.ToString(e))
+                                        Bitacora.Rows.Add(String.Join(" ", {e.Response.StepCustom, e.Response.MssgGral, e.Response.MssgDet, e.Response.MssgError}.Where(Function(m) m <> "")))
+                                        If e.Response.StepCustom = "ERROR" AndAlso Not errores.Contains(e.Response.MssgError) Then errores.Add(e.Response.MssgError)
                                         Application.DoEvents()
                                     End Sub
         Muestra(Bitacora)
@@ -278,6 +281,7 @@ Public Class frmConsolidaLORVAVEX
         bal.GetAccount(cb, lista, Destino.Text.Trim)
         bal.GetAccountDep(cb, lista, Destino.Text.Trim)
         bal.GetBalance(cb, AnioEdit.Value.ToString("0"), lista, Destino.Text.Trim)
+        If errores.Count > 0 Then Throw New Exception(String.Join(vbCrLf, errores))
         Estado.Text = "Consolidación terminada."
     End Sub
 End Class

@@ -176,6 +176,9 @@ Namespace Forms
         Private Sub CHKCONTANETBButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles CHKCONTANETBButtonItm.ItemClick
             Call ExecuteOption("CHK_CONTANET")
         End Sub
+        Private Sub ConfigGralContanetBButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles ConfigGralContanetBButtonItm.ItemClick
+            Call ExecuteOption("CONFIGCONTANET")
+        End Sub
         ''' <summary>
         ''' In the interface handlers below, the identifier suffix and the code prefix do not match.
         ''' To trace which module a button opens, search by the code string, not by the button name.

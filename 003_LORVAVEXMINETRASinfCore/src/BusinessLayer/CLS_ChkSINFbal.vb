@@ -119,6 +119,11 @@ Public Class CLS_ChkSINFbal
 
                 Dim lSinfSysStructBal As New CLS_SistemaContableBAL()
                 lSinfSysStructBal.GetOrCreateSistemaContable(m_AssemblyName)
+                ' The budget book this installer creates is SINF's (SINF#5, SINF#6 and the consolidation read it there).
+                Dim lSistemasBal As New CLS_AccountingSystemBAL()
+                Dim lSinfSys As CLS_AccountingSystemInfo = lSistemasBal.GetEntityObjects(m_AssemblyName)
+                lSinfSys.IdBookPresupuestos = New CLS_Book().GetId("ePresupuesto")
+                lSistemasBal.Save(lSinfSys)
 
                 Dim lBasicReportsBal As New CLS_BasicSINFReportBAL()
                 ' Reports are created before Verify_SINFMenu, whose REPORTE options resolve report
