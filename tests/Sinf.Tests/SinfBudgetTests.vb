@@ -85,10 +85,18 @@ Public Class SinfBudgetTests
         Dim cta = Cuenta("4")
         Insert("ePresupuestoPRESA", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", cta, "CveDepartamento", "50", "Saldo01", 100, "Saldo12", 7)
         Insert("ePresupuestoPRESB", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", cta, "CveDepartamento", "50", "Saldo01", 40, "Saldo12", 3)
-        Dim mensajes = Dialogos.Ejecuta("CONSOLIDA_PRESUPUESTO", Sub(f)
-                                                            DirectCast(Miembro(f, "EmpresaComboBox"), ComboBox).SelectedValue = "PRESC"
-                                                            DirectCast(Miembro(f, "btnConsolidaEmpresa"), DevExpress.XtraBars.BarButtonItem).PerformClick()
-                                                        End Sub)
+        Dim mensajes As List(Of String)
+        Try
+            mensajes = Dialogos.Ejecuta("CONSOLIDA_PRESUPUESTO", Sub(f)
+                                                                DirectCast(Miembro(f, "EmpresaComboBox"), ComboBox).SelectedValue = "PRESC"
+                                                                DirectCast(Miembro(f, "btnConsolidaEmpresa"), DevExpress.XtraBars.BarButtonItem).PerformClick()
+                                                            End Sub)
+        Finally
+            ' PRESC stops being a consolidator, so the other tests' consolidator list stays theirs.
+            Dim presc = sistemas.GetEntityObjects("PRESC")
+            presc.EsEmpresaConsolidadora = "N"
+            sistemas.Save(presc)
+        End Try
         Assert.Equal("Proceso de Consolidación terminado con éxito.", mensajes.Last())
         Assert.Equal({"140:10"}, Tabla("SELECT Saldo01, Saldo12 FROM ePresupuestoPRESC WHERE CveCtaContable = '" & cta & "' AND num_doc > 0"))
     End Sub
@@ -177,15 +185,15 @@ Public Class SinfBudgetTests
         For Each s In New LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.CLS_ContaNET().GetDefaultBookStruct().Where(Function(x) x IsNot Nothing)
             Call New CLS_Book().VerifyBookStruct(s, False)
         Next
-        Dim tabla = New CLS_Book().GetBook("ContaNET_ConfigGral").HeaderTableName
-        If CInt(Scalar("SELECT COUNT(*) FROM " & tabla & " WHERE num_doc > 0")) = 0 Then Insert("ContaNET_ConfigGral", "RFCcliente", "AAA010101AAA")
+        Dim configuracion = New CLS_Book().GetBook("ContaNET_ConfigGral").HeaderTableName
+        If CInt(Scalar("SELECT COUNT(*) FROM " & configuracion & " WHERE num_doc > 0")) = 0 Then Insert("ContaNET_ConfigGral", "RFCcliente", "AAA010101AAA")
         Dim abierta As Form = Nothing
         Using menu As New LORVAVEX.MINETRA.Sinf.Forms.xSIM100010, d As New Dialogos With {.AlAbrir = Sub(f) abierta = f}
             DirectCast(Miembro(menu, "ConfigGralContanetBButtonItm"), DevExpress.XtraBars.BarButtonItem).PerformClick()
             Assert.Empty(d.Mensajes)
         End Using
         Assert.IsType(Of LORVAVEX.MINETRA.WinForms.eBook.xEBC110014)(abierta)
-        Assert.Equal({New CLS_Book().GetBookId("ContaNET_ConfigGral"), CInt(Scalar("SELECT MIN(NUM_DOC) FROM " & tabla & " WHERE num_doc > 0"))}, {CInt(Miembro(abierta, "BookId")), CInt(Miembro(abierta, "DocumentNumber"))})
+        Assert.Equal({New CLS_Book().GetBookId("ContaNET_ConfigGral"), CInt(Scalar("SELECT MIN(NUM_DOC) FROM " & configuracion & " WHERE num_doc > 0"))}, {CInt(Miembro(abierta, "BookId")), CInt(Miembro(abierta, "DocumentNumber"))})
     End Sub
 
 End Class

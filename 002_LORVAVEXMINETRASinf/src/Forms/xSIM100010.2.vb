@@ -176,6 +176,7 @@ Namespace Forms
         Private Sub CHKCONTANETBButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles CHKCONTANETBButtonItm.ItemClick
             Call ExecuteOption("CHK_CONTANET")
         End Sub
+
         Private Sub ConfigGralContanetBButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles ConfigGralContanetBButtonItm.ItemClick
             Call ExecuteOption("CONFIGCONTANET")
         End Sub
