@@ -48,6 +48,8 @@ Namespace eBook
         Public Property BookId As Integer
         Public Property DocumentNumber As Integer
         Public Property OnlyOneDocument As Boolean
+        ''' <summary>SQL condition on the rows shown (all when empty).</summary>
+        Public Property Filter As String = ""
 
         Public Sub New()
             Name = "xEBC110014"
@@ -65,7 +67,7 @@ Namespace eBook
                 Dim book = New CLS_Book().GetBook(New CLS_Book().GetBookName(BookId))
                 If book Is Nothing Then Throw New Exception(String.Format("No existe el book {0}.", BookId))
                 Text = If(String.IsNullOrEmpty(book.Description), book.Name, book.Description)
-                Dim filter = If(OnlyOneDocument OrElse DocumentNumber > 0, "NUM_DOC = " & CInt(DocumentNumber), "")
+                Dim filter = If(OnlyOneDocument OrElse DocumentNumber > 0, "NUM_DOC = " & CInt(DocumentNumber), Me.Filter)
                 m_Grid.LoadBook(BookId, filter)
                 If OnlyOneDocument AndAlso m_Grid.Table.Rows.Count = 0 AndAlso m_Grid.AddRow(False) IsNot Nothing Then m_Grid.SaveBook()
             Catch ex As Exception
