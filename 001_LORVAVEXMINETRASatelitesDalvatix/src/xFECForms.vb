@@ -163,6 +163,7 @@ Public Class xFEC230011
 
     Public Sub New()
         MyBase.New("xFEC230011", "Certificado de sello digital")
+        ClientSize = New Size(480, 300)
         AddRow("Certificado (.cer)", Picker(m_Cer, "Certificado (*.cer)|*.cer"))
         AddRow("Llave privada (.key)", Picker(m_Key, "Llave privada (*.key)|*.key"))
         AddRow("Contraseña de la llave", m_Password)
@@ -170,7 +171,7 @@ Public Class xFEC230011
 
     ''' <summary>The file's box with a button that picks the file.</summary>
     Private Shared Function Picker(ByVal box As TextBox, ByVal filter As String) As Control
-        Dim pick As New Button With {.Text = "...", .Dock = DockStyle.Right, .Width = 30}
+        Dim pick As New Button With {.Text = "...", .Dock = DockStyle.Right, .Width = 40}
         AddHandler pick.Click, Sub()
                                    Using d As New OpenFileDialog With {.Filter = filter}
                                        If d.ShowDialog() = DialogResult.OK Then box.Text = d.FileName
@@ -246,6 +247,7 @@ Public Class xFEC240011
     End Sub
     Protected Sub New(ByVal formName As String)
         MyBase.New(formName, "Serie de folios")
+        ClientSize = New Size(480, 330)
         AddRow("Serie", m_Serie) : AddRow("Tipo de comprobante", m_Tipo) : AddRow("Folio inicial", m_First) : AddRow("Folio final", m_Last)
     End Sub
 
