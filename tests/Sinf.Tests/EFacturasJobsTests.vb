@@ -66,7 +66,12 @@ Public Class EFacturasJobsTests
     <Fact>
     Public Sub Series_AreSavedWithTheirBook_AndNewOperationOpensIt()
         DalvatixStampingTests.Setup("H20B")
-        Dim tipo = Insert("eFact_OperType", "Descripcion", "Factura H20", "TipoOperacion", CInt(CFDLib.TipoOperacion.Factura), "CFDDirection", 0)
+        ' An invoice document type (the types other tests install when there is none come first, as they make them).
+        If New CLS_TipoComprobanteBAL().GetTiposComprobante().Count = 0 Then
+            Insert("eFact_OperType", "CFDType", "1", "CFDdirection", "0", "TypeDescription", "Factura")
+            Insert("eFact_OperType", "CFDType", "2", "CFDdirection", "0", "TypeDescription", "Nota de crédito")
+        End If
+        Dim tipo = Insert("eFact_OperType", "CFDType", "1", "CFDdirection", "0", "TypeDescription", "Factura H20", "Descripcion", "Factura H20", "TipoOperacion", CInt(CFDLib.TipoOperacion.Factura))
         Dim series = {"S" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper(), "S" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()}
         For Each s In series
             Assert.True(Ejecuta("AE", Sub(f)
