@@ -203,7 +203,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
             MyBase.New(bookName)
         End Sub
         Protected Overrides Function Fields() As CLS_Template_Field_Collection
-            Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Departamento"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveDeptoPadre", "CLAVE", 20))
+            Return Coll(Fld("CveCtaContable", "CLAVE", 20, "Departamento"), Fld("Descripcion", "TEXTO", 100), Fld("NivelSum", "NUMERO"), Fld("CveDeptoPadre", "CLAVE", 20), Fld("TipoCuenta", "TEXTO", 2), Fld("IdCuentaPadre", "NUMERO"))
         End Function
         Protected Overrides Function DefaultRows() As Object()()
             Return {New Object() {"0", "SIN DEPARTAMENTO", 8D, ""}}

@@ -102,14 +102,13 @@ Namespace eBook
         End Sub
     End Class
 
-    ''' <summary>Journal-entry capture: the journals of a capture configuration's book (or the one of
-    ''' GrupoValue) above the lines of the focused journal.</summary>
+    ''' <summary>Journal-entry capture: the lines of entry FolioPoliza GrupoValue of a capture configuration, each
+    ''' line a row of the configuration's journal book. New lines take the entry's folio, capture and period; a new
+    ''' entry (GrupoValue 0) takes the next folio of its date's period on saving. An unbalanced entry is not saved.</summary>
     Public Class xEBC790010
         Inherits xEBCScreenBase
-        Private ReadOnly m_Headers As New DevExpress.XtraGrid.GridControl With {.Dock = DockStyle.Top, .Height = 200}
+        Private ReadOnly m_Headers As New DevExpress.XtraGrid.GridControl With {.Dock = DockStyle.Fill}
         Private ReadOnly m_HeaderView As New DevExpress.XtraGrid.Views.Grid.GridView
-        Private ReadOnly m_Lines As New DevExpress.XtraGrid.GridControl With {.Dock = DockStyle.Fill}
-        Private ReadOnly m_LineView As New DevExpress.XtraGrid.Views.Grid.GridView
         Private m_Data As CLS_BookDataset
         Private m_BookId As Integer
         Public Property ConfigurationId As Integer
@@ -119,14 +118,13 @@ Namespace eBook
             Name = "xEBC790010"
             Text = "Captura de pólizas"
             m_Headers.MainView = m_HeaderView
-            m_Lines.MainView = m_LineView
-            ClientPanel.Controls.Add(m_Lines)
-            ClientPanel.Controls.Add(New Splitter With {.Dock = DockStyle.Top})
             ClientPanel.Controls.Add(m_Headers)
-            AddHandler m_HeaderView.FocusedRowChanged, Sub() ShowLines()
-            AddButton("Nueva póliza", Sub() AddRow(m_Data.HeaderTable, Nothing))
-            AddButton("Nueva partida", Sub() AddRow(m_Data.DetailTable, m_HeaderView.GetFocusedDataRow()))
-            AddButton("Eliminar partida", Sub() m_LineView.GetFocusedDataRow()?.Delete())
+            AddButton("Nueva póliza", Sub()
+                                          GrupoValue = 0
+                                          LoadJournal()
+                                      End Sub)
+            AddButton("Nueva partida", AddressOf AddRow)
+            AddButton("Eliminar partida", Sub() m_HeaderView.GetFocusedDataRow()?.Delete())
             AddButton("Guardar", AddressOf SaveJournal)
         End Sub
 
@@ -142,34 +140,39 @@ Namespace eBook
         End Sub
 
         Private Sub LoadJournal()
-            Dim filter = If(GrupoValue > 0, "NUM_DOC = " & CInt(GrupoValue), "")
-            m_Data = New CLS_BookDataset(m_BookId, filter, If(filter = "", "1 = 1", filter))
+            m_Data = New CLS_BookDataset(m_BookId, String.Format("FolioPoliza = {0} AND IdCapturaContable = {1} AND NUM_DOC > 0 ORDER BY NumMovimiento", CInt(GrupoValue), CInt(ConfigurationId)))
             If m_Data.HeaderTable Is Nothing Then Throw New Exception(String.Format("No existe el book {0}.", m_BookId))
             m_Headers.DataSource = m_Data.HeaderTable
-            ShowLines()
         End Sub
 
-        Private Sub ShowLines()
-            If m_Data?.DetailTable Is Nothing Then Return
-            Dim head = m_HeaderView.GetFocusedDataRow()
-            Dim doc = If(head Is Nothing OrElse IsDBNull(head("NUM_DOC")), -1, CInt(head("NUM_DOC")))
-            m_Lines.DataSource = New DataView(m_Data.DetailTable, "NUM_DOC = " & doc, "NUM_REN", DataViewRowState.CurrentRows)
-        End Sub
-
-        Private Sub AddRow(ByVal table As DataTable, ByVal head As DataRow)
-            If table Is Nothing Then Return
+        Private Sub AddRow()
+            Dim table = m_Data.HeaderTable
+            Dim lines = table.Select()
             Dim row = table.NewRow()
-            If head IsNot Nothing Then
-                If IsDBNull(head("NUM_DOC")) Then Throw New Exception("Guarde la póliza antes de capturar sus partidas.")
-                row("NUM_DOC") = head("NUM_DOC")
-                row("NUM_REN") = table.Select("NUM_DOC = " & CInt(head("NUM_DOC"))).Select(Function(r) CInt(r("NUM_REN"))).DefaultIfEmpty(0).Max() + 1
+            row("FolioPoliza") = GrupoValue
+            row("IdCapturaContable") = ConfigurationId
+            row("NumMovimiento") = lines.Select(Function(r) If(IsDBNull(r("NumMovimiento")), 0, CInt(r("NumMovimiento")))).DefaultIfEmpty(0).Max() + 1
+            If lines.Length > 0 Then
+                For Each c In {"FechaPoliza", "AnioProceso", "MesProceso"}
+                    row(c) = lines(0)(c)
+                Next
             End If
-            If RowEditor.Edit(row, "Nuevo registro") Then table.Rows.Add(row)
-            ShowLines()
+            If RowEditor.Edit(row, "Nueva partida") Then table.Rows.Add(row)
         End Sub
 
         Private Sub SaveJournal()
             Validate()
+            Dim lines = m_Data.HeaderTable.Select()
+            Dim suma = Function(c As String) Math.Round(lines.Sum(Function(r) If(IsDBNull(r(c)), 0, CDbl(r(c)))), 2)
+            If suma("Cargo") <> suma("Credito") Then Throw New Exception("Póliza está descuadrada, Cargos = " & suma("Cargo") & " y Créditos = " & suma("Credito"))
+            If GrupoValue = 0 AndAlso lines.Length > 0 Then
+                Dim fecha = If(IsDBNull(lines(0)("FechaPoliza")), Today, CDate(lines(0)("FechaPoliza")))
+                GrupoValue = New CLS_PolicyBAL().GetNextFolio_Serie_AnioMesProceso(fecha.Year, fecha.Month, ConfigurationId)
+                For Each r In lines
+                    r("FolioPoliza") = GrupoValue : r("AnioProceso") = fecha.Year : r("MesProceso") = fecha.Month
+                    If IsDBNull(r("FechaPoliza")) Then r("FechaPoliza") = fecha
+                Next
+            End If
             m_Data.Update()
             LoadJournal()
             SetProgramMessage("Póliza guardada")

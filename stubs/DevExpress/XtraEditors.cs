@@ -41,6 +41,9 @@ namespace DevExpress.XtraEditors
         }
 
         void DisposeWhenIdle(object sender, EventArgs e) { if (!Modal) Dispose(); }
+
+        /// <summary>Mono validates every field of a form that closes; Windows only the focused one, as leaving it does.</summary>
+        public override bool ValidateChildren() => Validate();
     }
 
     public class StyleController : Component { }

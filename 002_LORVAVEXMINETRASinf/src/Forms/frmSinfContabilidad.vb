@@ -78,7 +78,7 @@ Public Class frmImportaPolizas
         If Cfg Is Nothing Then
             Dim r = View.GetFocusedDataRow()
             If r Is Nothing Then Throw New Exception("Elija un proceso de importación.")
-            Cfg = SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL.GetEntityObject(r)
+            Cfg = SinfCore.DataLayer.CLS_ConfigImportaPolizaDAL.GetEntityObject(CInt(r("NumProceso")))
             Text = "Importación de pólizas: " & Cfg.NombreProceso
         End If
         If DesdeArchivo OrElse Cfg.ImportaLayoutXLS Then
@@ -94,6 +94,7 @@ Public Class frmImportaPolizas
         Dim bal As New CLS_ImportaPolizaBAL()
         If New CLS_ConfigGralBAL().GetEntityObject()?.IsCuentaEquivalencia Then bal.SetCuentaEquivalenciaToPoliza(Tabla)
         Dim folio = bal.ContabilizaPoliza(Cfg, Tabla)
+        If folio <= 0 Then Throw New Exception(bal.msjErr)
         MessageBox.Show("Póliza generada. Folio: " & folio, Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 End Class

@@ -40,7 +40,9 @@ Public Class frmImportaArchivoPoliza
         If Tabla Is Nothing OrElse Tabla.Rows.Count = 0 Then Throw New Exception("No hay movimientos cargados.")
         Dim bal As New CLS_ImportaPolizaBAL()
         If New CLS_ConfigGralBAL().GetEntityObject()?.IsCuentaEquivalencia Then bal.SetCuentaEquivalenciaToPoliza(Tabla)
-        MessageBox.Show("Póliza generada. Folio: " & bal.ContabilizaPoliza(Configuracion(), Tabla), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Dim folio = bal.ContabilizaPoliza(Configuracion(), Tabla)
+        If folio <= 0 Then Throw New Exception(bal.msjErr)
+        MessageBox.Show("Póliza generada. Folio: " & folio, Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
 End Class
 
@@ -193,6 +195,7 @@ Public Class frmEstadisticas
                                End Sub)
         AddHandler Load, Sub()
                              Ds = New CLS_BookDataset("eEstadisticas", "num_doc > 0")
+                             If Ds.HeaderTable Is Nothing Then MessageBox.Show("No se pudo cargar el book [eEstadisticas].", Text, MessageBoxButtons.OK) : Close() : Return
                              Muestra(Ds.HeaderTable)
                          End Sub
     End Sub
