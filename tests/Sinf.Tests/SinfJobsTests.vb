@@ -157,16 +157,16 @@ Public Class SinfJobsTests
         Dim lineas = 0
         Dim mensajes = Dialogos.Ejecuta("PANTALLAPOLIZAS", Sub(f)
                                                                If f.GetType().Name = "RowEditor" Then
+                                                                   Dim cajas = Controles(f).ToList()
+                                                                   Dim caja_ = Function(c As String) cajas(cajas.FindIndex(Function(x) TypeOf x Is Label AndAlso x.Text = c) + 1)
+                                                                   If partidas.Count = 0 OrElse Not cajas.Any(Function(x) x.Text = "CveCtaContable") Then Return
                                                                    Dim p = partidas.Dequeue()
-                                                                   Dim caja_ = Controles(f).ToList()
-                                                                   For Each c In {"CveCtaContable", "Cargo", "Credito"}
-                                                                       caja_(caja_.FindIndex(Function(x) TypeOf x Is Label AndAlso x.Text = c) + 1).Text = p(Array.IndexOf({"CveCtaContable", "Cargo", "Credito"}, c))
-                                                                   Next
+                                                                   caja_("CveCtaContable").Text = p(0) : caja_("Cargo").Text = p(1) : caja_("Credito").Text = p(2)
                                                                    Pulsa(f, "Aceptar")
                                                                    Return
                                                                End If
                                                                Dim pantalla = DirectCast(f, LORVAVEX.MINETRA.WinForms.eBook.xEBC790010)
-                                                               lineas = DirectCast(Controles(pantalla).OfType(Of DevExpress.XtraGrid.GridControl)().Single().DataSource, DataTable).Rows.Count
+                                                               lineas = If(TryCast(Controles(pantalla).OfType(Of DevExpress.XtraGrid.GridControl)().First().DataSource, DataTable)?.Rows.Count, 0)
                                                                Dim boton = Function(t As String) pantalla.RibbonControl.Items.OfType(Of DevExpress.XtraBars.BarButtonItem)().First(Function(b) b.Caption = t)
                                                                boton("Nueva partida").PerformClick()
                                                                boton("Guardar").PerformClick()
