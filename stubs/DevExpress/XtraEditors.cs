@@ -42,8 +42,17 @@ namespace DevExpress.XtraEditors
 
         void DisposeWhenIdle(object sender, EventArgs e) { if (!Modal) Dispose(); }
 
-        /// <summary>Mono validates every field of a form that closes; Windows only the focused one, as leaving it does.</summary>
-        public override bool ValidateChildren() => Validate();
+        /// <summary>Mono validates every field of a form that closes; Windows only the focused one, as leaving it does
+        /// (Mono's Validate, which would do that, validates nothing).</summary>
+        public override bool ValidateChildren()
+        {
+            Control c = ActiveControl;
+            while (c is ContainerControl cc && cc.ActiveControl != null) c = cc.ActiveControl;
+            if (c == null || !c.CausesValidation) return true;
+            var e = new CancelEventArgs();
+            typeof(Control).GetMethod("OnValidating", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(c, new object[] { e });
+            return !e.Cancel;
+        }
     }
 
     public class StyleController : Component { }
