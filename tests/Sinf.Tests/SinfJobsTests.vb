@@ -146,7 +146,8 @@ Public Class SinfJobsTests
     <Fact>
     Public Sub JournalCapture_PANTALLAPOLIZAS_CapturesTheLinesOfItsEntry()
         Install()
-        Dim captura = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza").GetOrCreateCapturaPoliza("PolizaCxC")
+        ' A capture of its own, so that its folios are this test's alone in the shared database.
+        Dim captura = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza").GetOrCreateCapturaPoliza("T" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Dim caja = Cuenta("101"), banco = Cuenta("102"), gasto = Cuenta("601")
         Dim folio = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_PolicyBAL().GetNextFolio_Serie_AnioMesProceso(2031, 3, captura.Id)
         For Each l In {New Object() {caja, 100, 0, 1}, New Object() {banco, 0, 100, 2}}
