@@ -11,10 +11,6 @@ Public Class CxcProcessTests
         Call New CLS_ChkCxCBAL().ExecuteAssemblyBookStructure()
     End Sub
 
-    Private Shared Sub Pulsa(f As Form, boton As String)
-        Controles(f).OfType(Of Button)().First(Function(b) b.Text = boton).PerformClick()
-    End Sub
-
     Private Shared Function Grid(f As Form) As DataTable
         Return DirectCast(Controles(f).OfType(Of DevExpress.XtraGrid.GridControl)().First().DataSource, DataTable)
     End Function

@@ -16,10 +16,6 @@ Public Class CxpJobsTests
         Return f.GetType().GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
     End Function
 
-    Private Shared Sub Pulsa(f As Form, boton As String)
-        Controles(f).OfType(Of Button)().First(Function(b) b.Text = boton).PerformClick()
-    End Sub
-
     ''' <summary>Answers a save-file dialog with the given path.</summary>
     Private Shared Sub Guarda(f As Form, ruta As String)
         Controles(f).OfType(Of ComboBox)().First(Function(c) c.Visible AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = ruta

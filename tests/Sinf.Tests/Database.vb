@@ -22,6 +22,11 @@ Public Module Database
         Return DataAccess.SqlHelper.ExecuteScalar(sql, Cs())
     End Function
 
+    ''' <summary>The rows of the query, each as its values joined by ":" (numbers as 0.##).</summary>
+    Public Function Tabla(sql As String) As String()
+        Return DataAccess.SqlHelper.ExecuteDatatable(sql, Cs()).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Double, CDbl(v).ToString("0.##"), v.ToString())))).ToArray()
+    End Function
+
     ''' <summary>Writes a document into the book from name/value pairs, as the program's screens do; returns its num_doc.</summary>
     Public Function Insert(book As String, ParamArray values As Object()) As Integer
         Dim f As New List(Of LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer.CLS_FieldValues)

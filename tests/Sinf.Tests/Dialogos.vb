@@ -57,6 +57,11 @@ Friend Module Pantallas
         Return o.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(o)
     End Function
 
+    ''' <summary>Clicks the screen's button of that text.</summary>
+    Public Sub Pulsa(f As Form, boton As String)
+        Controles(f).OfType(Of Button)().First(Function(b) b.Text = boton).PerformClick()
+    End Sub
+
     Public Function Controles(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Controles(x)))
     End Function

@@ -11,10 +11,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>Sinf's budgets (SINF#5/#6, TXTLAYOUTPLAN, their consolidation), purchase orders, CONSOLIDANASA, SINF_P and a menu entry, run as a user runs them.</summary>
 Public Class SinfBudgetTests
 
-    Private Shared Function Tabla(sql As String) As String()
-        Return SqlHelper.ExecuteDatatable(sql, Cs()).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Double, CDbl(v).ToString("0.##"), v.ToString())))).ToArray()
-    End Function
-
     Private Shared Sub Install()
         Database.SignIn()
         Call New CLS_ChkSINFbal().ExecuteAssemblyBookStructure()

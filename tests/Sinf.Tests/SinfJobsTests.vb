@@ -7,10 +7,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>SINF journal imports, SINF#0, SINF#7 and the journal capture run as a user runs them (issue 19).</summary>
 Public Class SinfJobsTests
 
-    Private Shared Function Tabla(sql As String) As String()
-        Return SqlHelper.ExecuteDatatable(sql, Cs()).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Double, CDbl(v).ToString("0.##"), v.ToString())))).ToArray()
-    End Function
-
     Private Shared Sub Install()
         Database.SignIn()
         Call New CLS_ChkSINFbal().ExecuteAssemblyBookStructure()
@@ -32,10 +28,6 @@ Public Class SinfJobsTests
         Next
         Return num
     End Function
-
-    Private Shared Sub Pulsa(f As Form, texto As String)
-        Controles(f).OfType(Of Button)().First(Function(b) b.Text = texto).PerformClick()
-    End Sub
 
     <Fact>
     Public Sub RefusedImports_ShowThePostingsReason()

@@ -10,10 +10,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>Sinf's options started as the main window starts them (CLS_MenuOption.PerformOption), their dialogs answered.</summary>
 Public Class SinfOptionsTests
 
-    Private Shared Sub Pulsa(f As Form, boton As String)
-        Controles(f).OfType(Of Button)().First(Function(b) b.Text = boton).PerformClick()
-    End Sub
-
     Private Shared Sub Install()
         Database.SignIn()
         Call New CLS_ChkSINFbal().ExecuteAssemblyBookStructure()

@@ -11,10 +11,6 @@ Imports LORVAVEX.PROCNASA.DataAccess
 ''' <summary>Sinf's processing screens (journal imports, financial statements, consolidation) run as a user runs them.</summary>
 Public Class SinfProcessTests
 
-    Private Shared Function Tabla(sql As String) As String()
-        Return SqlHelper.ExecuteDatatable(sql, Cs()).Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r.ItemArray.Select(Function(v) If(TypeOf v Is Double, CDbl(v).ToString("0.##"), v.ToString())))).ToArray()
-    End Function
-
     Private Shared Function Cuenta(tipo As String) As String
         Dim cta = tipo & New Random(Guid.NewGuid().GetHashCode()).Next(1000000, 9999999)
         Insert("eCuentaContable", "CveCtaContable", cta, "Descripcion", "Cuenta " & cta, "NivelSum", 8, "TipoCuenta", tipo)
