@@ -19,7 +19,9 @@ dotnet stubs/SqlServer/bin/Debug/SqlServer.dll --port 14330 --db "$db" \
   --init framework/LORVAVEX.PROCNASA/Schema.sql --init framework/LORVAVEX.MINETRA.CoreFoundation/Schema.sql &
 pids+=($!)
 for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
-# One test project at a time: they share the database.
+# One test project at a time: they share the database. The tests get a home of their own, so that the state Mono keeps
+# there for the user (~/.mono/mwf_config: the file dialogs' last folder, which may be a virtual one) doesn't reach them.
 rc=0
-for p in tests/*/*.vbproj tests/*/*.csproj; do dotnet test "$p" --no-build -nologo || rc=1; done
+home=$(mktemp -d)
+for p in tests/*/*.vbproj tests/*/*.csproj; do HOME=$home dotnet test "$p" --no-build -nologo || rc=1; done
 exit $rc
