@@ -12,10 +12,6 @@ Public Class CxpJobsTests
         Return SqlHelper.ExecuteDatatable(sql, Cs())
     End Function
 
-    Private Shared Function Campo(f As Object, nombre As String) As Object
-        Return f.GetType().GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
-    End Function
-
     ''' <summary>Answers a save-file dialog with the given path.</summary>
     Private Shared Sub Guarda(f As Form, ruta As String)
         Controles(f).OfType(Of ComboBox)().First(Function(c) c.Visible AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = ruta

@@ -57,6 +57,15 @@ Friend Module Pantallas
         Return o.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(o)
     End Function
 
+    ''' <summary>The screen's private field of that name (declared on its class or a base class).</summary>
+    Public Function Campo(f As Object, nombre As String) As Object
+        Dim t = f.GetType()
+        While t.GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance) Is Nothing
+            t = t.BaseType
+        End While
+        Return t.GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+    End Function
+
     ''' <summary>Clicks the screen's button of that text.</summary>
     Public Sub Pulsa(f As Form, boton As String)
         Controles(f).OfType(Of Button)().First(Function(b) b.Text = boton).PerformClick()

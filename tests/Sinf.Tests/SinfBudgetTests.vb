@@ -16,18 +16,6 @@ Public Class SinfBudgetTests
         Call New CLS_ChkSINFbal().ExecuteAssemblyBookStructure()
     End Sub
 
-    Private Shared Function Campo(f As Object, nombre As String) As Object
-        Dim t = f.GetType()
-        While t.GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance) Is Nothing
-            t = t.BaseType
-        End While
-        Return t.GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
-    End Function
-
-    Private Shared Sub Boton(f As Form, texto As String)
-        Controles(f).OfType(Of Button)().First(Function(b) b.Text = texto).PerformClick()
-    End Sub
-
     ''' <summary>A book the user defines, with header (E) and detail (D) fields of the given types.</summary>
     Private Shared Sub Libro(nombre As String, ParamArray campos() As String)
         Dim t As New CLS_Template With {.Description = nombre}
@@ -52,7 +40,7 @@ Public Class SinfBudgetTests
         Dim filas As String() = Nothing
         Dim mensajes = Dialogos.Ejecuta("SINF#5", Sub(f)
                                                  DirectCast(Campo(f, "AnioEdit"), DevExpress.XtraEditors.SpinEdit).Value = anio
-                                                 Boton(f, "Cargar")
+                                                 Pulsa(f, "Cargar")
                                                  filas = If(TryCast(DirectCast(Campo(f, "Grid"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)?.Rows.Cast(Of DataRow)().Select(Function(r) r("CveCtaContable").ToString()).ToArray(), {})
                                              End Sub, "SINF")
         Assert.Empty(mensajes)
@@ -136,7 +124,7 @@ Public Class SinfBudgetTests
         Dim mensajes = Dialogos.Ejecuta("CONSOLIDANASA", Sub(f)
                                                     DirectCast(Campo(f, "Proyectos"), DevExpress.XtraEditors.TextEdit).Text = "1, 2"
                                                     DirectCast(Campo(f, "Destino"), DevExpress.XtraEditors.TextEdit).Text = "3"
-                                                    Boton(f, "Consolidar")
+                                                    Pulsa(f, "Consolidar")
                                                 End Sub)
         Assert.Contains(mensajes, Function(m) m.Contains("El servicio de licencias rechazó la solicitud."))
         Assert.Equal(cuentas, Scalar("SELECT COUNT(*) FROM eCuentaContable"))
@@ -167,7 +155,7 @@ Public Class SinfBudgetTests
                                                     DirectCast(Campo(f, "AnioEdit"), DevExpress.XtraEditors.SpinEdit).Value = anio
                                                     Dim lee = GetType(LORVAVEX.MINETRA.Sinf.frmSinfProceso).GetMethod("LeeArchivo", BindingFlags.NonPublic Or BindingFlags.Static)
                                                     GetType(LORVAVEX.MINETRA.Sinf.frmSinfProceso).GetMethod("Muestra", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {lee.Invoke(Nothing, {archivo})})
-                                                    Boton(f, "Importar")
+                                                    Pulsa(f, "Importar")
                                                 End Sub)
         IO.File.Delete(archivo)
         Assert.Equal("Presupuesto importado: 2 renglones.", mensajes.Single())
