@@ -338,11 +338,16 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
         }
         if (spec != null && spec.SelectElements.Any(e => e is SelectSetVariable))
         {
-            var rows = Rows(tr.Render(sel), sc);
+            string q = tr.Render(sel);
+            var rows = Rows(q, sc);
             var vars = spec.SelectElements.OfType<SelectSetVariable>().ToList();
-            foreach (var r in rows)
+            bool seen = vars.Any(v => q.Contains(Translator.VarName(v.Variable.Name))); // each row sees the values the one before left
+            for (int k = 0; k < rows.Count; k++)
                 for (int i = 0; i < vars.Count; i++)
+                {
+                    var r = seen && k + i > 0 ? Rows(q, sc).ElementAtOrDefault(k) ?? rows[k] : rows[k];
                     sc.Set(vars[i].Variable.Name, vars[i].AssignmentKind == AssignmentKind.AddEquals ? Functions.Add(sc.Vars.GetValueOrDefault(vars[i].Variable.Name), r[i]) : r[i]);
+                }
             rowCount = rows.Count;
             return;
         }

@@ -110,6 +110,25 @@ Public Class EFacturasFormsTests
         End Using
     End Sub
 
+    ''' <summary>Folios Dobles reads every monthly CFDI book: FA7 held twice in March 2019 is found though April's book comes after.</summary>
+    <Fact>
+    Public Sub FoliosDobles_FindsTheFolioHeldTwice_WithAnotherMonthsBookPresent()
+        DalvatixStampingTests.Setup("H6E")
+        Dim uuids = Enumerable.Range(0, 3).Select(Function(i) Guid.NewGuid().ToString().ToUpper()).ToArray()
+        For i = 0 To 2
+            Dim d = New Date(2019, If(i < 2, 3, 4), 10)
+            Call New CLS_ComprobanteBAL With {.ConnectionString = Cs()}.Save(New CLS_ComprobanteInfo With {.FolioSeries = "FA", .FolioNumber = "7",
+                .UUID = uuids(i), .EmisorRFC = New CLS_CompaniaBAL().GetCompaniaInfo().Rfc, .Total = 116, .InvoiceDate = d, .FechaTimbrado = d, .Version = "3.3"})
+        Next
+        Using f As New xFEC580010
+            Assert.Empty(ClosingDialogs(AddressOf f.Show))
+            Miembro(f, "InitialDateDateEdit").EditValue = New Date(2019, 3, 1)
+            Miembro(f, "FinalDateDateEdit").EditValue = New Date(2019, 3, 31)
+            Assert.Empty(ClosingDialogs(Sub() Miembro(f, "DuplicatedFoliosSimpleButton").PerformClick()))
+            Assert.Equal(uuids.Take(2).OrderBy(Function(u) u), Grid(Miembro(f, "GridControlInvoices")).Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(CType(r.DataBoundItem, DataRowView)("UUID"))).OrderBy(Function(u) u))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub InterfaceConfiguration_CreatesAndVerifiesTheInterfaceDatabase_AndSaves()
         Database.SignIn()
