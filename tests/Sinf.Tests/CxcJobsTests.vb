@@ -63,6 +63,16 @@ Public Class CxcJobsTests
     End Sub
 
     <Fact>
+    Public Sub PB_CountsTheAccountsCreated_AndShowsTheRefusal()
+        Dim clientes As Integer() = Nothing
+        Dim cve = Mayor(clientes)
+        Dim tomada = (CDec(cve) + 2).ToString()
+        Insert("eCuentaContable", "CveCtaContable", tomada, "Descripcion", "OTRA", "NivelSum", 8, "TipoCuenta", "1", "CveCuentaPadre", "")
+        Dim mensajes = Dialogos.Ejecuta("PB", Sub(f) AltaEnPantalla(f, cve, clientes))
+        Assert.Equal("Cuentas dadas de alta: 1" & vbCrLf & "La cuenta " & tomada & " ya existe.", mensajes.Last())
+    End Sub
+
+    <Fact>
     Public Sub SOLBENO_PB_GivesEachClientItsOwnAccount_AndNoKeyWhenTheAccountIsRefused()
         Dim clientes As Integer() = Nothing
         Dim cve = Mayor(clientes)

@@ -64,11 +64,13 @@ Public Class CTRL_ClientesCtaAltaAutomatica
         Dim bal As New CLS_CuentaContableBAL()
         Dim mayorInfo = bal.GetCuentaInfo(If(Mayor.Text, "").Trim)
         If mayorInfo Is Nothing Then Throw New Exception("Elija la cuenta de mayor.")
+        Dim rechazos As New List(Of String)
         For Each r In marcados
             Dim ds As New CLS_BookDataset(Libro(0), String.Format("num_doc = {0}", CInt(r("num_doc"))))
-            bal.AltaCuenta_Automatica(ds, mayorInfo, CInt(r("num_doc")), r(Libro(1)).ToString, r(Libro(2)).ToString, Libro(3), padre)
+            Dim msg = bal.AltaCuenta_Automatica(ds, mayorInfo, CInt(r("num_doc")), r(Libro(1)).ToString, r(Libro(2)).ToString, Libro(3), padre)
+            If Not msg.EndsWith(" dada de alta.") Then rechazos.Add(msg)
         Next
-        MessageBox.Show(String.Format("Cuentas dadas de alta: {0}", marcados.Count), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        MessageBox.Show(String.Join(vbCrLf, rechazos.Prepend(String.Format("Cuentas dadas de alta: {0}", marcados.Count - rechazos.Count))), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Search()
     End Sub
 
