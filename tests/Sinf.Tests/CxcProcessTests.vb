@@ -85,14 +85,18 @@ Public Class CxcProcessTests
     <Fact>
     Public Sub DepositRelation_PaysTheChosenOpenInvoicesOfTheDepositorsClientAndSettlesTheDeposit()
         Install()
-        Dim cta = Cuenta("105"), banco = Cuenta("102"), rfc = "M" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper()
+        Dim cta = "", ingresos = "", iva = "", banco = Cuenta("102"), rfc = "M" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper()
+        ' The first invoice is a stamped one of 116 (16 of VAT), posted as INTERFASE posts it; the second a manual entry.
+        Dim fa = SinfCorePostingTests.Factura("MRD", cta, ingresos, iva)
+        Assert.StartsWith("<SI>", New CLS_ContabilizaDalvatixBAL().ContabilizaFactura(fa.Folio.ToString(), fa.BookId))
         Dim cliente = Insert("eClient", "RFC", rfc, "RazonSocial", "Cliente MRDP", "CveCtaContable", cta)
         Insert(CLS_PrivemexDepositantesBAL.BookName, "ClientId", CStr(cliente), "RFC", rfc, "ResponseId", 1)
-        Linea(cta, Today.Year, Today.Month, 1000, 0, 1, "F")
-        Linea(cta, Today.Year, Today.Month, 800, 0, 2, "F")
+        Linea(cta, Today.Year, Today.Month, 800, 0, 900, "F")
         Dim clabe = Guid.NewGuid().ToString("N").Substring(0, 18), bal As New CLS_PrivemexDepositosBAL()
         Dim dep = bal.Save(New LORVAVEX.MINETRA.SinfCore.EntityObjects.CLS_PrivemexDepositosInfo With {.NombreDepositante = "Cliente MRDP", .AliasDepositante = cliente, .CLABEDepositante = clabe,
-            .Fecha = Today, .Hora = Now, .MontoDepositado = 1500, .MontoRecibido = 1500, .Saldado = "0"})
+            .Fecha = Today, .Hora = Now, .MontoDepositado = 616, .MontoRecibido = 616, .Saldado = "0"})
+        Dim antes = Tabla("SELECT AfectaIVAenChequesCxP FROM eConfigGral WHERE num_doc > 0")(0)
+        Scalar("UPDATE eConfigGral SET AfectaIVAenChequesCxP = 'S' WHERE num_doc > 0")
         Dim mensajes = Dialogos.Ejecuta("MRDP", Sub(f)
                                                     Dim v = DirectCast(Controles(f).OfType(Of DevExpress.XtraGrid.GridControl)().First().MainView, DevExpress.XtraGrid.Views.Grid.GridView)
                                                     Try
@@ -106,12 +110,15 @@ Public Class CxcProcessTests
                                                         f.Close()
                                                     End Try
                                                 End Sub)
+        Scalar("UPDATE eConfigGral SET AfectaIVAenChequesCxP = '" & antes & "' WHERE num_doc > 0")
         Assert.StartsWith("Pago contabilizado", mensajes.Single())
         Dim saldos = New CLS_ContabilizaPagoCxCbal().GetFacturasPorCobrar_NoSaldadas(cta)
-        Assert.Equal({"2:300"}, saldos.Select("Cargo > 0").Select(Function(r) r("numReferencia").ToString() & ":" & CDbl(r("SALDO_PENDIENTE"))).ToArray())
-        Assert.Equal(1500.0, CDbl(Scalar("SELECT SUM(Cargo) FROM ePoliza WHERE num_doc > 0 AND CveCtaContable = '" & banco & "'")))
+        Assert.Equal({"900:300"}, saldos.Select("Cargo > 0").Select(Function(r) r("numReferencia").ToString() & ":" & CDbl(r("SALDO_PENDIENTE"))).ToArray())
+        Assert.Equal(616.0, CDbl(Scalar("SELECT SUM(Cargo) FROM ePoliza WHERE num_doc > 0 AND CveCtaContable = '" & banco & "'")))
+        ' The stamped invoice's VAT, paid in full, is charged to the VAT account.
+        Assert.Equal(16.0, CDbl(Scalar("SELECT SUM(Cargo) FROM ePoliza WHERE num_doc > 0 AND CveCtaContable = '" & iva & "'")))
         Assert.Empty(bal.GetDepositosWithRFC(clabe).Rows)
-        Assert.Equal({"1:1000:1000:0", "2:800:500:300"}, bal.GetEntityObjectWithDetails(dep).Detalle.Select(Function(d) String.Join(":", d.Folio, d.ImpSaldoAnt, d.ImpPagado, d.SaldoActual)).ToArray())
+        Assert.Equal({fa.Folio & ":116:116:0", "900:800:500:300"}, bal.GetEntityObjectWithDetails(dep).Detalle.Select(Function(d) String.Join(":", d.Folio, d.ImpSaldoAnt, d.ImpPagado, d.SaldoActual)).ToArray())
     End Sub
 
     <Fact>

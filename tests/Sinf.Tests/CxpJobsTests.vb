@@ -195,8 +195,11 @@ Public Class CxpJobsTests
         Dim archivo = IO.Path.Combine(IO.Path.GetTempPath(), "Polizas" & Guid.NewGuid().ToString("N") & ".txt")
         Dialogos.Ejecuta("POLIZACONTPAQ", Sub(f)
                                               If TypeOf f Is LORVAVEX.MINETRA.Sinf.frmGeneraPolizaContpaq Then
-                                                  DirectCast(Campo(f, "MesEdit"), NumericUpDown).Value = 2
                                                   DirectCast(Campo(f, "AnioEdit"), NumericUpDown).Value = 2003
+                                                  ' Another month loaded first: the file holds the month on the screen when Generar is pressed.
+                                                  DirectCast(Campo(f, "MesEdit"), NumericUpDown).Value = 3
+                                                  Pulsa(f, "Cargar")
+                                                  DirectCast(Campo(f, "MesEdit"), NumericUpDown).Value = 2
                                                   Pulsa(f, "Generar archivo")
                                               ElseIf f.Text = "Save As" Then
                                                   Guarda(f, archivo)

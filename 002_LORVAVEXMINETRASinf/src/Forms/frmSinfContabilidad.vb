@@ -196,7 +196,7 @@ Public Class frmGeneraPolizaContpaq
     End Sub
 
     Private Sub Genera()
-        If Tabla Is Nothing Then Carga()
+        Carga()
         Using d As New SaveFileDialog With {.Filter = "Texto (*.txt)|*.txt", .FileName = String.Format("Polizas{0}{1:00}.txt", AnioEdit.Value, MesEdit.Value)}
             If d.ShowDialog(Me) <> DialogResult.OK Then Return
             Dim sb As New Text.StringBuilder, folio = ""
