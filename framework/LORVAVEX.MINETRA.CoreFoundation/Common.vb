@@ -47,6 +47,7 @@ Namespace Common.DataLayer
             Dim v As Object = FieldValue
             If v Is Nothing OrElse v Is DBNull.Value Then Return DBNull.Value
             If TypeOf v Is [Enum] Then v = Convert.ToInt64(v)
+            If TypeOf v Is Date Then Return v
             Select Case Type
                 Case eBOOK.DataLayer.ModEnums.FieldType.Numeric
                     If TypeOf v Is Boolean Then Return If(CBool(v), 1D, 0D)
@@ -57,7 +58,6 @@ Namespace Common.DataLayer
                     If String.IsNullOrWhiteSpace(v.ToString()) Then Return DBNull.Value
                     Return CLng(v)
                 Case eBOOK.DataLayer.ModEnums.FieldType.Fecha
-                    If TypeOf v Is Date Then Return v
                     If String.IsNullOrWhiteSpace(v.ToString()) Then Return DBNull.Value
                     Return CDate(v)
                 Case eBOOK.DataLayer.ModEnums.FieldType.SINO

@@ -41,19 +41,29 @@ Public Class EFacturasJobsTests
         DalvatixStampingTests.Setup("H20A")
         Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "csd_" & Guid.NewGuid().ToString("N"))).FullName
         Dim serial = "30001000000500" & New Random().Next(100000, 999999)
-        Dim serie16 = String.Concat(serial.Select(Function(c) Hex(AscW(c))))
-        For Each cmd In {"genrsa -out k.pem 2048", "req -new -x509 -key k.pem -days 730 -subj /CN=EMPRESA/x500UniqueIdentifier=AAA010101AAA -set_serial 0x" & serie16 & " -outform DER -out c.cer",
-                         "pkcs8 -topk8 -in k.pem -v2 des3 -v2prf hmacWithSHA1 -passout pass:clave123 -outform DER -out k.key"}
+        ' Valid from 15/12/2026 to 05/12/2028 (openssl ca sets the dates; its database and serial files first).
+        File.WriteAllText(Path.Combine(dir, "ca.cnf"), "[ca]" & vbLf & "default_ca=c" & vbLf & "[c]" & vbLf & "database=i" & vbLf & "new_certs_dir=." & vbLf & "serial=s" & vbLf & "default_md=sha256" & vbLf & "policy=p" & vbLf & "[p]" & vbLf)
+        File.WriteAllText(Path.Combine(dir, "i"), "")
+        File.WriteAllText(Path.Combine(dir, "s"), String.Concat(serial.Select(Function(c) Hex(AscW(c)))) & vbLf)
+        For Each cmd In {"genrsa -out k.pem 2048", "req -new -key k.pem -subj /CN=EMPRESA/x500UniqueIdentifier=AAA010101AAA -out c.csr",
+                         "ca -batch -selfsign -config ca.cnf -keyfile k.pem -in c.csr -startdate 20261215000000Z -enddate 20281205000000Z -preserveDN -out c.pem",
+                         "x509 -in c.pem -outform DER -out c.cer", "pkcs8 -topk8 -in k.pem -v2 des3 -v2prf hmacWithSHA1 -passout pass:clave123 -outform DER -out k.key"}
             Using p = Process.Start(New ProcessStartInfo("openssl", cmd) With {.WorkingDirectory = dir, .UseShellExecute = False})
                 p.WaitForExit()
             End Using
         Next
-        Dim r = Ejecuta("AD", Sub(f) Llena(f, Path.Combine(dir, "c.cer"), Path.Combine(dir, "k.key"), "clave123"))
-        Assert.True(r.OK)
+        ' In the culture Sinf runs in (MyApplication_Startup).
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+        Try
+            Assert.True(Ejecuta("AD", Sub(f) Llena(f, Path.Combine(dir, "c.cer"), Path.Combine(dir, "k.key"), "clave123")).OK)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
 
         Dim cert = New CLS_CertificadoDAO().GetCertificadoBySerial(serial)
         Dim x509 As New X509Certificate2(Path.Combine(dir, "c.cer"))
-        Assert.Equal(x509.NotAfter, cert.ValidTo)
+        Assert.Equal({x509.NotBefore, x509.NotAfter}, {cert.ValidFrom, cert.ValidTo})
         Assert.Equal(Convert.ToBase64String(x509.RawData), cert.Data)
         ' The key restored from the database seals what the certificate verifies, and carries the certificate's expiry.
         Dim keyFile = New CLS_CertificadoBAL With {.TempPath = dir}.RestoreCertificadoFileFromDb(cert)
