@@ -438,6 +438,13 @@ namespace DevExpress.XtraGrid.Views.Grid
             RefreshFooter();
         }
         public void RefreshData() { Bound?.Refresh(); RefreshFooter(); }
+        /// <summary>Adds a row to the bound table and focuses it.</summary>
+        public void AddNewRow()
+        {
+            if (!(List is DataView dv)) return;
+            dv.Table.Rows.Add(dv.Table.NewRow());
+            FocusedRowHandle = GetRowHandle(dv.Table.Rows.Count - 1);
+        }
 
         DataGridView Bound => GridControl?.MainView == this ? GridControl.Grid : null;
 
@@ -502,7 +509,8 @@ namespace DevExpress.XtraGrid.Views.Grid
                 RefreshFooter();
             };
             g.CurrentCellDirtyStateChanged += (s, e) => { if (g.CurrentCell is DataGridViewCheckBoxCell) g.CommitEdit(DataGridViewDataErrorContexts.Commit); };
-            g.DataError += (s, e) => e.ThrowException = false;
+            // A value the column refuses is not taken: the edit is cancelled and the cell keeps its value.
+            g.DataError += (s, e) => { e.ThrowException = false; g.CancelEdit(); };
         }
 
         void OnCellFormatting(object sender, DataGridViewCellFormattingEventArgs e)

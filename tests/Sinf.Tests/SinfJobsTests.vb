@@ -1,6 +1,7 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
+Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
@@ -130,9 +131,24 @@ Public Class SinfJobsTests
     End Sub
 
     <Fact>
-    Public Sub SINF7_WithoutTheStatisticsBook_SaysSo()
+    Public Sub SINF7_WithoutTheStatisticsBook_SaysSo_WithItCapturesANewStatistic()
         Install()
         Assert.Equal({"No se pudo cargar el book [eEstadisticas]."}, Dialogos.Ejecuta("SINF#7", Nothing))
+        ' The user defines the book (the shared database keeps it, hence one test), adds a statistic and saves it.
+        Dim t As New CLS_Template With {.Description = "eEstadisticas"}
+        t.Fields.Add(New CLS_Template_Fields With {.FieldName = "Concepto", .Description = "Concepto"})
+        t.Fields.Add(New CLS_Template_Fields With {.FieldName = "Valor", .Description = "Valor", .FieldType = "NUMERO"})
+        Call New CLS_Book().VerifyBookStruct(New CLS_BookStructure("Sinf.Tests", New CLS_BookInfo With {.Name = "eEstadisticas", .HeaderTableName = "eEstadisticas", .Description = "eEstadisticas"}, "eEstadisticas", t))
+        Dim clave = Guid.NewGuid().ToString("N")
+        Assert.Empty(Dialogos.Ejecuta("SINF#7", Sub(f)
+                                                    If Not Controles(f).Any(Function(c) c.Text = "Nuevo") Then Return ' nothing to capture with
+                                                    Pulsa(f, "Nuevo")
+                                                    Dim v = DirectCast(Campo(f, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                                    v.SetRowCellValue(v.FocusedRowHandle, "Concepto", clave)
+                                                    v.SetRowCellValue(v.FocusedRowHandle, "Valor", 12.5)
+                                                    Pulsa(f, "Guardar")
+                                                End Sub))
+        Assert.Equal({"12.5"}, Tabla("SELECT Valor FROM eEstadisticas WHERE Concepto = '" & clave & "' AND num_doc > 0"))
     End Sub
 
     <Fact>

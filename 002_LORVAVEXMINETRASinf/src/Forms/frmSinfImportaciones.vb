@@ -190,6 +190,7 @@ Public Class frmEstadisticas
     Private Ds As CLS_BookDataset
     Public Sub New()
         MyBase.New("Captura de estadísticas")
+        AgregaBoton("Nuevo", AddressOf View.AddNewRow)
         AgregaBoton("Guardar", Sub()
                                    Ds.Update()
                                    Estado.Text = "Guardado."
