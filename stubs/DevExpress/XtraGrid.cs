@@ -510,7 +510,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             };
             g.CurrentCellDirtyStateChanged += (s, e) => { if (g.CurrentCell is DataGridViewCheckBoxCell) g.CommitEdit(DataGridViewDataErrorContexts.Commit); };
             // A value the column refuses is not taken: the edit is cancelled and the cell keeps its value.
-            g.DataError += (s, e) => { e.ThrowException = false; g.CancelEdit(); };
+            g.DataError += (s, e) => { e.ThrowException = false; g.CancelEdit(); g.Focus(); };
         }
 
         void OnCellFormatting(object sender, DataGridViewCellFormattingEventArgs e)

@@ -144,8 +144,14 @@ Public Class SinfJobsTests
                                                     If Not Controles(f).Any(Function(c) c.Text = "Nuevo") Then Return ' nothing to capture with
                                                     Pulsa(f, "Nuevo")
                                                     Dim v = DirectCast(Campo(f, "View"), DevExpress.XtraGrid.Views.Grid.GridView)
-                                                    v.SetRowCellValue(v.FocusedRowHandle, "Concepto", clave)
-                                                    v.SetRowCellValue(v.FocusedRowHandle, "Valor", 12.5)
+                                                    Dim fila = v.FocusedRowHandle, g = Controles(f).OfType(Of DataGridView)().First()
+                                                    v.SetRowCellValue(fila, "Concepto", clave)
+                                                    ' A value the number column refuses, typed and saved: not taken, and the program goes on.
+                                                    g.CurrentCell = g(g.Columns("colValor").Index, fila)
+                                                    g.BeginEdit(True) : g.EditingControl.Text = "abc" : g.EndEdit()
+                                                    Pulsa(f, "Guardar")
+                                                    g.CurrentCell = g(0, 0)
+                                                    v.SetRowCellValue(fila, "Valor", 12.5)
                                                     Pulsa(f, "Guardar")
                                                 End Sub))
         Assert.Equal({"12.5"}, Tabla("SELECT Valor FROM eEstadisticas WHERE Concepto = '" & clave & "' AND num_doc > 0"))
