@@ -141,13 +141,18 @@ Public Class frmPagosPolizasCxC
         Dim r = View.GetFocusedDataRow()
         If r Is Nothing Then Throw New Exception("Elija la factura a pagar.")
         Dim col = Function(n As String) If(r.Table.Columns.Contains(n), r(n), Nothing)
-        Dim factura = CInt(Val(Convert.ToString(col("numReferencia")))), total = 0.0, serie = Convert.ToString(col("SerieReferencia"))
-        ' The VAT of the payment is the invoice's VAT (its Dalvatix document, when it has a series) in the share paid of its total.
-        Dim iva = If(serie = "", 0, New SinfCore.DataLayer.CLS_ContabilizaDalvatixDAL().ObtenIvaFactura(serie, factura.ToString, total) * CDbl(Importe.Value) / total)
+        Dim factura = CInt(Val(Convert.ToString(col("numReferencia"))))
+        Dim iva = IvaPagado(Convert.ToString(col("SerieReferencia")), factura.ToString, CDbl(Importe.Value))
         Dim r2 = New CLS_ContabilizaPagoCxCbal().ContabilizaPagoCxC(Convert.ToString(col("UUID")), Cliente.Text.Trim, factura, Banco.Text.Trim, CDbl(Importe.Value), iva, Fecha.DateTime)
         MessageBox.Show("Pago contabilizado. " & Convert.ToString(r2), Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Carga()
     End Sub
+
+    ''' <summary>The VAT of a payment: the invoice's VAT (its Dalvatix document, when it has a series) in the share paid of its total.</summary>
+    Friend Shared Function IvaPagado(serie As String, folio As String, pago As Double) As Double
+        Dim total = 0.0
+        Return If(serie = "", 0, New SinfCore.DataLayer.CLS_ContabilizaDalvatixDAL().ObtenIvaFactura(serie, folio, total) * pago / total)
+    End Function
 End Class
 
 ''' <summary>Picks the major account under which an automatic account is opened.</summary>

@@ -177,10 +177,9 @@ Public Class frmRelacionDepositos
         If Deposito Is Nothing Then Throw New Exception("Elija un depósito y las facturas que paga.")
         Dim resto = Deposito.MontoRecibido - Deposito.Detalle.Sum(Function(d) d.ImpPagado), polizas As New List(Of Integer)
         For Each f In View.GetSelectedRows().Select(Function(h) View.GetDataRow(h))
-            Dim saldo = CDbl(f("SALDO_PENDIENTE")), pago = Math.Min(resto, saldo), total = 0.0, serie = CStr(f("SerieReferencia"))
+            Dim saldo = CDbl(f("SALDO_PENDIENTE")), pago = Math.Min(resto, saldo)
             If pago <= 0 Then Continue For
-            ' The VAT of the payment is the invoice's VAT (its Dalvatix document, when it has a series) in the share paid of its total, as PAGOS_CXC posts it.
-            Dim iva = If(serie = "", 0, New SinfCore.DataLayer.CLS_ContabilizaDalvatixDAL().ObtenIvaFactura(serie, CStr(f("numReferencia")), total) * pago / total)
+            Dim iva = frmPagosPolizasCxC.IvaPagado(CStr(f("SerieReferencia")), CStr(f("numReferencia")), pago) ' as PAGOS_CXC posts it
             polizas.Add(New CLS_ContabilizaPagoCxCbal().ContabilizaPagoCxC("", Cliente, CInt(f("numReferencia")), Banco.Text.Trim, pago, iva, Fecha.DateTime))
             Deposito.Detalle.Add(New SinfCore.EntityObjects.CLS_PrivemexDepositosDETInfo With {.Serie = CStr(f("SerieReferencia")), .Folio = CStr(f("numReferencia")),
                 .InvoiceDate = CDate(f("FechaDocumento")), .Moneda = CStr(f("Moneda")), .Paridad = CDbl(f("Paridad")), .ImpSaldoAnt = saldo, .ImpPagado = pago, .SaldoActual = saldo - pago})
