@@ -347,7 +347,7 @@ Namespace eBook.BusinessLayer
                             If r(c) IsNot DBNull.Value AndAlso c.ExtendedProperties.ContainsKey("Db") Then v(c.ColumnName) = r(c)
                         Next
                         For Each kv In {New KeyValuePair(Of String, Object)("CVE_BLOQ", m_Book.Id), New KeyValuePair(Of String, Object)("FHA_ALTA", Now), New KeyValuePair(Of String, Object)("USUARIO", If(LORVAVEX.PROCNASA.[GLOBAL].gUsuario?.Login, ""))}
-                            If dt.Columns.Contains(kv.Key) AndAlso Not v.ContainsKey(kv.Key) Then v(kv.Key) = kv.Value
+                            If dt.Columns.Contains(kv.Key) AndAlso Not v.ContainsKey(kv.Key) Then v(kv.Key) = kv.Value : r(kv.Key) = kv.Value
                         Next
                         Dim id = Db.Insert(m_Cs, dt.TableName, v, If(keys(0) = "CVE_ENC", "CVE_ENC", Nothing))
                         If keys(0) = "CVE_ENC" Then r("CVE_ENC") = id

@@ -111,32 +111,32 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Return n.ToString("0").PadLeft(cveCtaMayor.Length, "0"c)
         End Function
 
+        ''' <summary>Creates the account; Nothing when its key is already in the catalogue.</summary>
         Private Function Alta(ByVal cve As String, ByVal nombre As String, ByVal tipo As String, ByVal padre As String, ByVal moneda As String) As String
-            If GetCuentaInfo(cve) IsNot Nothing Then Return "La cuenta " & cve & " ya existe."
+            If GetCuentaInfo(cve) IsNot Nothing Then Return Nothing
             Dim tipoCuenta = Scalar(ConnectionString, "SELECT TipoCuenta FROM [" & HeaderTableName() & "] WHERE CveCtaContable = @p", "@p", padre)
             InsertRow("CveCtaContable", cve, "Descripcion", nombre, "NivelSum", 8D, "TipoCuenta", If(tipoCuenta, ""), "CveTipoCuenta", tipo, "CveCuentaPadre", padre, "Moneda", moneda)
             Return "Cuenta " & cve & " dada de alta."
         End Function
         ''' <summary>Creates the next sub-account of its parent (cveCuentaPadre when the catalogue holds it, else ctaMayor) for a
-        ''' client/supplier and, when created, writes it into the document numDoc of the dataset's book (column CveCtaContable). Returns a message.</summary>
+        ''' client/supplier and, when created, writes it into the document numDoc of the dataset's book (column CveCtaContable). Returns a message, or Nothing when no account was created.</summary>
         Public Function AltaCuenta_Automatica(ByVal data As CLS_BookDataset, ByVal ctaMayor As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String, Optional ByVal cveCuentaPadre As String = "") As String
             Dim padre = If(String.IsNullOrEmpty(cveCuentaPadre) OrElse GetCuentaInfo(cveCuentaPadre) Is Nothing, ctaMayor.CveCtaContable, cveCuentaPadre)
             Dim cve = obtieneSiguienteCtaDeMayor(padre)
-            Dim existe = GetCuentaInfo(cve) IsNot Nothing
             Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon), cveTipoCuenta, padre, "MXN")
-            If Not existe Then SetCuenta(data, numDoc, "CveCtaContable", cve)
+            If msg IsNot Nothing Then SetCuenta(data, numDoc, "CveCtaContable", cve)
             Return msg
         End Function
         Public Function SOLBENO_AltaCuenta_Automatica_Dolares(ByVal data As CLS_BookDataset, ByVal cta As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String) As String
             Dim cve = obtieneSiguienteCtaDeMayor(cta.CveCtaContable)
             Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon) & " USD", cveTipoCuenta, cta.CveCtaContable, "USD")
-            SetCuenta(data, numDoc, "CveCtaContableDolares", cve)
+            If msg IsNot Nothing Then SetCuenta(data, numDoc, "CtaMonedaExtran", cve)
             Return msg
         End Function
         Public Function SOLBENO_AltaCuenta_Automatica_CtaComplementaria(ByVal data As CLS_BookDataset, ByVal cta As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String) As String
             Dim cve = obtieneSiguienteCtaDeMayor(cta.CveCtaContable)
             Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon) & " COMPLEMENTARIA", cveTipoCuenta, cta.CveCtaContable, "MXN")
-            SetCuenta(data, numDoc, "CveCtaComplementaria", cve)
+            If msg IsNot Nothing Then SetCuenta(data, numDoc, "CtaComplementar", cve)
             Return msg
         End Function
         Private Shared Sub SetCuenta(ByVal data As CLS_BookDataset, ByVal numDoc As Integer, ByVal column As String, ByVal cve As String)

@@ -69,7 +69,48 @@ Public Class CxcJobsTests
         Dim tomada = (CDec(cve) + 2).ToString()
         Insert("eCuentaContable", "CveCtaContable", tomada, "Descripcion", "OTRA", "NivelSum", 8, "TipoCuenta", "1", "CveCuentaPadre", "")
         Dim mensajes = Dialogos.Ejecuta("PB", Sub(f) AltaEnPantalla(f, cve, clientes))
-        Assert.Equal("Cuentas dadas de alta: 1" & vbCrLf & "La cuenta " & tomada & " ya existe.", mensajes.Last())
+        Assert.Equal("Cuentas dadas de alta: 1" & vbCrLf & "C2: la cuenta no pudo ser dada de alta.", mensajes.Last())
+    End Sub
+
+    ''' <summary>Picks the major account in the PA picker (frmCtaMayorAltaAutomatica) and accepts it.</summary>
+    Private Shared Sub EligeMayor(f As Form, cve As String)
+        Dim tabla = DirectCast(Miembro(f, "Tabla"), DataTable), v = Vista(f)
+        v.FocusedRowHandle = v.GetRowHandle(tabla.Rows.IndexOf(tabla.Select("CveCtaContable = '" & cve & "'")(0)))
+        Pulsa(f, "Aceptar")
+    End Sub
+
+    ''' <summary>PA's or SOLBENO_PA's step for one client, called as PerformOption calls it (both options then end the
+    ''' program), with the major account cve picked; the last message it showed.</summary>
+    Private Shared Function AltaDeCliente(paso As String, cve As String, cliente As Integer) As String
+        Using d As New Dialogos With {.AlAbrir = Sub(f) EligeMayor(f, cve)}
+            GetType(LORVAVEX.MINETRA.Sinf.Classes.CLS_MenuOption).GetMethod(paso, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New LORVAVEX.MINETRA.Sinf.Classes.CLS_MenuOption("PA"), {"C", cliente})
+            Return d.Mensajes.Last()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub PA_And_SOLBENO_PA_CreateTheNextAccount_AndRefuseAKeyTakenElsewhere()
+        Const Refusal = "La Cuenta no pudo ser dada de alta; favor de dar de alta manual en el Catálogo de Cuentas."
+        Dim clientes As Integer() = Nothing
+        Dim cve = Mayor(clientes)
+        Assert.Equal("Proceso de Alta efectuada correctamente.", AltaDeCliente("Execute_CuentaContableAutomático", cve, clientes(0)))
+        Insert("eCuentaContable", "CveCtaContable", (CDec(cve) + 2).ToString(), "Descripcion", "OTRA", "NivelSum", 8, "TipoCuenta", "1", "CveCuentaPadre", "")
+        Assert.Equal(Refusal, AltaDeCliente("Execute_CuentaContableAutomático", cve, clientes(1)))
+        ' SOLBENO_PA with a "Moneda Extranjera" major:
+        ' the USD account and its complementary account (key + 1000000), then the next USD key taken elsewhere.
+        SinfCoreVariantsTests.Campos("eClient", "ValidaCtaContable", "CtaMonedaExtran", "CtaComplementar")
+        Dim usd = (CDec(cve) + 10).ToString(), comp = (CDec(usd) + 1000000).ToString()
+        Insert("eCuentaContable", "CveCtaContable", usd, "Descripcion", "Moneda Extranjera", "NivelSum", 1, "TipoCuenta", "1")
+        Insert("eCuentaContable", "CveCtaContable", comp, "Descripcion", "COMPLEMENTARIA", "NivelSum", 1, "TipoCuenta", "1")
+        Dim tercero = Insert("eClient", "RFC", "C" & Guid.NewGuid().ToString("N").Substring(0, 11).ToUpper(), "RazonSocial", "CLIENTE 3 " & cve, "NombreComercial", "C3")
+        clientes = {clientes(0), clientes(1), tercero}
+        SqlHelper.ExecuteNonQuery("UPDATE eClient SET ValidaCtaContable = 'True' WHERE num_doc IN (" & String.Join(",", clientes) & ")", Cs())
+        Assert.Equal("Proceso de Alta efectuada correctamente.", AltaDeCliente("Execute_SOLBENO_CuentaContableAutomático", usd, clientes(1)))
+        Insert("eCuentaContable", "CveCtaContable", (CDec(usd) + 2).ToString(), "Descripcion", "OTRA", "NivelSum", 8, "TipoCuenta", "1", "CveCuentaPadre", "")
+        Assert.Equal(Refusal, AltaDeCliente("Execute_SOLBENO_CuentaContableAutomático", usd, tercero))
+        Assert.Equal({(CDec(cve) + 1).ToString() & "::", ":" & (CDec(usd) + 1).ToString() & ":" & (CDec(comp) + 1).ToString(), "::"},
+                     Tabla("SELECT ISNULL(CveCtaContable, ''), ISNULL(CtaMonedaExtran, ''), ISNULL(CtaComplementar, '') FROM eClient WHERE num_doc IN (" & String.Join(",", clientes) & ") ORDER BY num_doc"))
+        Assert.Equal("2", Scalar("SELECT COUNT(*) FROM eCuentaContable WHERE CveCuentaPadre IN ('" & usd & "', '" & comp & "') AND num_doc > 0").ToString())
     End Sub
 
     <Fact>

@@ -21,7 +21,7 @@ Public Class SinfCoreVariantsTests
     End Sub
 
     ''' <summary>The site's own text fields added to an installed book, when missing.</summary>
-    Private Shared Sub Campos(libro As String, ParamArray nombres() As String)
+    Friend Shared Sub Campos(libro As String, ParamArray nombres() As String)
         Dim b = New CLS_Book().GetBook(libro)
         Dim t As New CLS_Template(b.TemplateId)
         Dim nuevos = nombres.Where(Function(n) Not t.Fields.Any(Function(x) x.FieldName = n)).ToList()

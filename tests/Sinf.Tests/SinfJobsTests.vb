@@ -154,7 +154,8 @@ Public Class SinfJobsTests
                                                     v.SetRowCellValue(fila, "Valor", 12.5)
                                                     Pulsa(f, "Guardar")
                                                 End Sub))
-        Assert.Equal({"12.5"}, Tabla("SELECT Valor FROM eEstadisticas WHERE Concepto = '" & clave & "' AND num_doc > 0"))
+        ' Saved twice: the second save (an update of the row the first one added) keeps its creation columns.
+        Assert.Equal({"12.5"}, Tabla("SELECT Valor FROM eEstadisticas WHERE Concepto = '" & clave & "' AND num_doc > 0 AND CVE_BLOQ IS NOT NULL AND FHA_ALTA IS NOT NULL AND USUARIO IS NOT NULL"))
     End Sub
 
     <Fact>

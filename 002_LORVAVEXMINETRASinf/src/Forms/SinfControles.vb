@@ -68,7 +68,7 @@ Public Class CTRL_ClientesCtaAltaAutomatica
         For Each r In marcados
             Dim ds As New CLS_BookDataset(Libro(0), String.Format("num_doc = {0}", CInt(r("num_doc"))))
             Dim msg = bal.AltaCuenta_Automatica(ds, mayorInfo, CInt(r("num_doc")), r(Libro(1)).ToString, r(Libro(2)).ToString, Libro(3), padre)
-            If Not msg.EndsWith(" dada de alta.") Then rechazos.Add(msg)
+            If msg Is Nothing Then rechazos.Add(String.Format("{0}: la cuenta no pudo ser dada de alta.", r(Libro(1))))
         Next
         MessageBox.Show(String.Join(vbCrLf, rechazos.Prepend(String.Format("Cuentas dadas de alta: {0}", marcados.Count - rechazos.Count))), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Search()
