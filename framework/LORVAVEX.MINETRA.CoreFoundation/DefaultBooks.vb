@@ -111,33 +111,26 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Return n.ToString("0").PadLeft(cveCtaMayor.Length, "0"c)
         End Function
 
-        ''' <summary>Creates the account; Nothing when its key is already in the catalogue.</summary>
-        Private Function Alta(ByVal cve As String, ByVal nombre As String, ByVal tipo As String, ByVal padre As String, ByVal moneda As String) As String
+        ''' <summary>Creates the account and writes its key into the column of the document numDoc; Nothing (and no key
+        ''' written) when the key is already in the catalogue.</summary>
+        Private Function Alta(ByVal data As CLS_BookDataset, ByVal numDoc As Integer, ByVal column As String, ByVal cve As String, ByVal nombre As String, ByVal tipo As String, ByVal padre As String, ByVal moneda As String) As String
             If GetCuentaInfo(cve) IsNot Nothing Then Return Nothing
             Dim tipoCuenta = Scalar(ConnectionString, "SELECT TipoCuenta FROM [" & HeaderTableName() & "] WHERE CveCtaContable = @p", "@p", padre)
             InsertRow("CveCtaContable", cve, "Descripcion", nombre, "NivelSum", 8D, "TipoCuenta", If(tipoCuenta, ""), "CveTipoCuenta", tipo, "CveCuentaPadre", padre, "Moneda", moneda)
+            SetCuenta(data, numDoc, column, cve)
             Return "Cuenta " & cve & " dada de alta."
         End Function
         ''' <summary>Creates the next sub-account of its parent (cveCuentaPadre when the catalogue holds it, else ctaMayor) for a
         ''' client/supplier and, when created, writes it into the document numDoc of the dataset's book (column CveCtaContable). Returns a message, or Nothing when no account was created.</summary>
         Public Function AltaCuenta_Automatica(ByVal data As CLS_BookDataset, ByVal ctaMayor As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String, Optional ByVal cveCuentaPadre As String = "") As String
             Dim padre = If(String.IsNullOrEmpty(cveCuentaPadre) OrElse GetCuentaInfo(cveCuentaPadre) Is Nothing, ctaMayor.CveCtaContable, cveCuentaPadre)
-            Dim cve = obtieneSiguienteCtaDeMayor(padre)
-            Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon), cveTipoCuenta, padre, "MXN")
-            If msg IsNot Nothing Then SetCuenta(data, numDoc, "CveCtaContable", cve)
-            Return msg
+            Return Alta(data, numDoc, "CveCtaContable", obtieneSiguienteCtaDeMayor(padre), If(String.IsNullOrEmpty(razon), nombre, razon), cveTipoCuenta, padre, "MXN")
         End Function
         Public Function SOLBENO_AltaCuenta_Automatica_Dolares(ByVal data As CLS_BookDataset, ByVal cta As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String) As String
-            Dim cve = obtieneSiguienteCtaDeMayor(cta.CveCtaContable)
-            Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon) & " USD", cveTipoCuenta, cta.CveCtaContable, "USD")
-            If msg IsNot Nothing Then SetCuenta(data, numDoc, "CtaMonedaExtran", cve)
-            Return msg
+            Return Alta(data, numDoc, "CtaMonedaExtran", obtieneSiguienteCtaDeMayor(cta.CveCtaContable), If(String.IsNullOrEmpty(razon), nombre, razon) & " USD", cveTipoCuenta, cta.CveCtaContable, "USD")
         End Function
         Public Function SOLBENO_AltaCuenta_Automatica_CtaComplementaria(ByVal data As CLS_BookDataset, ByVal cta As CLS_CuentaContableInfo, ByVal numDoc As Integer, ByVal nombre As String, ByVal razon As String, ByVal cveTipoCuenta As String) As String
-            Dim cve = obtieneSiguienteCtaDeMayor(cta.CveCtaContable)
-            Dim msg = Alta(cve, If(String.IsNullOrEmpty(razon), nombre, razon) & " COMPLEMENTARIA", cveTipoCuenta, cta.CveCtaContable, "MXN")
-            If msg IsNot Nothing Then SetCuenta(data, numDoc, "CtaComplementar", cve)
-            Return msg
+            Return Alta(data, numDoc, "CtaComplementar", obtieneSiguienteCtaDeMayor(cta.CveCtaContable), If(String.IsNullOrEmpty(razon), nombre, razon) & " COMPLEMENTARIA", cveTipoCuenta, cta.CveCtaContable, "MXN")
         End Function
         Private Shared Sub SetCuenta(ByVal data As CLS_BookDataset, ByVal numDoc As Integer, ByVal column As String, ByVal cve As String)
             If data Is Nothing OrElse data.HeaderTable Is Nothing OrElse Not data.HeaderTable.Columns.Contains(column) Then Return
