@@ -43,9 +43,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                 // Only the certificate active for today's date is used to seal the file.
                 CLS_CertificadoInfo _cert = _brlCert.GetCertificadoActivo(DateTime.Today);
                 FirebirdCryptography _crypt = new FirebirdCryptography();
-                _crypt.PrivateKeySize = _cert.PrivateKeyLength;
                 if (_cert != null)
                 {
+                    _crypt.PrivateKeySize = _cert.PrivateKeyLength;
                     //This is to set Certificate
                     _cert.ResultKeyFile = _brlCert.RestoreCertificadoFileFromDb(_cert);
                     // The expiry date is read from the restored key file, so the file must be
@@ -484,9 +484,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                 CLS_CertificadoBAL _brlCert = new CLS_CertificadoBAL();
                 CLS_CertificadoInfo _cert = _brlCert.GetCertificadoActivo(DateTime.Today);
                 FirebirdCryptography _crypt = new FirebirdCryptography();
-                _crypt.PrivateKeySize = _cert.PrivateKeyLength;
                 if (_cert != null)
                 {
+                    _crypt.PrivateKeySize = _cert.PrivateKeyLength;
                     //This is to set Certificate
                     _cert.ResultKeyFile = _brlCert.RestoreCertificadoFileFromDb(_cert);
                     // The expiry date comes from the restored key file, so the restore must run
@@ -907,9 +907,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                 CLS_CertificadoBAL _brlCert = new CLS_CertificadoBAL();
                 CLS_CertificadoInfo _cert = _brlCert.GetCertificadoActivo(DateTime.Today);
                 FirebirdCryptography _crypt = new FirebirdCryptography();
-                _crypt.PrivateKeySize = _cert.PrivateKeyLength;
                 if (_cert != null)
                 {
+                    _crypt.PrivateKeySize = _cert.PrivateKeyLength;
                     //This is to set Certificate
                     _cert.ResultKeyFile = _brlCert.RestoreCertificadoFileFromDb(_cert);
                     // The expiry date is read from the restored file, so the restore must come
@@ -2549,16 +2549,15 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                             if (_detauxfol.CompNal != null && _detauxfol.CompNal.Count > 0)
                             {
-                                // ComprNal is opened once per DetAuxFol. Every CompNal whose
-                                // NumPoliza matches this NumUnIdenPol writes its attributes onto
-                                // this one element.
-                                w.WriteStartElement("RepAux:ComprNal");
+                                // Every CompNal whose NumPoliza matches this NumUnIdenPol is
+                                // written as its own ComprNal element.
                                 foreach (CLS_RepAux_CompNal _compnal in _detauxfol.CompNal)
                                 {
                                     // Matching compares trimmed strings, so " 12" and "12" are
                                     // equal, while "012" and "12" are not.
                                     if (_compnal.NumPoliza.ToString().Trim() == _detauxfol.NumUnIdenPol.ToString().Trim())
                                     {
+                                        w.WriteStartElement("RepAux:ComprNal");
                                         if (!String.IsNullOrEmpty(_compnal.UUID_CFDI.ToString().Trim()))
                                         {
                                             w.WriteStartAttribute("UUID_CFDI");
@@ -2604,18 +2603,18 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                             w.WriteString(_compnal.TipCambio.ToString().Trim());
                                             w.WriteEndAttribute();
                                         }
+                                        w.WriteEndElement();
                                     }
                                 }
-                                w.WriteEndElement();
                             }
 
                             if (_detauxfol.ComprNalOtr != null && _detauxfol.ComprNalOtr.Count > 0)
                             {
-                                // ComprNalOtr is not filtered by poliza. Every entry writes onto
-                                // the one element.
-                                w.WriteStartElement("RepAux:ComprNalOtr");
+                                // ComprNalOtr is not filtered by poliza. Every entry is written
+                                // as its own element.
                                 foreach (CLS_RepAux_ComprNalOtr _comprnalotr in _detauxfol.ComprNalOtr)
                                 {
+                                    w.WriteStartElement("RepAux:ComprNalOtr");
                                     if (!String.IsNullOrEmpty(_comprnalotr.CFD_CBB_Serie.ToString().Trim()))
                                     {
                                         w.WriteStartAttribute("CFD_CBB_Serie");
@@ -2664,15 +2663,15 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         w.WriteString(_comprnalotr.TipCamb.ToString().Trim());
                                         w.WriteEndAttribute();
                                     }
+                                    w.WriteEndElement();
                                 }
-                                w.WriteEndElement();
                             }
 
                             if (_detauxfol.CompExt != null && _detauxfol.CompExt.Count > 0)
                             {
-                                w.WriteStartElement("RepAux:ComprExt");
                                 foreach (CLS_RepAux_CompExt _comprext in _detauxfol.CompExt)
                                 {
+                                    w.WriteStartElement("RepAux:ComprExt");
                                     if (!String.IsNullOrEmpty(_comprext.NumFactExt.ToString().Trim()))
                                     {
                                         w.WriteStartAttribute("NumFactExt");
@@ -2714,8 +2713,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         w.WriteString(_comprext.TipCamb.ToString().Trim());
                                         w.WriteEndAttribute();
                                     }
+                                    w.WriteEndElement();
                                 }
-                                w.WriteEndElement();
                             }
                             // Closes this DetAuxFol after its receipt elements.
                             w.WriteEndElement();
@@ -2843,20 +2842,21 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
-                        // Holds the last NumUnIdenPol written. While it is empty, the next entry
-                        // reuses the element opened just above instead of opening a new one.
+                        // Holds the last NumUnIdenPol written.
                         String _DetAuxFol = "";
-                        // This element is opened once before the loop, and the first entry that
-                        // has a NumUnIdenPol takes its attributes. Each pass of the loop closes
+                        // True until the element opened before the loop has been used.
+                        bool _primerDetAuxFol = true;
+                        // This element is opened once before the loop, and the first entry takes
+                        // its attributes. Each pass of the loop closes
                         // one element, so opens and closes stay balanced.
                         w.WriteStartElement("RepAux:DetAuxFol");
                         foreach (CLS_RepAux_DetAuxFol _detauxfol in RepAux.DetAuxFol)
                         {
-                            // If the first entry has no NumUnIdenPol, the marker stays empty and
-                            // the next entry is also written into this element without opening a
-                            // new one.
-                            if (_DetAuxFol == "")
+                            // Only the first entry is written into this element. Later entries
+                            // open their own.
+                            if (_primerDetAuxFol)
                             {
+                                _primerDetAuxFol = false;
 
                                 if (!String.IsNullOrEmpty(_detauxfol.NumUnIdenPol.ToString().Trim()))
                                 {
