@@ -157,13 +157,15 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
         /// <summary>
         /// Maps a CLR type to a FieldType by its short name, upper-cased. Type.Name gives "Int32",
         /// "Boolean" or "Single", so "INT", "BOOL" and "FLOAT" never match a real type; a float or
-        /// a long falls to default and throws.
+        /// a long is matched by "SINGLE" or "INT64".
         /// </summary>
         public static FieldType GetFieldType(Type type)
         {
             switch (type.Name.ToUpper())
             {
                 case "FLOAT":
+                case "SINGLE":
+                case "INT64":
                 case "DOUBLE":
                 case "DECIMAL":
                 case "INT32":
@@ -189,6 +191,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
             switch (type.Name.ToUpper())
             {
                 case "FLOAT":
+                case "SINGLE":
+                case "INT64":
                 case "DOUBLE":
                 case "DECIMAL":
                 case "INT32":
