@@ -218,7 +218,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
 
         /// <summary>
         /// Matches on the CLR short type name in upper case; aliases such as "INT" and "BOOL" never
-        /// equal a Type.Name, so only Int32, Boolean, Double, Single excluded, Decimal, String and
+        /// equal a Type.Name, so only Int32, Boolean, Double, Single, Decimal, String and
         /// DateTime really match. Any other type throws.
         /// </summary>
         public static FieldType GetFieldType(Type type)
@@ -226,6 +226,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
             switch (type.Name.ToUpper())
             {
                 case "FLOAT":
+                case "SINGLE":
                 case "DOUBLE":
                 case "DECIMAL":
                 case "INT32":
@@ -256,6 +257,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
             switch (type.Name.ToUpper())
             {
                 case "FLOAT":
+                case "SINGLE":
                 case "DOUBLE":
                 case "DECIMAL":
                 case "INT32":
