@@ -53,10 +53,10 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                 // with the key file's expiry date a few lines below.
                 CLS_CertificadoInfo certificadoActivo = certificadoBAL.GetCertificadoActivo(DateTime.Today);
                 FirebirdCryptography fbc = new FirebirdCryptography();
-                fbc.PrivateKeySize = certificadoActivo.PrivateKeyLength;
 
                 if (certificadoActivo != null)
                 {
+                    fbc.PrivateKeySize = certificadoActivo.PrivateKeyLength;
                     // The key file is restored from the database before it is needed. Both the
                     // expiry check and the signature read it.
                     certificadoActivo.ResultKeyFile = certificadoBAL.RestoreCertificadoFileFromDb(certificadoActivo);
@@ -493,10 +493,10 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                 CLS_CertificadoBAL certificadoBAL = new CLS_CertificadoBAL();
                 CLS_CertificadoInfo certificadoActivo = certificadoBAL.GetCertificadoActivo(DateTime.Today);
                 FirebirdCryptography fbc = new FirebirdCryptography();
-                fbc.PrivateKeySize = certificadoActivo.PrivateKeyLength;
 
                 if (certificadoActivo != null)
                 {
+                    fbc.PrivateKeySize = certificadoActivo.PrivateKeyLength;
                     certificadoActivo.ResultKeyFile = certificadoBAL.RestoreCertificadoFileFromDb(certificadoActivo);
 
                     DateTime noCertExpiryDate = fbc.GetDateOfExpiry(certificadoActivo.ResultKeyFile);
@@ -936,10 +936,10 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                 CLS_CertificadoBAL certificadoBAL = new CLS_CertificadoBAL();
                 CLS_CertificadoInfo certificadoActivo = certificadoBAL.GetCertificadoActivo(DateTime.Today);
                 FirebirdCryptography fbc = new FirebirdCryptography();
-                fbc.PrivateKeySize = certificadoActivo.PrivateKeyLength;
 
                 if (certificadoActivo != null)
                 {
+                    fbc.PrivateKeySize = certificadoActivo.PrivateKeyLength;
                     certificadoActivo.ResultKeyFile = certificadoBAL.RestoreCertificadoFileFromDb(certificadoActivo);
 
                     DateTime noCertExpiryDate = fbc.GetDateOfExpiry(certificadoActivo.ResultKeyFile);
@@ -2539,10 +2539,10 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
                         //RepAux
-                        xmlW.WriteStartElement("RepAux:" + "DetAuxFol");
 
                         foreach (CLS_RepAux_DetAuxFol detAux in RepAux.DetAuxFol)
                         {
+                            xmlW.WriteStartElement("RepAux:" + "DetAuxFol");
                             if (!string.IsNullOrEmpty(detAux.NumUnIdenPol.ToString().Trim()))
                             {
                                 xmlW.WriteStartAttribute("NumUnIdenPol");
@@ -2560,7 +2560,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                             if (detAux.CompNal != null && detAux.CompNal.Count > 0)
                             {
                                 //CompNal
-                                xmlW.WriteStartElement("RepAux:" + "CompNal");
 
                                 foreach (CLS_RepAux_CompNal compNal in detAux.CompNal)
                                 {
@@ -2568,6 +2567,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     // NumUnIdenPol, after trimming both, are written.
                                     if (compNal.NumPoliza.ToString().Trim() == detAux.NumUnIdenPol.ToString().Trim())
                                     { 
+                                        xmlW.WriteStartElement("RepAux:" + "CompNal");
                                         if (!string.IsNullOrEmpty(compNal.UUID_CFDI.ToString().Trim()))
                                         {
                                             xmlW.WriteStartAttribute("UUID_CFDI");
@@ -2604,19 +2604,19 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                             xmlW.WriteString(compNal.TipCambio.ToString().Trim());
                                             xmlW.WriteEndAttribute();
                                         }
+                                        xmlW.WriteEndElement();
                                     }
                                 }                                
                                 
-                                xmlW.WriteEndElement();
                             }
 
                             if (detAux.ComprNalOtr != null && detAux.ComprNalOtr.Count > 0)
                             {
                                 //ComprNalOtr
-                                xmlW.WriteStartElement("RepAux:" + "ComprNalOtr");
 
                                 foreach (CLS_RepAux_ComprNalOtr complOtr in detAux.ComprNalOtr)
                                 {
+                                    xmlW.WriteStartElement("RepAux:" + "ComprNalOtr");
                                     if (!string.IsNullOrEmpty(complOtr.CFD_CBB_Serie.ToString().Trim()))
                                     {
                                         xmlW.WriteStartAttribute("CFD_CBB_Serie");
@@ -2659,18 +2659,18 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         xmlW.WriteString(complOtr.TipCamb.ToString().Trim());
                                         xmlW.WriteEndAttribute();
                                     }
+                                    xmlW.WriteEndElement();
                                 }
 
-                                xmlW.WriteEndElement();
                             }
 
                             if (detAux.CompExt != null && detAux.CompExt.Count > 0)
                             {
                                 //ComprExt
-                                xmlW.WriteStartElement("RepAux:" + "ComprExt");
 
                                 foreach (CLS_RepAux_CompExt complOtr in detAux.CompExt)
                                 {
+                                    xmlW.WriteStartElement("RepAux:" + "ComprExt");
                                     if (!string.IsNullOrEmpty(complOtr.NumFactExt.ToString().Trim()))
                                     {
                                         xmlW.WriteStartAttribute("NumFactExt");
@@ -2707,13 +2707,13 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         xmlW.WriteString(complOtr.TipCamb.ToString().Trim());
                                         xmlW.WriteEndAttribute();
                                     }
+                                    xmlW.WriteEndElement();
                                 }
 
-                                xmlW.WriteEndElement();
                             }
 
+                            xmlW.WriteEndElement();
                         }
-                        xmlW.WriteEndElement();
 
                     }
                 }
@@ -2835,12 +2835,13 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                         xmlW.WriteEndAttribute();
                     }
 
-                    // numUnIdenPol records whether the DetAuxFol opened before the loop has
+                    // primerDetAuxFol records whether the DetAuxFol opened before the loop has
                     // already been used.
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
                         //RepAux
                         string numUnIdenPol = "";
+                        bool primerDetAuxFol = true;
                         xmlW.WriteStartElement("RepAux:" + "DetAuxFol");
 
                         foreach(CLS_RepAux_DetAuxFol detAux in RepAux.DetAuxFol)
@@ -2849,8 +2850,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                             // the loop. Later entries open their own element. The WriteEndElement
                             // at the end of each pass closes whichever element is open, so the
                             // entries come out as siblings.
-                            if (numUnIdenPol == "")
+                            if (primerDetAuxFol)
                             {
+                                primerDetAuxFol = false;
                                 if (!string.IsNullOrEmpty(detAux.NumUnIdenPol.ToString().Trim()))
                                 {
                                     xmlW.WriteStartAttribute("NumUnIdenPol");
