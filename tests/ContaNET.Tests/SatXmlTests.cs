@@ -49,6 +49,23 @@ namespace ContaNET.Tests
             Assert.Contains("RFC", ex.Message);
         }
 
+        // The folio report writes each receipt of a folio as its own element and each folio as its own DetAuxFol,
+        // also when the first folio has no number.
+        [Fact]
+        public void FolioReportWritesOneElementPerReceiptAndPerFolio()
+        {
+            CLS_RepAux_CompNal Nal(string uuid) => new CLS_RepAux_CompNal { UUID_CFDI = uuid, MontoTotal = 116m, RFC = "XAXX010101000", MetPagoAux = "03", Moneda = "MXN", TipCambio = 1m, NumPoliza = "7" };
+            CLS_RepAux_DetAuxFol Folio(string num) => new CLS_RepAux_DetAuxFol { NumUnIdenPol = num, Fecha = new DateTime(2024, 3, 5), CompNal = new List<CLS_RepAux_CompNal> { Nal("A"), Nal("B") } };
+            CLS_RepAux_RepAuxFol Rep(params CLS_RepAux_DetAuxFol[] det) => new CLS_RepAux_RepAuxFol { Version = "1.3", RFC = "AAA010101AAA", Mes = "03", Anio = 2024,
+                TipoSolicitud = "AF", NumOrden = "", NumTramite = "", Sello = "", noCertificado = "", Certificado = "", DetAuxFol = det.ToList() };
+            XElement Root(byte[] xml) => XDocument.Load(new MemoryStream(xml)).Root;
+            foreach (var xml in new[] { new CLS_ContabilidadHandler13BAL().GeneraXMLRepAux(Rep(Folio("7"), Folio("7"))), new CLS_ContabilidadHandlerBAL().GeneraXMLRepAux(Rep(Folio("7"), Folio("7"))) })
+                Assert.Equal(new[] { "A", "B", "A", "B" }, Root(xml).Elements().SelectMany(f => f.Elements()).Select(c => (string)c.Attribute("UUID_CFDI")));
+            foreach (var xml in new[] { new CLS_ContabilidadHandler13BAL().GeneraXMLRepAuxEspirit(Rep(Folio(""), Folio("7")), Folio("")),
+                new CLS_ContabilidadHandlerBAL().GeneraXMLRepAuxEspirit(Rep(Folio(""), Folio("7")), Folio("")) })
+                Assert.Equal(new[] { "", "7AB" }, Root(xml).Elements().Select(f => (string)f.Attribute("NumUnIdenPol") + string.Concat(f.Elements().Select(c => (string)c.Attribute("UUID_CFDI")))));
+        }
+
         // GENERAXML runs only when ContaNet is an active satellite of the project: CHK_CONTANET registers it.
         [Fact]
         public void ChkContaNetRegistersTheSatelliteGeneraXmlAsksFor()
