@@ -1,4 +1,4 @@
-' Part of xFEC640110 that no copy holds (PLAN.md 5): the Crear BD and Verificar CFDI 3.3 buttons of the interface database.
+' Part of xFEC640110 that no copy holds: the Crear BD and Verificar CFDI 3.3 buttons of the interface database.
 Imports LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.Interfase
 
 Partial Public Class xFEC640110

@@ -1,4 +1,4 @@
-' Part of xFEC640110 that no copy holds (PLAN.md 5): the controls its designer creates, the fields and helpers its code
+' Part of xFEC640110 that no copy holds: the controls its designer creates, the fields and helpers its code
 ' uses, the joining of its handlers
 ' (the Crear BD / Verificar CFDI 3.3 buttons are in xFEC640110.Database.vb).
 Imports LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer

@@ -5,7 +5,7 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 
-''' <summary>SINF journal imports, SINF#0, SINF#7 and the journal capture run as a user runs them (issue 19).</summary>
+''' <summary>SINF journal imports, SINF#0, SINF#7 and the journal capture run as a user runs them.</summary>
 Public Class SinfJobsTests
 
     Private Shared Sub Install()

@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): base of the Dalvatix DAOs and the module MOD_Funciones they call.
+' Written from the callers: base of the Dalvatix DAOs and the module MOD_Funciones they call.
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer

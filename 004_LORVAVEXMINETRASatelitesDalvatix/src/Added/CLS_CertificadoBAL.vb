@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): the CSD certificates of the issuer (book eFact_Certificates).
+' Written from the callers: the CSD certificates of the issuer (book eFact_Certificates).
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects

@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): data access of the small catalogue books.
+' Written from the callers: data access of the small catalogue books.
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 Imports LORVAVEX.PROCNASA.DataAccess
 

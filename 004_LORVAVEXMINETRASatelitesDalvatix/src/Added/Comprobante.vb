@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): members of CLS_ComprobanteDAO that no copy holds, the user's series and
+' Written from the callers: members of CLS_ComprobanteDAO that no copy holds, the user's series and
 ' branches, MOD_General and the payments DAO.
 Imports LORVAVEX.PROCNASA.DataAccess
 

@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): the interface settings (gSystemConfig, xFEC640110), the Dalvatix general
+' Written from the callers: the interface settings (gSystemConfig, xFEC640110), the Dalvatix general
 ' configuration, document types, payment accounts, the module installer and the central-service client.
 Imports System.IO
 Imports System.Xml.Serialization

@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): entity objects of the Dalvatix books (members as the DAOs read and write them).
+' Written from the callers: entity objects of the Dalvatix books (members as the DAOs read and write them).
 
 Public Class CLS_MailTemplateInfo
     Public Property Id As Integer

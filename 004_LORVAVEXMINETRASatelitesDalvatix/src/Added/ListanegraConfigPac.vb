@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): the SAT blacklist book (Listanegra) and the PAC configuration book (eFact_ConfigPAC).
+' Written from the callers: the SAT blacklist book (Listanegra) and the PAC configuration book (eFact_ConfigPAC).
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
 
 Public Class CLS_ListanegraInfo

@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): folio series (book eFact_Folios, folio ranges in its detail) and document types (book eFact_OperType).
+' Written from the callers: folio series (book eFact_Folios, folio ranges in its detail) and document types (book eFact_OperType).
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.Satelites.Dalvatix.DataLayer

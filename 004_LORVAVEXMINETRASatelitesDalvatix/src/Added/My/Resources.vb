@@ -1,4 +1,4 @@
-' Written from the callers (issue 9): the library's resources (no .resx exists), each in its plainest working form.
+' Written from the callers: the library's resources (no .resx exists), each in its plainest working form.
 Namespace My.Resources
     Friend Module Resources
         Friend ReadOnly Property AssemblyName As String
