@@ -2842,8 +2842,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
-                        // Holds the last NumUnIdenPol written.
-                        String _DetAuxFol = "";
                         // True until the element opened before the loop has been used.
                         bool _primerDetAuxFol = true;
                         // This element is opened once before the loop, and the first entry takes
@@ -2863,7 +2861,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     w.WriteStartAttribute("NumUnIdenPol");
                                     w.WriteString(_detauxfol.NumUnIdenPol.ToString().Trim());
                                     w.WriteEndAttribute();
-                                    _DetAuxFol = _detauxfol.NumUnIdenPol.ToString().Trim();
                                 }
 
                                 if (!String.IsNullOrEmpty(_detauxfol.Fecha.ToString().Trim()))
@@ -2883,7 +2880,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     w.WriteStartAttribute("NumUnIdenPol");
                                     w.WriteString(_detauxfol.NumUnIdenPol.ToString().Trim());
                                     w.WriteEndAttribute();
-                                    _DetAuxFol = _detauxfol.NumUnIdenPol.ToString().Trim();
                                 }
 
                                 if (!String.IsNullOrEmpty(_detauxfol.Fecha.ToString().Trim()))

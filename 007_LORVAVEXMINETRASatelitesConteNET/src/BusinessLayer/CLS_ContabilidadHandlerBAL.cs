@@ -2840,7 +2840,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
                         //RepAux
-                        string numUnIdenPol = "";
                         bool primerDetAuxFol = true;
                         xmlW.WriteStartElement("RepAux:" + "DetAuxFol");
 
@@ -2858,8 +2857,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     xmlW.WriteStartAttribute("NumUnIdenPol");
                                     xmlW.WriteString(detAux.NumUnIdenPol.ToString().Trim());
                                     xmlW.WriteEndAttribute();
-
-                                    numUnIdenPol = detAux.NumUnIdenPol.ToString().Trim();
                                 }
                                 if (!string.IsNullOrEmpty(detAux.Fecha.ToString().Trim()))
                                 {
@@ -2877,8 +2874,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     xmlW.WriteStartAttribute("NumUnIdenPol");
                                     xmlW.WriteString(detAux.NumUnIdenPol.ToString().Trim());
                                     xmlW.WriteEndAttribute();
-
-                                    numUnIdenPol = detAux.NumUnIdenPol.ToString().Trim();
                                 }
                                 if (!string.IsNullOrEmpty(detAux.Fecha.ToString().Trim()))
                                 {
