@@ -201,9 +201,12 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Bulk
                         // the NUM_DOC values handed out.
                         BulkDAL.UpdateFolAct(bulk.Cve_bloq, bulk.Data.Rows.Count);
 
-                        // The return value is dropped and the entry in Books is not replaced, so
-                        // its Data still holds the inserted rows.
-                        Init(bulk.BookName, bulk.Type);
+                        // The entry in Books takes the fresh table and current folio, so inserted
+                        // rows are not inserted again.
+                        BulkInfo fresh = Init(bulk.BookName, bulk.Type);
+                        bulk.Data = fresh.Data;
+                        bulk.Id = fresh.Id;
+                        bulk.Cve_bloq = fresh.Cve_bloq;
 
                     }
                 }
