@@ -761,6 +761,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                     compExt.MontoTotal = string.IsNullOrEmpty(item["CompExtMontoTotal"].ToString().Trim()) ? 0m : Convert.ToDecimal(item["CompExtMontoTotal"]);
                     compExt.MetPagoAux = item["CompExtMetPagoAux"].ToString().Trim();
                     compExt.Moneda = item["CompExtMoneda"].ToString().Trim();
+                    compExt.TipCamb = string.IsNullOrEmpty(item["CompExtTipoCambio"].ToString().Trim()) ? 0m : Convert.ToDecimal(item["CompExtTipoCambio"]);
                     detAux.CompExt.Add(compExt);
                 }
 
