@@ -201,7 +201,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                 FieldName = "Texto",
                 Description = "Texto",
                 Coord_X = 5,
-                Coord_Y = 130,
+                Coord_Y = 230,
                 Length = 4000,
                 isMandatory = true,
                 BaseField = 4,
@@ -531,13 +531,13 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                             // elimina papel de trabajo existente 
                             {
 
-                                // For each Tipo in the rows just staged (values trimmed), take the
+                                // For each Tipo in the rows just staged (values as stored), take the
                                 // earliest and latest FechaPago. This runs after every row has
                                 // been added, so the range covers the whole file. A Tipo whose
                                 // FechaPago values are all empty gives a null Min/Max, and
                                 // Convert.ToDateTime(null) turns that into DateTime.MinValue.
                                 var temp = from r in objBulkBAL.Books.Find(x => x.BookName == "PapelTrabajoERP").Data.AsEnumerable()
-                                           group r by r.Field<string>("Tipo").Trim() into t
+                                           group r by r.Field<string>("Tipo") into t
                                            select new { typeValue = t.Key.ToString(), minDate = Convert.ToDateTime(t.Min(d => d.Field<DateTime?>("FechaPago"))), maxDate = Convert.ToDateTime(t.Max(d => d.Field<DateTime?>("FechaPago"))) };
 
                                 if (temp != null && temp.ToArray().Length > 0)
@@ -638,9 +638,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                 DataRow newRow = dtBulk.NewRow();
 
                 if (row[0] != null) newRow["Version"] = row[0];
-                // Tipo is stored untrimmed here but trimmed when grouping for the delete step.
-                // Values that differ only in surrounding spaces therefore fall into one group.
-                if (row[1] != null) newRow["Tipo"] = row[1];
+                // Tipo is stored untrimmed here and grouped untrimmed for the delete step.
+                // A blank cell is stored as empty text, so every row has a group key.
+                if (row[1] != null) newRow["Tipo"] = Convert.ToString(row[1]);
                 if (row[2] != null) newRow["CuentaOrigen"] = Convert.ToString(row[2]).Trim();
                 if (row[3] != null) newRow["ReferenciaERP"] = row[3].ToString().Trim();
                 if (row[4] != null) newRow["ClaveAgrupador"] = Convert.ToString(row[4]).Trim();
