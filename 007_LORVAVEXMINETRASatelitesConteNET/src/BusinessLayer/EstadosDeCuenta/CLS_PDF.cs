@@ -344,6 +344,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                                     // The mark is drawn in red, 8-point Arial, inside the
                                     // rectangle stored for the row.
                                     graphics.DrawString(Convert.ToString(row["marca"]), new Font("Arial", 8), brush, rectangleF);
+                                    graphics.AddToPageForeground(pdfProc.Document.Pages[Convert.ToInt32(row["Pagina"]) - 1], 72, 72);
                                 }
                             }
 
