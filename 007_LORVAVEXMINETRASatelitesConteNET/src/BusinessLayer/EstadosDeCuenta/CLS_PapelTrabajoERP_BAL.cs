@@ -440,19 +440,19 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
             #endregion
             #region *Prefijo de Marca*
 
-            // This entry reuses the FieldName, Coord_Y and TabIndex of the exchange-rate field
-            // above it; only the description differs.
+            // This entry follows the exchange-rate field above it, with its own FieldName,
+            // Coord_Y and TabIndex.
             templateFields = new CLS_Template_Fields();
             templateFields.SectionType = Char.Parse("E");
             templateFields.FieldType = "TEXTO";
-            templateFields.FieldName = "TipoCambioPago";
+            templateFields.FieldName = "PrefijoMarca";
             templateFields.Description = "Prefijo de Marca";
             templateFields.Coord_X = 5;
-            templateFields.Coord_Y = 480;
+            templateFields.Coord_Y = 505;
             templateFields.Length = 50;
             templateFields.BaseField = 1;
             templateFields.Width = 112;
-            templateFields.TabIndex = 76;
+            templateFields.TabIndex = 80;
 
 
             templateFieldCol.Add(templateFields);
