@@ -576,7 +576,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
 
                         // Counts distinct identifiers searched in this file. PaginasEncontradas
                         // counts the results returned. Neither total appears in the final message.
-                        ValoresEncontrados += LookUpTable.AsEnumerable().Select(r => r[IdentifierColumnName]).Distinct().Count();
+                        ValoresEncontrados += !string.IsNullOrWhiteSpace(IdentifierColumnName) ? LookUpTable.AsEnumerable().Select(r => r[IdentifierColumnName]).Distinct().Count() : LookUpTable.Rows.Count;
 
                         List<CLS_PDFSearchResult_Info> retList = FindDataTable(LookUpTable, TemplatePDFInfo.Fields.FindAll(x => x.Selected == true), TemplatePDFInfo.Encoding, keyFieldName, isRow, FilePath);
                         PaginasEncontradas += retList.Count;
@@ -613,7 +613,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
             try
             {
                 PDFSearchResults = new List<CLS_PDFSearchResult_Info>();
-                FindDataTable(dt, Fields, null, keyFieldName, isRow, files);
+                PDFSearchResults.AddRange(FindDataTable(dt, Fields, null, keyFieldName, isRow, files));
 
                 DataTable retDt = new DataTable();
                 if (PDFSearchResults != null && PDFSearchResults.Count > 0)
@@ -668,7 +668,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
                     TextPagesPDF = new List<string>();
                     for (int p = 0; p < documentProcessor.Document.Pages.Count; p++)
                     {
-                        TextPagesPDF.Add(documentProcessor.GetPageText(p));
+                        TextPagesPDF.Add(documentProcessor.GetPageText(p + 1));
                     }
 
                     // Holds the previous row's identifier. When consecutive rows share it, only
@@ -793,8 +793,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
         private List<CLS_PDFSearchResult_Info> SearchTextByPage(PdfDocumentProcessor documentProcessor, string text, string FieldName = "")
         {
             // Copies only the pages whose text contains the value into a temporary PDF and runs
-            // FindText there. Pages maps a page of the temporary file back to its index in
-            // TextPagesPDF.
+            // FindText there. Pages maps a page of the temporary file back to its page number in
+            // the source document.
             try
             {
                 string TempFolder = System.IO.Path.Combine(Environment.CurrentDirectory, "ContaNetConfig", "Processed", "Temp");
@@ -836,8 +836,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
                                     if (iLastPage != i)
                                     {
                                         iLastPage = i;
-                                        newDocumentProcessor.Document.Pages.Add(documentProcessor.Document.Pages[i-1]);
-                                        Pages.Add(i);
+                                        newDocumentProcessor.Document.Pages.Add(documentProcessor.Document.Pages[i]);
+                                        Pages.Add(i + 1);
                                     }
                                 }
                                 else 
