@@ -172,7 +172,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
                 // This count is taken over every result, not over the distinct ids, so one
                 // movement that fails more than once is counted each time. The text built here is
                 // never sent; the event below carries a fixed message.
-                string MsgFinish = String.Format("Proceso finalizado.{0}{1} movimientos no encontradas", Environment.NewLine, this.PDFSearchResults.FindAll(x => !x.ItIsValid).Count);
+                string MsgFinish = String.Format("Proceso finalizado.{0}{1} movimientos no encontradas", Environment.NewLine, this.PDFSearchResults == null ? 0 : this.PDFSearchResults.FindAll(x => !x.ItIsValid).Count);
 
                 CallBack.FireEvent(new CLS_BackgroundResponseInfo()
                 {
