@@ -130,13 +130,19 @@ namespace DevExpress.Pdf
 
         /// <summary>Finds the next occurrence (case-insensitive, also inside words) after the previous hit of the
         /// same text; after NotFound the next search starts again at the first page.</summary>
-        public PdfTextSearchResults FindText(string text)
+        public PdfTextSearchResults FindText(string text) => FindText(text, new PdfTextSearchParameters());
+
+        /// <summary>The same, in the case given, and with WholeWords only where no letter or digit touches the hit.</summary>
+        public PdfTextSearchResults FindText(string text, PdfTextSearchParameters parameters)
         {
             if (text != lastText) { lastText = text; searchPage = searchPos = 0; }
             for (; !string.IsNullOrEmpty(text) && searchPage < Text.Count; searchPage++, searchPos = 0)
             {
                 var page = Text[searchPage];
-                int i = page.Text.IndexOf(text, searchPos, StringComparison.OrdinalIgnoreCase);
+                int i = searchPos - 1;
+                do i = page.Text.IndexOf(text, i + 1, parameters.CaseSensitive ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase);
+                while (i >= 0 && parameters.WholeWords && (i > 0 && char.IsLetterOrDigit(page.Text[i - 1]) ||
+                    i + text.Length < page.Text.Length && char.IsLetterOrDigit(page.Text[i + text.Length])));
                 if (i < 0) continue;
                 searchPos = i + text.Length;
                 var rects = page.Glyphs.Skip(i).Take(text.Length).Where(g => g != null)

@@ -310,13 +310,16 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
             {
                 List<Result> ListPDFResults = new List<Result>();
                 PdfTextSearchResults SearchResult = null;
+                PdfTextSearchParameters searchParameters = new PdfTextSearchParameters();
+                searchParameters.CaseSensitive = false;
+                searchParameters.WholeWords = true;
                 do
                 {
                     // FindText continues from where the previous match ended, so repeated calls
                     // walk through every occurrence. The loop stops on the first status that is
                     // not Found. Only the first rectangle is recorded, so a match that wraps
                     // across lines keeps just its first part.
-                    SearchResult = documentProcessor.FindText(text);
+                    SearchResult = documentProcessor.FindText(text, searchParameters);
 
                     if (SearchResult.Status == PdfTextSearchStatus.Found)
                     {
@@ -386,9 +389,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
 
                                 // A cache hit skips the PDF search for this field, and the cached
                                 // entries are tagged with the current field name so the key-field
-                                // filter can still pick them out. Fresh hits from SearchText keep
-                                // an empty FieldName, so key-field filtering can never select
-                                // them.
+                                // filter can still pick them out. Fresh hits from SearchText are
+                                // tagged with the current field name as well.
                                 List<CLS_PDFSearchResult_Info> ResultsInfos = Results.Results.FindAll(x => x.Value == Convert.ToString(word));
                                 if (ResultsInfos != null && ResultsInfos.Count > 0)
                                 {
@@ -399,7 +401,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
                                     continue;
                                 }
 
-                                AllFieldsInSearch.AddRange(SearchText(DocumentProcessor, word));
+                                AllFieldsInSearch.AddRange(SearchText(DocumentProcessor, word, field.Name));
 
                             }
 
@@ -832,8 +834,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
                 }
 
                 SolidBrush drawBrush = new SolidBrush(Color.FromArgb(MarkStyle.TextColor));
-                // Draw string on page.
-                Graphics.DrawString(Text, drawFont, drawBrush, stringPoint);
 
                 if (MarkStyle.BackgroundColor != 0)
                 {
@@ -854,6 +854,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
 
                     Graphics.FillRectangle(brush, rect);
                 }
+
+                // Draw string on page.
+                Graphics.DrawString(Text, drawFont, drawBrush, stringPoint);
 
 
             }
