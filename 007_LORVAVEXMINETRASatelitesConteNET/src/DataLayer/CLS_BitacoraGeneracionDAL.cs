@@ -63,9 +63,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
             if (!string.IsNullOrEmpty(wTable))
             {
                 StringBuilder sb = new StringBuilder();
-                // TipoArchivo is formatted by its enum name, not its number, so the stored
-                // TipoArchivo values must compare equal to that name.
-                sb.AppendLine(string.Format("if exists(select num_doc from {0} where {1} = {2} and {3} = {4} and {5} = {6})", BookName, "TipoArchivo", TipoArchivo, "Anio", Anio, "Mes", Mes));
+                // TipoArchivo is formatted by its number, not its enum name, so it compares
+                // against the numeric TipoArchivo values.
+                sb.AppendLine(string.Format("if exists(select num_doc from {0} where {1} = {2} and {3} = {4} and {5} = {6})", BookName, "TipoArchivo", (int)TipoArchivo, "Anio", Anio, "Mes", Mes));
                 sb.AppendLine("select 1;");
                 sb.AppendLine("else");
                 sb.AppendLine("select 0;");
@@ -89,7 +89,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
             if (!string.IsNullOrEmpty(wTable))
             {
                 StringBuilder sb = new StringBuilder();
-                sb.AppendLine(string.Format("select max({7}) from {0} where {1} = {2} and {3} = {4} and {5} = {6}", BookName, "TipoArchivo", TipoArchivo, "Anio", Anio, "Mes", Mes, "Fecha"));
+                sb.AppendLine(string.Format("select max({7}) from {0} where {1} = {2} and {3} = {4} and {5} = {6}", BookName, "TipoArchivo", (int)TipoArchivo, "Anio", Anio, "Mes", Mes, "Fecha"));
                 var a = SqlHelper.ExecuteScalar(sb.ToString(), this.ConnectionString);
                 return a != null && a != DBNull.Value ? (DateTime?)Convert.ToDateTime(a) : null;
             }
