@@ -61,8 +61,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
                     CallBack.FireEvent(new CLS_BackgroundResponseInfo() { StepCustom = "SHOWSPLASH", MssgGral = "Por favor espere...", MssgDet = string.Format("Importando Polizas: {0} de {1}", (actuales), (TablaTemporal.Tables[0].Rows.Count)) });
                     if (facsincom < total) {
                         // "" tests below convert DBNull as well, since DBNull.ToString() is empty.
-                        // Assigning null to a DataRow column throws, so those lines fail for any
-                        // empty cell. TransfMonto, Moneda and TipCamb get defaults of 0, "MXN" and
+                        // Empty cells are set to DBNull.Value, except that TransfMonto, Moneda and
+                        // TipCamb get defaults of 0, "MXN" and
                         // 1.
                         dt["CVE_BLOQ"] = Book.Id;
                         dt["FHA_ALTA"] = System.DateTime.Now.ToString("yyyy-MM-dd H:mm:ss");
@@ -74,17 +74,17 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
                         // counter value read before that chunk.
                         dt["NUM_DOC"] = NumDoc + facsincom;
                         
-                        if (dt["ChequeFecha"].ToString() == "") { dt["ChequeFecha"] = null; }
-                        if (dt["MetFecha"].ToString() == "") { dt["MetFecha"] = null; }
-                        if (dt["Creditos"].ToString() == "") { dt["Creditos"] = null; }
-                        if (dt["Cargos"].ToString() == "") { dt["Cargos"] = null; }
-                        if (dt["CompNalMontoTotal"].ToString() == "") { dt["CompNalMontoTotal"] = null; }
-                        if (dt["CFD_CBB_NumFol"].ToString() == "") { dt["CFD_CBB_NumFol"] = null; }
-                        if (dt["CompNalOtrMontoTotal"].ToString() == "") { dt["CompNalOtrMontoTotal"] = null; }
-                        if (dt["CompExtMontoTotal"].ToString() == "") { dt["CompExtMontoTotal"] = null; }
-                        if (dt["ChequeMonto"].ToString() == "") { dt["ChequeMonto"] = null; }
-                        if (dt["MetMonto"].ToString() == "") { dt["MetMonto"] = null; }
-                        if (dt["TransfFecha"].ToString() == "") { dt["TransfFecha"] = null; }
+                        if (dt["ChequeFecha"].ToString() == "") { dt["ChequeFecha"] = DBNull.Value; }
+                        if (dt["MetFecha"].ToString() == "") { dt["MetFecha"] = DBNull.Value; }
+                        if (dt["Creditos"].ToString() == "") { dt["Creditos"] = DBNull.Value; }
+                        if (dt["Cargos"].ToString() == "") { dt["Cargos"] = DBNull.Value; }
+                        if (dt["CompNalMontoTotal"].ToString() == "") { dt["CompNalMontoTotal"] = DBNull.Value; }
+                        if (dt["CFD_CBB_NumFol"].ToString() == "") { dt["CFD_CBB_NumFol"] = DBNull.Value; }
+                        if (dt["CompNalOtrMontoTotal"].ToString() == "") { dt["CompNalOtrMontoTotal"] = DBNull.Value; }
+                        if (dt["CompExtMontoTotal"].ToString() == "") { dt["CompExtMontoTotal"] = DBNull.Value; }
+                        if (dt["ChequeMonto"].ToString() == "") { dt["ChequeMonto"] = DBNull.Value; }
+                        if (dt["MetMonto"].ToString() == "") { dt["MetMonto"] = DBNull.Value; }
+                        if (dt["TransfFecha"].ToString() == "") { dt["TransfFecha"] = DBNull.Value; }
                         if (dt["TransfMonto"].ToString() == "") { dt["TransfMonto"] = 0; }
                         if (dt["Moneda"].ToString() == "") { dt["Moneda"] = "MXN"; }
                         if (dt["TipCamb"].ToString() == "") { dt["TipCamb"] = 1; }                        
