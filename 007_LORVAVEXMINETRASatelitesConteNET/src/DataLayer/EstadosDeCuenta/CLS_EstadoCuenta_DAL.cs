@@ -120,23 +120,23 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                     CLS_EstadoCuenta_Info EstadoCuenta = new CLS_EstadoCuenta_Info();
 
                     // The row indexer throws if a column is missing, so the row must carry every
-                    // column read here. A DBNull value is not null, so it still reaches Convert.
-                    if (Row["Num_Doc"] != null) { EstadoCuenta.Id = Convert.ToInt32(Row["Num_Doc"]); }
-                    if (Row["IdMovimientoERP"] != null) { EstadoCuenta.IdMovimientoERP = Convert.ToInt32(Row["IdMovimientoERP"]); }
-                    if (Row["CuentaOrigen"] != null) { EstadoCuenta.CuentaOrigen = Convert.ToInt32(Row["CuentaOrigen"]); }
-                    if (Row["Importe"] != null) { EstadoCuenta.Importe = Convert.ToDouble(Row["Importe"]); }
+                    // column read here. Numeric and date columns holding DBNull are left at their defaults.
+                    if (!Row.IsNull("Num_Doc")) { EstadoCuenta.Id = Convert.ToInt32(Row["Num_Doc"]); }
+                    if (!Row.IsNull("IdMovimientoERP")) { EstadoCuenta.IdMovimientoERP = Convert.ToInt32(Row["IdMovimientoERP"]); }
+                    if (!Row.IsNull("CuentaOrigen")) { EstadoCuenta.CuentaOrigen = Convert.ToInt32(Row["CuentaOrigen"]); }
+                    if (!Row.IsNull("Importe")) { EstadoCuenta.Importe = Convert.ToDouble(Row["Importe"]); }
                     if (Row["Moneda"] != null) { EstadoCuenta.Moneda = Convert.ToString(Row["Moneda"]); }
                     if (Row["Signo"] != null) { EstadoCuenta.Signo = Convert.ToString(Row["Signo"]); }
-                    if (Row["NumeroCheque"] != null) { EstadoCuenta.NumeroCheque = Convert.ToInt32(Row["NumeroCheque"]); }
+                    if (!Row.IsNull("NumeroCheque")) { EstadoCuenta.NumeroCheque = Convert.ToInt32(Row["NumeroCheque"]); }
                     if (Row["ReferenciaBancaria"] != null) { EstadoCuenta.ReferenciaBancaria = Convert.ToString(Row["ReferenciaBancaria"]); }
                     if (Row["CCI"] != null) { EstadoCuenta.CCI = Convert.ToString(Row["CCI"]); }
                     if (Row["DescripcionCCI"] != null) { EstadoCuenta.DescripcionCCI = Convert.ToString(Row["DescripcionCCI"]); }
                     // The date goes through ToString() before parsing, so it round-trips through
                     // the current culture's format.
-                    if (Row["FechaMovimientoBanco"] != null) { EstadoCuenta.FechaMovimientoBanco = Convert.ToDateTime(Row["FechaMovimientoBanco"].ToString()); }
+                    if (!Row.IsNull("FechaMovimientoBanco")) { EstadoCuenta.FechaMovimientoBanco = Convert.ToDateTime(Row["FechaMovimientoBanco"].ToString()); }
                     if (Row["Texto"] != null) { EstadoCuenta.Texto = Convert.ToString(Row["Texto"].ToString()); }
                     if (Row["ReferenciaERP"] != null) { EstadoCuenta.ReferenciaERP = Convert.ToString(Row["ReferenciaERP"]); }
-                    if (Row["IdCuentaERP"] != null) { EstadoCuenta.IdCuentaERP = Convert.ToInt32(Row["IdCuentaERP"]); }
+                    if (!Row.IsNull("IdCuentaERP")) { EstadoCuenta.IdCuentaERP = Convert.ToInt32(Row["IdCuentaERP"]); }
 
                     return EstadoCuenta;
                 }
