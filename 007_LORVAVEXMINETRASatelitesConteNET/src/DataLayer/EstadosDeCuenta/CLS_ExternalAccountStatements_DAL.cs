@@ -223,7 +223,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                 query.AppendLine("SELECT DISTINCT TOP 1 IDCUENTA FROM INFOSAT.VRCUENTA ");
                 // This is a suffix match on the number after dashes and leading zeros are removed:
                 // "00-123" becomes 123 and matches any own account ending in 123.
-                query.AppendLine(string.Format("WHERE CUENTAPROPIA = 1 AND NUMEROCUENTA LIKE '%{0}'", Convert.ToDouble(NumberToCompare)));
+                query.AppendLine(string.Format("WHERE CUENTAPROPIA = 1 AND NUMEROCUENTA LIKE '%{0}'", Convert.ToDecimal(NumberToCompare)));
 
                 // TOP 1 means that when several accounts share the suffix, only one id comes back.
                 object id = SqlHelper.ExecuteScalar(query.ToString(), ConnectionString, 999);
@@ -271,7 +271,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                 StringBuilder query = new StringBuilder();
                 query.AppendLine("SELECT DISTINCT TOP 1 IDCUENTA FROM INFOSAT.VRCUENTA ");
                 // Same suffix match as GetIdAccountNumbers, limited to one company.
-                query.AppendLine(string.Format("WHERE IDEMPRESA = {0} AND CUENTAPROPIA = 1 AND NUMEROCUENTA LIKE '%{1}'", CompanyId, Convert.ToDouble(NumberToCompare)));
+                query.AppendLine(string.Format("WHERE IDEMPRESA = {0} AND CUENTAPROPIA = 1 AND NUMEROCUENTA LIKE '%{1}'", CompanyId, Convert.ToDecimal(NumberToCompare)));
                 object id = SqlHelper.ExecuteScalar(query.ToString(), ConnectionString, 999);
 
                 if (id != null)
