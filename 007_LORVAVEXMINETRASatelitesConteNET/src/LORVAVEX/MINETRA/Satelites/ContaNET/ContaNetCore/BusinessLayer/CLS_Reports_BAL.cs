@@ -1221,9 +1221,9 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.ContaNetCore.BusinessLayer
                 mySql.AppendLine("    WITH XMLNAMESPACES ('http://www.sat.gob.mx/cfd/3' as cfdi)");
                 mySql.AppendLine();
                 mySql.AppendLine("    --select @IvaTrasladado = @CFDXML.value('(cfdi:Comprobante/cfdi:Impuestos/cfdi:Traslados/cfdi:Traslado[@Tasa=\"16\"]/@importe)[1]', 'float');");
-                // Returns the document's TotalImpuestosTrasladados, the total of all transferred
-                // taxes, or 0 when it is absent.
-                mySql.AppendLine("    select @IvaTrasladado = @CFDXML.value('(cfdi:Comprobante/cfdi:Impuestos/@TotalImpuestosTrasladados)[1]', 'float');");
+                // Returns the sum of the document-level Traslado amounts whose Impuesto is VAT
+                // (key 002), or 0 when there is none.
+                mySql.AppendLine("    select @IvaTrasladado = @CFDXML.value('sum(cfdi:Comprobante/cfdi:Impuestos/cfdi:Traslados/cfdi:Traslado[@Impuesto=\"002\"]/@Importe)', 'float');");
                 mySql.AppendLine("RETURN isnull(@IvaTrasladado, 0)");
                 mySql.AppendLine("END");
 
