@@ -47,7 +47,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             CLS_CertificadoBAL CertificadoBAL;
             CLS_CertificadoInfo CertificadoInfo;
 
-            FirebirdCryptography FirebirdCryptography;
+            FirebirdCryptography FirebirdCryptography = null;
 
 
             DateTime DateTime;
@@ -57,10 +57,10 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             {
                 CertificadoBAL = new CLS_CertificadoBAL();
                 CertificadoInfo = CertificadoBAL.GetCertificadoActivo(DateTime.Today);
-                FirebirdCryptography = new FirebirdCryptography { PrivateKeySize = CertificadoInfo.PrivateKeyLength };
 
                 if (CertificadoInfo != null)
                 {
+                    FirebirdCryptography = new FirebirdCryptography { PrivateKeySize = CertificadoInfo.PrivateKeyLength };
                     CertificadoInfo.ResultKeyFile = CertificadoBAL.RestoreCertificadoFileFromDb(CertificadoInfo);
 
                     DateTime = FirebirdCryptography.GetDateOfExpiry(CertificadoInfo.ResultKeyFile);
@@ -480,7 +480,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             CLS_CertificadoBAL CertificadoBAL;
             CLS_CertificadoInfo CertificadoInfo;
 
-            FirebirdCryptography FirebirdCryptography;
+            FirebirdCryptography FirebirdCryptography = null;
 
 
             DateTime DateTime;
@@ -490,10 +490,10 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             {
                 CertificadoBAL = new CLS_CertificadoBAL();
                 CertificadoInfo = CertificadoBAL.GetCertificadoActivo(DateTime.Today);
-                FirebirdCryptography = new FirebirdCryptography { PrivateKeySize = CertificadoInfo.PrivateKeyLength };
 
                 if (CertificadoInfo != null)
                 {
+                    FirebirdCryptography = new FirebirdCryptography { PrivateKeySize = CertificadoInfo.PrivateKeyLength };
                     CertificadoInfo.ResultKeyFile = CertificadoBAL.RestoreCertificadoFileFromDb(CertificadoInfo);
 
                     DateTime = FirebirdCryptography.GetDateOfExpiry(CertificadoInfo.ResultKeyFile);
@@ -879,7 +879,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             CLS_CertificadoBAL CertificadoBAL;
             CLS_CertificadoInfo CertificadoInfo;
 
-            FirebirdCryptography FirebirdCryptography;
+            FirebirdCryptography FirebirdCryptography = null;
 
 
             DateTime DateTime;
@@ -889,10 +889,10 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             {
                 CertificadoBAL = new CLS_CertificadoBAL();
                 CertificadoInfo = CertificadoBAL.GetCertificadoActivo(DateTime.Today);
-                FirebirdCryptography = new FirebirdCryptography { PrivateKeySize = CertificadoInfo.PrivateKeyLength };
 
                 if (CertificadoInfo != null)
                 {
+                    FirebirdCryptography = new FirebirdCryptography { PrivateKeySize = CertificadoInfo.PrivateKeyLength };
                     CertificadoInfo.ResultKeyFile = CertificadoBAL.RestoreCertificadoFileFromDb(CertificadoInfo);
 
                     DateTime = FirebirdCryptography.GetDateOfExpiry(CertificadoInfo.ResultKeyFile);
@@ -2597,12 +2597,11 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
-                        // One DetAuxFol element is opened before the loop and closed after it, so
-                        // every item writes into that same element.
-                        writer.WriteStartElement("RepAux:DetAuxFol");
-
+                        // Each item opens its own DetAuxFol element and closes it at the end of
+                        // its iteration.
                         foreach (var itemDetAuxFol in RepAux.DetAuxFol)
                         {
+                            writer.WriteStartElement("RepAux:DetAuxFol");
                             if(!string.IsNullOrEmpty(itemDetAuxFol.NumUnIdenPol.ToString().Trim()))
                             {
                                 writer.WriteStartAttribute("NumUnIdenPol");
@@ -2619,7 +2618,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                             if (itemDetAuxFol.CompNal!=null && itemDetAuxFol.CompNal.Count>0)
                             {
-                                writer.WriteStartElement("RepAux:CompNal");
                                 foreach (var itemCompNal in itemDetAuxFol.CompNal)
                                 {
                                     
@@ -2627,6 +2625,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                 // NumUnIdenPol, after trimming, contribute attributes.
                                 if (itemCompNal.NumPoliza.ToString().Trim() == itemDetAuxFol.NumUnIdenPol.ToString().Trim())
                                     {
+                                        writer.WriteStartElement("RepAux:CompNal");
 
 
                                         if(!string.IsNullOrEmpty(itemCompNal.UUID_CFDI.ToString().Trim()))
@@ -2667,9 +2666,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                             writer.WriteString(itemCompNal.TipCambio.ToString().Trim());
                                             writer.WriteEndAttribute();
                                         }
+                                        writer.WriteEndElement();
                                     }
                                 }
-                                writer.WriteEndElement();
                             }
 
                             if (itemDetAuxFol.ComprNalOtr != null && itemDetAuxFol.ComprNalOtr.Count > 0)
@@ -2777,8 +2776,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                 }
                                 writer.WriteEndElement();
                             }
+                            writer.WriteEndElement();
                         }
-                        writer.WriteEndElement();
                     }
                     
                     #endregion
@@ -3153,11 +3152,11 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                     if (RepAuxCtas.Cuenta != null && RepAuxCtas.Cuenta.Count > 0)
                     {
-                        // A single Cuenta element is opened for the whole list, and each account's
-                        // attributes are written into it.
-                        writer.WriteStartElement("AuxiliarCtas:Cuenta");
+                        // Each account opens its own Cuenta element, and its attributes are
+                        // written into it.
                         foreach (var itemCuenta in RepAuxCtas.Cuenta)
                         {
+                            writer.WriteStartElement("AuxiliarCtas:Cuenta");
                             if(!string.IsNullOrEmpty(itemCuenta.NumCta.ToString().Trim()))
                             {
                                 writer.WriteStartAttribute("NumCta");
@@ -3188,11 +3187,11 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                             if (itemCuenta.DetalleAux != null && itemCuenta.DetalleAux.Count > 0)
                             {
-                                // Likewise, one DetalleAux element per account receives the
-                                // attributes of every detail line in it.
-                                writer.WriteStartElement("AuxiliarCtas:DetalleAux");
+                                // Likewise, each detail line of the account gets its own
+                                // DetalleAux element.
                                 foreach (var itemDetalleAux in itemCuenta.DetalleAux)
                                 {
+                                    writer.WriteStartElement("AuxiliarCtas:DetalleAux");
                                     if(!string.IsNullOrEmpty(itemDetalleAux.Fecha.ToString().Trim()))
                                     {
                                         writer.WriteStartAttribute("Fecha");
@@ -3229,11 +3228,11 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         writer.WriteString(itemDetalleAux.Haber.ToString().Trim());
                                         writer.WriteEndAttribute();
                                     }
+                                    writer.WriteEndElement();
                                 }
-                                writer.WriteEndElement();
                             }
+                            writer.WriteEndElement();
                         }
-                        writer.WriteEndElement();
                     }
                     
                     #endregion
