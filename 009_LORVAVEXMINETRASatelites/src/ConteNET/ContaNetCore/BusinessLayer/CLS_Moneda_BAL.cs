@@ -290,8 +290,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             try
             {
                 // Any download error is swallowed, and the bundled spreadsheet is used instead.
-                // Both sources write to the same path, so the code below reads from one place
-                // either way.
+                // Each source writes to its own file, and the code below reads whichever was
+                // written.
                 wbclient.DownloadFile(new Uri(SFilePath1), Cbtearchivo_respaldo);
                 from_Internet = true;
             }
@@ -300,11 +300,14 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             }
 
             if (!from_Internet)
+            {
+                Cbtearchivo_respaldo = Path.ChangeExtension(Cbtearchivo_respaldo, ".xls");
                 CLS_FileAccess.WriteFile(Cbtearchivo_respaldo, LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.Properties.Resources.Monedas);
+            }
 
 
             // tranforma excel a objeto 
-            DataSet Detalle = CLS_Excel.GetExcelDataXLSX(Cbtearchivo_respaldo);
+            DataSet Detalle = from_Internet ? CLS_Excel.GetExcelDataXLSX(Cbtearchivo_respaldo) : CLS_Excel.GetExcelData(Cbtearchivo_respaldo);
 
 
             // elimina excel deespues de leerlos
