@@ -55,9 +55,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
             if (!String.IsNullOrEmpty(strTBLHeaderName))
             {
                 StringBuilder query = new StringBuilder();
-                // TipoArchivo is formatted through the enum's ToString, so the comparison uses the
-                // member name, not its number.
-                query.AppendLine(String.Format("if exists(select num_doc from {0} where {1} = {2} and {3} = {4} and {5} = {6})", BookName, "TipoArchivo", TipoArchivo, "Anio", Anio, "Mes", Mes));
+                // TipoArchivo is cast to int, so the comparison uses the enum's number.
+                query.AppendLine(String.Format("if exists(select num_doc from {0} where {1} = {2} and {3} = {4} and {5} = {6})", BookName, "TipoArchivo", (int)TipoArchivo, "Anio", Anio, "Mes", Mes));
                 query.AppendLine("select 1;");
                 query.AppendLine("else");
                 query.AppendLine("select 0;");
@@ -80,7 +79,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
             if (!String.IsNullOrEmpty(strTBLHeaderName))
             {
                 StringBuilder query = new StringBuilder();
-                query.AppendLine(String.Format("select max({7}) from {0} where {1} = {2} and {3} = {4} and {5} = {6}", BookName, "TipoArchivo", TipoArchivo, "Anio", Anio, "Mes", Mes, "Fecha"));
+                query.AppendLine(String.Format("select max({7}) from {0} where {1} = {2} and {3} = {4} and {5} = {6}", BookName, "TipoArchivo", (int)TipoArchivo, "Anio", Anio, "Mes", Mes, "Fecha"));
                 object response = PROCNASA.DataAccess.SqlHelper.ExecuteScalar(query.ToString(), ConnectionString);
                 if (response != null && response != DBNull.Value)
                     return Convert.ToDateTime(response);
