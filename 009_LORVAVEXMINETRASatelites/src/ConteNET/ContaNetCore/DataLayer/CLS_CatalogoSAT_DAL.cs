@@ -123,9 +123,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
                     // MesPeriodo is compared as quoted text here while the other queries compare
                     // it as a number, so the text passed in must match the stored form.
                     query.AppendLine(String.Format("WHERE (NUM_DOC > 0) AND (NUMCUENTA = '{0}') AND (MesPeriodo ='{1}') AND (AnioPeriodo = {2}) ", (NumCta ?? String.Empty).Replace("'", "''"), (Mes ?? String.Empty).Replace("'", "''"), Anio));
-                    // The cast assumes the column is text; a NULL result comes back as DBNull and
-                    // fails this cast.
-                    String CodigoAgrupSAT = (string)SqlHelper.ExecuteScalar(query.ToString(), m_ConnectionString);
+                    // A NULL result comes back as DBNull, which converts to an empty string.
+                    String CodigoAgrupSAT = Convert.ToString(SqlHelper.ExecuteScalar(query.ToString(), m_ConnectionString));
                     if (String.IsNullOrEmpty(CodigoAgrupSAT))
                     {
                         CodigoAgrupSAT = String.Empty;
