@@ -136,7 +136,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Bulk
                         // happen after the insert succeeds.
                         BulkDAL.UpdateFolAct(bi.Cve_bloq, bi.Data.Rows.Count);
                         // Init's result is not stored back into Books, so this entry keeps its
-                        // rows and its advanced Id. A second Commit would insert them again.
+                        // advanced Id. Its committed rows are cleared so they are not inserted again.
+                        bi.Data.Rows.Clear();
                         Init(bi.BookName, bi.Type);
                     }
                 }
