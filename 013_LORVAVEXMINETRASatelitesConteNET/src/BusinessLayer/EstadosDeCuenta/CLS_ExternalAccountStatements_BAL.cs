@@ -228,6 +228,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                 
                 string fileDestinationPath = System.IO.Path.Combine(
                    System.IO.Directory.GetCurrentDirectory(), $@"Temp\EstadosCuenta\", new System.IO.FileInfo(FileName).Name);
+                System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(fileDestinationPath));
                 
                 // Errors while clearing the local copy are swallowed so that a locked or missing
                 // file does not stop the copy below.
