@@ -269,17 +269,17 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                             float PosicionAlto = float.Parse(row["PosicionAlto"].ToString());
                             RectangleF rectangleF = new RectangleF(PosicionLeft, PosicionTop, PosicionAncho, PosicionAlto);
                             SolidBrush brush = new SolidBrush(Color.Red);
-                            // CreateGraphics is not given the page number, so the row's page is
-                            // not passed to the drawing here.
+                            // CreateGraphics is not given the page number, so the drawing is added
+                            // to the row's page after it is drawn.
                             using (PdfGraphics images = documentProcessor.CreateGraphics())
                             {
                                 images.DrawString(Convert.ToString(row["marca"]), new Font("Arial", 8), brush, rectangleF);
+                                images.AddToPageForeground(documentProcessor.Document.Pages[PaginaBD - 1], 72, 72);
                             }
                         }
                         PaginaDocumento++;
-                        // Replace is case-sensitive. A path ending ".pdf" is left unchanged, so
-                        // SaveDocument targets the same path as the loaded file.
-                        string fileNewPDF = filePath.Replace(".PDF", DateTime.Now.ToString("yyyyMMdd") + ".PDF");
+                        // The date is placed before the file's own extension, whatever its case.
+                        string fileNewPDF = Path.ChangeExtension(filePath, null) + DateTime.Now.ToString("yyyyMMdd") + Path.GetExtension(filePath);
                         documentProcessor.SaveDocument(fileNewPDF);
                         // Only a copy that exists on disk after saving is listed.
                         if (File.Exists(fileNewPDF))
