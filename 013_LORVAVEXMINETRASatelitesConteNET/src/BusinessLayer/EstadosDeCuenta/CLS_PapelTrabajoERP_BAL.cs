@@ -343,14 +343,14 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
             tf = new CLS_Template_Fields();
             tf.SectionType = 'E';
             tf.FieldType = "TEXTO";
-            tf.FieldName = "TipoCambioPago";
+            tf.FieldName = "PrefijoMarca";
             tf.Description = "Prefijo de Marca";
             tf.Coord_X = 5;
-            tf.Coord_Y = 480;
+            tf.Coord_Y = 380;
             tf.Length = 50;
             tf.BaseField = 1;
             tf.Width = 112;
-            tf.TabIndex = 76;
+            tf.TabIndex = 60;
             fields.Add(tf);
 
             return fields;
