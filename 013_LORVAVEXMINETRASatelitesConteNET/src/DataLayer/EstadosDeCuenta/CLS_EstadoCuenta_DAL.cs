@@ -106,22 +106,22 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                 {
                     var piResult = new CLS_EstadoCuenta_Info();
 
-                    if (Row["Num_Doc"] != null) piResult.Id = Convert.ToInt32(Row["Num_Doc"]);
-                    if (Row["IdMovimientoERP"] != null) piResult.IdMovimientoERP = Convert.ToInt32(Row["IdMovimientoERP"]);
-                    if (Row["CuentaOrigen"] != null) piResult.CuentaOrigen = Convert.ToInt32(Row["CuentaOrigen"]);
-                    if (Row["Importe"] != null) piResult.Importe = Convert.ToDouble(Row["Importe"]);
-                    if (Row["Moneda"] != null) piResult.Moneda = Convert.ToString(Row["Moneda"]);
-                    if (Row["Signo"] != null) piResult.Signo = Convert.ToString(Row["Signo"]);
-                    if (Row["NumeroCheque"] != null) piResult.NumeroCheque = Convert.ToInt32(Row["NumeroCheque"]);
-                    if (Row["ReferenciaBancaria"] != null) piResult.ReferenciaBancaria = Convert.ToString(Row["ReferenciaBancaria"]);
-                    if (Row["CCI"] != null) piResult.CCI = Convert.ToString(Row["CCI"]);
-                    if (Row["DescripcionCCI"] != null) piResult.DescripcionCCI = Convert.ToString(Row["DescripcionCCI"]);
+                    if (Row["Num_Doc"] != DBNull.Value) piResult.Id = Convert.ToInt32(Row["Num_Doc"]);
+                    if (Row["IdMovimientoERP"] != DBNull.Value) piResult.IdMovimientoERP = Convert.ToInt32(Row["IdMovimientoERP"]);
+                    if (Row["CuentaOrigen"] != DBNull.Value) piResult.CuentaOrigen = Convert.ToInt32(Row["CuentaOrigen"]);
+                    if (Row["Importe"] != DBNull.Value) piResult.Importe = Convert.ToDouble(Row["Importe"]);
+                    if (Row["Moneda"] != DBNull.Value) piResult.Moneda = Convert.ToString(Row["Moneda"]);
+                    if (Row["Signo"] != DBNull.Value) piResult.Signo = Convert.ToString(Row["Signo"]);
+                    if (Row["NumeroCheque"] != DBNull.Value) piResult.NumeroCheque = Convert.ToInt32(Row["NumeroCheque"]);
+                    if (Row["ReferenciaBancaria"] != DBNull.Value) piResult.ReferenciaBancaria = Convert.ToString(Row["ReferenciaBancaria"]);
+                    if (Row["CCI"] != DBNull.Value) piResult.CCI = Convert.ToString(Row["CCI"]);
+                    if (Row["DescripcionCCI"] != DBNull.Value) piResult.DescripcionCCI = Convert.ToString(Row["DescripcionCCI"]);
                     // The value is turned into text and parsed again, so the parse follows the
                     // current culture's date format.
-                    if (Row["FechaMovimientoBanco"] != null) piResult.FechaMovimientoBanco = Convert.ToDateTime(Row["FechaMovimientoBanco"].ToString());
-                    if (Row["Texto"] != null) piResult.Texto = Convert.ToString(Row["Texto"].ToString());
-                    if (Row["ReferenciaERP"] != null) piResult.ReferenciaERP = Convert.ToString(Row["ReferenciaERP"]);
-                    if (Row["IdCuentaERP"] != null) piResult.IdCuentaERP = Convert.ToInt32(Row["IdCuentaERP"]);
+                    if (Row["FechaMovimientoBanco"] != DBNull.Value) piResult.FechaMovimientoBanco = Convert.ToDateTime(Row["FechaMovimientoBanco"].ToString());
+                    if (Row["Texto"] != DBNull.Value) piResult.Texto = Convert.ToString(Row["Texto"].ToString());
+                    if (Row["ReferenciaERP"] != DBNull.Value) piResult.ReferenciaERP = Convert.ToString(Row["ReferenciaERP"]);
+                    if (Row["IdCuentaERP"] != DBNull.Value) piResult.IdCuentaERP = Convert.ToInt32(Row["IdCuentaERP"]);
                     return piResult;
                 }
                 else
