@@ -190,7 +190,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
         {
             try
             {
-                if (ConnectionInfo == null && ConnectionInfo.Connections.Id == 0)
+                if (ConnectionInfo == null || ConnectionInfo.Connections == null || ConnectionInfo.Connections.Id == 0)
                     throw new Exception("No se ha configurado la conexión");
 
                 string query = string.Format("SELECT IDCUENTA, NUMEROCUENTA " +
@@ -213,7 +213,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
         {
             try
             {
-                if (ConnectionInfo == null && ConnectionInfo.Connections.Id == 0)
+                if (ConnectionInfo == null || ConnectionInfo.Connections == null || ConnectionInfo.Connections.Id == 0)
                     throw new Exception("No se ha configurado la conexión");
 
                 string query = string.Format("SELECT IDCUENTA, NUMEROCUENTA " +
@@ -244,7 +244,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                 // The LIKE '%n' pattern matches on a suffix of the number after hyphen removal and
                 // numeric parsing. For example, "0012-3456" becomes 123456 and matches any account
                 // ending in 123456. Leading zeros are dropped, and non-numeric input throws.
-                piQuery.AppendLine(string.Format("WHERE CUENTAPROPIA = 1 AND NUMEROCUENTA LIKE '%{0}'", Convert.ToDouble(accountNumber)));
+                piQuery.AppendLine(string.Format("WHERE CUENTAPROPIA = 1 AND NUMEROCUENTA LIKE '%{0}'", Convert.ToDecimal(accountNumber)));
 
                 // With no ORDER BY, TOP 1 does not fix which id is returned when several accounts
                 // share the suffix.
@@ -289,7 +289,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                 StringBuilder piQuery = new StringBuilder();
                 piQuery.AppendLine("SELECT DISTINCT TOP 1 IDCUENTA FROM INFOSAT.VRCUENTA ");
                 piQuery.AppendLine(string.Format("WHERE IDEMPRESA = {0} AND CUENTAPROPIA = 1 AND NUMEROCUENTA LIKE '%{1}'",
-                    CompanyId, Convert.ToDouble(accountNumber)));
+                    CompanyId, Convert.ToDecimal(accountNumber)));
 
                 object query = SqlHelper.ExecuteScalar(piQuery.ToString(), ConnectionString, 999);
                 if (query != null)
@@ -389,7 +389,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
             {
                 // The procedure gets both dates truncated to midnight as "yyyy-MM-dd 00:00:00"
                 // text. Any time of day on dateFrom or dateTo is discarded.
-                if (ConnectionInfo == null && ConnectionInfo.Connections.Id == 0)
+                if (ConnectionInfo == null || ConnectionInfo.Connections == null || ConnectionInfo.Connections.Id == 0)
                     throw new Exception("No se ha configurado la conexión");
 
                 string SPName = SP_EstadosCuenta;
