@@ -121,9 +121,12 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.Bulk
                         // The folio advances by the number of inserted rows, matching the NUM_DOC
                         // values handed out since Init.
                         BulkDAL.UpdateFolAct(Book.Cve_bloq, Book.Data.Rows.Count);
-                        // The result of Init is not stored back into Books, so the list entry
-                        // keeps its old rows and counter.
-                        Init(Book.BookName, Book.Type);
+                        // The list entry is refreshed from Init, so it starts with no rows and the
+                        // advanced folio.
+                        var fresh = Init(Book.BookName, Book.Type);
+                        Book.Data = fresh.Data;
+                        Book.Id = fresh.Id;
+                        Book.Cve_bloq = fresh.Cve_bloq;
                     }
                 }
             }
