@@ -48,7 +48,7 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer
         {
             CoreFoundation.eBOOK.BusinessLayer.CLS_Template_Field_Collection result = new CoreFoundation.eBOOK.BusinessLayer.CLS_Template_Field_Collection();
 
-            // This field defaults to "1.2", while AuxFoliosEntity always writes Version "1.1".
+            // This field defaults to "1.2", and AuxFoliosEntity always writes Version "1.2".
             result.Add(new CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
             {
                 Coord_X = 5,
@@ -657,7 +657,7 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer
         {
             CLS_RepAux_RepAuxFol rep = new CLS_RepAux_RepAuxFol();
             // The version is fixed and does not come from the VersionDocumentoSAT column.
-            rep.Version = "1.1";
+            rep.Version = "1.2";
             rep.RFC = Dt.Rows[0]["RFCcontribuyente"].ToString().Trim();
             rep.Mes = Dt.Rows[0]["MesPeriodo"].ToString().Trim();
             // An empty or DBNull year becomes 0, because DBNull.ToString() gives an empty string.
