@@ -278,14 +278,15 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.EstadosDeCuenta
 								using (PdfGraphics graphics = documentProcessor.CreateGraphics())
 								{
 									graphics.DrawString(Convert.ToString(item["marca"]), new System.Drawing.Font("Arial", 8), brush, rectangleF);
+									graphics.AddToPageForeground(documentProcessor.Document.Pages[Convert.ToInt32(item["Pagina"]) - 1], 72, 72);
 								}
 							}
 						}
 
 						indx += 1;
-						// Replace is case-sensitive: a path ending in ".pdf" is not changed and
-						// the save overwrites the source file.
-						string newFile = filePath.Replace(".PDF", DateTime.Now.ToString("yyyyMMdd") + ".PDF");
+						// The date is inserted before the extension, whatever its case, so the
+						// source file is not overwritten.
+						string newFile = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(filePath), System.IO.Path.GetFileNameWithoutExtension(filePath) + DateTime.Now.ToString("yyyyMMdd") + System.IO.Path.GetExtension(filePath));
 						documentProcessor.SaveDocument(newFile);
 						// Only files that exist after saving are reported back through ListFiles.
 						if (System.IO.File.Exists(newFile))
