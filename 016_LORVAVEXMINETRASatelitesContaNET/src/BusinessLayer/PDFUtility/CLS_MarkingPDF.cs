@@ -149,9 +149,9 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                 dt.Load(reader);
                 var newDs = new DataSet();
                 newDs.Tables.Add(dt);
-                // The detail table is added as it is. A DataTable can only belong to one DataSet,
-                // so this throws unless it is first removed from ds.
-                newDs.Tables.Add(ds.Tables[1]);
+                // A copy of the detail table is added, because a DataTable can only belong to one
+                // DataSet.
+                newDs.Tables.Add(ds.Tables[1].Copy());
                 // The relation rebuilds the first relation of ds using the same column names.
                 // Passing false means no constraints are created, so orphan detail rows are
                 // allowed.
@@ -280,9 +280,13 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                 }
 
                 // Distinct on the anonymous type compares by account number. Field<string> returns
-                // null for DBNull, and ToString on null throws.
+                // null for DBNull, and those rows are skipped.
                 foreach (var x in (dtReport.AsEnumerable().Select(x => new { NumeroCuenta = x.Field<string>(column) }).Distinct().ToArray()))
                 {
+                    if (x.NumeroCuenta == null)
+                    {
+                        continue;
+                    }
                     // Only the account number is set. The other columns take the values that
                     // follow and the rest stay null.
                     _dtFiles.Rows.Add(x.NumeroCuenta.ToString(), "", "", "", "");
@@ -1583,9 +1587,14 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                 foreach (string value in uniqueValues)
                 {
                     // Single quotes in the value are doubled so the DataTable filter expression
-                    // stays valid. CopyToDataTable throws when no row matches, and that happens
-                    // for a value whose rows all have Encontrado = false.
-                    var selected = dtSelected.Select(FieldName + "= '" + (value ?? string.Empty).Replace("'", "''") + "' AND ENCONTRADO = 1 ").CopyToDataTable();
+                    // stays valid. A value whose rows all have Encontrado = false matches no row
+                    // and is skipped.
+                    var selectedRows = dtSelected.Select(FieldName + "= '" + (value ?? string.Empty).Replace("'", "''") + "' AND ENCONTRADO = 1 ");
+                    if (selectedRows.Length == 0)
+                    {
+                        continue;
+                    }
+                    var selected = selectedRows.CopyToDataTable();
                     Dictionary<int, int> dicIndex = new Dictionary<int, int>();
                     selected.DefaultView.Sort = "OrdenDeBusqueda ASC";
                     // Passing true to ToTable removes duplicate rows. The numbering m then
