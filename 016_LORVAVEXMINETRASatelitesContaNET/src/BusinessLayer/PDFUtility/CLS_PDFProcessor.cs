@@ -369,11 +369,14 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                                 }
                                 else
                                 {
-                                    // Newly found hits are not added to resultsInfo here, so they
-                                    // are not saved to the cache, unlike in SearchData. They also
-                                    // keep the FieldName default of "", which means a key-field
-                                    // filter drops them.
-                                    data.AddRange(SearchText(documentProcessor, word));
+                                    // Newly found hits carry the field name and are added to
+                                    // resultsInfo, so they are saved to the cache as in SearchData.
+                                    List<CLS_PDFUtility.Result> resultsDocument = SearchText(documentProcessor, word, field.Name);
+                                    foreach (CLS_PDFUtility.Result result in resultsDocument)
+                                    {
+                                        resultsInfo.Results.Add(new CLS_PDFSearchResult_Info() { Id = 0, Page = result.Page, Value = result.Value, Top = result.Top, Left = result.Left, Width = result.Width, Height = result.Height, ItIsValid = true });
+                                    }
+                                    data.AddRange(resultsDocument);
                                 }
                             }
 
@@ -606,10 +609,10 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                         p++;
                     }
 
-                    // Min and Max throw on an empty list, so a run with no valid results fails
-                    // here after drawing. That exception is wrapped as "MarkPDF:".
-                    int MinPage = PDFSearchResults.FindAll(x => x.ItIsValid).Min(m => m.Page);
-                    int MaxPage = PDFSearchResults.FindAll(x => x.ItIsValid).Max(x => x.Page);
+                    // With no valid results the page range covers the whole document, so no page
+                    // is removed.
+                    int MinPage = validResult.Count > 0 ? validResult.Min(m => m.Page) : 1;
+                    int MaxPage = validResult.Count > 0 ? validResult.Max(x => x.Page) : documentProcessor.Document.Pages.Count;
                     // Pages are deleted from last to first so the indexes of the pages still to be
                     // checked do not shift. Pages outside the range from the first to the last
                     // marked page are removed, while unmarked pages inside that range stay.
@@ -740,11 +743,10 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                 }
 
                 SolidBrush TextBrush = new SolidBrush(System.Drawing.Color.FromArgb(MarkStyle.TextColor));
-                Graphics.DrawString(Text, TextFont, TextBrush, TextPoint);
 
-                // The background is filled after the text, so it covers it. With alpha 120 the
-                // text remains visible through it; a white or transparent fill keeps its own
-                // alpha.
+                // The background is filled before the text, so the text is drawn over it. Colors
+                // other than white or transparent are drawn at alpha 120; a white or transparent
+                // fill keeps its own alpha.
                 if (MarkStyle.BackgroundColor != 0)
                 {
                     SolidBrush BGBrush = new SolidBrush(System.Drawing.Color.FromArgb(MarkStyle.BackgroundColor));
@@ -760,6 +762,8 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                     RectangleF TextRectangle = new RectangleF(TextPoint, size);
                     Graphics.FillRectangle(BGBrush, TextRectangle);
                 }
+
+                Graphics.DrawString(Text, TextFont, TextBrush, TextPoint);
 
             }
             catch (Exception ex)
