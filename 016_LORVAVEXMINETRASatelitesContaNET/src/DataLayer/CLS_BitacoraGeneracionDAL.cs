@@ -82,11 +82,9 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.DataLayer
                 {
                     #region Texto SQL
                         StringBuilder qry = new StringBuilder();
-                        // TipoArchivo is formatted through the enum's ToString, which yields the
-                        // member name rather than its number unless the value is not a defined
-                        // member.
+                        // TipoArchivo is formatted as its underlying number, not the member name.
                         qry.AppendLine(string.Format("if exists(select num_doc from {0} where {1} = {2} and {3} = {4} and {5} = {6})", 
-                                                    BookName, "TipoArchivo", TipoArchivo, 
+                                                    BookName, "TipoArchivo", Convert.ToInt32(TipoArchivo), 
                                                     "Anio", Anio, 
                                                     "Mes", Mes));
                         qry.AppendLine("select 1;");
@@ -111,8 +109,8 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.DataLayer
             }
 
             /// <summary>
-            /// The script only contains an IF EXISTS with no statement after it, so nothing here
-            /// reads the Fecha value out of a log row.
+            /// Returns the latest Fecha value among the log rows for this type, year and month,
+            /// or null when there is none.
             /// </summary>
             public DateTime? UltimaFechaDeGeneracion(CLS_BitacoraGeneracionInfo.eTipoArchivo TipoArchivo, int Anio, int Mes)
             {
@@ -122,8 +120,8 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.DataLayer
                 {
                     #region Texto SQL
                         StringBuilder qry = new StringBuilder();
-                        qry.AppendLine(string.Format("if exists(select {7} from {0} where {1} = {2} and {3} = {4} and {5} = {6})",
-                                                    BookName, "TipoArchivo", TipoArchivo,
+                        qry.AppendLine(string.Format("select top 1 {7} from {0} where {1} = {2} and {3} = {4} and {5} = {6} order by {7} desc;",
+                                                    BookName, "TipoArchivo", Convert.ToInt32(TipoArchivo),
                                                     "Anio", Anio,
                                                     "Mes", Mes,
                                                     "Fecha"));
