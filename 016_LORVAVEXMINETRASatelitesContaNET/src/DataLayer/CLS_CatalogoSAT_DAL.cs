@@ -122,9 +122,9 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.DataLayer
                         qry.AppendLine(string.Format("SELECT TOP 1 CodigoAgrupSAT FROM {0}", strTablaHeader));
                         qry.AppendLine(string.Format("WHERE (NUM_DOC > 0) AND (NUMCUENTA = '{0}') AND (MesPeriodo ='{1}') AND (AnioPeriodo = {2}) ", EscapeSqlText(NumCta), EscapeSqlText(Mes), Anio));
                     #endregion
-                    // The direct cast requires CodigoAgrupSAT to come back as a string; a DBNull
-                    // result would throw InvalidCastException here.
-                    string strresultado = (string)SqlHelper.ExecuteScalar(qry.ToString(), this.m_ConnectionString);
+                    // A DBNull or missing result comes back as null here and is turned into an
+                    // empty string below.
+                    string strresultado = SqlHelper.ExecuteScalar(qry.ToString(), this.m_ConnectionString) as string;
 
                     if (string.IsNullOrEmpty(strresultado))
                     {
