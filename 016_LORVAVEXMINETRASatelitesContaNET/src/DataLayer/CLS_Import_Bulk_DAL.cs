@@ -108,7 +108,7 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.DataLayer
                     string _usuario = gUsuario.Login;
 
                     //Actualizar el NUM_DOC de las polizas en el libro SAT_POLIZAS_PADRON.                    
-                    if (_numDoc > 0)
+                    if (_numDoc > 0 || _cveBloq > 0)
                     {
                         // The SET @var = col = expr form numbers each row in turn; with folio 10
                         // and three new rows they get 11, 12 and 13.
