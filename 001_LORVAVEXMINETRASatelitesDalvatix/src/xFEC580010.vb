@@ -262,6 +262,7 @@ Public Class xFEC580010
                 ComprobanteInfo.CFDXML = CStr(TryCast(TempGridCheckMarksSelection.GetSelectedRow(0), DataRowView)("CFDXML"))
                 Viewer = New xFEC750010(ComprobanteInfo)
                 Viewer.ShowDialog(Me.ParentForm)
+                Viewer.Dispose()
             Catch ex As Exception
                 MessageBox.Show(String.Format("BarButtonItemVerXML_ItemClick: {0}", ex.Message))
             Finally
