@@ -127,7 +127,7 @@ Partial Public Class CLS_MenuOption
                 End If
             Else
                 NextFolio = PolizaFolio
-                SqlHelper.ExecuteNonQuery("DELETE FROM ePoliza WHERE FolioPoliza = " & NextFolio, CONFIG.SystemConnectionString)
+                SqlHelper.ExecuteNonQuery("DELETE FROM ePoliza WHERE FolioPoliza = " & NextFolio & " AND MesProceso = " & MesProceso & " AND AnioProceso = " & AnioProceso, CONFIG.SystemConnectionString)
             End If
 
             ' The filter matches no row, so the dataset starts empty and holds only the lines
@@ -314,6 +314,7 @@ Partial Public Class CLS_MenuOption
 
             Dim cveRetencion1 As String = book.dtEnc.Rows(0)("CodRetencion1").ToString.Trim
             Dim CveCtaContableRetencion1 As String = ""
+            Dim ImporteRetencion1 As Double = 0
             ' Retention codes are optional, and an empty code adds no debit line. A code that is
             ' present must map to a CXC account. These checks run before the old entry is deleted,
             ' so a missing configuration leaves any existing entry in place.
@@ -323,16 +324,22 @@ Partial Public Class CLS_MenuOption
                     MessageBox.Show("Código de Retención[" & cveRetencion1 & "], no tiene cuenta contable CXC configurada en book[TablaRetencion]. NO se grabó la información contable.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
                 End If
+                ' The amount is converted from its trimmed text under the current culture. An
+                ' empty or null value cannot convert to Double, and the outer handler reports the
+                ' failure.
+                ImporteRetencion1 = book.dtEnc.Rows(0)("MontoRetencion1").ToString.Trim
             End If
 
             Dim cveRetencion2 As String = book.dtEnc.Rows(0)("CodRetencion2").ToString.Trim
             Dim CveCtaContableRetencion2 As String = ""
+            Dim ImporteRetencion2 As Double = 0
             If Not String.IsNullOrEmpty(cveRetencion2) Then
                 CveCtaContableRetencion2 = obtenerCuentaRetencionCXC(cveRetencion2)
                 If CveCtaContableRetencion2.ToString.Trim = "" Then
                     MessageBox.Show("Código de Retención[" & cveRetencion2 & "], no tiene cuenta contable CXC configurada en book[TablaRetencion]. NO se grabó la información contable.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Exit Sub
                 End If
+                ImporteRetencion2 = book.dtEnc.Rows(0)("MontoRetencion2").ToString.Trim
             End If
 
             Dim FechaRetencion As Date = book.dtEnc.Rows(0)("FechaRetencion")
@@ -386,7 +393,7 @@ Partial Public Class CLS_MenuOption
                 End If
             Else
                 NextFolio = PolizaFolio
-                SqlHelper.ExecuteNonQuery("DELETE FROM ePoliza WHERE FolioPoliza = " & NextFolio, CONFIG.SystemConnectionString)
+                SqlHelper.ExecuteNonQuery("DELETE FROM ePoliza WHERE FolioPoliza = " & NextFolio & " AND MesProceso = " & MesProceso & " AND AnioProceso = " & AnioProceso, CONFIG.SystemConnectionString)
             End If
 
             ePoliza_Dataset = New CLS_BookDataset("ePoliza", "1 > 2")
@@ -408,15 +415,10 @@ Partial Public Class CLS_MenuOption
             insertaCredito_RetencionCXC(CveCliente, ImporteRetencion, Factura, Descrpcn, FechaRetencion, ePoliza_Dataset, NextFolio)
 
             If Not String.IsNullOrEmpty(cveRetencion1) Then
-                ' The amount is converted from its trimmed text under the current culture. An
-                ' empty or null value cannot convert to Double, and the outer handler reports the
-                ' failure.
-                Dim ImporteRetencion1 As Double = book.dtEnc.Rows(0)("MontoRetencion1").ToString.Trim
                 insertaCargo_RetencionCXC(CveCtaContableRetencion1, CveCliente, ImporteRetencion1, Factura, FechaRetencion, ePoliza_Dataset, NextFolio)
             End If
 
             If Not String.IsNullOrEmpty(cveRetencion2) Then
-                Dim ImporteRetencion2 As Double = book.dtEnc.Rows(0)("MontoRetencion2").ToString.Trim
                 insertaCargo_RetencionCXC(CveCtaContableRetencion2, CveCliente, ImporteRetencion2, Factura, FechaRetencion, ePoliza_Dataset, NextFolio)
             End If
 
