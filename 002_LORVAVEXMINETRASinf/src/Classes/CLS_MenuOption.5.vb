@@ -165,8 +165,6 @@ Partial Public Class CLS_MenuOption
                 End If
             Else
                 numFolio = FolioPoliza
-                ' Borrar la Póliza que ya ha sido importada.
-                SqlHelper.ExecuteNonQuery("DELETE FROM " & "ePoliza" & " WHERE FolioPoliza = " & numFolio, CONFIG.SystemConnectionString)
             End If
 
             ' Leer book de Cxc Cliente_Definicion de Objeto
@@ -190,6 +188,10 @@ Partial Public Class CLS_MenuOption
 
             ' Both rows are written here. The source document is stamped only afterwards, so if
             ' Update throws, FolioPoliza stays unchanged.
+            ' Borrar la Póliza que ya ha sido importada.
+            If (FolioPoliza <> 0) Then
+                SqlHelper.ExecuteNonQuery("DELETE FROM " & "ePoliza" & " WHERE FolioPoliza = " & numFolio & " AND MesProceso = " & MesProceso & " AND AnioProceso = " & AnioProceso, CONFIG.SystemConnectionString)
+            End If
             eBook_DataSet.Update()
 
             If ebook_doc_Cxc.dtEnc.Rows.Count > 0 Then
@@ -591,12 +593,13 @@ Partial Public Class CLS_MenuOption
                     Return dtParamSinf
                 End If
             Else
-                ' The empty Catch below swallows this and any file or XML error. The caller then
-                ' gets an empty DataTable and no message is shown.
+                ' The Catch below shows this and any file or XML error. The caller then
+                ' gets an empty DataTable.
                 Throw New Exception("El archivo ParametrosSinf.xml no tiene registros.")
             End If
 
         Catch ex As Exception
+            MessageBox.Show("GetParametrosSinf: " & ex.Message)
         End Try
         Return dtParamSinf
     End Function
