@@ -150,8 +150,7 @@ Partial Public Class CLS_MenuOption
                 nextFolio = _folioPoliza
                 ' A voucher number already on the invoice is reused, and its earlier lines are
                 ' deleted so that reposting replaces them instead of doubling them. The delete
-                ' runs at once, on its own call, before any new line is built or saved.
-                SqlHelper.ExecuteNonQuery("DELETE FROM ePoliza WHERE FolioPoliza = " & nextFolio, CONFIG.SystemConnectionString)
+                ' runs on its own call, after every new line is built and just before they are saved.
             End If
 
             ' The filter is never true, so the dataset starts with no rows. Update then writes
@@ -251,6 +250,9 @@ Partial Public Class CLS_MenuOption
 
             ' All lines are written in this one call, after every line has been built. An
             ' exception before this point leaves no new lines saved.
+            If _folioPoliza <> 0 Then
+                SqlHelper.ExecuteNonQuery("DELETE FROM ePoliza WHERE FolioPoliza = " & nextFolio & " AND MesProceso = " & MesProceso & " AND AnioProceso = " & AnioProceso, CONFIG.SystemConnectionString)
+            End If
             ePoliza_Dataset.Update()
 
             If _cls_Book.dtEnc.Rows.Count > 0 Then
@@ -450,7 +452,7 @@ Partial Public Class CLS_MenuOption
     ''' <summary>
     ''' Returns the CXP retention account for a withholding code, or an empty string when no row
     ''' matches. Callers treat the empty string as "not configured". After an exception the message
-    ''' is shown and Nothing is returned instead.
+    ''' is shown and the exception is passed on to the caller.
     ''' </summary>
     Private Function obtenerCuentaRetencionCXP(CodigoRetencion As String) As String
         Dim cveCtaRetenCXP As String = ""
@@ -477,6 +479,7 @@ Partial Public Class CLS_MenuOption
 
         Catch ex As Exception
             MessageBox.Show("obtenerCuentaRetencionCXP: " & ex.Message)
+            Throw
         End Try
     End Function
 End Class
