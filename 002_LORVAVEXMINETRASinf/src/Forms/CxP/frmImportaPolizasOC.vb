@@ -86,6 +86,7 @@ Public Class frmImportaPolizasOC
             ' Rows with no ledger account carry CUENTA = "0", the same value the grid's format
             ' rule paints red. Posting is refused while any such row remains. dtPolizas is set
             ' only by the LOADGRIDCONTROL callback, so it is Nothing until a load has finished.
+            If dtPolizas Is Nothing Then Exit Sub
             dr = dtPolizas.Select("CUENTA='0'")
             If Not dr.Length > 0 Then
                 If MessageBox.Show("Contabilizar la factura seleccionada. ¿Desea continuar?", "", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
@@ -229,6 +230,8 @@ Public Class frmImportaPolizasOC
         If dr.Length > 0 Then
             Me.LayoutControlItemMensaje.Visibility = DevExpress.XtraLayout.Utils.LayoutVisibility.Always
             Me.LabelControlMensaje.Text = String.Format("Se encontaron {0} registros sin cuenta contable.", dr.Length)
+        Else
+            Me.LayoutControlItemMensaje.Visibility = DevExpress.XtraLayout.Utils.LayoutVisibility.Never
         End If
 
     End Sub
