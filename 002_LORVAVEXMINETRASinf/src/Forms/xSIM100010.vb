@@ -97,6 +97,7 @@ Partial Public Class xSIM100010
             xEBC8600101.Show()
         Else
             xEBC8600101.ShowDialog()
+            xEBC8600101.Dispose()
         End If
 
         ' Only the local reference is dropped here. A form shown as an MDI child stays open and
@@ -192,6 +193,7 @@ Partial Public Class xSIM100010
             .idConfigSemaforo = oe.Id
         }
         frm2.ShowDialog()
+        frm2.Dispose()
     End Sub
 
     Private Sub BarButtonItem6_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem6.ItemClick
