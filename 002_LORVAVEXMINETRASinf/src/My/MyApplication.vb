@@ -35,6 +35,10 @@ Namespace My
                     ' Command-line login is tried only when no user is set yet.
                     If [GLOBAL].gUsuario Is Nothing OrElse [GLOBAL].gUsuario.Login.Trim = "" Then
                         If e.CommandLine.Count > 0 Then
+                            If e.CommandLine.Count < 2 Then
+                                MessageBox.Show("Falta la contraseña del usuario", "Aviso", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                End
+                            End If
                             If CLS_USUARIO.ExistUsuario_(e.CommandLine(0), e.CommandLine(1)) Then
                                 [GLOBAL].gUsuario = CLS_USUARIO.GetUsuaurioByLogin_(e.CommandLine(0))
 
