@@ -209,7 +209,7 @@ Public Class frmAsistente
             DalvatixBook.SetNumDocto(1)
             ' With no header row, ContabilizaAuto keeps its default of 0 and the combo shows
             ' "Desactivado".
-            If DalvatixBook.dtEnc.Rows.Count > 0 Then
+            If DalvatixBook.dtEnc.Rows.Count > 0 AndAlso Not IsDBNull(DalvatixBook.dtEnc.Rows(0)("CxCContabilizaAutomatica")) Then
                 ContabilizaAuto = CInt(DalvatixBook.dtEnc.Rows(0)("CxCContabilizaAutomatica"))
             End If
             ' The stored flag is used directly as the combo index, so only 0 and 1 match an item.
@@ -275,6 +275,9 @@ Public Class frmAsistente
         If e.Direction = DevExpress.XtraWizard.Direction.Forward Then
             Try
 
+                If CtrL_ClientesCtaAltaAutomatica1 IsNot Nothing Then
+                    CtrL_ClientesCtaAltaAutomatica1.Dispose()
+                End If
                 CtrL_ClientesCtaAltaAutomatica1 = New CTRL_ClientesCtaAltaAutomatica
                 With CtrL_ClientesCtaAltaAutomatica1
                     .Dock = DockStyle.Fill
@@ -311,7 +314,11 @@ Public Class frmAsistente
                 Me.WizardPage5.Controls.Clear()
                 Me.WizardPage5.Controls.Add(CtrL_ProductosCtaAltaAutomatica1)
                 CtrL_ProductosCtaAltaAutomatica1.LoadControl()
+                If Not IsDalvatixInstalled Then
+                    LoadOrganiGramaControl()
+                End If
             Catch ex As Exception
+                MessageBox.Show(ex.Message)
                 e.Valid = False
             End Try
         End If
