@@ -87,9 +87,11 @@ Public Class frmCatalogoMaestroBackMinetra
 
                 For Each rowCuenta As DataRow In dtCuentasNS.Rows
                     Dim tipoCuenta As String = rowCuenta("TipoCuenta").ToString.Trim
+                    Dim tipoNum As Double = 0
+                    Double.TryParse(tipoCuenta, tipoNum)
                     ' Types 1 to 3 give one row under department 50. Every other type gives one
                     ' row per level-8 department, so with no departments it gives none.
-                    If (tipoCuenta = 1 Or tipoCuenta = 2 Or tipoCuenta = 3) Then
+                    If (tipoNum = 1 Or tipoNum = 2 Or tipoNum = 3) Then
                         insertaCuenta(tableNameCatMaestro, rowCuenta, "50")
                     Else
                         For Each rowDepto As DataRow In dtDeptos.Rows
