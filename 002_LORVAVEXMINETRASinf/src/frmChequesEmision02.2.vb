@@ -54,7 +54,7 @@ Partial Public Class frmChequesEmision02
                 '*********CHEQUERA
                 Dim sId_Chequera As String = ""
 
-                If ChequeraTextBox.Tag IsNot Nothing Then
+                If ChequeraTextBox.Tag IsNot Nothing AndAlso ChequeraTextBox.Tag <> 0 Then
                     sId_Chequera = ChequeraTextBox.Tag.ToString.Trim
                 End If
                 ' A key typed by hand has no Tag, so the id is resolved from the key alone.
