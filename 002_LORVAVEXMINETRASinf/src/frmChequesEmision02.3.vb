@@ -177,7 +177,7 @@ Partial Public Class frmChequesEmision02
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show("FacturaTextBox_Leave: " & ex.Message)
         End Try
 
     End Sub
@@ -540,10 +540,10 @@ Partial Public Class frmChequesEmision02
 
             ' The grid's Sum of CantPagarProv becomes the cheque amount. A zero total leaves the
             ' previous amount in place. Example: 1234.5 shows as "1,234.50" where comma grouping
-            ' is used, and 5 shows as "05.00" because of the two integer zeros in the format.
+            ' is used, and 5 shows as "5.00".
             montoTotal = CDbl(GridView.Columns("CantPagarProv").SummaryItem.SummaryValue)
             If montoTotal > 0 Then
-                MontoChequeTextBox.Text = montoTotal.ToString("0,0.00")
+                MontoChequeTextBox.Text = montoTotal.ToString("#,0.00")
                 ' Tag keeps the numeric total next to the formatted text.
                 MontoChequeTextBox.Tag = montoTotal
             End If
