@@ -315,7 +315,7 @@ Partial Public Class frmChequesEmision02
                     ' The default chequebook from the configuration is preferred over the one held
                     ' by the form.
                     Dim FolioChequera As Integer = GetFolSigCheq(If(ConfigGralInfo.CtaChequeraDefault > 0, ConfigGralInfo.CtaChequeraDefault, If(CveChequera > 0, CveChequera, 0)))
-                    ChequeraTextBox.Text = ConfigGralInfo.CtaChequeraDefault
+                    ChequeraTextBox.Text = If(ConfigGralInfo.CtaChequeraDefault > 0, ConfigGralInfo.CtaChequeraDefault, If(CveChequera > 0, CveChequera, 0))
                     ' The proposed journal number is one more than the returned folio, so 120
                     ' gives 121. A result of zero or less leaves the field as it was.
                     If FolioChequera > 0 Then
