@@ -400,6 +400,7 @@ Partial Public Class frmChequesEmision03
             End If
 
         Catch ex As Exception
+            MessageBox.Show("CveFlujo_Help: " & ex.Message)
         End Try
 
 
