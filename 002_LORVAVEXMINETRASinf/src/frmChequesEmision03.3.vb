@@ -29,6 +29,9 @@ Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.DefaultBooks
 Partial Public Class frmChequesEmision03
     Inherits LORVAVEX.MINETRA.WinForms.eBookGeneralRibbonForm
 
+    ' Account whose SAT data last filled the transfer destination fields.
+    Private m_CveCtaTransferencia As String = ""
+
 
 #Region "HelpfunctionsANDVALIDATIONS"
 
@@ -99,6 +102,12 @@ Partial Public Class frmChequesEmision03
                     m_Transferencia.BancoDestinoExtanjero = ""
                     m_Transferencia.FechaTransaccion = Now
                 End If
+                If m_CveCtaTransferencia <> "" AndAlso m_CveCtaTransferencia <> strCveCta Then
+                    m_Transferencia.CuentaDestino = ""
+                    m_Transferencia.BancoDestinoNacional = ""
+                    m_Transferencia.BancoDestinoExtanjero = ""
+                End If
+                m_CveCtaTransferencia = strCveCta
                 '16/Nov/2020, Se llena directo con la tabla de proveedores
                 If m_Transferencia.CuentaDestino.ToString().Trim = "" AndAlso Not dtInfoSAT Is Nothing AndAlso dtInfoSAT.Rows.Count > 0 Then
                     m_Transferencia.CuentaDestino = dtInfoSAT.Rows(0)("CtaDestSAT").ToString().Trim()
@@ -346,6 +355,7 @@ Partial Public Class frmChequesEmision03
                 ' The transfer data is replaced as a whole. A null FechaTransaccion becomes the
                 ' current time, and a blank TipoTransferencia becomes "DEFA".
                 m_Transferencia = New CLS_TransferenciaInfo
+                m_CveCtaTransferencia = ""
                 With m_Transferencia
                     .EsTransferencia = drr(0)("EsTransferencia").ToString.Trim
                     .BancoDestinoExtanjero = drr(0)("BancoDestExt").ToString.Trim
