@@ -39,6 +39,8 @@ Public Class frmChequesMarcaDIOT
             ' El procedimiento anterior obtiene todos los cheques que se han marcado como contabilizados, y que aun no tienen su "fecha_DIOT" asginada en la tabla de "POLIZAS_PAGO_cls"
 
             If dt_00PT18 Is Nothing OrElse dt_00PT18.Rows.Count = 0 Then
+                If TempGridCheckMarksSelection IsNot Nothing Then TempGridCheckMarksSelection.ClearSelection()
+                GridControl.DataSource = dt_00PT18
                 MessageBox.Show("Tipo de Documentos seleccionado, no tiene Documentos Contabilizados pendientes por Marcar como Reportados DIOT.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Return
             End If
