@@ -201,13 +201,21 @@ Public Class frmConfigChequera
 
         If Not String.IsNullOrEmpty(IdFormatoChequeTextBox.Text) Then
 
-            ' KeyPress lets only digits and control keys through, so the text is read as a number;
+            ' KeyPress lets only digits and control keys through, but pasted text can be anything,
+            ' so text that is not a number within Integer range is taken as no report;
             ' CInt rounds any fraction to the nearest even integer, so 2.5 becomes 2.
-            idForm = CInt(CDbl(IdFormatoChequeTextBox.Text.ToString().Trim))
+            Dim valor As Double = 0
+            Dim valido As Boolean = Double.TryParse(IdFormatoChequeTextBox.Text.ToString().Trim, valor) _
+                AndAlso Math.Round(valor) >= Integer.MinValue AndAlso Math.Round(valor) <= Integer.MaxValue
+            If valido Then idForm = CInt(valor)
 
             Dim lReportsBAL As New CLS_ReportBAL
             Dim rpt As New CLS_ReportInfo
-            rpt = lReportsBAL.GetReport(idForm)
+            If valido Then
+                rpt = lReportsBAL.GetReport(idForm)
+            Else
+                rpt = Nothing
+            End If
 
             If rpt Is Nothing Then
                 MessageBox.Show("El Reporte no existe en el Sistema, favor de verificar.", "", _
