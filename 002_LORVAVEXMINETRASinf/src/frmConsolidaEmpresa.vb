@@ -256,10 +256,9 @@ Public Class frmConsolidaEmpresa
                                     ' The source folio is kept so each copy can be traced back to
                                     ' its original entry.
                                     row.Item("FolioPolizaOriginal") = dRowDet.Item("FolioPoliza")
-                                    ' CveEmpresa is copied from the source row. The marking step
-                                    ' above finds these copies on a later run only when this value
-                                    ' equals the selected company key.
-                                    row.Item("CveEmpresa") = dRowDet.Item("CveEmpresa")
+                                    ' CveEmpresa is set to the selected company key, so the marking
+                                    ' step above finds these copies on a later run.
+                                    row.Item("CveEmpresa") = sEmpresa
                                     row.Item("MesProceso") = dRowDet.Item("MesProceso")
                                     row.Item("AnioProceso") = dRowDet.Item("AnioProceso")
 
@@ -367,6 +366,8 @@ Public Class frmConsolidaEmpresa
 
     Private Sub obtieneMesAnioProceso()
         Try
+            MesProceso = Now.Month
+            AnioProceso = Now.Year
             Dim statusbookEnc As String = New CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook("iProjectVariables").HeaderTableName
             Dim dtProyVar As DataTable = LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteDatatable("Select * FROM " & statusbookEnc & " WHERE num_doc >0", LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
 
@@ -375,8 +376,8 @@ Public Class frmConsolidaEmpresa
                 ' company.
                 Dim rows As DataRow() = dtProyVar.Select("ProgramName='" & ProgramName & "' AND Sectionname='" & SectionName & "' AND Variablename='" & "MesProceso" & "'")
                 If rows IsNot Nothing AndAlso rows.Length > 0 Then
-                    ' When the value is NULL, the current value is kept. When no matching row
-                    ' exists, the value from the previously selected company stays in place.
+                    ' When the value is NULL, or no matching row exists, the current month and
+                    ' year defaults stay in place.
                     MesProceso = CInt(IIf(IsDBNull(rows(0)("NumeroValue")), Me.MesProceso, rows(0)("NumeroValue")))
                 End If
 
