@@ -624,8 +624,8 @@ Public Class frmContabilidadElectronicaXML
         Dim Chequera As String = ""
         Try
             Dim StrTableName = LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName("cxpTab20")
-            ' The key is placed unquoted, so CveCon20 is compared as written.
-            Dim Dt As DataTable = SqlHelper.ExecuteDatatable("SELECT * FROM " + StrTableName + " WHERE CveCon20=" & CveCtaContable_Chequera & " AND num_doc>0", Global.LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+            ' Single quotes are doubled because the key is placed inside a SQL string literal.
+            Dim Dt As DataTable = SqlHelper.ExecuteDatatable("SELECT * FROM " + StrTableName + " WHERE CveCon20='" & Replace(CStr(CveCtaContable_Chequera), "'", "''") & "' AND num_doc>0", Global.LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             If Not Dt Is Nothing Then
                 If Dt.Rows.Count > 0 Then
                     Chequera = Dt.Rows(0)("NumCta20").ToString.Trim()
