@@ -137,7 +137,7 @@ Public Class frmImportaSINF
         End If
 
 
-        If TextEditPolizasMesFin.Text.Trim < 1 Or TextEditPolizasMesFin.Text.Trim > 12 Then
+        If IsNumeric(TextEditPolizasMesFin.Text) AndAlso (TextEditPolizasMesFin.Text.Trim < 1 Or TextEditPolizasMesFin.Text.Trim > 12) Then
 
             MessageBox.Show("Campo MesFinal fuera de rango, favor de verificar.", "", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
             e.Cancel = True
@@ -1074,9 +1074,9 @@ Public Class frmImportaSINF
 
                 If MessageBox.Show("Se Ingresará la Póliza de Apertura en el Periodo Elegido y se quitarán las que tenga grabadas de ese Periodo, ¿Desea continuar?", "", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
 
-                    ' The selection takes every entry of that year with num_doc above zero, not
-                    ' only December. The deletes below mark all of them.
-                    BookImportar_Dataset = New CLS_BookDataset("ePoliza", "AnioProceso=" & CInt(AnioPolizaApertura) & " AND num_doc > 0")
+                    ' The selection takes the December entries of that year with num_doc above
+                    ' zero. The deletes below mark all of them.
+                    BookImportar_Dataset = New CLS_BookDataset("ePoliza", "MesProceso=12 AND AnioProceso=" & CInt(AnioPolizaApertura) & " AND num_doc > 0")
 
                     Dim DbfConnection2 As String = DBF.DBFConnectionString(DirectorioTab01)
                     Dim SqlSelect2 As String = "select * from " & DireccionTabla2
@@ -1297,6 +1297,35 @@ Public Class frmImportaSINF
                             CuentaPrincipal = CTANew
 
                         Next
+
+                        ' The last account has no following account, so its adjustment row is
+                        ' written here, with the department of its last row.
+                        Dim NumDeptoUltimo As String = DtPolizasDeApertura.Rows(DtPolizasDeApertura.Rows.Count - 1)("NumDep14").ToString.Trim
+                        If Len(NumDeptoUltimo) = 1 Then NumDeptoUltimo = "0" & NumDeptoUltimo
+
+                        Dim RowAjusteFinal As DataRow = BookImportar_Dataset.HeaderTable.NewRow()
+                        RowAjusteFinal("CVEBUSQUEDA1") = "DIA"
+                        RowAjusteFinal("CVEBUSQUEDA2") = "DIA"
+                        RowAjusteFinal("NUMPOLIZA") = 0
+                        RowAjusteFinal("FechaPOLIZA") = FechaApertura
+                        RowAjusteFinal("REFERPOLIZA") = "PÓLIZA DE APERTURA ***AUTOMÁTICA*** [DICIEMBRE_" & AnioPolizaApertura & "]"
+                        RowAjusteFinal("DescripCuenta") = CLS_ImportaPolizaBAL.obtenDescripcionCuenta(CuentaPrincipal)
+                        RowAjusteFinal("FolioPoliza") = CuentaPoliza
+                        RowAjusteFinal("idCapturaContable") = "1"
+                        RowAjusteFinal("MesProceso") = 12
+                        RowAjusteFinal("AnioProceso") = AnioPolizaApertura
+                        RowAjusteFinal("MesSinfExport") = 0
+                        RowAjusteFinal("NUMMOVIMIENTO") = 0
+                        RowAjusteFinal("CVECTACONTABLE") = CuentaPrincipal
+                        RowAjusteFinal("CVEDEPARTAMENTO") = NumDeptoUltimo
+                        RowAjusteFinal("REFERENCIAMOVTO") = "AJUSTE AUTOMÁTICO CUENTA: " & CuentaPrincipal
+                        RowAjusteFinal("NUMREFERENCIA") = 0
+
+                        Dim AjusteFinal As Double = DebeTotal - HaberTotal
+                        If DebeTotal > HaberTotal Then RowAjusteFinal("Credito") = Math.Abs(AjusteFinal)
+                        If HaberTotal > DebeTotal Then RowAjusteFinal("Cargo") = Math.Abs(AjusteFinal)
+
+                        BookImportar_Dataset.HeaderTable.Rows.Add(RowAjusteFinal)
 
                         ' A single Update saves both the balance-based rows and the adjustment
                         ' rows.
