@@ -209,10 +209,16 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                   insertaMovto_Credito("F", StatusFactura, dr, cuentaPagarProveedorLocal, folioPoliza, importeProd, departamento, servicio)
                Next
             Else
-               ' Throwing here leaves the loop through the outer Catch. The remaining invoices are
-               ' not processed, and the charge and IVA rows already added for this invoice stay in
-               ' ePoliza_Dataset.
-               Throw New Exception("Factura no tiene productos")
+               ' The charge and IVA rows already added for this invoice are marked deleted, the
+               ' folio is handed back, and the loop moves on to the next invoice.
+               For Each drDel As DataRow In ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & folioPoliza & " AND MesProceso=" & DateAndTime.Month(fechaPoliza_) & " AND AnioProceso=" & DateAndTime.Year(fechaPoliza_))
+                  drDel.Delete()
+               Next
+               Dim DataMatriculaProd As New CLS_MatriculaBAL
+               DataMatriculaProd.DescuentaFolio(clsPoliza.ObtenSerieMatricula(CStr(DateAndTime.Year(fechaPoliza_)), CStr(DateAndTime.Month(fechaPoliza_))))
+               dr("EstatusImportacion") = False
+               dr("Mensaje") = dr("Mensaje") & "Factura no tiene productos"
+               Continue For
             End If
 
             Dim bko As CLS_AccountingSystemInfo = (New CLS_AccountingSystemBAL With {.ConnectionString = CONFIG.SystemConnectionString}).GetEntityObjects("SINF")
@@ -248,15 +254,19 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                Dim SerieMatricula As String = clsPoliza.ObtenSerieMatricula(CStr(DateAndTime.Year(fechaPoliza_)), CStr(DateAndTime.Month(fechaPoliza_)))
 
                Dim DataMatricula As New CLS_MatriculaBAL
-               ' When the entry does not balance, the folio is handed back, its rows are marked
-               ' deleted, and the case is logged with LogType 99. The invoice is not stamped, so a
-               ' later run can retry it.
+               ' When the entry does not balance, both folios are handed back, the rows of the main
+               ' and auxiliary entries are marked deleted, and the case is logged with LogType 99.
+               ' The invoice is not stamped, so a later run can retry it.
+               DataMatricula.DescuentaFolio(SerieMatricula)
                DataMatricula.DescuentaFolio(SerieMatricula)
 
                For cx = 0 To rowsPoliza.Length - 1
                   ' Delete runs over the array returned by Select, so removing rows does not
                   ' disturb this loop.
                   rowsPoliza(cx).Delete()
+               Next
+               For Each drAux As DataRow In ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & folioPolizaAux)
+                  drAux.Delete()
                Next
 
                Dim clsBitacora As New CLS_Bitacora
@@ -355,6 +365,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
          Mensaje = ""
       Catch ex As Exception
          MessageBox.Show("validaConceptosFactura: " & ex.Message)
+         Mensaje = "validaConceptosFactura: " & ex.Message
       End Try
       Return Mensaje
    End Function
