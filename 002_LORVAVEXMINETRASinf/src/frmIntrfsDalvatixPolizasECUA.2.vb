@@ -63,8 +63,9 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
             PolicyConfigInfo = cxc_PolicyConfigBAL.GetCapturaPolizaCxC_CxP("PolizaCxC")
             If PolicyConfigInfo Is Nothing Then
                 MessageBox.Show("No está configurada la Pantalla de Pólizas clave: 'PolizaCxC'")
-                ' Unlike the checks above, this leaves the form open. Everything below is skipped,
-                ' including the posting date and the filter labels.
+                ' Like the checks above, this closes the form before the rest of Load runs.
+                Me.Dispose()
+                Me.Close()
                 Return
             End If
 
@@ -131,10 +132,9 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
         End If
 
         Try
-            carga_dtFacturas()
+            dtFacturas = carga_dtFacturas()
 
-            ' dtFacturas is only reassigned when the query succeeds. After a failure it still
-            ' holds the previously loaded set, which is then bound again.
+            ' carga_dtFacturas returns Nothing after a failure, so no earlier set is bound again.
             If dtFacturas IsNot Nothing Then
                 ' Adds the columns the processing loops fill with each document's result. They are
                 ' skipped when already present, because adding a column name that already exists
@@ -211,8 +211,8 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
 
     Private Sub btnProcess_ItemClick(sender As System.Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnProcess.ItemClick
         Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
-        ' These stay disabled after a completed run. Only the no-rows path and the exception path
-        ' enable them again, while Finally restores just the cursor.
+        ' These stay disabled after a completed run. The paths that stop without processing and
+        ' the exception path enable them again, while Finally restores just the cursor.
         btnViewInvoices.Enabled = False
         btnViewCancelInvoices.Enabled = False
         btnProcess.Enabled = False
@@ -229,11 +229,17 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
             If dtFacturas IsNot Nothing AndAlso dtFacturas.Rows.Count > 0 Then
                 If Not carga_dtClientes() Then
                     MessageBox.Show("No se ejecutó ningún Proceso.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    btnViewInvoices.Enabled = True
+                    btnViewCancelInvoices.Enabled = True
+                    btnProcess.Enabled = True
                     Exit Sub
                 End If
 
                 If Not carga_dtProductos() Then
                     MessageBox.Show("No se ejecutó ningún Proceso.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    btnViewInvoices.Enabled = True
+                    btnViewCancelInvoices.Enabled = True
+                    btnProcess.Enabled = True
                     Exit Sub
                 End If
 
@@ -264,6 +270,9 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
 
                 If Not ValidaConfigGral() Then
                     MessageBox.Show("No se ejecutó ningún Proceso.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    btnViewInvoices.Enabled = True
+                    btnViewCancelInvoices.Enabled = True
+                    btnProcess.Enabled = True
                     Exit Sub
                 End If
 
