@@ -176,7 +176,7 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
                 ' schema.
                 dtFacturasPdtesContabilizarEspecifico = dtFacturasPdtesContabilizar.Clone
 
-                Dim rows() As DataRow = dtFacturasPdtesContabilizar.Select("MetodoDePago = '" & ConfigInfo.CveFiltroFacturasAPolizas & "'")
+                Dim rows() As DataRow = dtFacturasPdtesContabilizar.Select("MetodoDePago = '" & ConfigInfo.CveFiltroFacturasAPolizas.Replace("'", "''") & "'")
                 If rows IsNot Nothing AndAlso rows.Count > 0 Then
                     For Each dr As DataRow In rows
                         dtFacturasPdtesContabilizarEspecifico.ImportRow(dr)
