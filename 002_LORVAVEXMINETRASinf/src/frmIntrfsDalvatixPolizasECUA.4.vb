@@ -70,6 +70,7 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
                         Dim Mes_Poliza As String = dt(0)("MesProceso").ToString.Trim()
                         Dim Folio_Poliza As String = dt(0)("FolioPoliza").ToString.Trim()
 
+                        ddRow.Item("EstatusImportacion") = False
                         ddRow.Item("Mensaje") = "Nota de Crédito ya existe en la Póliza: " + Num_poliza + " en el Mes: " + Mes_Poliza + " Folio: " + Folio_Poliza
 
                         Dim folPoliza As String = ddRow.Item("cxcFolioPoliza").ToString.Trim()
@@ -340,9 +341,9 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
 
                 'VALIDACION poliza cuadrada --|
 
-                Dim dr_Poliza_part As DataRow() = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & NextPolizafolio)
+                Dim dr_Poliza_part As DataRow() = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & NextPolizafolio & " AND MesProceso=" & Month(fechaPoliza_) & " AND AnioProceso=" & Year(fechaPoliza_))
 
-                ' The sum covers every row carrying this folio. Null amounts count as 0.
+                ' The sum covers every row carrying this folio in this period. Null amounts count as 0.
                 Dim oCargos As Double = 0.0
                 Dim oAbonos As Double = 0.0
 
