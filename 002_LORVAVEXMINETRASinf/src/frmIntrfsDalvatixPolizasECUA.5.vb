@@ -105,7 +105,7 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
 			For Each row_ As DataRow In RowsCiclo
 
 				' DoEvents lets the form repaint the progress message during the loop.
-				MyBase.SetProgramMessage(String.Format("Procesando factura {0} de {1}...", i, RowsCiclo.Length))
+				MyBase.SetProgramMessage(String.Format("Procesando factura {0} de {1}...", Array.IndexOf(RowsCiclo, row_) + 1, RowsCiclo.Length))
 				Application.DoEvents()
 
 				' The book is loaded once, from the first row's BookId, and reused for every later
@@ -409,7 +409,7 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
 				' folio is handed back to its series, the rows are deleted and the document is
 				' logged and rejected. Rows still in the Added state are removed outright by
 				' Delete.
-				Dim rowsPolizaGeneradosCiclo As DataRow() = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & nextPolizaFolio)
+				Dim rowsPolizaGeneradosCiclo As DataRow() = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & nextPolizaFolio & " AND MesProceso=" & Month(fechaPoliza_) & " AND AnioProceso=" & Year(fechaPoliza_))
 
 				Dim sumaCargos As Double = 0
 				Dim sumaCredit As Double = 0
@@ -473,8 +473,8 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
 
 					Application.DoEvents()
 
-					' The counter advances only on success, so skipped documents do not move the
-					' progress count.
+					' The counter advances only on success; the progress message uses the
+					' document's position in the batch.
 					i += 1
 
 				End If
