@@ -50,10 +50,11 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
                 Dim Parametros As String = gUsuario.Login & " " & gUsuario.Password & " CCB4 " & FolioFactura
 
                 Dim pStartInfo As New System.Diagnostics.ProcessStartInfo(Ejecutable, Parametros)
-                Dim ProcessEXE As New Process
-                ProcessEXE.StartInfo = pStartInfo
-                ProcessEXE.Start()
-                ProcessEXE.WaitForExit()
+                Using ProcessEXE As New Process
+                    ProcessEXE.StartInfo = pStartInfo
+                    ProcessEXE.Start()
+                    ProcessEXE.WaitForExit()
+                End Using
             Else
                 MessageBox.Show("No hay ningún registro seleccionado.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
