@@ -269,6 +269,9 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 ' built.
                 If carga_dtClientes() = False Then
                     MessageBox.Show("No se ejecutó ningún Proceso.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    btnViewInvoices.Enabled = True
+                    btnViewCancelInvoices.Enabled = True
+                    btnProcess.Enabled = True
                     Exit Sub
                 End If
 
@@ -283,6 +286,9 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 'Validar la configuración del movimiento
                 If ValidaConfiguracionPolizaEspacial() = False Then
                     MessageBox.Show("No se ejecutó ningún Proceso.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    btnViewInvoices.Enabled = True
+                    btnViewCancelInvoices.Enabled = True
+                    btnProcess.Enabled = True
                     Exit Sub
                 End If
 
@@ -336,13 +342,13 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                     'ciclo principal para las notas de credito cancelada
                     SplashScreenManager1.SetWaitFormDescription("Ciclo principal de cancelaciones...")
                     Dim drWithoutCancellations As DataRow() = dtFacturas.Select("[IsCancelled] = 1")
-                    CicloPrincipal_NotasPolizaEspecial("C", dr2)
+                    CicloPrincipal_NotasPolizaEspecial("C", drWithoutCancellations)
 
                     '===================================================================================
                     SplashScreenManager1.SetWaitFormDescription("Guardando las pólizas...")
                     ePoliza_Dataset.Update()
 
-                    MessageBox.Show("Proceso terminado con éxito. En la columna Mensaje," & vbCrLf & "usted puede ver el status de cada Nota de Crédito procesada.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show(IIf(HasAnError > 0, "El proceso ha terminado. " & vbCrLf & "Verificar la informacion de la columna mensaje. ", "Proceso terminado con éxito. En la columna Mensaje," & vbCrLf & "usted puede ver el status de cada Nota de Crédito procesada."), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
                 End If
 
@@ -380,7 +386,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
         Finally
             ' The Finally always restores the cursor and closes the wait form, including after
             ' the Exit Sub paths above. The view and process buttons are re-enabled only in
-            ' the empty-list branch and the Catch branch.
+            ' the empty-list branch, the early Exit Sub paths and the Catch branch.
             Me.Cursor = Cursors.Default
             If SplashScreenManager1.IsSplashFormVisible Then
                 SplashScreenManager1.CloseWaitForm()
@@ -577,15 +583,14 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 SQLSelectHeader = SQLSelectHeader & " WHERE isGenerated = 1 AND num_doc > 0 "
                 ' dateadd(dd, datediff(dd, 0, x), 0) drops the time part, so whole days are
                 ' compared and both ends are inclusive. With FhaFinal on day 15, an invoice
-                ' stamped 23:59 on day 15 is included. The literal is built as MM/dd/yyyy. In
-                ' VB Format, "/" becomes the current culture's date separator, and SQL Server
-                ' reads the text according to its own date format setting.
+                ' stamped 23:59 on day 15 is included. The literal is built as yyyyMMdd, which
+                ' SQL Server reads the same way under any language or date format setting.
                 SQLSelectHeader = SQLSelectHeader &
                               " AND (dateadd(dd, datediff(dd, 0, InvoiceDate ), 0) >=  " & "'" &
-                              Format(FhaInicial.DateTime.Date, "MM/dd/yyyy") & "'"
+                              Format(FhaInicial.DateTime.Date, "yyyyMMdd") & "'"
                 SQLSelectHeader = SQLSelectHeader &
                               " AND dateadd(dd, datediff(dd, 0, InvoiceDate ), 0) <=  " & "'" &
-                              Format(FhaFinal.DateTime.Date, "MM/dd/yyyy") & "')"
+                              Format(FhaFinal.DateTime.Date, "yyyyMMdd") & "')"
 
 
                 'si ConfigInfo.FiltraFacturasAPolizas = "S" se filtra por metodo de Pago, datos mockup: PUE
@@ -623,6 +628,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
             Dim serieNumdoc As Integer = SerieFacturas.SelectedValue
 
             Dim eBookBAL As New CLS_Book() 'dbo
+            eBookBAL.ConnectionString = _DalvatixConnectionString
 
             bookPrefacturas = eBookBAL.GetBook(serieNumdoc)
             If bookPrefacturas Is Nothing = False Then
@@ -650,7 +656,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
 
                 SQLSelectHeader = SQLSelectHeader & " ORDER BY FolioNumber"
 
-                dtFacturasPdtesContabilizar = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(SQLSelectHeader, CONFIG.SystemConnectionString)
+                dtFacturasPdtesContabilizar = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(SQLSelectHeader, _DalvatixConnectionString)
                 carga_dtFacturasPdtesContabilizar = dtFacturasPdtesContabilizar
             End If
         Catch ex As Exception
