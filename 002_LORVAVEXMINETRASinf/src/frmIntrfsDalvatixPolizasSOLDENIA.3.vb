@@ -192,6 +192,9 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
         End Try
     End Sub
 
+    ''' <summary>Set when a movement of the entry being built could not be added; the caller then rejects the entry.</summary>
+    Private MovimientoFallido As Boolean
+
     Private Sub InsertMovimientoPoliza(Tipo As TipoMovimiento, ClaveBusqueda As String, FolioPoliza As Integer, FechaPoliza As Date, CuentaContable As String, Departamento As String, Descripcion As String, Importe As Double, FolioSerie As String, FolioNumber As String, Optional Rfc As String = "", Optional UUID As String = "", Optional TotalFactura As Double = 0)
         Try
             ' Zero amounts create no row, so absent taxes or discounts leave no empty movement.
@@ -235,11 +238,13 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 Row("MontoXML") = TotalFactura
 
                 ' ePoliza_Dataset must be set before this call. If anything above throws, the row
-                ' is not added and only a message is shown.
+                ' is not added, a message is shown and MovimientoFallido is set, so the caller
+                ' rejects the whole entry.
                 ePoliza_Dataset.HeaderTable.Rows.Add(Row)
             End If
         Catch ex As Exception
             MessageBox.Show("InsertMovimientoPoliza: " & ex.Message)
+            MovimientoFallido = True
         End Try
     End Sub
 End Class

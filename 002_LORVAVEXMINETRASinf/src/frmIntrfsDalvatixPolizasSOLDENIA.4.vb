@@ -285,6 +285,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                     Continue For
                 End If
 
+                MovimientoFallido = False
                 Dim foliop As Integer = 0
                 Dim _bll As New SinfCore.BusinessLayer.CLS_ImportaPolizaBAL
 
@@ -363,7 +364,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 Next
 
                 'Si está Descuadrada Borra la Poliza del DataSet
-                If Math.Round(SumCargos, 2) <> Math.Round(SumAbonos, 2) Then
+                If MovimientoFallido OrElse Math.Round(SumCargos, 2) <> Math.Round(SumAbonos, 2) Then
                     'Recupera la matricula, para el costo (serieMatricula)
                     Dim serieMatricula As String = _bll.ObtenSerieMatricula(Year(fechaPoliza_), Month(fechaPoliza_))
                     'Descuenta en 1 el Folio Consecutivo anterior

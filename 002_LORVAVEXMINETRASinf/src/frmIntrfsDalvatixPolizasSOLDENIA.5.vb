@@ -210,6 +210,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                     End If
 
                     'CONSTRUIR POLIZA ENCABEZADO
+                    MovimientoFallido = False
                     Dim FolioPoliza As Integer = 0
                     Dim bookPolizas As LORVAVEX.MINETRA.SinfCore.BusinessLayer.CLS_ImportaPolizaBAL = New LORVAVEX.MINETRA.SinfCore.BusinessLayer.CLS_ImportaPolizaBAL
                     ' The folio comes from the year and month of fechaPoliza_, not from the
@@ -340,7 +341,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                         SumacargosE += IIf(IsDBNull(rowsMovimientosF(a)("cargo")) = True, 0, rowsMovimientosF(a)("cargo"))
                         SumaAbonosE += IIf(IsDBNull(rowsMovimientosF(a)("credito")) = True, 0, rowsMovimientosF(a)("credito"))
                     Next
-                    If Math.Round(SumacargosE, 2) <> Math.Round(SumaAbonosE, 2) Then
+                    If MovimientoFallido OrElse Math.Round(SumacargosE, 2) <> Math.Round(SumaAbonosE, 2) Then
                         Dim SerieMatricula__ As String = bookPolizas.ObtenSerieMatricula(Year(fechaPoliza_), Month(fechaPoliza_))
                         Dim MatriculaBAL As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_MatriculaBAL
                         ' Returning the folio keeps the series without a gap for the discarded
