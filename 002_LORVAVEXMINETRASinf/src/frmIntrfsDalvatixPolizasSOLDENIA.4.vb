@@ -293,6 +293,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 ' only in the F and C branches, so any other status reuses the date left by an
                 ' earlier row.
                 foliop = _bll.obtenSiguienteFolioPoliza(Year(fechaPoliza_), Month(fechaPoliza_), 0)
+                Dim filaInicial As Integer = ePoliza_Dataset.HeaderTable.Rows.Count
 
                 ' Any status other than "C" posts as an invoice.
                 If StatusFactura <> "C" Then
@@ -347,10 +348,10 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 'Validar que la poliza esté cuadrada que la suma de cargos = la suma de abonos
                 '-------------------------------------------------------------------------------
                 Dim dr_DetailPoliza() As DataRow
-                ' This selects every header row carrying foliop, not only the lines just inserted.
-                ' Rows already in the dataset with the same folio count toward the sums and would
-                ' be deleted with them.
+                ' This selects the header rows carrying foliop that were inserted for this row only.
+                ' Rows already in the dataset with the same folio are left out of the sums.
                 dr_DetailPoliza = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & foliop)
+                dr_DetailPoliza = Array.FindAll(dr_DetailPoliza, Function(fila) ePoliza_Dataset.HeaderTable.Rows.IndexOf(fila) >= filaInicial)
 
                 ' The sums are compared after rounding to 2 decimals, so floating-point residue
                 ' from Val and Double addition does not mark a balanced entry as unbalanced.
