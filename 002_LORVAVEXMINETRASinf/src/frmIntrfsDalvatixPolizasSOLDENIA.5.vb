@@ -67,6 +67,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                         Dim Mes As String = PolizaConReferencia(0)("MesProceso").ToString.Trim
                         Dim Folio As String = PolizaConReferencia(0)("FolioPoliza").ToString.Trim
 
+                        contador("EstatusImportacion") = False
                         contador("Mensaje") = "Nota de Crédito ya existe en la Póliza: " & NumPoliza & " en el Mes: " & Mes & " Folio: " & Folio
                         'PRIMERO VALIDAR HA PREFACTURA, *** GARANTIZAR CLIENTE VALIDO ***, ENSEGUIDA CONSTRUIR COMPONENTES RELAVANTES SI SON NECESARIOS
 
@@ -337,9 +338,9 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                     Dim rowsMovimientosF As DataRow() = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & FolioPoliza)
                     Dim SumacargosE As Double = 0
                     Dim SumaAbonosE As Double = 0
-                    For a = 0 To rowsMovimientosF.Length - 1 Step 1
-                        SumacargosE += IIf(IsDBNull(rowsMovimientosF(a)("cargo")) = True, 0, rowsMovimientosF(a)("cargo"))
-                        SumaAbonosE += IIf(IsDBNull(rowsMovimientosF(a)("credito")) = True, 0, rowsMovimientosF(a)("credito"))
+                    For m As Integer = 0 To rowsMovimientosF.Length - 1 Step 1
+                        SumacargosE += IIf(IsDBNull(rowsMovimientosF(m)("cargo")) = True, 0, rowsMovimientosF(m)("cargo"))
+                        SumaAbonosE += IIf(IsDBNull(rowsMovimientosF(m)("credito")) = True, 0, rowsMovimientosF(m)("credito"))
                     Next
                     If MovimientoFallido OrElse Math.Round(SumacargosE, 2) <> Math.Round(SumaAbonosE, 2) Then
                         Dim SerieMatricula__ As String = bookPolizas.ObtenSerieMatricula(Year(fechaPoliza_), Month(fechaPoliza_))
@@ -350,8 +351,8 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
 
                         ' Delete only marks the rows. This document's movements leave the dataset,
                         ' so they cannot be saved with the rest of the batch.
-                        For a = 0 To rowsMovimientosF.Length - 1 Step 1
-                            rowsMovimientosF(a).Delete()
+                        For m As Integer = 0 To rowsMovimientosF.Length - 1 Step 1
+                            rowsMovimientosF(m).Delete()
                         Next
                         ' The same text goes to the log and to the row's message, so the user sees
                         ' the unbalanced amounts without opening the log.
