@@ -55,9 +55,10 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 Dim sFileParams As String = [GLOBAL].gUsuario.Login & " " & [GLOBAL].gUsuario.Password & " " & "CCB4" & " " & sNameFile
 
                 Dim oProcessInfo = New ProcessStartInfo(sFileName, sFileParams)
-                Dim oProcess = New Process With {.StartInfo = oProcessInfo}
-                oProcess.Start()
-                oProcess.WaitForExit()
+                Using oProcess = New Process With {.StartInfo = oProcessInfo}
+                    oProcess.Start()
+                    oProcess.WaitForExit()
+                End Using
             Else
                 MessageBox.Show("No hay ningún registro seleccionado.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
