@@ -105,7 +105,7 @@ Public Class frmPolizaAperturaProcesar
         Catch ex As Exception
             MessageBox.Show("ValidaImportacion:" & ex.Message)
         End Try
-        Return True
+        Return False
     End Function
 
 
@@ -224,16 +224,16 @@ Public Class frmPolizaAperturaProcesar
             rowPoliza("MesProceso") = MesProceso
             rowPoliza("AnioProceso") = AnioProceso
 
-            ' The month and year of Now replace the values set just above, so the stored period is
-            ' the current calendar month and year.
-            rowPoliza("MesProceso") = Month(Now)
-            rowPoliza("AnioProceso") = Year(Now)
+            ' The stored period is the process period, the same one used to get the folio.
+            rowPoliza("MesProceso") = MesProceso
+            rowPoliza("AnioProceso") = AnioProceso
 
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
 
         Catch ex As Exception
             MessageBox.Show("insertaFactura_Cargo:" & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -277,8 +277,8 @@ Public Class frmPolizaAperturaProcesar
             rowPoliza("MesProceso") = MesProceso
             rowPoliza("AnioProceso") = AnioProceso
 
-            rowPoliza("MesProceso") = Month(Now)
-            rowPoliza("AnioProceso") = Year(Now)
+            rowPoliza("MesProceso") = MesProceso
+            rowPoliza("AnioProceso") = AnioProceso
 
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
@@ -332,14 +332,15 @@ Public Class frmPolizaAperturaProcesar
             rowPoliza("MesProceso") = MesProceso
             rowPoliza("AnioProceso") = AnioProceso
 
-            rowPoliza("MesProceso") = Month(Now)
-            rowPoliza("AnioProceso") = Year(Now)
+            rowPoliza("MesProceso") = MesProceso
+            rowPoliza("AnioProceso") = AnioProceso
 
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
 
         Catch ex As Exception
             MessageBox.Show("insertaPago_Cargo:" & ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -387,8 +388,8 @@ Public Class frmPolizaAperturaProcesar
             rowPoliza("MesProceso") = MesProceso
             rowPoliza("AnioProceso") = AnioProceso
 
-            rowPoliza("MesProceso") = Month(Now)
-            rowPoliza("AnioProceso") = Year(Now)
+            rowPoliza("MesProceso") = MesProceso
+            rowPoliza("AnioProceso") = AnioProceso
 
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
@@ -403,8 +404,7 @@ Public Class frmPolizaAperturaProcesar
             Dim reportBAL As New CLS_ReportBAL
             report = reportBAL.GetReport("cxcBalanzaDeComprobacion")
             Dim paramsIn As New ArrayList
-            ' The report takes the current month and year, which matches the period stored on the
-            ' imported lines.
+            ' The report takes the current month and year.
             paramsIn.Add(Month(Now))
             paramsIn.Add(Year(Now))
             Dim clsReport As New CLS_Report
