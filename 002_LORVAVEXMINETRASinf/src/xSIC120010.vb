@@ -96,10 +96,12 @@ Public Class xSIC120010
     End Sub
 
     Private Sub CveCuentaTextBox_Validating(ByVal sender As Object, ByVal e As CancelEventArgs) Handles CveCuentaTextBox.Validating
-        If Not CveCuentaTextEdit_Valida() Then e.Cancel = True
+        If Not CveCuentaTextEdit_Valida() Then
+            e.Cancel = True
+            Return
+        End If
 
-        ' A failed check has already cleared the box, so this return also stops the grid from
-        ' loading after a rejected account.
+        ' A rejected account has already returned above, and an empty box has nothing to load.
         If String.IsNullOrEmpty(CveCuentaTextBox.Text) Then Return
 
         Dim Capitulos As CLS_BookDataset
