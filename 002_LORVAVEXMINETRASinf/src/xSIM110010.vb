@@ -100,6 +100,7 @@ Public Class xSIM110010
             End Try
         Else
             MessageBox.Show("El archivo no se pudo guardar." + Environment.NewLine + Environment.NewLine + "Path: " + FileName, "Error!", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End If
 
         MessageBox.Show("Exportación Terminada", "Exportación", MessageBoxButtons.OK)
