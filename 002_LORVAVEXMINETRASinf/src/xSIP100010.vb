@@ -190,6 +190,7 @@ Public Class xSIP100010
 
         Catch ex As Exception
             MessageBox.Show(String.Format("WizardPage1_PageValidating: {0}", ex.Message), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            e.Valid = False
         End Try
     End Sub
 
@@ -339,7 +340,7 @@ Public Class xSIP100010
             ' Only a timeout offers Retry. A retry opens a new request form with the same file,
             ' the same ResponseInfo and the same clients, so no second file or record is created.
             Do
-                Dim requestForm As New xSIP110010
+                Using requestForm As New xSIP110010
                 ' ResponseInfo is set by PrivemexAltaDepositantes above. The response grid later
                 ' reads it too, so it must not be replaced between the file step and the request.
                 requestForm.ResponseInfo = Me.ResponseInfo
@@ -374,6 +375,7 @@ Public Class xSIP100010
                         MessageBox.Show(String.Format("Proceso finalizado. {0}", requestForm.ErrorMessage), "Información", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     End If
                 End If
+                End Using
             Loop Until Not TryAgain
 
         Catch ex As Exception
@@ -639,14 +641,14 @@ Public Class xSIP100010
                     ' SA|1234|correo@dominio". Commas are already stripped from RazonSocial. Email
                     ' is the value from the verify row, which is a single address only when the
                     ' row had exactly one.
-                    Dim NewRow As String = String.Format("{0}|{1}|{2}", RazonSocial.Trim, NumDoc, Email.Trim)
-                    Email = GetEmailList(Email)(0)
-
                     If RazonSocial.Length > 255 Then
-                        RazonSocial = RazonSocial.Substring(1, 255)
+                        RazonSocial = RazonSocial.Substring(0, 255)
                     End If
 
                     RazonSocial = RazonSocial.Replace(".", "")
+
+                    Dim NewRow As String = String.Format("{0}|{1}|{2}", RazonSocial.Trim, NumDoc, Email.Trim)
+                    Email = GetEmailList(Email)(0)
 
 
                     output.Add(NewRow)
@@ -683,7 +685,7 @@ Public Class xSIP100010
                     ' Borrar el ultimo salto de línea.
 
                     Dim allText As String = IO.File.ReadAllText(fullFileName)
-                    allText = System.Text.RegularExpressions.Regex.Replace(allText, "\n$", "")
+                    allText = System.Text.RegularExpressions.Regex.Replace(allText, "\r?\n$", "")
                     IO.File.WriteAllText(fullFileName, allText)
 
                     Return fullFileName
@@ -756,10 +758,10 @@ Public Class xSIP100010
 
             ResponseGridControl.DataSource = ResponseTable
             ResponseGridView.BestFitColumns()
-            ResponseGridView.ExpandAllGroups()
             ' The master rows are grouped by ResponseId and expanded to show every response at
             ' once.
             ResponseGridView.Columns.Item("ResponseId").Group()
+            ResponseGridView.ExpandAllGroups()
             ResponseGridView.Columns.Item("Codigo").Visible = False
 
             ResponseGridView.Columns.Item("Validos").Caption = "Válidos"
@@ -769,12 +771,12 @@ Public Class xSIP100010
             ResponseDetailGridView.ViewCaption = "Alta " & Me.TipoAlta.ToLower
             ResponseDetailGridView.PopulateColumns(Relation.ChildTable)
             ResponseDetailGridView.BestFitColumns()
-            ResponseDetailGridView.ExpandAllGroups()
             ResponseDetailGridView.OptionsView.ShowGroupedColumns = False
 
             ' The detail rows are grouped by Mensaje, so clients with the same bank status appear
             ' together. Its column is hidden through ShowGroupedColumns.
             ResponseDetailGridView.Columns.Item("Mensaje").Group()
+            ResponseDetailGridView.ExpandAllGroups()
 
             ResponseDetailGridView.Columns.Item("NUM_DOC").Visible = False
             ResponseDetailGridView.Columns.Item("ResponseId").Visible = False
@@ -782,7 +784,7 @@ Public Class xSIP100010
             ResponseDetailGridView.Columns.Item("ClientId").Caption = "Cliente ID"
             ResponseDetailGridView.Columns.Item("Mensaje").Caption = "Estado"
 
-            For x As Integer = 0 To ResponseGridView.DataRowCount
+            For x As Integer = 0 To ResponseGridView.DataRowCount - 1
                 ResponseGridView.ExpandMasterRow(x)
             Next
 
