@@ -82,7 +82,7 @@ Public Class CLS_BasicSINFReportBAL
             ' The cube's source is the catalogue id of this report, looked up by its exact name.
             Dim KeyCubo As Integer = RepBAL.GetId("cxcBalanzaDeComprobacion")
 
-            SaveCube("CUBOBALANZA", CStr(KeyCubo), "OlapCube20140904174338.xml")
+            Ide = SaveCube("CUBOBALANZA", CStr(KeyCubo), "OlapCube20140904174338.xml")
 
         Catch ex As Exception
             ' The new exception keeps only the message, prefixed with the method name, so callers
@@ -126,6 +126,7 @@ Public Class CLS_BasicSINFReportBAL
 
             Value = CubeBAL.Save(CubeInfo)
             CubeInfo.Id = Value
+            SaveCube = Value
 
             Dim XMLLayout As Byte() = System.Text.Encoding.ASCII.GetBytes(My.Resources.OlapCube20140904174338)
             Dim AlternativeString As String = "My.Resources." & XMLLayoutName
@@ -139,7 +140,7 @@ Public Class CLS_BasicSINFReportBAL
 
             DocInfo.AttachDate = System.DateTime.Now
             DocInfo.FileName = XMLLayoutName
-            DocInfo.FileData = Buf
+            DocInfo.FileData = XMLLayout
             DocBal.Save(DocInfo)
         Catch ex As Exception
             strAux = String.Format("CLS_BasicReportsBAL.SaveCube: {0}", ex.Message)
