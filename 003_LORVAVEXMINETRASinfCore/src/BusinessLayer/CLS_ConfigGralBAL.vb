@@ -590,7 +590,7 @@ Namespace BusinessLayer
 
       TemplateCampo = New CLS_Template_Fields()
       TemplateCampo.Coord_X() = 300
-      TemplateCampo.Coord_Y() = 25
+      TemplateCampo.Coord_Y() = 205
       TemplateCampo.Description() = "idProyectoCompras"
       TemplateCampo.Documentation() = "Id de Proyecto de Compras"
       TemplateCampo.FieldName() = "idProyectoCompras"
@@ -795,10 +795,10 @@ Namespace BusinessLayer
       TemplateCampo.TabIndex = 56
       TemplateCampos.Add(TemplateCampo)
 
-      ' Shares Coord_Y 25 with CveCtaIva11. Only the X and Y values set here decide placement.
+      ' Placed in a free row of the first column. Only the X and Y values set here decide placement.
       TemplateCampo = New CLS_Template_Fields()
       TemplateCampo.Coord_X() = 5
-      TemplateCampo.Coord_Y() = 25
+      TemplateCampo.Coord_Y() = 380
       TemplateCampo.Description() = "Cuenta ISR"
       TemplateCampo.Documentation() = "Cuenta asignada para el ISR, en el traspaso de Facturas a Pólizas"
       TemplateCampo.FieldName() = "CveCtaISR"
@@ -815,7 +815,7 @@ Namespace BusinessLayer
 
       TemplateCampo = New CLS_Template_Fields()
       TemplateCampo.Coord_X() = 5
-      TemplateCampo.Coord_Y() = 25
+      TemplateCampo.Coord_Y() = 440
       TemplateCampo.Description() = "Cuenta IVA Retenido"
       TemplateCampo.Documentation() = "Cuenta asignada para el IVA Retenido, en el traspaso de Facturas a Pólizas"
       TemplateCampo.FieldName() = "CveCtaIvaRetenido"
@@ -831,7 +831,7 @@ Namespace BusinessLayer
       TemplateCampos.Add(TemplateCampo)
 
       TemplateCampo = New CLS_Template_Fields()
-      TemplateCampo.Coord_X() = 20
+      TemplateCampo.Coord_X() = 550
       TemplateCampo.Coord_Y() = 45
       TemplateCampo.Description() = "Cuenta Contable Para Impuesto Derecho"
       TemplateCampo.Documentation() = "Cuenta asignada para el Impuesto Local Derecho"
@@ -846,8 +846,8 @@ Namespace BusinessLayer
       TemplateCampos.Add(TemplateCampo)
 
       TemplateCampo = New CLS_Template_Fields()
-      TemplateCampo.Coord_X() = 20
-      TemplateCampo.Coord_Y() = 45
+      TemplateCampo.Coord_X() = 550
+      TemplateCampo.Coord_Y() = 65
       TemplateCampo.Description() = "Cuenta Contable Para Utilidad de dólares"
       TemplateCampo.Documentation() = "Cuenta Contable Para Utilidad de dólares"
       TemplateCampo.FieldName() = "CveCtaUtilidadUSD"
@@ -861,8 +861,8 @@ Namespace BusinessLayer
       TemplateCampos.Add(TemplateCampo)
 
       TemplateCampo = New CLS_Template_Fields()
-      TemplateCampo.Coord_X() = 20
-      TemplateCampo.Coord_Y() = 45
+      TemplateCampo.Coord_X() = 550
+      TemplateCampo.Coord_Y() = 85
       TemplateCampo.Description() = "Cuenta Contable Para Perdida de dólares"
       TemplateCampo.Documentation() = "Cuenta Contable Para Perdida de dólares"
       TemplateCampo.FieldName() = "CveCtaPerdidaUSD"
@@ -876,8 +876,8 @@ Namespace BusinessLayer
       TemplateCampos.Add(TemplateCampo)
 
       TemplateCampo = New CLS_Template_Fields()
-      TemplateCampo.Coord_X() = 20
-      TemplateCampo.Coord_Y() = 45
+      TemplateCampo.Coord_X() = 550
+      TemplateCampo.Coord_Y() = 105
       TemplateCampo.Description() = "SOLBENO: CveCuenta Complementaria BANCOS M.Extranjera"
       TemplateCampo.Documentation() = "SOLBENO: CveCuenta Complementaria BANCOS M.Extranjera"
       TemplateCampo.FieldName() = "SOLBENOCtaBancosCom"
@@ -892,8 +892,8 @@ Namespace BusinessLayer
       TemplateCampos.Add(TemplateCampo)
 
       TemplateCampo = New CLS_Template_Fields()
-      TemplateCampo.Coord_X() = 20
-      TemplateCampo.Coord_Y() = 45
+      TemplateCampo.Coord_X() = 550
+      TemplateCampo.Coord_Y() = 125
       TemplateCampo.Description() = "Cuenta Contable Para Flujo de Pagos Clientes"
       TemplateCampo.Documentation() = "Cuenta Contable Para Flujo de Pagos Clientes"
       TemplateCampo.FieldName() = "CveFlujoPagosClientes"
@@ -907,8 +907,8 @@ Namespace BusinessLayer
       TemplateCampos.Add(TemplateCampo)
 
       TemplateCampo = New CLS_Template_Fields()
-      TemplateCampo.Coord_X() = 20
-      TemplateCampo.Coord_Y() = 45
+      TemplateCampo.Coord_X() = 550
+      TemplateCampo.Coord_Y() = 145
       TemplateCampo.Description() = "Cuenta Contable Para Flujo de Pagos Proveedores"
       TemplateCampo.Documentation() = "Cuenta Contable Para Flujo de Pagos Proveedores"
       TemplateCampo.FieldName() = "CveFlujoPagosProv"
@@ -1175,7 +1175,7 @@ Namespace BusinessLayer
     Public Shadows Function Save(ByVal EntityObject As CLS_GeneralConfigInfo) As Integer
       ' Save is declared Shadows, not Overrides. A call made through a CLS_GeneralConfigBAL
       ' reference runs the base Save, and only a call through CLS_ConfigGralBAL reaches this one.
-      Dim oConfigGralDAL As DataLayer.CLS_ConfigGralDAL = New DataLayer.CLS_ConfigGralDAL
+      Dim oConfigGralDAL As DataLayer.CLS_ConfigGralDAL = m_ConfigGralDAL
       Dim Id As Integer = 0
       Try
         If EntityObject IsNot Nothing Then
