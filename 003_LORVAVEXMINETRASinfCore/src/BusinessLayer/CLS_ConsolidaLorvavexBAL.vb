@@ -14,8 +14,8 @@ Namespace BusinessLayer
     ''' <summary>
     ''' Copies journal entries, yearly balances, accounts and departments from each listed source
     ''' company into the target project, renumbering rows before bulk loading. Each public Get
-    ''' routine resolves the target with VerifySelectProject and calls its Delete routine before
-    ''' reading any source. It then merges every source, builds rows on the target's table structure
+    ''' routine resolves the target with VerifySelectProject, merges every source and only then
+    ''' calls its Delete routine. It then builds rows on the target's table structure
     ''' and reports BEGIN, PROGRESS, FINISHED or ERROR through the callback.
     ''' </summary>
     Public Class CLS_ConsolidaLorvavexBAL
@@ -57,10 +57,7 @@ Namespace BusinessLayer
                     Dim ProjectInfo As CLS_ProjectInfo = objlicensing.GetProject(CInt(ProjectId))
 
                     If ProjectInfo Is Nothing Then
-                        MsgBox(String.Format("No fue posible encontrar al proyecto [{0}] especificado en el Projects.sys", ProjectId))
-                        ' This ends the whole process with exit code 0 instead of throwing, so no
-                        ' caller's Catch block runs and no ERROR event is raised.
-                        Environment.Exit(0)
+                        Throw New Exception(String.Format("No fue posible encontrar al proyecto [{0}] especificado en el Projects.sys", ProjectId))
                     Else
                         ' Only these fields are copied from the service's object; IdSerial and
                         ' LicenseSerial keep the defaults of a new CLS_ProjectInfo.
@@ -159,10 +156,7 @@ Namespace BusinessLayer
                         Dim ProjectInfo As CLS_ProjectInfo = objlicensing.GetProject(CInt(ProjectId))
 
                         If ProjectInfo Is Nothing Then
-                            MsgBox(String.Format("No fue posible encontrar al proyecto [{0}] especificado en el Projects.sys", ProjectId))
-                            ' Environment.Exit cannot be caught by the surrounding Try; the
-                            ' process ends here with exit code 0.
-                            Environment.Exit(0)
+                            Throw New Exception(String.Format("No fue posible encontrar al proyecto [{0}] especificado en el Projects.sys", ProjectId))
                         Else
                             xEmpresa = New CoreFoundation.CHK_NET.EntityObjects.CLS_ProjectInfo
                             With xEmpresa
@@ -181,9 +175,9 @@ Namespace BusinessLayer
 
                 ConnectionString = String.Empty
 
-                ' The choice of SQL login depends on EstuderUser, while the credentials put into
+                ' The choice of SQL login depends on EbookUser, and the credentials put into
                 ' the string are EbookUser and EbookPassword.
-                If Not String.IsNullOrEmpty(xEmpresa.EstuderUser) Then
+                If Not String.IsNullOrEmpty(xEmpresa.EbookUser) Then
                     ConnectionString = String.Format("server={0};uid={1};pwd={2};database={3}", xEmpresa.EbookServer.Trim, xEmpresa.EbookUser.ToString.Trim, xEmpresa.EbookPassword.ToString.Trim, xEmpresa.EbookDatabase.Trim)
                 Else
                     ConnectionString = String.Format("Persist Security Info=False; Integrated Security=True; Initial Catalog={0}; Server={1}", xEmpresa.EbookDatabase.ToString().Trim(), xEmpresa.EbookServer.ToString().Trim())
@@ -201,8 +195,8 @@ Namespace BusinessLayer
             End Try
         End Function
         ''' <summary>
-        ''' Consolidates the journal entries of one month. It calls DeletePolicesProcesss for the
-        ''' book, month and year, then merges every source's rows and gives each entry a new period
+        ''' Consolidates the journal entries of one month. It merges every source's rows, then calls
+        ''' DeletePolicesProcesss for the book, month and year and gives each entry a new period
         ''' folio. Finally it stores the last sequence used and bulk-loads the rows into ePoliza.
         ''' </summary>
         Public Sub GetPoliza(ByVal CallBack As BackgroundTask.CLS_BackgroundCallBack,
@@ -232,21 +226,6 @@ Namespace BusinessLayer
                 ' Cve_bloq.
                 IdCapturaContable = objAccountingSystemInfo.IdCapturaContable
                 Bloq = objAccountingSystemInfo.IdBookPolizas
-                ' This runs before any source company is read or verified.
-                objConsolidaNASADAL.DeletePolicesProcesss(Bloq, MonthProcess, YearProcess)
-
-                ' obtenSiguienteFolioPoliza is called only when no row exists for this capture id
-                ' and period.
-                If objConsolidaNASADAL.GetMatriculaProcess(IdCapturaContable, FolPeriodo).Rows.Count = 0 Then
-
-                    Dim REPOLIBAL As New CLS_ImportaPolizaBAL
-                    REPOLIBAL.obtenSiguienteFolioPoliza(YearProcess, MonthProcess, IdCapturaContable)
-
-                End If
-
-                ' Month and year are stored as process variables before any source is read.
-                objConsolidaNASADAL.SetVariablesProcess(MonthProcess, "Mesproceso")
-                objConsolidaNASADAL.SetVariablesProcess(YearProcess, "AnioProceso")
                 Dim connectionString = String.Empty
                 Dim dtDataProcess As New DataTable
                 For Each proyecto As String In Projects
@@ -259,13 +238,28 @@ Namespace BusinessLayer
                     ' its schema, and columns that are new in later tables are added.
                     dtDataProcess.Merge(objConsolidaNASADAL.GetPolices("Epoliza", YearProcess, MonthProcess, proyecto, connectionString))
                 Next
+                ' This runs after every source company is read and verified.
+                objConsolidaNASADAL.DeletePolicesProcesss(Bloq, MonthProcess, YearProcess)
+
+                ' obtenSiguienteFolioPoliza is called only when no row exists for this capture id
+                ' and period.
+                If objConsolidaNASADAL.GetMatriculaProcess(IdCapturaContable, FolPeriodo).Rows.Count = 0 Then
+
+                    Dim REPOLIBAL As New CLS_ImportaPolizaBAL
+                    REPOLIBAL.obtenSiguienteFolioPoliza(YearProcess, MonthProcess, IdCapturaContable)
+
+                End If
+
+                ' Month and year are stored as process variables after every source is read.
+                objConsolidaNASADAL.SetVariablesProcess(MonthProcess, "Mesproceso")
+                objConsolidaNASADAL.SetVariablesProcess(YearProcess, "AnioProceso")
 
                 If dtDataProcess.Rows.Count > 0 Then
                     Dim dtTableModel As DataTable = objConsolidaNASADAL.GetStructureTable("epoliza")
                     Dim Index As Integer = 0
                     Dim counter As Integer = 1
                     Dim cveproceso As String = String.Empty
-                    For Each Row As DataRow In dtDataProcess.Rows
+                    For Each Row As DataRow In dtDataProcess.Select("", "item, FolioPoliza, NumMovimiento")
                         ' Progress uses floating division and then rounds to Integer. For example,
                         ' row 2 of 3 gives 66.67 and reports 67, and the last row always reports
                         ' 100.
@@ -286,12 +280,11 @@ Namespace BusinessLayer
                         dRow("BLQPADRE") = 0
                         dRow("CONT_ENC") = 1
 
-                        ' Index advances only when FolioPoliza differs from the previous row's.
-                        ' All lines of one entry share a number only if they arrive next to each
-                        ' other, and adjacent rows with equal folios share a number even when they
-                        ' come from different companies.
-                        If Not cveproceso.Equals(Row("FolioPoliza").ToString.Trim) Then
-                            cveproceso = Row("FolioPoliza")
+                        ' Index advances only when the company and trimmed FolioPoliza differ from
+                        ' the previous row's. Rows are visited sorted by company and folio, so all
+                        ' lines of one entry share a number and different companies never do.
+                        If Not cveproceso.Equals(String.Format("{0}|{1}", Row("item"), Row("FolioPoliza").ToString.Trim)) Then
+                            cveproceso = String.Format("{0}|{1}", Row("item"), Row("FolioPoliza").ToString.Trim)
                             Index = Index + 1
                         End If
 
@@ -362,8 +355,8 @@ Namespace BusinessLayer
             End Try
         End Sub
         ''' <summary>
-        ''' Consolidates one year's balances. It calls DeleteBalance for the year, merges every
-        ''' source's data and writes one esaldo row per distinct account with the amounts summed.
+        ''' Consolidates one year's balances. It merges every source's data, calls DeleteBalance
+        ''' for the year and writes one esaldo row per distinct account with the amounts summed.
         ''' </summary>
         Public Sub GetBalance(ByVal CallBack As BackgroundTask.CLS_BackgroundCallBack, ByVal YearProcess As String, ByVal Projects As List(Of String), ByVal Project As String)
             Try
@@ -378,13 +371,13 @@ Namespace BusinessLayer
                     ' on each row.
                     BookIdSaldo = .GetBookIdbyTableName("esaldo")
                 End With
-                objConsolidaNASADAL.DeleteBalance(YearProcess)
                 Dim connectionString = String.Empty
                 Dim dtDataProcess As New DataTable
                 For Each proyecto As String In Projects
                     connectionString = VerificationProject(proyecto)
                     dtDataProcess.Merge(objConsolidaNASADAL.GetBalanceProcess(YearProcess, connectionString))
                 Next
+                objConsolidaNASADAL.DeleteBalance(YearProcess)
 
                 If dtDataProcess.Rows.Count > 0 Then
                     Dim dtTableModel As DataTable = objConsolidaNASADAL.GetStructureTable("esaldo")
@@ -480,8 +473,8 @@ Namespace BusinessLayer
             End Try
         End Sub
         ''' <summary>
-        ''' Rebuilds the chart of accounts. It clears the target eCuentaContable table, merges every
-        ''' source's accounts and keeps one row per distinct account number.
+        ''' Rebuilds the chart of accounts. It merges every source's accounts, clears the target
+        ''' eCuentaContable table and keeps one row per distinct account number.
         ''' </summary>
         Public Sub GetAccount(ByVal CallBack As BackgroundTask.CLS_BackgroundCallBack, ByVal Projects As List(Of String), ByVal Project As String)
             Dim Bloq As Integer
@@ -497,15 +490,14 @@ Namespace BusinessLayer
                 End With
 
                 Dim strDeleteInbox As New StringBuilder
-                ' This is called before any source is read.
-                objConsolidaNASADAL.DeleteTable("eCuentaContable")
-
                 Dim connectionString = String.Empty
                 Dim dtDataProcess As New DataTable
                 For Each proyecto As String In Projects
                     connectionString = VerificationProject(proyecto)
                     dtDataProcess.Merge(objConsolidaNASADAL.GetDataTable("eCuentaContable", connectionString))
                 Next
+                ' This is called after every source is read.
+                objConsolidaNASADAL.DeleteTable("eCuentaContable")
 
                 If dtDataProcess.Rows.Count > 0 Then
                     Dim dtTableModel As DataTable = objConsolidaNASADAL.GetStructureTable("eCuentaContable")
@@ -580,8 +572,8 @@ Namespace BusinessLayer
             End Try
         End Sub
         ''' <summary>
-        ''' Rebuilds eDepartamentoContable the same way GetAccount rebuilds accounts. It clears the
-        ''' target table, merges the sources and keeps one row per distinct cveCtaContable.
+        ''' Rebuilds eDepartamentoContable the same way GetAccount rebuilds accounts. It merges the
+        ''' sources, clears the target table and keeps one row per distinct cveCtaContable.
         ''' </summary>
         Public Sub GetAccountDep(ByVal CallBack As BackgroundTask.CLS_BackgroundCallBack, ByVal Projects As List(Of String), ByVal Project As String)
             Dim Bloq As Integer
@@ -595,14 +587,13 @@ Namespace BusinessLayer
                     .GetHeaderTableName("eDepartamentoContable")
                     Bloq = .GetBookIdbyTableName("eDepartamentoContable")
                 End With
-                objConsolidaNASADAL.DeleteTable("eDepartamentoContable")
-
                 Dim connectionString = String.Empty
                 Dim dtDataProcess As New DataTable
                 For Each proyecto As String In Projects
                     connectionString = VerificationProject(proyecto)
                     dtDataProcess.Merge(objConsolidaNASADAL.GetDataTable("eDepartamentoContable", connectionString))
                 Next
+                objConsolidaNASADAL.DeleteTable("eDepartamentoContable")
 
                 If dtDataProcess.Rows.Count > 0 Then
                     Dim dtTableModel As DataTable = objConsolidaNASADAL.GetStructureTable("eDepartamentoContable")
