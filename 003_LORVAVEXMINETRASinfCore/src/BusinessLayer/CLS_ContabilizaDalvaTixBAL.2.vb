@@ -472,14 +472,10 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
         Try
             Dim msg As String = ""
 
-            '--- Antes de ver si existe la cancelacion, ve si la factura ya existe
-            ' ya que si no hay factura no puede haber cancelacion
+            '--- Ve si ya existe la cancelacion, aunque la factura no tenga poliza
             Dim cxc_Folio_Poliza_Canc As String = RowFactura("cxcFolioPolizaCanc").ToString.Trim
 
-            ' Only an invoice with a cxcFolioPoliza is checked; otherwise an empty message is
-            ' returned and the cancellation goes on to be posted.
-            If Not String.IsNullOrWhiteSpace(RowFactura("cxcFolioPoliza").ToString.Trim) Then
-                'existe la factura , veamos si existe la cancelacion
+                'veamos si existe la cancelacion
 
                 If cxc_Folio_Poliza_Canc > "0" Then
                     ' Folios are compared as text: "15" counts as above "0", while "" and "0" do
@@ -489,7 +485,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                 End If
 
                 Dim FolioNumber As String = RowFactura("FolioNumber")
-                Dim FolioSerie As String = RowFactura("FolioSerie")
+                Dim FolioSerie As String = RowFactura("FolioSerie").ToString.Trim
 
                 Dim DrPoliza As DataRow() = Existe_CancelacionDeFacturaEnPolizas(FolioNumber, FolioSerie)
 
@@ -518,6 +514,8 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                     Return msg
                 End If
 
+            ' Only an invoice with a cxcFolioPoliza gets the period check.
+            If Not String.IsNullOrWhiteSpace(RowFactura("cxcFolioPoliza").ToString.Trim) Then
                 Dim mes As Integer, anio As Integer, fecha As Date
 
                 fecha = RowFactura("CancelledOn")
