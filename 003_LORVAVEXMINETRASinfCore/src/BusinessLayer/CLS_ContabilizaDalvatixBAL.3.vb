@@ -245,7 +245,7 @@ Namespace BusinessLayer
                 Dim FacTotal As Double = 0
                 FacTotal = CDbl(rowFactura.Item("TotalAPagar"))
                 Dim Moneda As String = IIf(IsDBNull(rowFactura.Item("Moneda")), "", rowFactura.Item("Moneda"))
-                Dim Paridad As Double = IIf(IsDBNull(rowFactura.Item("Paridad")), "", rowFactura.Item("Paridad"))
+                Dim Paridad As Double = CDbl(IIf(IsDBNull(rowFactura.Item("Paridad")), 1, rowFactura.Item("Paridad")))
 
                 'Importes en Dolares, sólo si se solicitó realizar SIN asiento complementario...
                 If FacturasAPolizasDolaresAsientoComplementaria = "S" Then
@@ -395,7 +395,7 @@ Namespace BusinessLayer
                     Dim FacTotal As Double = 0
                     FacTotal = rowFactura.Item("TotalAPagar")
                     Dim Moneda As String = IIf(IsDBNull(rowFactura.Item("Moneda")), "", rowFactura.Item("Moneda"))
-                    Dim Paridad As Double = IIf(IsDBNull(rowFactura.Item("Paridad")), "", rowFactura.Item("Paridad"))
+                    Dim Paridad As Double = CDbl(IIf(IsDBNull(rowFactura.Item("Paridad")), 1, rowFactura.Item("Paridad")))
 
                     ' When the flag is "S", a USD total is booked in dollars (1850 at Paridad 18.5
                     ' gives 100). Any other flag value sends every non-MXN total through the round
