@@ -65,7 +65,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                 Dim Monto As Double = 0
                 Monto = rowFactura("TotalAPagar")
                 Dim Moneda As String = CType(IIf(IsDBNull(rowFactura("Moneda")), "", rowFactura("Moneda")), String)
-                Dim Paridad As Double = CType(IIf(IsDBNull(rowFactura("Paridad")), "", rowFactura("Paridad")), Double)
+                Dim Paridad As Double = CType(IIf(IsDBNull(rowFactura("Paridad")), 1, rowFactura("Paridad")), Double)
 
                 ' With flag "S", USD amounts stay in dollars, e.g. 1,850.00 / 18.50 = 100.00.
                 ' Otherwise any non-MXN amount is rounded to foreign cents and multiplied back,
