@@ -202,6 +202,7 @@ Namespace BusinessLayer
 
                 ePoliza_Dataset.HeaderTable.Rows.Add(newRow)
             Catch ex As Exception
+                Throw New Exception(String.Format("insertaMovto_ISH: {0}", ex.Message))
 
             End Try
         End Sub
@@ -287,7 +288,7 @@ Namespace BusinessLayer
                     .Cargo = Math.Round(rowFactura("ImpLocRetenidoImporte"), 2)
                     .Credito = 0
                     ' For ImpLocRetenidoImporte 12.345 cancelled, TotalCargos adds the rounded
-                    ' 12.35, then subtracts the raw 12.345. TotalCreditos adds 12.35.
+                    ' 12.35, then subtracts the same 12.35. TotalCreditos adds 12.35.
                     TotalCargos += Math.Round(rowFactura("ImpLocRetenidoImporte"), 2)
                     .NumReferencia = 0
                     .ReferPoliza = ""
@@ -300,7 +301,7 @@ Namespace BusinessLayer
                         .CveBusqueda2 = "CAN"
                         .Cargo = 0
                         .Credito = Math.Round(rowFactura("ImpLocRetenidoImporte"), 2)
-                        TotalCargos -= rowFactura("ImpLocRetenidoImporte")
+                        TotalCargos -= Math.Round(rowFactura("ImpLocRetenidoImporte"), 2)
                         TotalCreditos += Math.Round(rowFactura("ImpLocRetenidoImporte"), 2)
                         .FechaPoliza = rowFactura("CancelledOn")
                     End If
