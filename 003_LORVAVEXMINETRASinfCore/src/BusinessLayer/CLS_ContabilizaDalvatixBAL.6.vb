@@ -86,7 +86,7 @@ Namespace BusinessLayer
                 ePoliza_Dataset.HeaderTable.Rows.Add(row)
 
             Catch ex As Exception
-
+                Throw New Exception("insertaMovto_ImpDerecho: " & ex.Message)
             End Try
         End Sub
 
@@ -127,7 +127,7 @@ Namespace BusinessLayer
                     .Cargo = Math.Round(rowFactura("RetencionISR"), 2)
                     .Credito = 0
 
-                    TotalCargos = TotalCargos + rowFactura("RetencionISR")
+                    TotalCargos = TotalCargos + Math.Round(rowFactura("RetencionISR"), 2)
 
                     If StatusFactura = "C" Then
 
@@ -141,8 +141,8 @@ Namespace BusinessLayer
                         ' takes it back, so the net effect swaps sides. For example, RetencionISR
                         ' 150 gives TotalCargos +150 -150 = 0 and TotalCreditos +150, matching the
                         ' credit written on the line.
-                        TotalCargos = TotalCargos - rowFactura("RetencionISR")
-                        TotalCreditos = TotalCreditos + rowFactura("RetencionISR")
+                        TotalCargos = TotalCargos - Math.Round(rowFactura("RetencionISR"), 2)
+                        TotalCreditos = TotalCreditos + Math.Round(rowFactura("RetencionISR"), 2)
 
                         .FechaPoliza = rowFactura("CancelledOn")
 
@@ -240,7 +240,7 @@ Namespace BusinessLayer
                 ePoliza_Dataset.HeaderTable.Rows.Add(row)
 
             Catch ex As Exception
-
+                Throw New Exception("insertaMovto_ISR: " & ex.Message)
 
             End Try
 
@@ -282,7 +282,7 @@ Namespace BusinessLayer
                     .Cargo = Math.Round(rowFactura("RetencionIVA"), 2)
                     .Credito = 0
 
-                    TotalCargos = TotalCargos + rowFactura("RetencionIVA")
+                    TotalCargos = TotalCargos + Math.Round(rowFactura("RetencionIVA"), 2)
 
                     If StatusFactura = "C" Then
 
@@ -292,8 +292,8 @@ Namespace BusinessLayer
                         .Cargo = 0
                         .Credito = Math.Round(rowFactura("RetencionIVA"), 2)
 
-                        TotalCargos = TotalCargos - rowFactura("RetencionIVA")
-                        TotalCreditos = TotalCreditos + rowFactura("RetencionIVA")
+                        TotalCargos = TotalCargos - Math.Round(rowFactura("RetencionIVA"), 2)
+                        TotalCreditos = TotalCreditos + Math.Round(rowFactura("RetencionIVA"), 2)
 
                         .FechaPoliza = rowFactura("CancelledOn")
 
@@ -354,7 +354,7 @@ Namespace BusinessLayer
                     .Cargo = 0
                     .Credito = Math.Round(rowFactura("Propina"), 2)
 
-                    TotalCreditos = TotalCreditos + rowFactura("Propina")
+                    TotalCreditos = TotalCreditos + Math.Round(rowFactura("Propina"), 2)
 
                     If StatusFactura = "C" Then
 
@@ -364,8 +364,8 @@ Namespace BusinessLayer
                         .Cargo = Math.Round(rowFactura("Propina"), 2)
                         .Credito = 0
 
-                        TotalCargos = TotalCargos + rowFactura("Propina")
-                        TotalCreditos = TotalCreditos - rowFactura("Propina")
+                        TotalCargos = TotalCargos + Math.Round(rowFactura("Propina"), 2)
+                        TotalCreditos = TotalCreditos - Math.Round(rowFactura("Propina"), 2)
 
                         .FechaPoliza = rowFactura("CancelledOn")
 
@@ -459,7 +459,7 @@ Namespace BusinessLayer
                 ePoliza_Dataset.HeaderTable.Rows.Add(row)
 
             Catch ex As Exception
-
+                Throw New Exception("insertaMovto_PropinaFront: " & ex.Message)
             End Try
 
         End Sub
