@@ -114,6 +114,9 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
             row("IdCapturaContable") = idCaptura_PolizaCxC
             row("NumMovimiento") = 1
 
+            TotalCargos = Math.Round(TotalCargos, 2)
+            TotalCreditos = Math.Round(TotalCreditos, 2)
+
             If TotalCargos > TotalCreditos Then
                 row("Cargo") = 0
                 row("Credito") = TotalCargos - TotalCreditos
@@ -131,7 +134,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
 
             ePoliza_Dataset.HeaderTable.Rows.Add(row)
         Catch ex As Exception
-
+            Throw New Exception("insertaMovto_Ajuste: " & ex.Message)
         End Try
     End Sub
 
