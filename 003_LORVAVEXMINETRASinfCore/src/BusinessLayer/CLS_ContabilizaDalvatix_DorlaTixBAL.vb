@@ -372,12 +372,20 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
                     insertaMovto_ISR(StatusFactura, RowFactura, cuenta_ISR, nextPolizaFolio, RowFactura("CancelledOn").ToString.Trim)
                 End If
             End If
-            If IIf(IsDBNull(RowFactura("Propina")), 0, RowFactura("Propina")) <> 0 Then
+            If RowFactura.Table.Columns.Contains("Propina") AndAlso IIf(IsDBNull(RowFactura("Propina")), 0, RowFactura("Propina")) <> 0 Then
                 If StatusFactura = "F" Then
                     insertaMovto_PropinaFront(StatusFactura, RowFactura, cuenta_Propina, nextPolizaFolio, RowFactura("InvoiceDate").ToString.Trim)
                 End If
                 If StatusFactura = "C" Then
                     insertaMovto_PropinaFront(StatusFactura, RowFactura, cuenta_Propina, nextPolizaFolio, RowFactura("CancelledOn").ToString.Trim)
+                End If
+            End If
+            If Math.Round(TotalCargos, 2) <> Math.Round(TotalCreditos, 2) Then
+                If StatusFactura = "F" Then
+                    insertaMovto_Ajuste(StatusFactura, RowFactura, cuenta_Ajuste, nextPolizaFolio, RowFactura("InvoiceDate").ToString.Trim)
+                End If
+                If StatusFactura = "C" Then
+                    insertaMovto_Ajuste(StatusFactura, RowFactura, cuenta_Ajuste, nextPolizaFolio, RowFactura("CancelledOn").ToString.Trim)
                 End If
             End If
 
@@ -683,7 +691,8 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             Else
                 DblGranTotal = rowFactura("TotalAPagar")
             End If
-            Dim DblPropina As Double = IIf(IsDBNull(rowFactura("Propina")), 0, rowFactura("Propina"))
+            Dim DblPropina As Double = 0
+            If rowFactura.Table.Columns.Contains("Propina") AndAlso Not IsDBNull(rowFactura("Propina")) Then DblPropina = rowFactura("Propina")
             If DblPropina <> 0 Then DblGranTotal = rowFactura("TotalAPagar") + DblPropina
 
 
@@ -787,7 +796,8 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             Else
                 DblGranTotal = rowFactura("TotalAPagar")
             End If
-            Dim DblPropina As Double = IIf(IsDBNull(rowFactura("Propina")), 0, rowFactura("Propina"))
+            Dim DblPropina As Double = 0
+            If rowFactura.Table.Columns.Contains("Propina") AndAlso Not IsDBNull(rowFactura("Propina")) Then DblPropina = rowFactura("Propina")
             If DblPropina <> 0 Then DblGranTotal = rowFactura("TotalAPagar") + DblPropina
 
             Dim Moneda As String = IIf(IsDBNull(rowFactura("Moneda")), "", rowFactura("Moneda"))
@@ -899,7 +909,8 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             Else
                 DblGranTotal = rowFactura("TotalAPagar")
             End If
-            Dim DblPropina As Double = IIf(IsDBNull(rowFactura("Propina")), 0, rowFactura("Propina"))
+            Dim DblPropina As Double = 0
+            If rowFactura.Table.Columns.Contains("Propina") AndAlso Not IsDBNull(rowFactura("Propina")) Then DblPropina = rowFactura("Propina")
             If DblPropina <> 0 Then DblGranTotal = rowFactura("TotalAPagar") + DblPropina
 
             Dim Moneda As String = IIf(IsDBNull(rowFactura("Moneda")), "", rowFactura("Moneda"))
@@ -1159,6 +1170,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             rowPoliza.Item("versPoliza") = versPoliza
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
 
@@ -1214,6 +1226,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             rowPoliza.Item("versPoliza") = versPoliza
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
 
@@ -1257,8 +1270,8 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
                 rowPoliza.Item("Cargo") = 0
                 rowPoliza.Item("Credito") = rowFactura("RetencionISR")
 
-                TotalCargos = TotalCargos + rowFactura("RetencionISR")
-                TotalCreditos = TotalCreditos - rowFactura("RetencionISR")
+                TotalCargos = TotalCargos - rowFactura("RetencionISR")
+                TotalCreditos = TotalCreditos + rowFactura("RetencionISR")
             End If
 
             rowPoliza.Item("NumReferencia") = 0
@@ -1270,6 +1283,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             rowPoliza.Item("versPoliza") = versPoliza
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
     ''' <summary>
@@ -1325,7 +1339,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             rowPoliza.Item("versPoliza") = versPoliza
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Sub
     Public Sub insertaMovto_Ajuste(ByVal StatusFactura As String, ByVal rowFactura As DataRow, ByVal cuenta_Ajuste As String, ByVal nextPolizaFolio As Integer, ByVal FhaPoliza As Date)
@@ -1373,6 +1387,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             rowPoliza.Item("versPoliza") = versPoliza
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
     ''' <summary>
