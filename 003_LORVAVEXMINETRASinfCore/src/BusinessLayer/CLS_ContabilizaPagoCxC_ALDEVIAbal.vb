@@ -202,7 +202,11 @@ Namespace BusinessLayer
                 'AQUI - -2DO MOVIMIENTO
                 ' - - CARGO - - - -AL - CLIENTE
                 '- - Datos del Detalle : toma info de la factura con Dataset eFacturasPagar_DataSet
+                Dim folioPago As Integer = nextFolio
+                Dim fechaPago As DateTime = fechaPoliza_
                 For Each row2 As Object In eFacturasPagar_DataSet.HeaderTable.Rows
+                    nextFolio = folioPago
+                    fechaPoliza_ = fechaPago
                     ' Saldo is the amount this payment applies to the invoice, read from the
                     ' Credito column. The entry balances against the single bank line only when
                     ' these amounts add up to MontoPagoTotal.
@@ -251,7 +255,7 @@ Namespace BusinessLayer
                         For Each row3 As Object In dt_eFactDet.Rows
                             ' The product amount is scaled by the payment factor. Example: Importe
                             ' 400 with factor 0.25 posts 100 on both lines for this product.
-                            Dim ImporteTemp1 As Decimal = IIf(IsDBNull(row3("Importe")), 0, row3("Importe") * _factorPorcenPagoDeFactura)
+                            Dim ImporteTemp1 As Decimal = If(IsDBNull(row3("Importe")), 0, row3("Importe") * _factorPorcenPagoDeFactura)
                             Dim ClaveProducto As String = row3("ClaveProducto").ToString.Trim
                             Call ObtenInfo_eProductCOPA(ClaveProducto)
 
@@ -304,8 +308,8 @@ Namespace BusinessLayer
                         ' The auxiliary rows go into the same ePoliza_Dataset, so the single
                         ' Update after the loop writes the payment lines and every auxiliary entry
                         ' together. The call also assigns Me.nextFolio and Me.fechaPoliza_ (to
-                        ' Now), so rows added for later invoices in this loop, and the folio
-                        ' returned at the end, carry the values set here.
+                        ' Now). Both are reset to the payment values at the start of each pass,
+                        ' so only the folio returned at the end carries the value set here.
                         Me.ContabilizaPFCxC_ALDEVIAPOLIZA_AUX(ePoliza_Dataset, Now(), _nextFolioPxP, row2, "P", EsCancelacion)
                     Else
                         Throw New Exception("Factura no tiene productos")
@@ -417,7 +421,7 @@ Namespace BusinessLayer
                     'AQUI --3ER MOVIMIENTO DE OPERACION FACTURAS PDTES DE COBRO
                     'PRIMERO SE AFECTA LA CUENTA DE FACTURAS PENDIENTES CON LA CANTIDAD DE LA INFORMACION DE PAGO
                     For Each row3 As Object In dt_eFactDet.Rows
-                        Dim ImporteTemp1 As Decimal = IIf(IsDBNull(row3("Importe")), 0, row3("Importe") * _factorPorcenPagoDeFactura)
+                        Dim ImporteTemp1 As Decimal = If(IsDBNull(row3("Importe")), 0, row3("Importe") * _factorPorcenPagoDeFactura)
                         Dim ClaveProducto As String = row3("ClaveProducto").ToString.Trim
                         Call ObtenInfo_eProductCOPA(ClaveProducto)
 
