@@ -366,8 +366,8 @@ Public Class CLS_ContabilizaPagoCxC_DorlaTixBAL
                 End If
 
 
-                'Mismo Tipo de Moneda para Pago y Factura: MXN = (Monto a Pagar de Factura)
-                If gsMonedaPagoCliente = "MXN" And gsMonedaFact = "MXN" Then
+                'Factura en MXN: MXN = (Monto a Pagar de Factura)
+                If gsMonedaFact = "MXN" Then
                     cantidad_Factura = IIf(IsDBNull(rowFactura("Credito")), 0, rowFactura("Credito"))
                     InsertaPagoFacturaCxC_CreditoCLIENTE(rowFactura("UUIDxml").ToString.Trim, ctaContableCliente,
                                                      numRefFactura, cantidad_Factura,
@@ -425,7 +425,7 @@ Public Class CLS_ContabilizaPagoCxC_DorlaTixBAL
                     Dim cantidad_SaldoPartidaTotal As Double = regFactura("TotalAPagar")
                     ' Percentage of the invoice covered by this payment, rounded to 2 decimals.
                     ' For example, 580 paid on a TotalAPagar of 1160 gives 50.00. For an MXN
-                    ' invoice, cantidad_Factura is only set on the MXN-payment path above.
+                    ' invoice, cantidad_Factura is set on the MXN-invoice path above.
                     ' TotalAPagar is expected to be nonzero, because Double division by zero
                     ' yields Infinity or NaN instead of throwing.
                     porPrecioTotalAPagarFacturaCliente = (cantidad_Factura * 100) / cantidad_SaldoPartidaTotal
