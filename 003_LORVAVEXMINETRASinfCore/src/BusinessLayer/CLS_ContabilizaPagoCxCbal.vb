@@ -350,11 +350,11 @@ Namespace BusinessLayer
                         ' as foreign here is decided by the header Moneda. Each row starts from
                         ' the whole converted MontoPagoTotal, not from what earlier rows left.
                         ' Example: total 17,500, credit 400 at MontoXML 17.00 gives
-                        ' CantidadAbonar_ 6,800, and Paridad 17.50 gives 17,500 - 6,800 - 6,800 ×
-                        ' 0.50 = 7,300.
+                        ' CantidadAbonar_ 6,800, and Paridad 17.50 gives 17,500 - 6,800 - 400 ×
+                        ' 0.50 = 10,500.
                         If Not String.IsNullOrEmpty(Moneda_) AndAlso String.Compare(Moneda, "MXN", True) <> 0 Then
                             'A CANTIDAD PAGADO HAY QUE IRSELE RESTANDO EL CONTRAVALOR DE LO PAGADO, DIFERENCIA A FAVOR EN DOLARES DEL AJUSTE DEL SALDO A LA PARIDAD
-                            Dim CantidadComplementaria As Double = MontoPagoTotal - CantidadAbonar_ - (CantidadAbonar_ * (Paridad - MontoXML))
+                            Dim CantidadComplementaria As Double = MontoPagoTotal - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
                             'CUENTA COMPLEMENTARIA AFECTADA EN DOLARES
                             InsertaPagoFacturaCxC_ComplementariaDolares(ConfigGralInfo.CveCtaDolaresComplementariaClientes,
                                                                         NumFactura_, CantidadComplementaria,
@@ -362,9 +362,9 @@ Namespace BusinessLayer
 
                             'The premise is that the exchange rate at any time will decrease the payment that is made to the lender, 
                             'decreasing the value of the loan and generating a GAIN when the value of the loan is adjusted.
-                            Dim CantidadUtilidadPerdida As Double = CantidadAbonar_ * (Paridad - MontoXML)
-                            ' The gain or loss is CantidadAbonar_ × (Paridad - MontoXML); with the
-                            ' numbers above, 6,800 × 0.50 = 3,400. This overload writes the signed
+                            Dim CantidadUtilidadPerdida As Double = CantidadAbonar * (Paridad - MontoXML)
+                            ' The gain or loss is CantidadAbonar × (Paridad - MontoXML); with the
+                            ' numbers above, 400 × 0.50 = 200. This overload writes the signed
                             ' amount to the single configured account, as a credit, or as a charge
                             ' when cancelling.
                             InsertaPagoFacturaCxC_UtilidadPerdidaCambiaria(ConfigGralInfo.CveCtaUtilidadPerdidaDolares,
@@ -539,7 +539,7 @@ Namespace BusinessLayer
                 Dim configGralBal As New CLS_ConfigGralBAL() With {.ConnectionString = Me.ConnectionString}
                 ConfigGralInfo = configGralBal.GetEntityObject()
 
-                ' The first pass adds one bank line per detail. After it, Paridad holds the last
+                ' One bank line is added after the first pass. After it, Paridad holds the last
                 ' detail's value, and that value is used for every line of the second pass.
                 For Each PolizaDetalle In ListaPolizaDetalles
                     If String.IsNullOrEmpty(PolizaDetalle.Paridad.ToString.Trim) Then
@@ -566,13 +566,16 @@ Namespace BusinessLayer
                     ' After the loop, NumFactura holds the last detail's reference. That reference
                     ' becomes NumPoliza on every entity built in the second pass.
                     NumFactura = PolizaDetalle.NumReferencia
+
+                Next
+
+                If ListaPolizaDetalles.Count > 0 Then
                     If String.Compare(Moneda, "MXN", True) <> 0 Then
                         MontoPagoTotal = MontoPagoTotal * Paridad
                     End If
 
                     PolizaDetalles.Add(InsertaPagoFacturaCxC_CargoBANCOEntityObject(CveCtaBanco, MontoPagoTotal, NumFactura, EsCancelacion))
-
-                Next
+                End If
 
 
                 For Each PolizaDetalle In ListaPolizaDetalles
@@ -629,14 +632,14 @@ Namespace BusinessLayer
                         ' MontoPagoTotal minus the credit minus the rate-difference term.
                         If Not String.IsNullOrEmpty(Moneda_) AndAlso String.Compare(Moneda, "MXN", True) <> 0 Then
                             'SE CALCULA EL SALDO RESTARIO PARA GENERAR LA CUENTA COMPLEMENTARIA EN DÓLARES
-                            Dim CantidadComplementaria As Double = MontoPagoTotal - CantidadAbonar_ - (CantidadAbonar_ * (Paridad - MontoXML))
+                            Dim CantidadComplementaria As Double = MontoPagoTotal - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
 
                             PolizaDetalles.Add(InsertaPagoFacturaCxC_ComplementariaDolaresEntityObject(ConfigGralInfo.CveCtaDolaresComplementariaClientes, NumFacturaEncPol,
                                                                         CantidadComplementaria, NumFactura, SerieFactura, EsCancelacion))
 
                             'The premise is that the exchange rate at any time will decrease the payment that is made to the lender, 
                             'decreasing the value of the loan and generating a GAIN when the value of the loan is adjusted.
-                            Dim CantidadUtilidadPerdida As Double = CantidadAbonar_ * (Paridad - MontoXML)
+                            Dim CantidadUtilidadPerdida As Double = CantidadAbonar * (Paridad - MontoXML)
                             PolizaDetalles.Add(InsertaPagoFacturaCxC_UtilidadPerdidaCambiariaEntityObject(ConfigGralInfo.CveCtaUtilidadPerdidaDolares, NumFacturaEncPol,
                                                                            CantidadUtilidadPerdida, NumFactura, SerieFactura, EsCancelacion))
 
@@ -709,8 +712,15 @@ Namespace BusinessLayer
                     End If
                 End If
 
+                ePoliza_Dataset = New CoreFoundation.eBook.BusinessLayer.CLS_BookDataset("ePoliza", "1 > 2", "", ConnectionString)
+
                 Dim ImportaPolizaBal As New CLS_ImportaPolizaBAL
                 ImportaPolizaBal.ConnectionString = Me.ConnectionString
+                nextFolio = ImportaPolizaBal.obtenSiguienteFolioPoliza(Year(FechaPoliza), Month(FechaPoliza), idCapturaContable)
+
+                If nextFolio = 0 Then
+                    Throw New Exception("No se pudo obtener siguiente Folio de Póliza a utilizar")
+                End If
 
                 NumFactura = eFacturasPagar_DataSet.HeaderTable.Rows(0)("NumReferencia")
 
@@ -989,19 +999,19 @@ Namespace BusinessLayer
 
                         If ConfigGralInfo.FacturasAPolizasDolaresAsientoComplementaria = "S" Then
                             ' The foreign test uses this payment's Moneda(cont_dt). Each row
-                            ' starts from the whole converted payment: 17,500 - 7,000 - 7,000 ×
-                            ' 0.50 = 7,000.
+                            ' starts from the whole converted payment: 17,500 - 7,000 - 400 ×
+                            ' 0.50 = 10,300.
                             If String.Compare(Moneda(cont_dt), "MXN", True) <> 0 Then
 
                                 'SE CALCULA EL SALDO RESTARIO PARA GENERAR LA CUENTA COMPLEMENTARIA EN DÓLARES
-                                Dim CantidadComplementaria As Double = dataRowItem - CantidadAbonar_ - (CantidadAbonar_ * (Paridad - MontoXML))
+                                Dim CantidadComplementaria As Double = dataRowItem - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
                                 'CUENTA COMPLEMENTARIA AFECTADA EN DÓLARES CXC
                                 InsertaPagoFacturaCxC_ComplementariaDolares(ConfigGralInfo.CveCtaDolaresComplementariaClientes, NumFactura_,
                                         CantidadComplementaria, NumFactura, SerieFactura_, EsCancelacion)
 
                                 'The premise is that the exchange rate at any time will decrease the payment that is made to the lender, 
                                 'decreasing the value of the loan and generating a GAIN when the value of the loan is adjusted.
-                                Dim CantidadUtilidadPerdida As Double = CantidadAbonar_ * (Paridad - MontoXML)
+                                Dim CantidadUtilidadPerdida As Double = CantidadAbonar * (Paridad - MontoXML)
                                 InsertaPagoFacturaCxC_UtilidadPerdidaCambiaria(ConfigGralInfo.CveCtaUtilidadPerdidaDolares, NumFactura_, CantidadUtilidadPerdida, NumFactura, SerieFactura_, EsCancelacion)
 
                             End If
@@ -1145,6 +1155,9 @@ Namespace BusinessLayer
 
                 nextFolio = ImportaPolizaBal.obtenSiguienteFolioPoliza(Year(FechaPoliza), Month(FechaPoliza), idCapturaContable)
 
+                If nextFolio = 0 Then
+                    Throw New Exception("No se pudo obtener siguiente Folio de Póliza a utilizar")
+                End If
 
                 NumFacturaEncPol = NumFactura
 
@@ -1217,7 +1230,6 @@ Namespace BusinessLayer
                     rowCargoBanco("FechaPoliza") = fechaPoliza_
                 End If
 
-                rowCargoBanco("FechaMovto") = Now
                 rowCargoBanco("FolioPoliza") = nextFolio
                 rowCargoBanco("NumPoliza") = NumFacturaEncPol
                 ' NumMovimiento below falls back to 1 when the caller passes 0 or less. Callers
