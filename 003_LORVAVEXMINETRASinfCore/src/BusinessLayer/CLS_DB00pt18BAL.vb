@@ -609,7 +609,7 @@ Public Class CLS_DB00pt18BAL
         mTemplate_Fields = New CLS_Template_Fields
         With mTemplate_Fields
             .Coord_X = 250
-            .Coord_Y = 185
+            .Coord_Y = 205
             .Description = "RetIVA"
             .FieldName = "RetIVA"
             .FieldType = "NUMERO"
@@ -626,7 +626,7 @@ Public Class CLS_DB00pt18BAL
         mTemplate_Fields = New CLS_Template_Fields
         With mTemplate_Fields
             .Coord_X = 250
-            .Coord_Y = 205
+            .Coord_Y = 225
             .Description = "RetISR"
             .FieldName = "RetISR"
             .FieldType = "NUMERO"
@@ -643,7 +643,7 @@ Public Class CLS_DB00pt18BAL
         mTemplate_Fields = New CLS_Template_Fields
         With mTemplate_Fields
             .Coord_X = 250
-            .Coord_Y = 225
+            .Coord_Y = 245
             .Description = "Ret4Fletes"
             .FieldName = "Ret4Fletes"
             .FieldType = "NUMERO"
@@ -660,7 +660,7 @@ Public Class CLS_DB00pt18BAL
         mTemplate_Fields = New CLS_Template_Fields
         With mTemplate_Fields
             .Coord_X = 250
-            .Coord_Y = 245
+            .Coord_Y = 265
             .Description = "RetIVAxArren"
             .FieldName = "RetIVAxArren"
             .FieldType = "NUMERO"
@@ -677,7 +677,7 @@ Public Class CLS_DB00pt18BAL
         mTemplate_Fields = New CLS_Template_Fields
         With mTemplate_Fields
             .Coord_X = 250
-            .Coord_Y = 265
+            .Coord_Y = 285
             .Description = "RetISRxArren"
             .FieldName = "RetISRxArren"
             .FieldType = "NUMERO"
@@ -694,7 +694,7 @@ Public Class CLS_DB00pt18BAL
         mTemplate_Fields = New CLS_Template_Fields
         With mTemplate_Fields
             .Coord_X = 250
-            .Coord_Y = 285
+            .Coord_Y = 305
             .Description = "Leyend_SN"
             .FieldName = "Leyend_SN"
             .FieldType = "TEXTO"
