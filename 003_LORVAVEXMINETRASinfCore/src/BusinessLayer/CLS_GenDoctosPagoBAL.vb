@@ -552,14 +552,15 @@ Public Class CLS_GenDoctosPagoBAL
                 Dim CveCtaContable As String = dr("CveCtaContable").ToString.Trim
                 ' The payment method is resolved from the supplier that owns this ledger account,
                 ' with one database lookup per row.
+                CveBusqueda = "CHE"
                 Dim cveTipoDocto As String = obtenTipoDoctoDePago(CveCtaContable)
                 newRow("CveTipoDocto") = cveTipoDocto
 
                 newRow("DescripTipoDocto") = obtenDescripTipoDocto(cveTipoDocto)
 
                 ' CveBusqueda is read only after obtenTipoDoctoDePago, which may overwrite it from
-                ' cxpTab20. It is never reset between rows, so a row whose lookup leaves it
-                ' untouched gets the value left by an earlier row, or "CHE" if none changed it.
+                ' cxpTab20. It is reset to "CHE" before each row's lookup, so a row whose lookup
+                ' leaves it untouched gets "CHE".
                 newRow("CveBus17") = CveBusqueda
 
                 bookDataSet.HeaderTable.Rows.Add(newRow)
