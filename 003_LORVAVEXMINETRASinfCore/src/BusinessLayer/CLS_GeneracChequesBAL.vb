@@ -126,11 +126,11 @@ Namespace BusinessLayer
                             InsertaDB00PO14_Cargo(rowTAB17, rowDetalle, Num_Doc_Encabezado, UUIDxml)
 
                             ''Se inserta el Iva Acreditable y la contrapartida en caso de que se especifique en el catalogo de generales.
-                            If ConfigGralInfo.AfectaIVAenChequesCxP = "S" AndAlso rowDetalle("IVAacreditable").ToString.Trim <> "0" Then
+                            If ConfigGralInfo.AfectaIVAenChequesCxP = "S" AndAlso Val(rowDetalle("IVAacreditable").ToString.Trim) <> 0 Then
                                 ' The VAT pair nets to zero on the voucher. With IVAacreditable
                                 ' 160, the pending VAT account is credited 160 and the creditable
-                                ' VAT account is charged 160. The test compares text, so only the
-                                ' exact string "0" skips the pair.
+                                ' VAT account is charged 160. The test compares the numeric value,
+                                ' so any zero amount skips the pair.
                                 InsertaDB00PO14_IVAxAcreditar(rowTAB17, rowDetalle, Num_Doc_Encabezado, ConfigGralInfo.CveCtaIvaXacreeditar, UUIDxml)
                                 InsertaDB00PO14_IVAacreditable(rowTAB17, rowDetalle, Num_Doc_Encabezado, ConfigGralInfo.CveCtaIvaAcreeditable, UUIDxml)
                             End If
@@ -589,8 +589,8 @@ Namespace BusinessLayer
                 Book_Document.dtEnc.Rows(0)("RFCSupplier") = rowTAB17("RFCSupplier").ToString.Trim
                 Book_Document.dtEnc.Rows(0)("DescripCveBan") = rowTAB17("DescripTipoDocto").ToString.Trim
                 ' Unlike the insert, IdChequera17 is copied as text with no fallback lookup.
-                ' MontoOriginal, IVAOriginal, supplier bank data and the cheque number are left as
-                ' they were.
+                ' MontoOriginal, IVAOriginal and supplier bank data are left as they were, and a
+                ' header already linked to the voucher folio keeps its cheque number.
                 Book_Document.dtEnc.Rows(0)("IdChequera18") = rowTAB17("IdChequera17").ToString.Trim
 
                 If (Not TransferenciaInfo Is Nothing) Then
@@ -606,8 +606,25 @@ Namespace BusinessLayer
 
                 If Not String.IsNullOrEmpty(FolioPolizaParametro) AndAlso IsNumeric(FolioPolizaParametro) Then
                     Dim idPoliza As Double = Convert.ToDouble(FolioPolizaParametro)
+                    If idPoliza > 0 AndAlso Val(Book_Document.dtEnc.Rows(0)("FolioPoliza").ToString) <> idPoliza Then
+                        If Len(FolioPolizaParametro) = 9 Then
+                            Book_Document.dtEnc.Rows(0)("States18") = "CONTA"
+                        End If
+                        Book_Document.dtEnc.Rows(0)("FolioPoliza") = FolioPolizaParametro
+                        Book_Document.dtEnc.Rows(0)("EfecCobrado") = "N"
+                        Dim ChequeraBAL As New CLS_ChequerasBAL
+                        Dim ChequeraInfo As CLS_ChequeraInfo = ChequeraBAL.GetChequeraInfo(rowTAB17("CveTipoDocto").ToString.Trim, CInt(Book_Document.dtEnc.Rows(0)("IdChequera18")))
+                        Dim numCheque As Integer = ChequeraInfo.FolChe20 + 1
+                        Book_Document.dtEnc.Rows(0)("NumCheque") = numCheque
+                        ChequeraBAL.GrabaFolioCheque(numCheque, ChequeraInfo.NumCta20, ChequeraInfo.Id)
+                    End If
                 End If
                 Book_Document.Save()
+
+                If Not String.IsNullOrEmpty(FolioPolizaParametro) AndAlso IsNumeric(FolioPolizaParametro) AndAlso Convert.ToDouble(FolioPolizaParametro) > 0 AndAlso Len(FolioPolizaParametro) < 9 Then
+                    Dim var As CLS_SESS_VARS = New CLS_SESS_VARS(FolioPolizaParametro)
+                    var.putVar("ID_PT18_FIELD", Num_Doc_Encabezado)
+                End If
 
                 Return Nothing
 
