@@ -232,14 +232,14 @@ Public Class CLS_ImportaPolizaBAL
             If DtPolizaImportar IsNot Nothing Then
                 Dim tCuentaEquivalencia As DataTable = CLS_ImportaPolizaDAL.GetCuentaEquivalenciaTable()
 
-                If tCuentaEquivalencia IsNot Nothing And tCuentaEquivalencia.Rows.Count > 0 Then
+                If tCuentaEquivalencia IsNot Nothing AndAlso tCuentaEquivalencia.Rows.Count > 0 Then
                     Dim strCuentaESI As String
                     Dim strCuentaCurrent As String
                     Dim rowsFindCuenta() As DataRow
 
                     For Each row As DataRow In DtPolizaImportar.Rows
                         strCuentaCurrent = row.Item("Cuenta").ToString
-                        rowsFindCuenta = tCuentaEquivalencia.Select(String.Format("NUM_DOC>0 and EquivalenciaERP='{0}'", strCuentaCurrent))
+                        rowsFindCuenta = tCuentaEquivalencia.Select(String.Format("NUM_DOC>0 and EquivalenciaERP='{0}'", strCuentaCurrent.Replace("'", "''")))
                         If rowsFindCuenta IsNot Nothing AndAlso rowsFindCuenta.Length > 0 Then
                             strCuentaESI = rowsFindCuenta(0).Item("CveCtaContable").ToString
                             row.Item("Cuenta") = strCuentaESI
@@ -504,7 +504,7 @@ Public Class CLS_ImportaPolizaBAL
                 Dim drCuentaFlujo() As DataRow = CLS_ContabilizaDalvatixDAL.obtenCuentaFlujo(CveFlujo)
                 ' The cash-flow key must exist and have NivelSum 8, the same level rule used for
                 ' accounts.
-                If drCuentaFlujo Is Nothing Then
+                If drCuentaFlujo Is Nothing OrElse drCuentaFlujo.Length = 0 Then
                     Return "La CveFlujo: " & CveFlujo & ", que se agrego en la cuenta " & rowPoliza.Item("Cuenta").ToString.Trim & ", no existe en las Cuentas Flujo." & vbCrLf
                 ElseIf drCuentaFlujo(0).Item("NivelSum").ToString.Trim <> 8 Then
                     Return "La CveFlujo: " & CveFlujo & ", que se agrego en la cuenta " & rowPoliza.Item("Cuenta").ToString.Trim & ", no es de nivel 8, seleccione una clave de flujo diferente." & vbCrLf
@@ -975,6 +975,7 @@ Public Class CLS_ImportaPolizaBAL
         templateFields.SectionType = "E"c
         templateFields.TabIndex = 80
         templateFields.Width = 112
+        templateFieldCollection.Add(templateFields)
 
         templateFields = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields()
         templateFields.Coord_X = 5
