@@ -300,7 +300,7 @@ Public Class CLS_PrivemexRespuestasBAL
 
     Public Function Delete(ByVal Id As Integer) As Integer
         Try
-            m_PrivemexRespuestasDAL.Delete(Id)
+            Return m_PrivemexRespuestasDAL.Delete(Id)
         Catch ex As Exception
             Throw New Exception(String.Format("Delete: {0}", ex.Message))
         End Try
