@@ -100,9 +100,9 @@ Namespace BusinessLayer
                     ' configurar los datos de la agenda
 
                     ' en este caso se configura la agenda predeterminada creada por el sistema
-                    _semaphore.ScheduleId = _default_schedule_config.Id
+                    If _default_schedule_config IsNot Nothing Then _semaphore.ScheduleId = _default_schedule_config.Id
                     ' se decidio que el semaforo usara una agenda avanzada
-                    _semaphore.ScheduleId = _advanced_schedule_config.Id
+                    If _advanced_schedule_config IsNot Nothing Then _semaphore.ScheduleId = _advanced_schedule_config.Id
                     _semaphore.UsarAgenda = True
 
                     ' The id returned by Save links every button below through IdConfiguracion.
@@ -280,7 +280,7 @@ Namespace BusinessLayer
                 _btn.IdConfiguracion = _semaphoreId
                 ' Same report as Estado de Cuenta, but delivered through the EMAIL process type.
                 _btn.OptionTypeId = _reportBal.GetId("cxcEstadoDeCuentaDetalladoSinFactCeros")
-                _btn.MinetraOptionType = CoreFoundation.Estuder.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Dashboard
+                _btn.MinetraOptionType = CoreFoundation.Estuder.EntityObjects.CLS_OptionTypeInfo.eMinetraElement.Reporte
                 _btn.ProcessType = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eType.EMAIL
                 With _btn
                     .ProgramName = CoreFoundation.eBOOK.EntityObjects.InternalBooks.CLS_ButtonInfo.eProgramName.COM_DOCTOS.ToString
@@ -370,7 +370,11 @@ Namespace BusinessLayer
 
                 ' Save(String) takes the encoder from the bitmap's own format, not from the .PNG
                 ' extension.
-                icon_original.Save(path_filename_temp)
+                Try
+                    icon_original.Save(path_filename_temp)
+                Finally
+                    icon_original.Dispose()
+                End Try
 
                 Return path_filename_temp
 
@@ -403,7 +407,7 @@ Namespace BusinessLayer
                 Dim _bookId As Integer = (New CoreFoundation.eBOOK.BusinessLayer.CLS_Book).GetId("Agenda_Sistema")
 
                 ' If there is no Agenda_Sistema book, nothing is created and Nothing is returned,
-                ' and the caller then reads .Id from it.
+                ' and the caller then keeps the default schedule instead.
                 If _bookId > 0 Then
 
                     ' crear una configuracion para esta agenda avanzada de cobranza
