@@ -226,7 +226,7 @@ Public Class CLS_eSuppierBAL
             _Template_Fields.Letter = ""
             _Template_Fields.Read_Only = False
             _Template_Fields.SectionType = CLS_Template_Fields.eSection_Type.Encabezado
-            _Template_Fields.TabIndex = 120
+            _Template_Fields.TabIndex = 130
             _Template.Fields.Add(_Template_Fields)
 
             '****************Aqui termina la estructura de algun book (Template)
