@@ -198,7 +198,7 @@ Public Class CLS_cxpDB00pt18_detBAL
 		l_Template_Fields.Letter = "G"
 		l_Template_Fields.Read_Only = False
 		l_Template_Fields.SectionType = "E"
-		l_Template_Fields.TabIndex = 14
+		l_Template_Fields.TabIndex = 13
 		l_Template_Fields.Width = 112
 		l_Template_Field_Collection.Add(l_Template_Fields)
 
@@ -315,7 +315,7 @@ Public Class CLS_cxpDB00pt18_detBAL
 		l_Template_Fields.Letter = "M"
 		l_Template_Fields.Read_Only = False
 		l_Template_Fields.SectionType = "E"
-		l_Template_Fields.TabIndex = 19
+		l_Template_Fields.TabIndex = 20
 		l_Template_Fields.Width = 112
 		l_Template_Field_Collection.Add(l_Template_Fields)
 		'fin llenado de campos
