@@ -105,7 +105,7 @@ Public Class CLS_ConfigFormulasTempoDAL
             Dim TableName = GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(TableName) Then
                 'CONTROL DE LA TRANSACCION LOCAL
-                Return SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", TableName, "Cuenta", idProceso), [GLOBAL].CONFIG.SystemConnectionString)
+                Return SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", TableName, "CveMes", idProceso), [GLOBAL].CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
             Dim ErrMsg As String = String.Format("CLS_ConfigBackOffice_ConfigDAL.Delete: {0}", ex.Message)
