@@ -484,6 +484,10 @@ Public Class CLS_ContabilizaDalvatixDAL
                 rowsCliente = obtenCliente(RFC, IDCliente)
             End If
 
+            If rowsCliente Is Nothing OrElse rowsCliente.Length = 0 Then
+                Throw New Exception(String.Format("No se encontró el cliente [{0}] con id [{1}].", RFC, IDCliente))
+            End If
+
             Return rowsCliente(0)("CveCtaContable").ToString.Trim()
 
         Catch ex As Exception
