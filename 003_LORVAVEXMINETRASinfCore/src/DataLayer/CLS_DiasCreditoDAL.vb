@@ -156,7 +156,11 @@ Public Class CLS_DiasCreditoDAL
             If dtbObjectData IsNot Nothing AndAlso dtbObjectData.Rows.Count > 0 Then
                 Update(EntityObject, ConnString)
             Else
-                Insert(EntityObject, ConnString)
+                Dim lstFields As New List(Of CLS_FieldValues)
+                lstFields.Add(New CLS_FieldValues("num_doc", CStr(EntityObject.Id), FieldType.ftFormula))
+                lstFields.Add(New CLS_FieldValues("Dias", CStr(EntityObject.Dias), FieldType.ftFormula))
+                lstFields.Add(New CLS_FieldValues("Descripcion", EntityObject.Descripcion, FieldType.ftTextW))
+                Functions.InsertinBook(BookName, lstFields, Nothing, ConnString)
             End If
 
             ' Always returns 0. The results of Update and Insert are not passed back.
