@@ -41,8 +41,7 @@ Namespace DataLayer
 
         ''' <summary>
         ''' Returns the NUM_DOC of the first unposted cheque that matches the chequebook, amount and
-        ''' NumPol18, as text, or an empty string. Any error also returns an empty string, so
-        ''' callers cannot tell a failure from no match.
+        ''' NumPol18, as text, or an empty string. Any error is raised as an exception.
         ''' </summary>
         Public Shared Function GetChequesSinContabilizarDeChequeraByVal(ByVal CveCuentaChequera As String, ByVal IdChequera As Integer, ByVal Import As Double, ByVal NumPol As Integer) As String
 
@@ -67,7 +66,9 @@ Namespace DataLayer
                 End If
                 Return CadSalida
             Catch ex As Exception
-                Return String.Empty
+                Dim msgError As String = String.Format("CLS_ImprimeContabilizChequeDAL.GetChequesSinContabilizarDeChequeraByVal: {0}", ex.Message)
+                Console.WriteLine(msgError)
+                Throw New Exception(msgError)
             End Try
         End Function
 
