@@ -160,9 +160,9 @@ Public Class CLS_PolizasCHEQUESdal
                 DT = Nothing
             End If
         Catch ex As Exception
-            ' A failed query also yields Nothing, so callers cannot tell an error from having no
+            ' A failed query is passed on to the caller, so it is not mistaken for having no
             ' level 8 flow accounts.
-            DT = Nothing
+            Throw
         End Try
         Return DT
     End Function
