@@ -642,9 +642,7 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
             try
             {
                 PDFSearchResults = new List<CLS_PDFSearchResult_Info>();
-                // The result of this call is discarded, so PDFSearchResults stays empty and the
-                // filtering below never runs.
-                FindDataTable(dt, Fields, null, keyFieldName, isRow, files);
+                PDFSearchResults.AddRange(FindDataTable(dt, Fields, null, keyFieldName, isRow, files));
 
                 DataTable dtFilter = new DataTable();
 
