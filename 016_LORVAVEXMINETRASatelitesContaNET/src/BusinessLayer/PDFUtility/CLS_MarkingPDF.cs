@@ -710,7 +710,7 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                     // test each page without extracting it again for every value.
                     for (int i = 0; i < documentProcessor.Document.Pages.Count; i++)
                     {
-                        TextPagesPDF.Add(documentProcessor.GetPageText(i));
+                        TextPagesPDF.Add(documentProcessor.GetPageText(i + 1));
                     }
 
 
@@ -905,12 +905,10 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility
                                 if (index > 0 && isTopPage != i)
                                 {
                                     isTopPage = i;
-                                    // Pages are copied as Pages[i - 1] and recorded as i. The page
-                                    // text list is 0-based, so the page copied and the number
-                                    // recorded are both offset by one from the text that was
-                                    // searched. The mapping above depends on this pairing.
-                                    pdfApply.Document.Pages.Add(documentProcessor.Document.Pages[i - 1]);
-                                    PagesApplyToPdf.Add(i);
+                                    // The page text list is 0-based, so the page searched is
+                                    // Pages[i] and its number is recorded as i + 1.
+                                    pdfApply.Document.Pages.Add(documentProcessor.Document.Pages[i]);
+                                    PagesApplyToPdf.Add(i + 1);
                                 }
                             } while (index > 0);
                             index = 0;
