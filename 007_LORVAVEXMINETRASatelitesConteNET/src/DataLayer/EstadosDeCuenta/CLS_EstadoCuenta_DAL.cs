@@ -187,7 +187,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                 // Counts rows with Num_Doc > 0. Both dates are compared by day only and inclusive,
                 // so an endDate of 15:30 still covers that whole day.
                 return Convert.ToInt32(SqlHelper.ExecuteScalar(string.Format("SELECT COUNT(*) AS CANTIDAD FROM {0} WHERE {1} > 0 AND {2} = '{3}' AND CAST({4} AS DATE) BETWEEN '{5}' AND '{6}' ",
-                                                                                            HeaderTableName, "Num_Doc", "CuentaOrigen", Convert.ToDouble(AccountNumber), "FechaMovimientoBanco", startDate.ToString("yyyy-MM-dd"), endDate.ToString("yyyy-MM-dd")), ConnectionString, 0));
+                                                                                            HeaderTableName, "Num_Doc", "CuentaOrigen", Convert.ToDecimal(AccountNumber), "FechaMovimientoBanco", startDate.ToString("yyyy-MM-dd"), endDate.ToString("yyyy-MM-dd")), ConnectionString, 0));
             }
             catch (Exception Ex_Error) { throw new Exception(string.Format("GetAccount: {0}", Ex_Error.Message)); }
         }
