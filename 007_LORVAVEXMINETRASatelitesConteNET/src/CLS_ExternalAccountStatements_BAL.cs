@@ -251,6 +251,7 @@ namespace LORVAVEX. MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estado
                 // current working directory, so a second request for the same statement lands on
                 // the same local path.
                 string _tempFile = Path.Combine(Directory.GetCurrentDirectory(), "Temp\\EstadosCuenta\\", new FileInfo(FileName).Name);
+                Directory.CreateDirectory(Path.GetDirectoryName(_tempFile));
                 try
                 {
                     // The stale temp copy is removed only when the source is reachable without
@@ -292,8 +293,8 @@ namespace LORVAVEX. MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estado
             }
             catch (Exception)
             {
-                // Any failure, including a missing Temp folder or a bad logon, ends up as an empty
-                // string instead of an exception. Callers must check for it.
+                // Any failure, such as a bad logon, ends up as an empty string instead of an
+                // exception. Callers must check for it.
                 return String.Empty;
             }
         }
