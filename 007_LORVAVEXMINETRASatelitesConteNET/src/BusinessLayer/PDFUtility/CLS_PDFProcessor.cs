@@ -686,10 +686,10 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
                         i++;
                     }
 
-                    // Min and Max throw on an empty sequence, so at least one valid result is
-                    // needed; otherwise the run fails after everything has been drawn.
-                    int min = PDFSearchResults.FindAll(x => x.ItIsValid).Min(x => x.Page);
-                    int max = PDFSearchResults.FindAll(x => x.ItIsValid).Max(x => x.Page);
+                    // With no valid results the page range covers the whole document, so no page
+                    // is removed.
+                    int min = validResults.Count > 0 ? validResults.Min(x => x.Page) : 1;
+                    int max = validResults.Count > 0 ? validResults.Max(x => x.Page) : documentProcessor.Document.Pages.Count;
 
                     // Pages are removed from the last one backwards, so deleting a page never
                     // shifts the number of a page still to be checked. Only pages between the
