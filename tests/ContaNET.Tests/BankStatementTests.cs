@@ -23,5 +23,20 @@ namespace ContaNET.Tests
             Assert.Equal(2, bal.GetAccount("123-45", new DateTime(2024, 1, 1), new DateTime(2024, 1, 31)));
             Assert.False(bal.ExistData("12345", new DateTime(2024, 2, 1), new DateTime(2024, 2, 29)));
         }
+
+        // An 18-digit account (a CLABE) that already has movements in the range is found, so the reconciliation does not import them again.
+        [Fact]
+        public void EighteenDigitAccountIsFoundForItsDates()
+        {
+            Database.Books();
+            var dt = new DataTable();
+            foreach (var c in new[] { "IdMovimientoEC", "CuentaOrigen", "Importe", "Moneda", "Signo", "NumeroCheque", "ReferenciaBancaria", "CCI",
+                                      "DescripcionCCI", "FechaMovimientoBanco", "Texto", "ReferenciaDalnolio" })
+                dt.Columns.Add(c, typeof(object));
+            dt.Rows.Add(3, "123456789012345678", 900m, "MXN", "+", DBNull.Value, "REF3", "", "", new DateTime(2024, 3, 5), "Depósito", "T3");
+            var bal = new CLS_EstadoCuenta_BAL();
+            bal.ImportData(dt, "BANCO");
+            Assert.True(bal.ExistData("123456789012345678", new DateTime(2024, 3, 1), new DateTime(2024, 3, 31)));
+        }
     }
 }
