@@ -15,16 +15,19 @@ namespace ContaNET.Tests
     public class PdfTests
     {
         // A statement page written with PDFsharp: one movement per line.
-        static string MakeStatement(params string[] lines)
+        static string MakeStatement(params string[] lines) => MakeStatementPages(lines);
+
+        // A statement of several pages, one array of lines each.
+        static string MakeStatementPages(params string[][] pages)
         {
             var doc = new PdfSharp.Pdf.PdfDocument();
-            var page = doc.AddPage();
             CreateGraphicsFonts();
-            using (var g = XGraphics.FromPdfPage(page))
-            {
-                var font = new XFont("Arial", 10);
-                for (int i = 0; i < lines.Length; i++) g.DrawString(lines[i], font, XBrushes.Black, 60, 100 + 20 * i);
-            }
+            foreach (var lines in pages)
+                using (var g = XGraphics.FromPdfPage(doc.AddPage()))
+                {
+                    var font = new XFont("Arial", 10);
+                    for (int i = 0; i < lines.Length; i++) g.DrawString(lines[i], font, XBrushes.Black, 60, 100 + 20 * i);
+                }
             string path = Path.Combine(Path.GetTempPath(), "edo" + Guid.NewGuid().ToString("N") + ".pdf");
             doc.Save(path);
             return path;
@@ -86,6 +89,21 @@ namespace ContaNET.Tests
                     Assert.InRange(m.Rectangles[0].Top, hit.Top - 4, hit.Top + 4);
                 }
             }
+        }
+
+        // The marking search of one statement keeps its matches, with their pages, down to the last page.
+        [Fact]
+        public void MarkingSearchFindsAmountsOnEveryPage()
+        {
+            string pdf = MakeStatementPages(new[] { "01/03 DEPOSITO 1,500.50" }, new[] { "02/03 CHEQUE 230.00" });
+            var m = new LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer.PDFUtility.CLS_MarkingPDF
+            {
+                CallBack = new CLS_BackgroundCallBack(),
+                keyFieldName = "",
+                Fields = new List<CLS_PDFUtility.Field> { new CLS_PDFUtility.Field { Name = "Importe", Type = CLS_PDFUtility.FieldType.Numero, Format = "N2" } }
+            };
+            m.FindDataTable(pdf, "", Movements(1500.5, 230));
+            Assert.Equal(new[] { (1, 1), (2, 2) }, m.PDFSearchResults.ConvertAll(r => (r.Id, r.Page)).ToArray());
         }
     }
 }
