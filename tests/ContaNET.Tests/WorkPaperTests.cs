@@ -1,4 +1,8 @@
 using System;
+using System.Collections.Generic;
+using System.IO;
+using ClosedXML.Excel;
+using LORVAVEX.PROCNASA.BackgroundTask;
 using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Bulk;
 using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.EstadosDeCuenta;
 using Xunit;
@@ -32,6 +36,35 @@ namespace ContaNET.Tests
             rows = bal.GetDataWorkPaper(new DateTime(2023, 3, 1), new DateTime(2023, 3, 31), "P");
             Assert.Equal("WP6P", ((System.Data.DataRow)Assert.Single(rows.Rows))["ReferenciaERP"]);
             Assert.Single(bal.GetDataWorkPaper(new DateTime(2023, 3, 1), new DateTime(2023, 3, 31), "C").Rows);
+        }
+
+        // A workpaper file (19 columns) with a row whose Tipo cell is blank is imported whole.
+        [Fact]
+        public void WorkPaperFileWithABlankTipoIsImported()
+        {
+            Database.Books();
+            string file = Path.Combine(Path.GetTempPath(), "papel" + Guid.NewGuid().ToString("N") + ".xlsx");
+            using (var wb = new XLWorkbook())
+            {
+                var ws = wb.Worksheets.Add("Papel");
+                for (int c = 0; c < 19; c++) ws.Cell(1, c + 1).Value = "Col" + c;
+                foreach (var (r, tipo) in new[] { (2, "P"), (3, "") })
+                {
+                    ws.Cell(r, 1).SetValue("1"); if (tipo != "") ws.Cell(r, 2).SetValue(tipo); ws.Cell(r, 4).SetValue("WPB" + r);
+                    ws.Cell(r, 8).SetValue("2023-04-0" + r); ws.Cell(r, 10).SetValue(Database.Rfc); ws.Cell(r, 13).SetValue("10");
+                }
+                wb.SaveAs(file);
+            }
+            var events = new List<LORVAVEX.EVRERA.BackgroundTask.CLS_BackgroundResponseInfo>();
+            var cb = new CLS_BackgroundCallBack();
+            cb.GralCallBack += (s, e) => events.Add(e.Response);
+            var mov = new CLS_MovimientosEstadosCuentaERP_BAL { CallBack = cb };
+            mov.CreateFileTable();
+            mov.AddFile(file);
+            mov.Import();
+            Assert.DoesNotContain(events, e => e.StepCustom == "ERROR");
+            Assert.True((bool)mov.dtFiles.Rows[0]["Imported"]);
+            Assert.Single(new CLS_PapelTrabajoERP_BAL().GetDataWorkPaper(new DateTime(2023, 4, 1), new DateTime(2023, 4, 30), "P").Rows);
         }
     }
 }
