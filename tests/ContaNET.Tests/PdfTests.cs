@@ -105,5 +105,25 @@ namespace ContaNET.Tests
             m.FindDataTable(pdf, "", Movements(1500.5, 230));
             Assert.Equal(new[] { (1, 1), (2, 2) }, m.PDFSearchResults.ConvertAll(r => (r.Id, r.Page)).ToArray());
         }
+
+        // The statement marking writes each row's mark on its stored page of the dated copy.
+        [Fact]
+        public void StatementMarkIsWrittenOnTheCopy()
+        {
+            string pdf = MakeStatementPages(new[] { "01/03 DEPOSITO 1,500.50" }, new[] { "02/03 CHEQUE 230.00" });
+            var dt = new DataTable();
+            foreach (var c in new[] { "Pagina", "PosicionTop", "PosicionLeft", "PosicionAncho", "PosicionAlto" }) dt.Columns.Add(c, typeof(float));
+            dt.Columns.Add("marca", typeof(string));
+            dt.Rows.Add(2, 300, 300, 100, 20, "MK7");
+            var marker = new LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.EstadosDeCuenta.CLS_PDF();
+            marker.MarkPDF(new CLS_BackgroundCallBack(), dt, pdf);
+            using (var check = new PdfDocumentProcessor())
+            {
+                check.LoadDocument(Assert.Single(marker.ListFiles));
+                var m = check.FindText("MK7");
+                Assert.Equal(PdfTextSearchStatus.Found, m.Status);
+                Assert.Equal(2, m.PageNumber);
+            }
+        }
     }
 }
