@@ -3069,10 +3069,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                     if (RepAuxCtas.Cuenta != null && RepAuxCtas.Cuenta.Count > 0)
                     {
                         //Cuenta
-                        xmlW.WriteStartElement("AuxiliarCtas:" + "Cuenta");
-
                         foreach (CLS_AuxCts_Cuenta cuenta in RepAuxCtas.Cuenta)
                         {
+                            xmlW.WriteStartElement("AuxiliarCtas:" + "Cuenta");
                             if (!string.IsNullOrEmpty(cuenta.NumCta.ToString().Trim()))
                             {
                                 xmlW.WriteStartAttribute("NumCta");
@@ -3103,10 +3102,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                             if (cuenta.DetalleAux != null && cuenta.DetalleAux.Count > 0)
                             {
                                 //DetalleAux
-                                xmlW.WriteStartElement("AuxiliarCtas:" + "DetalleAux");
-
                                 foreach (CLS_AuxCts_DetalleAux detAux in cuenta.DetalleAux)
                                 {
+                                    xmlW.WriteStartElement("AuxiliarCtas:" + "DetalleAux");
                                     if (!string.IsNullOrEmpty(detAux.Fecha.ToString().Trim()))
                                     {
                                         xmlW.WriteStartAttribute("Fecha");
@@ -3140,13 +3138,12 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         xmlW.WriteEndAttribute();
                                     }
 
+                                    xmlW.WriteEndElement();
                                 }
 
-                                xmlW.WriteEndElement();
-
                             }
+                            xmlW.WriteEndElement();
                         }
-                        xmlW.WriteEndElement();
 
                     }
                 }
