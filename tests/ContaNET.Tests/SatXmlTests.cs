@@ -66,6 +66,19 @@ namespace ContaNET.Tests
                 Assert.Equal(new[] { "", "7AB" }, Root(xml).Elements().Select(f => (string)f.Attribute("NumUnIdenPol") + string.Concat(f.Elements().Select(c => (string)c.Attribute("UUID_CFDI")))));
         }
 
+        // The accounts report writes each account as its own Cuenta and each of its lines as its own DetalleAux.
+        [Fact]
+        public void AccountsReportWritesOneElementPerAccountAndPerLine()
+        {
+            CLS_AuxCts_DetalleAux Line(string pol) => new CLS_AuxCts_DetalleAux { Fecha = new DateTime(2024, 3, 5), NumUnIdenPol = pol, Concepto = "Renta", Debe = 100, Haber = 0 };
+            CLS_AuxCts_Cuenta Cuenta(string num) => new CLS_AuxCts_Cuenta { NumCta = num, DesCta = "Cuenta " + num, SaldoIni = 0, SaldoFin = 200, DetalleAux = new List<CLS_AuxCts_DetalleAux> { Line("1"), Line("2") } };
+            var rep = new CLS_AuxCts_AuxiliarCtas { Version = "1.3", RFC = "AAA010101AAA", Mes = "03", Anio = 2024, TipoSolicitud = "AF", NumOrden = "", NumTramite = "",
+                Sello = "", noCertificado = "", Certificado = "", Cuenta = new List<CLS_AuxCts_Cuenta> { Cuenta("1000"), Cuenta("2000") } };
+            foreach (var xml in new[] { new CLS_ContabilidadHandler13BAL().GeneraXMLRepAuxCuentas(rep), new CLS_ContabilidadHandlerBAL().GeneraXMLRepAuxCuentas(rep) })
+                Assert.Equal(new[] { "1000:12", "2000:12" }, XDocument.Load(new MemoryStream(xml)).Root.Elements()
+                    .Select(c => (string)c.Attribute("NumCta") + ":" + string.Concat(c.Elements().Select(d => (string)d.Attribute("NumUnIdenPol")))));
+        }
+
         // GENERAXML runs only when ContaNet is an active satellite of the project: CHK_CONTANET registers it.
         [Fact]
         public void ChkContaNetRegistersTheSatelliteGeneraXmlAsksFor()
