@@ -79,34 +79,34 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
                         dr["NUM_DOC"] = Folio + cont;
 
 
-                        // Empty cells become null so dates and amounts are stored as database
+                        // Empty cells become DBNull so dates and amounts are stored as database
                         // nulls instead of failing conversion. TransfMonto, Moneda and TipCamb
                         // instead get the defaults 0, MXN and 1.
                         if (dr["ChequeFecha"].ToString() == "")
-                            dr["ChequeFecha"] = null;
+                            dr["ChequeFecha"] = DBNull.Value;
                         if (dr["MetFecha"].ToString() == "")
-                            dr["MetFecha"] = null;
+                            dr["MetFecha"] = DBNull.Value;
                         if (dr["Creditos"].ToString() == "")
-                            dr["Creditos"] = null;
+                            dr["Creditos"] = DBNull.Value;
                         if (dr["Cargos"].ToString() == "")
-                            dr["Cargos"] = null;
+                            dr["Cargos"] = DBNull.Value;
                         if (dr["CompNalMontoTotal"].ToString() == "")
-                            dr["CompNalMontoTotal"] = null;
+                            dr["CompNalMontoTotal"] = DBNull.Value;
                         if (dr["CFD_CBB_NumFol"].ToString() == "")
-                            dr["CFD_CBB_NumFol"] = null;
+                            dr["CFD_CBB_NumFol"] = DBNull.Value;
                         if (dr["CompNalOtrMontoTotal"].ToString() == "")
-                            dr["CompNalOtrMontoTotal"] = null;
+                            dr["CompNalOtrMontoTotal"] = DBNull.Value;
                         if (dr["CompExtMontoTotal"].ToString() == "")
-                            dr["CompExtMontoTotal"] = null;
+                            dr["CompExtMontoTotal"] = DBNull.Value;
 
                         if (dr["ChequeMonto"].ToString() == "")
-                            dr["ChequeMonto"] = null;
+                            dr["ChequeMonto"] = DBNull.Value;
 
                         if (dr["MetMonto"].ToString() == "")
-                            dr["MetMonto"] = null;
+                            dr["MetMonto"] = DBNull.Value;
 
                         if (dr["TransfFecha"].ToString() == "")
-                            dr["TransfFecha"] = null;
+                            dr["TransfFecha"] = DBNull.Value;
 
                         if (dr["TransfMonto"].ToString() == "")
                             dr["TransfMonto"] = 0;
