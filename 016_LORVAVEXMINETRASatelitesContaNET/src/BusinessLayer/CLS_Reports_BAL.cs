@@ -1789,9 +1789,9 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer
                 SQLCode.AppendLine("    WITH XMLNAMESPACES ('http://www.sat.gob.mx/cfd/3' as cfdi)");
                 SQLCode.AppendLine("");
                 SQLCode.AppendLine("    --select @IvaTrasladado = @CFDXML.value('(cfdi:Comprobante/cfdi:Impuestos/cfdi:Traslados/cfdi:Traslado[@Tasa=\"16\"]/@importe)[1]', 'float');");
-                // Despite the IVA name, this returns the total of all transferred taxes, and 0
-                // when the attribute is absent.
-                SQLCode.AppendLine("    select @IvaTrasladado = @CFDXML.value('(cfdi:Comprobante/cfdi:Impuestos/@TotalImpuestosTrasladados)[1]', 'float');");
+                // Returns the sum of the document-level Traslado amounts whose Impuesto is VAT
+                // (key 002), or 0 when there is none.
+                SQLCode.AppendLine("    select @IvaTrasladado = @CFDXML.value('sum(cfdi:Comprobante/cfdi:Impuestos/cfdi:Traslados/cfdi:Traslado[@Impuesto=\"002\"]/@Importe)', 'float');");
                 SQLCode.AppendLine("RETURN isnull(@IvaTrasladado, 0)");
                 SQLCode.AppendLine("END");
 
