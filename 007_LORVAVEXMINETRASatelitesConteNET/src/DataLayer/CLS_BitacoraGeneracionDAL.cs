@@ -45,7 +45,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer
                 // culture.
                 Fields.Add(new CLS_FieldValues("Fecha", BitacoraGeneralInfo.Fecha.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.DateHour));
                 Fields.Add(new CLS_FieldValues("Mes", BitacoraGeneralInfo.Mes.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
-                Fields.Add(new CLS_FieldValues("TipoArchivo", BitacoraGeneralInfo.TipoArchivo.ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
+                Fields.Add(new CLS_FieldValues("TipoArchivo", ((int)BitacoraGeneralInfo.TipoArchivo).ToString(), CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.NUMERICO));
                 int num = Functions.InsertinBook(BookName, Fields, null);
                 return true;
             }
