@@ -684,9 +684,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             // row; an empty table throws. Every row, including the first, then becomes one detail
             // entry.
             CLS_RepAux_RepAuxFol Auxfol = new CLS_RepAux_RepAuxFol();
-            // This header version is "1.1", while AuxFoliosEspiritEntity sets "1.2" and the
-            // template defaults VersionDocumentoSAT to "1.2".
-            Auxfol.Version = "1.1";
+            // This header version is "1.2", as AuxFoliosEspiritEntity sets and the template
+            // defaults VersionDocumentoSAT to.
+            Auxfol.Version = "1.2";
             Auxfol.RFC = Dt.Rows[0]["RFCcontribuyente"].ToString().Trim();
             Auxfol.Mes = Dt.Rows[0]["MesPeriodo"].ToString().Trim();
             // An empty or DBNull year becomes 0 instead of failing the conversion.
