@@ -2,6 +2,8 @@ using System;
 using System.IO;
 using ClosedXML.Excel;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer;
+using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Bulk;
+using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.EstadosDeCuenta;
 using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Interfaces;
 using Xunit;
 
@@ -77,6 +79,26 @@ namespace ContaNET.Tests
             bal.ImportPolizasXlsFile(Workbook(Row(4, "6010", 80, 0), Row(4, "1020", 0, 80)), 2024, 4, out string second);
             Assert.Equal("Archivo de PÓLIZAS procesado correctamente.", second);
             Assert.Equal(2, Stored(2024, 4));
+        }
+
+        // Rows added after a Commit are stored by the next Commit, each row once and with its own NUM_DOC.
+        [Fact]
+        public void SecondCommitStoresOnlyTheNewRows()
+        {
+            Database.Books();
+            var bulk = new BulkBAL();
+            bulk.Insert(CLS_PapelTrabajoERP_BAL.BookName, 1);
+            var dt = bulk.GetStructure(CLS_PapelTrabajoERP_BAL.BookName, 1);
+            foreach (var dia in new[] { 3, 4 })
+            {
+                var r = dt.NewRow();
+                r["Tipo"] = "B"; r["ReferenciaERP"] = "BK" + dia; r["RFC"] = Database.Rfc; r["Importe"] = 10m; r["FechaPago"] = new DateTime(2022, 8, dia);
+                bulk._AddRow(r, CLS_PapelTrabajoERP_BAL.BookName);
+                bulk.Commit();
+            }
+            var rows = new CLS_BookDataset(CLS_PapelTrabajoERP_BAL.BookName, "Tipo = 'B'").HeaderTable.Rows;
+            Assert.Equal(2, rows.Count);
+            Assert.NotEqual(rows[0]["NUM_DOC"].ToString(), rows[1]["NUM_DOC"].ToString());
         }
     }
 }
