@@ -1,3 +1,4 @@
+using System;
 using System.Data;
 using System.Data.SqlClient;
 using LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer;
@@ -33,6 +34,23 @@ namespace ContaNET.Tests
             }
             Assert.Equal(2, rows.Rows.Count);
             Assert.Equal(300m, System.Convert.ToDecimal(rows.Compute("SUM(Cargos)", "")));
+        }
+
+        // The folio report built from rows of the folio book keeps a foreign voucher's exchange rate and is stamped version 1.2.
+        [Fact]
+        public void FolioReportFromTheBookKeepsTheForeignExchangeRate()
+        {
+            Database.SignIn();
+            var bal = new LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.CLS_AuxiliarDeFoliosBAL();
+            var dt = new DataTable();
+            foreach (var f in bal.GetTemplateFieldCollection()) if (!dt.Columns.Contains(f.FieldName)) dt.Columns.Add(f.FieldName, typeof(object));
+            var row = dt.NewRow();
+            row["RFCcontribuyente"] = Database.Rfc; row["MesPeriodo"] = "03"; row["AnioPeriodo"] = 2024; row["NumUnIdenPol"] = "7"; row["Fecha"] = new DateTime(2024, 3, 5);
+            row["NumFactExt"] = "INV-9"; row["TaxID"] = "US123"; row["CompExtMontoTotal"] = 500m; row["CompExtMoneda"] = "USD"; row["CompExtTipoCambio"] = "17.25";
+            dt.Rows.Add(row);
+            var rep = bal.AuxFoliosEntity(dt);
+            Assert.Equal("1.2", rep.Version);
+            Assert.Equal(17.25m, Assert.Single(Assert.Single(rep.DetAuxFol).CompExt).TipCamb);
         }
     }
 }
