@@ -62,6 +62,18 @@ Public Class SinfCorePostingTests
     End Sub
 
     <Fact>
+    Public Sub Cancellation_OfAnInvoiceNeverPosted_IsPostedOnce()
+        Dim cliente = "", ingresos = "", iva = ""
+        Dim f = Factura("PSU", cliente, ingresos, iva)
+        Dim header = New CLS_Book().GetBook(f.BookId).HeaderTableName
+
+        ' Cancelled on SAT before its invoice was posted: the cancellation is posted, and a second run finds it.
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsCancelled = 1, CancelledOn = '{1:yyyy-MM-dd}' WHERE NUM_DOC = {2}", header, Today, f.NumDoc), Cs())
+        Assert.StartsWith("<SI> Importada Folio: ", New CLS_ContabilizaDalvatixBAL().ContabilizaFacturaCancelacion(f.Folio, f.BookId))
+        Assert.StartsWith("Cancelación ya existe", New CLS_ContabilizaDalvatixBAL().ContabilizaFacturaCancelacion(f.Folio, f.BookId))
+    End Sub
+
+    <Fact>
     Public Sub CreditNote_ReversesTheInvoiceLines()
         Dim cliente = "", ingresos = "", iva = ""
         Dim f = Factura("PSN", cliente, ingresos, iva)
