@@ -194,6 +194,19 @@ Public Class SinfCoreVariantsTests
     End Sub
 
     <Fact>
+    Public Sub AldeviaReceipt_OfTwoInvoices_CreditsBothClientsInTheReceiptsEntry()
+        Dim c = Factura("ALQ"), c2 = Factura("ALR")
+        Dim d = Pago(c), r = d.HeaderTable.NewRow()
+        r("NumReferencia") = c2.Folio : r("SerieReferencia") = c2.S.Serie : r("CveCtaContable") = c2.Cliente : r("Credito") = 116 : r("Moneda") = "MXN" : r("Paridad") = 1 : r("UUIDxml") = ""
+        d.HeaderTable.Rows.Add(r)
+        Call New CLS_ContabilizaPagoCxC_ALDEVIAbal().ContabilizaPagoCxC_ALDEVIA(c.Cliente, 232, c.Banco, c.Fecha, d)
+        ' Each client's credit goes in the entry of the bank charge, dated as the receipt (not in an auxiliary entry).
+        Dim linea = Function(cuenta As String) SqlHelper.ExecuteDatatable("SELECT FolioPoliza, FechaPoliza FROM ePoliza WHERE CveCtaContable = '" & cuenta & "' AND CveBusqueda1 = 'PAGO' AND num_doc > 0", Cs()).Rows.Cast(Of DataRow)().Select(Function(x) CInt(x(0)) & ":" & CDate(x(1)).ToString("yyyy-MM-dd")).Single()
+        Assert.Equal(linea(c.Banco), linea(c.Cliente))
+        Assert.Equal(linea(c.Banco), linea(c2.Cliente))
+    End Sub
+
+    <Fact>
     Public Sub DorlaTixReceipt_ThroughItsEntry_ChargesTheBankCreditsTheClient_TheVatAndTheCollectedIncome()
         Dim c = Factura("DTP")
         Dim folio = New CLS_ContabilizaPagoCxC_DorlaTixBAL().ContabilizaPagoCxC(c.Rfc, c.Cliente, 116, c.Banco, c.Fecha, Pago(c))
