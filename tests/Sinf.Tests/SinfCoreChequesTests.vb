@@ -128,6 +128,42 @@ Public Class SinfCoreChequesTests
     End Sub
 
     <Fact>
+    Public Sub DocumentsToPay_EachTakesTheSearchKeyOfItsOwnPaymentMethod()
+        Install()
+        Dim a = Proveedor(41), b = Proveedor(42)
+        ' a's bank pays by transfer (search key TRF); b pays by a method that is no bank of cxpTab20, so its documents keep CHE.
+        SqlHelper.ExecuteNonQuery("UPDATE " & Header("cxpTab20") & " SET CveBusqDefault = 'TRF' WHERE CveCon20 = '" & a(1) & "'", Cs())
+        SqlHelper.ExecuteNonQuery("UPDATE " & Header("eSupplier") & " SET cxpFormaPago = 'EFECTIVO' WHERE CveCtaContable = '" & b(0) & "'", Cs())
+        Dim bal As New CLS_GenDoctosPagoBAL()
+        Call bal.BorraDocumentosTab17()
+        Dim facturas = New CLS_PolizasCHEQUESbal().GetFacturasPorPagar(a(0), "3", "2024", #3/31/2024#)
+        facturas.Merge(New CLS_PolizasCHEQUESbal().GetFacturasPorPagar(b(0), "3", "2024", #3/31/2024#))
+        Assert.True(bal.GrabaDoctosGenerar(facturas, #3/31/2024#))
+        Dim claves = bal.GetDocumentosTab17().Rows.Cast(Of DataRow)().OrderBy(Function(d) CDbl(d("NumRes17"))).Select(Function(d) d("CveBus17").ToString).ToArray()
+        Assert.Equal({"TRF", "CHE"}, claves)
+    End Sub
+
+    <Fact>
+    Public Sub TemporaryCheque_SavedAgainWithItsVoucherFolio_IsLinkedToItAndNumbered()
+        Install()
+        Dim p = Proveedor(66)
+        Dim cuenta = p(0), banco = p(1)
+        Dim info = New CLS_ChequerasBAL().GetChequeraInfo(banco)
+        Assert.True(New CLS_GeneracChequesBAL().EmisionCheque(banco, info.Id.ToString, "0", "9", cuenta, "CHE", "", 66, 700, 0, "REF 66", 0, "", "PROVEEDOR", "BANCO", Nothing, ""))
+        Dim folio = CInt(New CLS_ImprimeContabilizChequeBAL().GetChequesSinContabilizarDeChequeraByVal(banco, info.Id, 700, 9))
+        ' Saved again under its folio for voucher 240300007, as frmChequesEmision02 does with a voucher's cheque: linked and numbered.
+        Dim guarda = Sub() Assert.True(New CLS_GeneracChequesBAL().EmisionCheque(banco, info.Id.ToString, folio.ToString, "9", cuenta, "CHE", "", 66, 700, 0, "REF 66", 0, "",
+                                                                                 "PROVEEDOR", "BANCO", Nothing, "", Nothing, "240300007"))
+        guarda()
+        Dim cheque = "SELECT FolioPoliza, NumCheque, States18 FROM " & Header("cxpDB00PT18") & " WHERE num_doc = " & folio
+        Assert.Equal({"240300007:101:CONTA"}, Tabla(cheque))
+        ' Once another cheque of the checkbook takes number 101, saving the linked cheque again keeps its number.
+        Call New CLS_ChequerasBAL().GrabaFolioCheque(101, banco, info.Id)
+        guarda()
+        Assert.Equal({"240300007:101:CONTA"}, Tabla(cheque))
+    End Sub
+
+    <Fact>
     Public Sub PostedCheque_IsMarkedCashed_ReportedInTheDIOT_AndCancelledWithItsEntry()
         Install()
         Dim p = Proveedor(99)
