@@ -65,9 +65,9 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
             Exit Sub
         End If
         Try
-            carga_dtFacturasCanceladas()
-            ' dtFacturas is only replaced when the cancelled-invoice query runs. If the series
-            ' book is not found, the previous table stays in place.
+            dtFacturas = carga_dtFacturasCanceladas()
+            ' carga_dtFacturasCanceladas returns Nothing when the series book is not found or the
+            ' query fails, so the previous table is not bound again.
             If Not dtFacturas Is Nothing Then
                 ' Adding a column whose name already exists throws, so the status columns are
                 ' added only when missing.

@@ -151,7 +151,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
         End If
 
         Try
-            carga_dtFacturas()
+            dtFacturas = carga_dtFacturas()
             If dtFacturas IsNot Nothing Then
                 ' Columns are added only when missing, because adding a duplicate name to a
                 ' DataTable throws.

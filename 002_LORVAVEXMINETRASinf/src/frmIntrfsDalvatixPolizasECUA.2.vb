@@ -167,7 +167,7 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
         End If
 
         Try
-            carga_dtFacturasCanceladas()
+            dtFacturas = carga_dtFacturasCanceladas()
 
             If dtFacturas IsNot Nothing Then
                 If Not dtFacturas.Columns.Contains("EstatusImportacion") Then dtFacturas.Columns.Add("EstatusImportacion", GetType(Boolean))

@@ -144,7 +144,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
         Try
 
 
-            carga_dtFacturas()
+            dtFacturas = carga_dtFacturas()
             If dtFacturas Is Nothing = False Then
 
                 ' Both columns are added only if absent. Mensaje is the column the closing
@@ -184,7 +184,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
 
         Try
 
-            carga_dtFacturasCanceladas()
+            dtFacturas = carga_dtFacturasCanceladas()
             If dtFacturas Is Nothing = False Then
 
                 If Not dtFacturas.Columns.Contains("EstatusImportacion") Then
@@ -605,8 +605,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 dtFacturas = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(SQLSelectHeader, _DalvatixConnectionString, 120)
 
                 ' The return value is set only when the series book is found. Otherwise the
-                ' function returns Nothing and dtFacturas keeps whatever table it held before.
-                ' The caller ignores the return value and reads dtFacturas.
+                ' function returns Nothing, which the caller stores in dtFacturas.
                 carga_dtFacturas = dtFacturas
             End If
         Catch ex As Exception
