@@ -85,7 +85,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
 
                     Dim filteredFacturasDT As DataTable = dtFacturasPdtesContabilizar.Clone
                     'aplica filtro manualmente, porque por la logica de los querys que necesitamos es complicado
-                    Dim foundRows As DataRow() = dtFacturasPdtesContabilizar.Select("Observaciones10 = '" & ConfigInfo.CveFiltroFacturasAPolizas & "'")
+                    Dim foundRows As DataRow() = dtFacturasPdtesContabilizar.Select("Observaciones10 = '" & ConfigInfo.CveFiltroFacturasAPolizas.Replace("'", "''") & "'")
 
                     If (Not (foundRows) Is Nothing) AndAlso (foundRows.Count > 0) Then
 
