@@ -335,7 +335,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                     ' The entry must balance to the cent. Example: 1160.00 credited to the client
                     ' against 1000.00 taxable income plus 160.00 IVA charged gives 1160.00 on each
                     ' side. Rounding to 2 decimals hides differences below half a cent.
-                    Dim rowsMovimientosF As DataRow() = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & FolioPoliza)
+                    Dim rowsMovimientosF As DataRow() = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & FolioPoliza & " AND MesProceso=" & Month(fechaPoliza_) & " AND AnioProceso=" & Year(fechaPoliza_))
                     Dim SumacargosE As Double = 0
                     Dim SumaAbonosE As Double = 0
                     For m As Integer = 0 To rowsMovimientosF.Length - 1 Step 1
