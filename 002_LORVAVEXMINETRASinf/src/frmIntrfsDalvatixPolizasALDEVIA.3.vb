@@ -422,9 +422,9 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
 
                 'Valida si la Poliza quedo balanceada (Cargos y Abonos deben dar Cero en total)
                 Dim RowsMovtosByFolio() As DataRow
-                ' Every header row carrying this folio counts, so movements added earlier under
-                ' the same folio also count toward the balance.
-                RowsMovtosByFolio = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & PolizaFolio)
+                ' Every header row carrying this folio in this entry's period counts; entries of
+                ' other periods with the same folio number are left out.
+                RowsMovtosByFolio = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & PolizaFolio & " AND MesProceso=" & DateAndTime.Month(fechaPoliza_) & " AND AnioProceso=" & DateAndTime.Year(fechaPoliza_))
 
                 Dim SumCargos As Double = 0.0
                 Dim SumCreditos As Double = 0.0

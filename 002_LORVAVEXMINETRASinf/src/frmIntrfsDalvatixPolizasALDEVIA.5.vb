@@ -237,9 +237,9 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                                                     If(StatusFactura = "F", 0, 1),
                                                     False)
 
-            ' Only rows with the main folio are summed. The auxiliary entry written under
-            ' folioPolizaAux is not part of this balance check.
-            Dim rowsPoliza() As DataRow = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & folioPoliza)
+            ' Only rows with the main folio in this entry's period are summed. The auxiliary
+            ' entry written under folioPolizaAux is not part of this balance check.
+            Dim rowsPoliza() As DataRow = ePoliza_Dataset.HeaderTable.Select("FolioPoliza=" & folioPoliza & " AND MesProceso=" & DateAndTime.Month(fechaPoliza_) & " AND AnioProceso=" & DateAndTime.Year(fechaPoliza_))
             Dim totCargos As Double = 0
             Dim totAbonos As Double = 0
             Dim cx As Integer
