@@ -88,9 +88,9 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
 
     Private Sub btnProcess_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnProcess.ItemClick
         Me.Cursor = Cursors.WaitCursor
-        ' After a completed run these buttons stay disabled. They are re-enabled only when
-        ' there is nothing to process or an exception is caught. The early exits after a
-        ' failed check also leave them disabled, while Finally always resets the cursor.
+        ' After a completed run these buttons stay disabled. They are re-enabled when there
+        ' is nothing to process, when a check stops the run early or when an exception is
+        ' caught, while Finally always resets the cursor.
         btnViewInvoices.Enabled = False
         btnViewCancelInvoices.Enabled = False
         btnProcess.Enabled = False
@@ -106,16 +106,25 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                 If ValidaConfigGral() = False Then
                     MessageBox.Show("No se ejecutó ningún Proceso.", "",
                                     MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    btnViewInvoices.Enabled = True
+                    btnViewCancelInvoices.Enabled = True
+                    btnProcess.Enabled = True
                     Exit Sub
                 End If
                 If carga_dtClientes() = False Then
                     MessageBox.Show("No se ejecutó ningún Proceso.", "",
                                     MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    btnViewInvoices.Enabled = True
+                    btnViewCancelInvoices.Enabled = True
+                    btnProcess.Enabled = True
                     Exit Sub
                 End If
                 If carga_dtProductos() = False Then
                     MessageBox.Show("No se ejecutó ningún Proceso.", "",
                                     MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    btnViewInvoices.Enabled = True
+                    btnViewCancelInvoices.Enabled = True
+                    btnProcess.Enabled = True
                     Exit Sub
                 End If
                 carga_dtFacturasDetalles()
