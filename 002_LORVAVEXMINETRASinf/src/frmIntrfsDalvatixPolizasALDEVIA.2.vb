@@ -155,8 +155,9 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                     Dim rowsNCC() As DataRow = dtFacturas.Select("IsCancelled = 1")
                     CicloPrincipal_Notas("C", rowsNCC)
                     ePoliza_Dataset.Update()
-                    MessageBox.Show(
-                        "Proceso terminado con éxito. En la columna Mensaje," & vbCrLf & "usted puede ver el status de cada Nota de Crédito procesada.", "",
+                    MessageBox.Show(IIf(HasAnError = 0,
+                        "Proceso terminado con éxito. En la columna Mensaje," & vbCrLf & "usted puede ver el status de cada Nota de Crédito procesada.",
+                        "El proceso ha terminado " & vbCrLf & "Verificar la informacion de la columna mensaje. "), "",
                         MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
                 ' These flags start False for each run, so a warning appears only when a

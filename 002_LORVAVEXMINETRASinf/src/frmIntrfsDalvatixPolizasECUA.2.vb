@@ -330,8 +330,9 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
 
                     ePoliza_Dataset.Update()
 
-                    MessageBox.Show("Proceso terminado con éxito. En la columna Mensaje," & vbCrLf &
-                                    "usted puede ver el status de cada Nota de Crédito procesada.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show(IIf(HasAnError > 0, "El proceso ha terminado. " & vbCrLf & "Verificar la informacion de la columna mensaje. ",
+                                    "Proceso terminado con éxito. En la columna Mensaje," & vbCrLf &
+                                    "usted puede ver el status de cada Nota de Crédito procesada."), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
 
                 If lMsjeCveCtaClienteVacia Then
