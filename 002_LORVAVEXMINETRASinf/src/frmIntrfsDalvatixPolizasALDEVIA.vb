@@ -101,10 +101,12 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
             PolicyConfigInfo = New LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.InternalBooks.CLS_PolicyConfigInfo
             cxc_PolicyConfigBAL = New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL
             PolicyConfigInfo = cxc_PolicyConfigBAL.GetCapturaPolizaCxC_CxP("PolizaCxC")
-            ' On this path the form stays open, but the capture id, entry date and filter labels
-            ' below are left unset.
+            ' Like the checks above, this closes the form before the capture id, entry date and
+            ' filter labels below are set.
             If PolicyConfigInfo Is Nothing Then
                 MessageBox.Show("No está configurada la Pantalla de Pólizas clave: 'PolizaCxC'")
+                Me.Dispose()
+                Me.Close()
                 Exit Sub
             End If
 

@@ -82,6 +82,8 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
             If PolicyConfigInfo Is Nothing Then
 
                 MessageBox.Show("No está configurada la Pantalla de Pólizas clave: 'PolizaCxC'")
+                Me.Dispose()
+                Me.Close()
                 Exit Sub
             End If
             idCaptura_PolizaCxC = PolicyConfigInfo.Id
