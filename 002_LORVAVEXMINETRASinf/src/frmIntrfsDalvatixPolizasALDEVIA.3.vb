@@ -177,7 +177,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
 
             For Each Row As DataRow In RowsCiclo
 
-                SetProgramMessage(String.Format("Procesando nota de credito {0} de {1}...", index, RowsCiclo.Length))
+                SetProgramMessage(String.Format("Procesando nota de credito {0} de {1}...", Array.IndexOf(RowsCiclo, Row) + 1, RowsCiclo.Length))
                 Application.DoEvents()
 
                 'Checa que la Nota No exista: si ya existe la salta

@@ -22,11 +22,11 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
    Private Sub CicloPrincipal_Facturas(ByVal StatusFactura As String, ByVal RowsCiclo() As DataRow)
       Try
 
-         ' ct advances only after an entry is written, so skipped rows do not move the progress
-         ' counter.
+         ' ct advances only after an entry is written; the progress message shows the row's
+         ' position in the batch.
          Dim ct = 1
          For Each dr As DataRow In RowsCiclo
-            SetProgramMessage(String.Format("Procesando factura {0} de {1}...", ct, RowsCiclo.Length))
+            SetProgramMessage(String.Format("Procesando factura {0} de {1}...", Array.IndexOf(RowsCiclo, dr) + 1, RowsCiclo.Length))
             System.Windows.Forms.Application.DoEvents()
 
             ' The book is loaded once, from the first row's BookId, and reused for every later row

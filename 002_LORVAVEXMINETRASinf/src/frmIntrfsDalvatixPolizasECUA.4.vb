@@ -47,10 +47,9 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
             Dim t As Integer = 0
             For Each ddRow As DataRow In RowsCiclo
 
-                ' t only advances after a successful import at the end of the loop. The counter
-                ' therefore shows notes imported so far, starting at 0, and skipped rows never
-                ' move it.
-                SetProgramMessage($"Procesando nota de credito {t} de {RowsCiclo.Length}...")
+                ' t only advances after a successful import at the end of the loop; the progress
+                ' message shows the note's position in the batch.
+                SetProgramMessage($"Procesando nota de credito {Array.IndexOf(RowsCiclo, ddRow) + 1} de {RowsCiclo.Length}...")
                 Application.DoEvents()
 
                 'VALIDACION para verificar si ya esta IMPORTADA ... por modo de lOperacion ( C- nota cancelada ) ( F - nota facturada )

@@ -11,8 +11,8 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
 #Region "Poliza Especial"
     Private Sub CicloPrincipal_FacturasPolizaEspecial(ByVal StatusFactura As String,
                                                       ByVal RowsCiclo() As DataRow)
-        ' The counter advances only when an entry balances and is recorded. Skipped and unbalanced
-        ' rows leave the progress number unchanged.
+        ' The counter advances only when an entry balances and is recorded; the progress message
+        ' shows the row's position in the batch.
         Dim iteraLenght As Integer = 1
 
         Try
@@ -24,7 +24,7 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
             For Each r_eBook_Facturas As DataRow In RowsCiclo
 
                 ' DoEvents lets the progress message repaint during the loop.
-                SetProgramMessage(String.Format("Procesando factura {0} de {1}...", iteraLenght, RowsCiclo.Length))
+                SetProgramMessage(String.Format("Procesando factura {0} de {1}...", Array.IndexOf(RowsCiclo, r_eBook_Facturas) + 1, RowsCiclo.Length))
                 Application.DoEvents()
 
                 'Prefactura -> BOOK

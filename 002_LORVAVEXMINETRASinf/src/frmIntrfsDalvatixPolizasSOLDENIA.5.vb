@@ -36,8 +36,8 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
             ConfiguracionPolizaSoldeniaInfo = ConfiguracionPolizaSoldeniaBAL.GetEntityObject("N")
 
             For Each contador As DataRow In RowsCiclo
-                SplashScreenManager1.SetWaitFormDescription(String.Format("Procesando nota de credito {0} de {1}...", a, RowsCiclo.Length))
-                Me.SetProgramMessage(String.Format("Procesando nota de credito {0} de {1}...", a, RowsCiclo.Length))
+                SplashScreenManager1.SetWaitFormDescription(String.Format("Procesando nota de credito {0} de {1}...", Array.IndexOf(RowsCiclo, contador) + 1, RowsCiclo.Length))
+                Me.SetProgramMessage(String.Format("Procesando nota de credito {0} de {1}...", Array.IndexOf(RowsCiclo, contador) + 1, RowsCiclo.Length))
                 ' DoEvents repaints the splash and the form between rows, but it also lets other
                 ' UI events run in the middle of the loop.
                 Windows.Forms.Application.DoEvents()
