@@ -30,8 +30,8 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
     ''' <summary>
     ''' Returns "" when every detail line of the invoice passes. Otherwise it returns the message
     ''' for the first failing line and checks no further lines. An invoice with no detail rows fails
-    ''' with "Factura no tiene Conceptos". After an exception the message box is the only report,
-    ''' and the function returns "".
+    ''' with "Factura no tiene Conceptos". After an exception the message is shown and also
+    ''' returned, so the invoice is rejected.
     ''' </summary>
     Private Function valida_ConceptosFactura(idEncabezadoFactura) As String
         Dim msjeError As String = ""
@@ -157,6 +157,7 @@ Partial Public Class frmIntrfsDalvatixPolizasECUA
 
         Catch ex As Exception
             MessageBox.Show("validaConceptosFactura: " & ex.Message)
+            msjeError = "validaConceptosFactura: " & ex.Message
         End Try
 
         Return msjeError
