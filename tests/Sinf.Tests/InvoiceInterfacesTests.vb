@@ -89,6 +89,40 @@ Public Class InvoiceInterfacesTests
         ' The patient's invoice also moves its total from the patient's account to the patients' balance, in the clinic's journal.
         Dim paciente = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito FROM [{0}] WHERE NumPoliza = {1} AND num_doc > 0", clinica.HeaderTableName, filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("NUM_DOC")) = docs.Keys.First())("FolioNumber")), Cs())
         Assert.Equal({"0000123:0:116", "9999999:116:0"}, paciente.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)))).OrderBy(Function(x) x))
+
+        ' An invoice of the next month and an unbalanced one of this month (charged 150 for 100 + 16) that draw the same folio
+        ' number from their months' folio series: only the unbalanced entry is refused; the next month's keeps its lines.
+        Dim siguiente = fecha.AddMonths(1), n = Function(sql As String) If(IsDBNull(Scalar(sql)), 0, CInt(Scalar(sql)))
+        Dim igual = {fecha, siguiente}.Max(Function(m) Math.Max(n("SELECT MAX(NextFol) FROM dbMatricula WHERE Serie = '" & m.ToString("yyMM") & "'"),
+                                                               n(String.Format("SELECT MAX(FolioPoliza) FROM ePoliza WHERE AnioProceso = {0} AND MesProceso = {1}", m.Year, m.Month)) + 1))
+        For Each m In {fecha, siguiente}
+            If n("SELECT COUNT(*) FROM dbMatricula WHERE Serie = '" & m.ToString("yyMM") & "'") = 0 Then SqlHelper.ExecuteNonQuery("INSERT INTO dbMatricula (Descripcion, NextFol, Serie) VALUES ('Polizas', 0, '" & m.ToString("yyMM") & "')", Cs())
+            SqlHelper.ExecuteNonQuery(String.Format("UPDATE dbMatricula SET NextFol = {0} WHERE Serie = '{1}'", igual, m.ToString("yyMM")), Cs())
+        Next
+        Dim nuevos As New List(Of Integer)
+        For Each caso In {(siguiente, 116), (fecha, 150)}
+            Dim numDoc = DalvatixStampingTests.NewOperacion(s).Id
+            Dim folio = CInt(Scalar("SELECT COALESCE(MAX(FolioNumber), 0) + 1 FROM [" & book.HeaderTableName & "]"))
+            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, IsCancelled = 0, TotalAPagar = {6}, GranTotal = {6}, IvaCalculado = 16, numIVA = 16, Descuento = 0, ISHImporte = 0, Propina = 0, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', NombreComercial = 'PACIENTE', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
+                book.HeaderTableName, folio, s.Serie, rfc, caso.Item1, numDoc, caso.Item2), Cs())
+            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}', Importe = 100 WHERE NUM_DOC = {2}", book.DetailTableName, prod, numDoc), Cs())
+            nuevos.Add(numDoc)
+        Next
+        mensajes = Dialogos.Ejecuta("ECUA_INTFACT", Sub(f)
+                                                       DirectCast(Miembro(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
+                                                       DirectCast(Miembro(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = siguiente
+                                                       Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
+                                                       tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = 1)
+                                                       Dim series = DirectCast(Miembro(f, "SerieFacturas"), ComboBox)
+                                                       series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = s.Serie)
+                                                       DirectCast(Miembro(f, "btnViewInvoices"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                       DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                       filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                   End Sub)
+        Dim mensaje = Function(numDoc As Integer) filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("NUM_DOC")) = numDoc)("Mensaje").ToString()
+        Assert.Equal("<SI> Importada Folio: " & igual, mensaje(nuevos(0)))
+        Assert.Contains("pólizaDescuadrada", mensaje(nuevos(1)))
+        Assert.Equal(3, CInt(Scalar(String.Format("SELECT COUNT(*) FROM ePoliza WHERE FolioPoliza = {0} AND AnioProceso = {1} AND MesProceso = {2} AND num_doc > 0", igual, siguiente.Year, siguiente.Month))))
     End Sub
 
     <Fact>
@@ -116,6 +150,36 @@ Public Class InvoiceInterfacesTests
         Assert.StartsWith("<SI> Importada Folio: ", fila("Mensaje").ToString())
         Assert.Equal(fila("cxcFolioPoliza").ToString(), Scalar("SELECT cxcFolioPoliza FROM [" & c.Book.HeaderTableName & "] WHERE NUM_DOC = " & c.NumDoc).ToString())
         Assert.StartsWith("Proceso terminado con éxito.", mensajes.Last())
+    End Sub
+
+    <Fact>
+    Public Sub AldeviaInvoices_FromCOPA_INTFACT_AnInvoiceWithoutProductLinesIsSkipped_AndTheNextOneIsStillPosted()
+        SinfCoreVariantsTests.Factura("ALV")
+        Dim s = DalvatixStampingTests.Setup("ALW")
+        s.OperationType = 1 : Call New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.CLS_SerieBAL With {.ConnectionString = Cs()}.Save(s, False)
+        Dim sinLineas As SinfCoreVariantsTests.Caso = Nothing, c As SinfCoreVariantsTests.Caso = Nothing, filas As DataTable = Nothing, mostrada = ""
+        Dim mensajes = Dialogos.Ejecuta("COPA_INTFACT", Sub(f)
+                                                           Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
+                                                           tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = 1)
+                                                           ' Two issued invoices of the series shown; the first has lost its product lines.
+                                                           mostrada = DirectCast(Miembro(f, "SerieFacturas"), ComboBox).Text
+                                                           sinLineas = SinfCoreVariantsTests.Factura(mostrada)
+                                                           SqlHelper.ExecuteNonQuery("DELETE FROM [" & sinLineas.Book.DetailTableName & "] WHERE NUM_DOC = " & sinLineas.NumDoc, Cs())
+                                                           c = SinfCoreVariantsTests.Factura(mostrada)
+                                                           DirectCast(Miembro(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                           DirectCast(Miembro(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = c.Fecha
+                                                           DirectCast(Miembro(f, "btnViewInvoices"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                           filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                           If filas IsNot Nothing Then DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                       End Sub)
+        Assert.True(filas IsNot Nothing, mostrada & ": " & String.Join(" | ", mensajes))
+        ' The invoice without lines is refused on its row and nothing of it is saved; the run goes on to the next invoice.
+        Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = sinLineas.Folio)
+        Assert.Equal("Factura no tiene productos", fila("Mensaje").ToString())
+        Assert.False(CBool(fila("EstatusImportacion")))
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM ePoliza WHERE ReferenciaMovto LIKE '%/" & mostrada & sinLineas.Folio & " %' AND num_doc > 0")))
+        fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("FolioNumber")) = c.Folio)
+        Assert.StartsWith("<SI> Importada Folio: ", fila("Mensaje").ToString())
     End Sub
 
 End Class
