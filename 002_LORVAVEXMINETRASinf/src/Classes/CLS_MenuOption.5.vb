@@ -34,8 +34,7 @@ Partial Public Class CLS_MenuOption
             'Consulta SQl
             resDT = SqlHelper.ExecuteDatatable("SELECT " & "CveCtaRetencCXC" & " FROM " & nBook.HeaderTableName & " WHERE Codigo = '" & If(CodigoRetencion, "").Replace("'", "''") & "'" & " AND num_doc>0", CONFIG.SystemConnectionString)
             ' When no row has this code with num_doc above zero, the result is an empty string.
-            ' When an exception is caught, the function ends without a Return, so the caller gets
-            ' Nothing.
+            ' An exception is shown and passed on to the caller.
             If (Not (resDT Is Nothing)) AndAlso (resDT.Rows.Count > 0) Then
                 result = resDT.Rows(0)("CveCtaRetencCXC").ToString.Trim
             End If
@@ -46,6 +45,7 @@ Partial Public Class CLS_MenuOption
         Catch ex As Exception
             ' The message shows this method's name so the failing lookup can be identified.
             MessageBox.Show("obtenerCuentaRetencionCXC: " & ex.Message)
+            Throw
         End Try
     End Function
 
