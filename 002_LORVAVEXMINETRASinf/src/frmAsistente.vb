@@ -305,6 +305,9 @@ Public Class frmAsistente
             Try
                 CtrL_ClientesCtaAltaAutomatica1.Save()
 
+                If CtrL_ProductosCtaAltaAutomatica1 IsNot Nothing Then
+                    CtrL_ProductosCtaAltaAutomatica1.Dispose()
+                End If
                 CtrL_ProductosCtaAltaAutomatica1 = New CTRL_ClientesCtaAltaAutomatica
                 With CtrL_ProductosCtaAltaAutomatica1
                     .Dock = DockStyle.Fill
