@@ -76,7 +76,7 @@ Partial Public Class frmChequesEmision02
     ' The cheque amount follows the grid's CantPagarProv sum while it is positive.
     Private Sub MuestraSumaCheque()
         Dim sumCheq As Double = GridView.Columns("CantPagarProv").SummaryItem.SummaryValue
-        If sumCheq > 0 Then MontoChequeTextBox.Text = sumCheq.ToString("0,0.00") : MontoChequeTextBox.Tag = sumCheq
+        If sumCheq > 0 Then MontoChequeTextBox.Text = sumCheq.ToString("#,0.00") : MontoChequeTextBox.Tag = sumCheq
     End Sub
 
     Private Sub GridView_DoubleClick(sender As Object, e As EventArgs) Handles GridView.DoubleClick
