@@ -105,7 +105,7 @@ Partial Public Class frmChequesEmision02
     Private Function EmiteCheque(ByRef r As DataRow) As Boolean
         Dim cve As String = ChequeraTextBox.Text.Trim
         Dim id As String = If(ChequeraTextBox.Tag Is Nothing, "", ChequeraTextBox.Tag.ToString.Trim)
-        If id = "" Then id = New CLS_ChequerasBAL().GetChequeraInfo(cve).Id
+        If id = "" OrElse id = "0" Then id = New CLS_ChequerasBAL().GetChequeraInfo(cve).Id
         r = GridView.GetDataRow(0)
         Dim uuid() As DataRow = If(dtMovtos_NoSaldados Is Nothing, Nothing, dtMovtos_NoSaldados.Select(String.Format("NumReferencia = {0} and UUIDxml <> ''", CLng(r("NumFactura")))))
         Return New CLS_GeneracChequesBAL().EmisionCheque(cve, id, FolioChequePrevioTextBox.Text.Trim, PolizaChequeTextBox.Text.Trim, r("CveBen18"),
