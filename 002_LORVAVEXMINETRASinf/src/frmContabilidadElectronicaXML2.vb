@@ -689,7 +689,7 @@ Public Class frmContabilidadElectronicaXML2
             ' The table name is resolved through GetHeaderTableName rather than used as written.
             Dim strTable As String = GetHeaderTableName("cxpTab20")
             Dim strSelect As String = "SELECT * FROM " & strTable
-            strSelect &= " WHERE CveCon20=" & CveCtaContable_Chequera & " AND num_doc>0"
+            strSelect &= " WHERE CveCon20='" & Replace(CStr(CveCtaContable_Chequera), "'", "''") & "' AND num_doc>0"
             Dim dtChequeras As DataTable = SqlHelper.ExecuteDatatable(strSelect, CONFIG.SystemConnectionString)
             If dtChequeras IsNot Nothing AndAlso dtChequeras.Rows.Count > 0 Then
                 ConfigChequera = dtChequeras.Rows(0)("NumCta20").ToString.Trim()
