@@ -363,6 +363,9 @@ Partial Public Class frmChequesEmision02
         End Try
     End Function
 
+    ' Account whose supplier data last filled the transfer destination fields.
+    Private m_CveCtaTransferencia As String = ""
+
     Private Function CveCuentaTextEdit_Valida() As Boolean
         Try
             Dim ClaveCuenta As String = ""
@@ -424,7 +427,14 @@ Partial Public Class frmChequesEmision02
                 End If
 
                 ' Destination fields are filled from the supplier only while blank, so values
-                ' already set are kept when the account is validated again.
+                ' already set are kept when the same account is validated again. Another
+                ' account clears them first, so they are not the previous supplier's.
+                If m_CveCtaTransferencia <> "" AndAlso m_CveCtaTransferencia <> ClaveCuenta Then
+                    m_Transferencia.CuentaDestino = ""
+                    m_Transferencia.BancoDestinoNacional = ""
+                    m_Transferencia.BancoDestinoExtanjero = ""
+                End If
+                m_CveCtaTransferencia = ClaveCuenta
                 If m_Transferencia.CuentaDestino.ToString.Trim = "" Then
                     If oDtSupplier IsNot Nothing AndAlso oDtSupplier.Rows.Count > 0 Then
                         m_Transferencia.CuentaDestino = oDtSupplier.Rows(0).Item("CtaDestSAT").ToString.Trim

@@ -67,6 +67,7 @@ Partial Public Class frmChequesEmision02
 
                 'PROPIEDADES DE TRANSFERENCIAS
                 m_Transferencia = New CLS_TransferenciaInfo
+                m_CveCtaTransferencia = ""
                 With m_Transferencia
                     .EsTransferencia = datosCheques(0)("EsTransferencia").ToString.Trim
                     .BancoDestinoExtanjero = datosCheques(0)("BancoDestExt").ToString.Trim
