@@ -149,6 +149,16 @@ Public Class SinfOptionsTests
         Dim folio = CInt(Scalar("SELECT FolioPoliza FROM cxcAnticipos WHERE NUM_DOC = " & doc))
         Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito, FolioPoliza FROM ePoliza WHERE CveCtaContable IN ('{0}', '{1}') ORDER BY Cargo DESC", banco, cliente), Cs())
         Assert.Equal({banco & ":500:0:" & folio, cliente & ":0:500:" & folio}, t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)), CInt(r(3)))).ToArray())
+
+        ' Reposting replaces its own entry only: last year's entry with the same folio stays.
+        Dim otro = Today.AddYears(-1)
+        LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer.Functions.InsertinBook("ePoliza", New List(Of CLS_FieldValues) From {
+            New CLS_FieldValues("CveCtaContable", banco), New CLS_FieldValues("Cargo", 7), New CLS_FieldValues("Credito", 0), New CLS_FieldValues("FolioPoliza", folio),
+            New CLS_FieldValues("MesProceso", otro.Month), New CLS_FieldValues("AnioProceso", otro.Year), New CLS_FieldValues("FechaPoliza", otro)}, Nothing, Cs())
+        aviso = Dialogos.Ejecuta("SINFECUA_CXCANTICIPOS", Nothing, doc.ToString()).Last()
+        Assert.True(aviso.StartsWith("Asiento contable registrado correctamente"), aviso)
+        t = SqlHelper.ExecuteDatatable(String.Format("SELECT CveCtaContable, Cargo, Credito, FolioPoliza FROM ePoliza WHERE CveCtaContable IN ('{0}', '{1}') ORDER BY Cargo DESC", banco, cliente), Cs())
+        Assert.Equal({banco & ":500:0:" & folio, banco & ":7:0:" & folio, cliente & ":0:500:" & folio}, t.Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r(0), CDbl(r(1)), CDbl(r(2)), CInt(r(3)))).ToArray())
     End Sub
 
 End Class
