@@ -124,6 +124,9 @@ Public Class SinfProcessTests
         Assert.Equal("Proceso de Consolidación terminado con éxito.", mensajes.Last())
         Assert.Equal({cta & ":400:900:" & cons.IdCapturaContable}, Tabla("SELECT CveCtaContable, Cargo, FolioPolizaOriginal, IdCapturaContable FROM ePolizaCons WHERE CveCtaContable = '" & cta & "' AND num_doc > 0"))
         Assert.Equal({mes.Month & ":" & mes.Year}, Tabla("SELECT ConsolidaMesNum, ConsolidaAnioEn FROM EmpresasConsolida WHERE ClaveSINF = 'SINF' AND num_doc > 0"))
+        ' A second run replaces the copies of the first one instead of adding to them.
+        Assert.Equal("Proceso de Consolidación terminado con éxito.", Dialogos.Ejecuta("CONSOLIDA_EMPRESA", Nothing, "SINF").Last())
+        Assert.Equal({cta & ":400"}, Tabla("SELECT CveCtaContable, Cargo FROM ePolizaCons WHERE CveCtaContable = '" & cta & "' AND num_doc > 0"))
     End Sub
 
     <Fact>
