@@ -1211,41 +1211,7 @@ Public Class frmImportaSINF
                                 ' the change. Then the totals restart with the current row.
                                 If CuentaPrincipal <> CTANew Then
 
-                                    Dim RowPoliza As DataRow = BookImportar_Dataset.HeaderTable.NewRow()
-                                    RowPoliza("CVEBUSQUEDA1") = "DIA"
-                                    RowPoliza("CVEBUSQUEDA2") = "DIA"
-                                    RowPoliza("NUMPOLIZA") = 0
-                                    RowPoliza("FechaPOLIZA") = FechaApertura
-                                    RowPoliza("REFERPOLIZA") = "PÓLIZA DE APERTURA ***AUTOMÁTICA*** [DICIEMBRE_" & AnioPolizaApertura & "]"
-                                    RowPoliza("DescripCuenta") = CLS_ImportaPolizaBAL.obtenDescripcionCuenta(CuentaPrincipal)
-                                    RowPoliza("FolioPoliza") = CuentaPoliza
-                                    RowPoliza("idCapturaContable") = "1"
-                                    RowPoliza("MesProceso") = 12
-                                    RowPoliza("AnioProceso") = AnioPolizaApertura
-                                    RowPoliza("MesSinfExport") = 0
-                                    RowPoliza("NUMMOVIMIENTO") = 0
-                                    RowPoliza("CVECTACONTABLE") = CuentaPrincipal
-                                    RowPoliza("CVEDEPARTAMENTO") = NumDepto
-
-                                    RowPoliza("REFERENCIAMOVTO") = "AJUSTE AUTOMÁTICO CUENTA: " & CuentaPrincipal
-                                    RowPoliza("NUMREFERENCIA") = 0
-
-
-                                    ' The adjustment takes the opposite side of the net. Debe 1000
-                                    ' and Haber 400 give Credito 600. Debe 300 and Haber 900 give
-                                    ' Cargo 600. Equal totals leave both columns unset.
-                                    Dim Ajuste As Double = DebeTotal - HaberTotal
-
-                                    If DebeTotal > HaberTotal Then
-                                        RowPoliza("Credito") = Math.Abs(Ajuste)
-                                    End If
-
-                                    If HaberTotal > DebeTotal Then
-                                        RowPoliza("Cargo") = Math.Abs(Ajuste)
-                                    End If
-
-
-                                    BookImportar_Dataset.HeaderTable.Rows.Add(RowPoliza)
+                                    AgregaAjusteApertura(CuentaPrincipal, NumDepto, DebeTotal, HaberTotal, CuentaPoliza, FechaApertura, AnioPolizaApertura)
 
                                     'Reinicio de Variables globales
 
@@ -1303,29 +1269,7 @@ Public Class frmImportaSINF
                         Dim NumDeptoUltimo As String = DtPolizasDeApertura.Rows(DtPolizasDeApertura.Rows.Count - 1)("NumDep14").ToString.Trim
                         If Len(NumDeptoUltimo) = 1 Then NumDeptoUltimo = "0" & NumDeptoUltimo
 
-                        Dim RowAjusteFinal As DataRow = BookImportar_Dataset.HeaderTable.NewRow()
-                        RowAjusteFinal("CVEBUSQUEDA1") = "DIA"
-                        RowAjusteFinal("CVEBUSQUEDA2") = "DIA"
-                        RowAjusteFinal("NUMPOLIZA") = 0
-                        RowAjusteFinal("FechaPOLIZA") = FechaApertura
-                        RowAjusteFinal("REFERPOLIZA") = "PÓLIZA DE APERTURA ***AUTOMÁTICA*** [DICIEMBRE_" & AnioPolizaApertura & "]"
-                        RowAjusteFinal("DescripCuenta") = CLS_ImportaPolizaBAL.obtenDescripcionCuenta(CuentaPrincipal)
-                        RowAjusteFinal("FolioPoliza") = CuentaPoliza
-                        RowAjusteFinal("idCapturaContable") = "1"
-                        RowAjusteFinal("MesProceso") = 12
-                        RowAjusteFinal("AnioProceso") = AnioPolizaApertura
-                        RowAjusteFinal("MesSinfExport") = 0
-                        RowAjusteFinal("NUMMOVIMIENTO") = 0
-                        RowAjusteFinal("CVECTACONTABLE") = CuentaPrincipal
-                        RowAjusteFinal("CVEDEPARTAMENTO") = NumDeptoUltimo
-                        RowAjusteFinal("REFERENCIAMOVTO") = "AJUSTE AUTOMÁTICO CUENTA: " & CuentaPrincipal
-                        RowAjusteFinal("NUMREFERENCIA") = 0
-
-                        Dim AjusteFinal As Double = DebeTotal - HaberTotal
-                        If DebeTotal > HaberTotal Then RowAjusteFinal("Credito") = Math.Abs(AjusteFinal)
-                        If HaberTotal > DebeTotal Then RowAjusteFinal("Cargo") = Math.Abs(AjusteFinal)
-
-                        BookImportar_Dataset.HeaderTable.Rows.Add(RowAjusteFinal)
+                        AgregaAjusteApertura(CuentaPrincipal, NumDeptoUltimo, DebeTotal, HaberTotal, CuentaPoliza, FechaApertura, AnioPolizaApertura)
 
                         ' A single Update saves both the balance-based rows and the adjustment
                         ' rows.
@@ -1354,6 +1298,47 @@ Public Class frmImportaSINF
             Me.Cursor = Cursors.Default
 
         End Try
+
+    End Sub
+
+    ''' <summary>Adds the adjustment row of one account to the opening entry.</summary>
+    Private Sub AgregaAjusteApertura(CuentaPrincipal As String, NumDepto As String, DebeTotal As Double, HaberTotal As Double, CuentaPoliza As Integer, FechaApertura As Date, AnioPolizaApertura As String)
+
+        Dim RowPoliza As DataRow = BookImportar_Dataset.HeaderTable.NewRow()
+        RowPoliza("CVEBUSQUEDA1") = "DIA"
+        RowPoliza("CVEBUSQUEDA2") = "DIA"
+        RowPoliza("NUMPOLIZA") = 0
+        RowPoliza("FechaPOLIZA") = FechaApertura
+        RowPoliza("REFERPOLIZA") = "PÓLIZA DE APERTURA ***AUTOMÁTICA*** [DICIEMBRE_" & AnioPolizaApertura & "]"
+        RowPoliza("DescripCuenta") = CLS_ImportaPolizaBAL.obtenDescripcionCuenta(CuentaPrincipal)
+        RowPoliza("FolioPoliza") = CuentaPoliza
+        RowPoliza("idCapturaContable") = "1"
+        RowPoliza("MesProceso") = 12
+        RowPoliza("AnioProceso") = AnioPolizaApertura
+        RowPoliza("MesSinfExport") = 0
+        RowPoliza("NUMMOVIMIENTO") = 0
+        RowPoliza("CVECTACONTABLE") = CuentaPrincipal
+        RowPoliza("CVEDEPARTAMENTO") = NumDepto
+
+        RowPoliza("REFERENCIAMOVTO") = "AJUSTE AUTOMÁTICO CUENTA: " & CuentaPrincipal
+        RowPoliza("NUMREFERENCIA") = 0
+
+
+        ' The adjustment takes the opposite side of the net. Debe 1000
+        ' and Haber 400 give Credito 600. Debe 300 and Haber 900 give
+        ' Cargo 600. Equal totals leave both columns unset.
+        Dim Ajuste As Double = DebeTotal - HaberTotal
+
+        If DebeTotal > HaberTotal Then
+            RowPoliza("Credito") = Math.Abs(Ajuste)
+        End If
+
+        If HaberTotal > DebeTotal Then
+            RowPoliza("Cargo") = Math.Abs(Ajuste)
+        End If
+
+
+        BookImportar_Dataset.HeaderTable.Rows.Add(RowPoliza)
 
     End Sub
 
