@@ -50,30 +50,37 @@ Public Class InvoiceInterfacesTests
         Call New CLS_Book().VerifyBookStruct(New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza-CLINICA").GetBookStructure("Sinf.Tests"))
         Dim clinica = New CLS_Book().GetBook("ePoliza-CLINICA")
         If CInt(Scalar("SELECT COUNT(*) FROM dbPolicyConfig WHERE Id = 5")) = 0 Then SqlHelper.ExecuteNonQuery("INSERT INTO dbPolicyConfig (Id, BookId, Code, Name) VALUES (5, " & clinica.Id & ", 'PolizaClinica', 'Pólizas de la clínica')", Cs())
+        ' An issued invoice of the series for the client: its date, total and VAT, and one line of the product.
+        Dim factura = Function(dia As Date, total As Double, ivaFactura As Double, importe As Double)
+                          Dim numDoc = DalvatixStampingTests.NewOperacion(s).Id
+                          Dim folio = CInt(Scalar("SELECT COALESCE(MAX(FolioNumber), 0) + 1 FROM [" & book.HeaderTableName & "]"))
+                          SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, IsCancelled = 0, TotalAPagar = {6}, GranTotal = {6}, IvaCalculado = {7}, numIVA = 16, Descuento = 0, ISHImporte = 0, Propina = 0, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', NombreComercial = 'PACIENTE', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
+                              book.HeaderTableName, folio, s.Serie, rfc, dia, numDoc, total, ivaFactura), Cs())
+                          SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}', Importe = {2} WHERE NUM_DOC = {3}", book.DetailTableName, prod, importe, numDoc), Cs())
+                          Return (numDoc:=numDoc, folio:=folio)
+                      End Function
         ' Two issued invoices of 100 + 16% VAT (the second 200 + 32) for the client, of the product; the first is a patient's.
         Dim docs As New Dictionary(Of Integer, Integer)
         For Each importe In {100, 200}
-            Dim numDoc = DalvatixStampingTests.NewOperacion(s).Id
-            Dim folio = CInt(Scalar("SELECT COALESCE(MAX(FolioNumber), 0) + 1 FROM [" & book.HeaderTableName & "]"))
-            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, IsCancelled = 0, TotalAPagar = {6}, GranTotal = {6}, IvaCalculado = {7}, numIVA = 16, Descuento = 0, ISHImporte = 0, Propina = 0, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', NombreComercial = 'PACIENTE', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
-                book.HeaderTableName, folio, s.Serie, rfc, fecha, numDoc, importe * 1.16, importe * 0.16), Cs())
-            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}', Importe = {2} WHERE NUM_DOC = {3}", book.DetailTableName, prod, importe, numDoc), Cs())
-            If docs.Count = 0 Then SqlHelper.ExecuteNonQuery(String.Format("INSERT INTO ecFactura (Folio, IdPaciente, TOT_Importe, FechaEmision) VALUES ({0}, '123', 116, '{1:yyyy-MM-dd}')", folio, fecha), Cs())
-            docs(numDoc) = importe
+            Dim nueva = factura(fecha, importe * 1.16, importe * 0.16, importe)
+            If docs.Count = 0 Then SqlHelper.ExecuteNonQuery(String.Format("INSERT INTO ecFactura (Folio, IdPaciente, TOT_Importe, FechaEmision) VALUES ({0}, '123', 116, '{1:yyyy-MM-dd}')", nueva.folio, fecha), Cs())
+            docs(nueva.numDoc) = importe
         Next
 
+        ' ECUA_INTFACT shows the series' invoices from the entry's date up to hasta and posts them; filas is its grid.
         Dim filas As DataTable = Nothing
-        Dim mensajes = Dialogos.Ejecuta("ECUA_INTFACT", Sub(f)
-                                                           DirectCast(Miembro(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
-                                                           DirectCast(Miembro(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
-                                                           Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
-                                                           tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = 1)
-                                                           Dim series = DirectCast(Miembro(f, "SerieFacturas"), ComboBox)
-                                                           series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = s.Serie)
-                                                           DirectCast(Miembro(f, "btnViewInvoices"), DevExpress.XtraBars.BarItem).PerformClick()
-                                                           DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
-                                                           filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
-                                                       End Sub)
+        Dim procesa = Function(hasta As Date) Dialogos.Ejecuta("ECUA_INTFACT", Sub(f)
+                                                                                  DirectCast(Miembro(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
+                                                                                  DirectCast(Miembro(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = hasta
+                                                                                  Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
+                                                                                  tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = 1)
+                                                                                  Dim series = DirectCast(Miembro(f, "SerieFacturas"), ComboBox)
+                                                                                  series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = s.Serie)
+                                                                                  DirectCast(Miembro(f, "btnViewInvoices"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                                                  DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                                                  filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                                              End Sub)
+        Dim mensajes = procesa(fecha)
         Assert.True(filas IsNot Nothing, String.Join(" | ", mensajes))
         For Each d In docs
             Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("NUM_DOC")) = d.Key)
@@ -101,24 +108,9 @@ Public Class InvoiceInterfacesTests
         Next
         Dim nuevos As New List(Of Integer)
         For Each caso In {(siguiente, 116), (fecha, 150)}
-            Dim numDoc = DalvatixStampingTests.NewOperacion(s).Id
-            Dim folio = CInt(Scalar("SELECT COALESCE(MAX(FolioNumber), 0) + 1 FROM [" & book.HeaderTableName & "]"))
-            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET IsGenerated = 1, IsCancelled = 0, TotalAPagar = {6}, GranTotal = {6}, IvaCalculado = 16, numIVA = 16, Descuento = 0, ISHImporte = 0, Propina = 0, FolioNumber = {1}, FolioSerie = '{2}', RFC = '{3}', NombreComercial = 'PACIENTE', InvoiceDate = '{4:yyyy-MM-dd}' WHERE NUM_DOC = {5}",
-                book.HeaderTableName, folio, s.Serie, rfc, caso.Item1, numDoc, caso.Item2), Cs())
-            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET ClaveProducto = '{1}', Importe = 100 WHERE NUM_DOC = {2}", book.DetailTableName, prod, numDoc), Cs())
-            nuevos.Add(numDoc)
+            nuevos.Add(factura(caso.Item1, caso.Item2, 16, 100).numDoc)
         Next
-        mensajes = Dialogos.Ejecuta("ECUA_INTFACT", Sub(f)
-                                                       DirectCast(Miembro(f, "FhaInicial"), DevExpress.XtraEditors.DateEdit).DateTime = fecha
-                                                       DirectCast(Miembro(f, "FhaFinal"), DevExpress.XtraEditors.DateEdit).DateTime = siguiente
-                                                       Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
-                                                       tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = 1)
-                                                       Dim series = DirectCast(Miembro(f, "SerieFacturas"), ComboBox)
-                                                       series.SelectedIndex = series.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) r("Series").ToString() = s.Serie)
-                                                       DirectCast(Miembro(f, "btnViewInvoices"), DevExpress.XtraBars.BarItem).PerformClick()
-                                                       DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
-                                                       filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
-                                                   End Sub)
+        mensajes = procesa(siguiente)
         Dim mensaje = Function(numDoc As Integer) filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("NUM_DOC")) = numDoc)("Mensaje").ToString()
         Assert.Equal("<SI> Importada Folio: " & igual, mensaje(nuevos(0)))
         Assert.Contains("pólizaDescuadrada", mensaje(nuevos(1)))
