@@ -364,7 +364,7 @@ Public Class CLS_PrivemexDepositosDAL
             End With
             lstDet.Add(lstDetail)
         Next
-        UpdateinBook(BookName, lstHdr, lstDet, PrivemexDepositosInfo.Id)
+        Return UpdateinBook(BookName, lstHdr, lstDet, PrivemexDepositosInfo.Id, Me.ConnectionString)
     End Function
 
     Public Function Exists(ByVal EntityObject As SinfCore.EntityObjects.CLS_PrivemexDepositosInfo) As Boolean
@@ -394,7 +394,7 @@ Public Class CLS_PrivemexDepositosDAL
                 Strquery &= String.Format("MontoDepositado = {0} and MontoRecibido = {1} and BancoReceptor = '{2}') {3}", EntityObject.MontoDepositado, EntityObject.MontoRecibido, EntityObject.BancoReceptor.Trim.Replace("'", "''"), vbNewLine)
                 Strquery &= String.Format("select cast(1 as bit) as [Exists] else select cast(0 as bit) as [Exists]")
 
-                Return CBool(SqlHelper.ExecuteScalar(Strquery, [GLOBAL].CONFIG.SystemConnectionString))
+                Return CBool(SqlHelper.ExecuteScalar(Strquery, Me.ConnectionString))
             Else : Throw New Exception("No se recibieron los parámetros correctos.")
             End If
         Catch ex As Exception
