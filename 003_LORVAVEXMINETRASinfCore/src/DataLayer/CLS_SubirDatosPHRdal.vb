@@ -121,60 +121,58 @@ Namespace DataLayer
                             .sucursal = CInt(Row("Sucursal"))
                         End If
 
-                        ' Balance columns are written as Numeric but read back through CInt, which
-                        ' drops the fraction with round-half-to-even. For example, 1234.5 reads as
-                        ' 1234 and 1235.5 reads as 1236, so a read-then-update cycle stores the
-                        ' rounded values.
+                        ' Balance columns are written as Numeric and read back through CDec, which
+                        ' keeps the fraction, so a read-then-update cycle stores the same values.
                         If Not IsDBNull(Row("Sal00")) Then
-                            .sal00 = CInt(Row("Sal00"))
+                            .sal00 = CDec(Row("Sal00"))
                         End If
 
                         If Not IsDBNull(Row("Ene")) Then
-                            .ene = CInt(Row("Ene"))
+                            .ene = CDec(Row("Ene"))
                         End If
 
                         If Not IsDBNull(Row("Feb")) Then
-                            .feb = CInt(Row("Feb"))
+                            .feb = CDec(Row("Feb"))
                         End If
 
                         If Not IsDBNull(Row("Mar")) Then
-                            .mar = CInt(Row("Mar"))
+                            .mar = CDec(Row("Mar"))
                         End If
 
                         If Not IsDBNull(Row("Abr")) Then
-                            .abr = CInt(Row("Abr"))
+                            .abr = CDec(Row("Abr"))
                         End If
 
                         If Not IsDBNull(Row("May")) Then
-                            .may = CInt(Row("May"))
+                            .may = CDec(Row("May"))
                         End If
 
                         If Not IsDBNull(Row("Jun")) Then
-                            .jun = CInt(Row("Jun"))
+                            .jun = CDec(Row("Jun"))
                         End If
 
                         If Not IsDBNull(Row("Jul")) Then
-                            .jul = CInt(Row("Jul"))
+                            .jul = CDec(Row("Jul"))
                         End If
 
                         If Not IsDBNull(Row("Ago")) Then
-                            .ago = CInt(Row("Ago"))
+                            .ago = CDec(Row("Ago"))
                         End If
 
                         If Not IsDBNull(Row("Sep")) Then
-                            .sep = CInt(Row("Sep"))
+                            .sep = CDec(Row("Sep"))
                         End If
 
                         If Not IsDBNull(Row("Oct")) Then
-                            .oct = CInt(Row("Oct"))
+                            .oct = CDec(Row("Oct"))
                         End If
 
                         If Not IsDBNull(Row("Nov")) Then
-                            .nov = CInt(Row("Nov"))
+                            .nov = CDec(Row("Nov"))
                         End If
 
                         If Not IsDBNull(Row("Dic")) Then
-                            .dic = CInt(Row("Dic"))
+                            .dic = CDec(Row("Dic"))
                         End If
 
                         If Not IsDBNull(Row("Ini")) Then
@@ -192,22 +190,22 @@ Namespace DataLayer
                             .cuentadepto = CInt(Row("CuentaDepto"))
                         End If
 
-                        ' The totals T00, Tmes, Tacu and TMesAnt go through the same CInt rounding
+                        ' The totals T00, Tmes, Tacu and TMesAnt go through the same CDec conversion
                         ' as the monthly balances.
                         If Not IsDBNull(Row("T00")) Then
-                            .t00 = CInt(Row("T00"))
+                            .t00 = CDec(Row("T00"))
                         End If
 
                         If Not IsDBNull(Row("Tmes")) Then
-                            .tmes = CInt(Row("Tmes"))
+                            .tmes = CDec(Row("Tmes"))
                         End If
 
                         If Not IsDBNull(Row("Tacu")) Then
-                            .tacu = CInt(Row("Tacu"))
+                            .tacu = CDec(Row("Tacu"))
                         End If
 
                         If Not IsDBNull(Row("TMesAnt")) Then
-                            .tmesant = CInt(Row("TMesAnt"))
+                            .tmesant = CDec(Row("TMesAnt"))
                         End If
 
                         If Not IsDBNull(Row("TnombreMes")) Then
@@ -417,12 +415,11 @@ Namespace DataLayer
             Try
                 Dim tableName As String = GetHeaderTableName(BookName)
                 If Not String.IsNullOrEmpty(tableName) Then
-                    ' Negation is its own inverse. A num_doc of 7 becomes -7 and disappears from
-                    ' reads, but a second call on the same account turns -7 back into 7 and the
-                    ' rows reappear. A row with num_doc 0 stays 0 and is never visible either way.
-                    ' @@RowCount counts every row matched, including ones that were already
-                    ' negative.
-                    Return CInt(SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", tableName, "Cuenta", idProceso), PROCNASA.GLOBAL.CONFIG.SystemConnectionString))
+                    ' Only live rows are negated. A num_doc of 7 becomes -7 and disappears from
+                    ' reads, and a second call on the same account leaves -7 as it is. A row with
+                    ' num_doc 0 stays 0 and is never visible either way.
+                    ' @@RowCount counts only the rows negated by this call.
+                    Return CInt(SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", tableName, "Cuenta", idProceso), PROCNASA.GLOBAL.CONFIG.SystemConnectionString))
                 End If
             Catch ex As Exception
                 Dim errmsg As String = String.Format("CLS_Config141H_E00113DAL.Delete: {0}", ex.Message)
