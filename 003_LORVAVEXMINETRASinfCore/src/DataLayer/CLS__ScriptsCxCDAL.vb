@@ -68,7 +68,7 @@ Public Class CLS__ScriptsCxCDAL
         Try
             Dim _Dt As DataTable = Nothing
             _Dt = SqlHelper.ExecuteDatatable("Select name From sysobjects Where name = 'SP_CXC_CreateCuentaContable'", PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
-            If _Dt Is Nothing Or _Dt.Rows.Count = 0 Then
+            If _Dt Is Nothing OrElse _Dt.Rows.Count = 0 Then
                 SqlHelper.ExecuteNonQuery(My.Resources.SP_CXC_CreateCuentaContable, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
             Else
                 SqlHelper.ExecuteNonQuery(My.Resources.SP_CXC_CreateCuentaContable.Replace("CREATE", "ALTER"), PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
