@@ -38,12 +38,14 @@ Public Class CLS__ScriptsSINFdal
         Try
             Dim dt As DataTable = Nothing
             dt = SqlHelper.ExecuteDatatable("EXECUTE sp_helpindex N'ePoliza'", CONFIG.SystemConnectionString)
-            ' When sp_helpindex gives no rows, this method creates no index.
+            ' When sp_helpindex gives no rows, the table has no index yet and this one is created.
             If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                 Dim rows() As DataRow = dt.Select("index_Name = 'CveCtaContable_NumReferencia'")
                 If rows IsNot Nothing AndAlso rows.Count = 0 Then
                     SqlHelper.ExecuteNonQuery("CREATE INDEX CveCtaContable_NumReferencia ON ePoliza (CveCtaContable,NumReferencia)", CONFIG.SystemConnectionString)
                 End If
+            Else
+                SqlHelper.ExecuteNonQuery("CREATE INDEX CveCtaContable_NumReferencia ON ePoliza (CveCtaContable,NumReferencia)", CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
             Dim msg As String = String.Format("CLS__ScriptsSINFdal.Execute_createIndex_Poliza_CveCtaContableNumReferencia: {0}", ex.Message)
