@@ -84,10 +84,10 @@ Namespace BusinessLayer
             If objReport Is Nothing Then
                 blnNewRecord = True
             Else
-                ' An existing report counts as outdated when its StoredProcedure text differs in
+                ' An existing report counts as outdated when its SQLStatement text differs in
                 ' any way from the current script, letter case included. That triggers the
                 ' delete-and-recreate path below.
-                blnNewRecord = (String.Compare(objReport.StoredProcedure, strVersion) <> 0)
+                blnNewRecord = (String.Compare(objReport.SQLStatement, strVersion) <> 0)
                 intReportId = objReport.Id
             End If
 
