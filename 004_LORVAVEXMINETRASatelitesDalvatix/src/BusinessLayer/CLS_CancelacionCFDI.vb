@@ -290,6 +290,7 @@ Namespace BusinessLayer
                         Return False
                     End If
 
+                    Return True
                 End If
 
                 Return False
@@ -795,9 +796,8 @@ Namespace BusinessLayer
                     Case CLS_GeneralConfigInfo.ePSECFDI.InvoiceOne
                         'Consulta Cancelaciones En Proceso InvoiceOne Por responder
                         If Not MOD_General.gGeneralConfig.CFDIEnProduccion Then
-                            ' The message box is modal, so in test mode the run waits here until
-                            ' someone closes it.
-                            MessageBox.Show("Modo Prueba")
+                            ' In test mode a line is written to Mensajes and the run continues.
+                            Mensajes.Add(String.Format("{0} - Modo Prueba", Now.ToString("HH:mm:ss:fff")))
                         End If
                         ResultOneCancelacionesPendientesPorResponder = FacturaHandler.InvoiceOneCancelacionesPendientesPorResponder(MOD_General.gGeneralConfig.CFDIEnProduccion,
                                                                                            ConfiguracionPacInfo.Usuario,
@@ -806,7 +806,7 @@ Namespace BusinessLayer
 
                     Case Else
                         If Not MOD_General.gGeneralConfig.CFDIEnProduccion Then
-                            MessageBox.Show("Modo Prueba")
+                            Mensajes.Add(String.Format("{0} - Modo Prueba", Now.ToString("HH:mm:ss:fff")))
                         End If
                         ResultOneCancelacionesPendientesPorResponder = FacturaHandler.InvoiceOneCancelacionesPendientesPorResponder(MOD_General.gGeneralConfig.CFDIEnProduccion,
                                                                                            ConfiguracionPacInfo.Usuario,
@@ -1038,7 +1038,7 @@ Namespace BusinessLayer
                     ComprobanteInfo.FolioCancelacion = FolioNumber
                     ' Enum.TryParse sets the output to the enum's default value when the provider
                     ' name matches no member.
-                    [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(InvoiceCancelacion.PAC, ComprobanteInfo.PSECFDICAN)
+                    If InvoiceCancelacion IsNot Nothing Then [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(InvoiceCancelacion.PAC, ComprobanteInfo.PSECFDICAN)
 
                 Else
                     ' A comprobante that is not cancelled gets its detail folio from the query
@@ -1060,7 +1060,7 @@ Namespace BusinessLayer
                     .UUID_ = CancelacionInfo.UUID
                     .FolioSerie_ = SerieInfo.Serie
                     .FolioNumber_ = FolioNumber
-                    [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(InvoiceCancelacion.PAC, .PSECFDI_)
+                    If InvoiceCancelacion IsNot Nothing Then [Enum].TryParse(Of CLS_GeneralConfigInfo.ePSECFDI)(InvoiceCancelacion.PAC, .PSECFDI_)
 
                 End With
 
