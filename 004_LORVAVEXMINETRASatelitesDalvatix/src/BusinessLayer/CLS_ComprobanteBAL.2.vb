@@ -180,8 +180,8 @@ Namespace BusinessLayer
         End Function
 
         ''' <summary>
-        ''' Resets a received comprobante's status. Every exception is swallowed, so the caller
-        ''' cannot detect a failure.
+        ''' Resets a received comprobante's status. Returns False when any exception occurs, so the
+        ''' caller can detect a failure.
         ''' </summary>
         Public Function SetEstatusIni(ByVal comprobanteid As Integer) As Boolean
             Try
@@ -200,10 +200,11 @@ Namespace BusinessLayer
                 Me.m_ComprobanteDAO.ConnectionString = Me.ConnectionString
                 Me.m_ComprobanteDAO.UpdateStatusIni(comprobanteInfo)
             Catch ex As Exception
+                Return False
 
             End Try
 
-            ' Returns True in every case, including when the update threw.
+            ' Returns True only when the update completed without an exception.
             Return True
         End Function
 
