@@ -475,9 +475,9 @@ Namespace BusinessLayer
                     End If
                 End Using
             Catch ex As Exception
-                ' A service failure is shown as an information message and returns False, the same
-                ' result as a cancelled invoice.
+                ' A service failure is shown as an information message and then rethrown.
                 MessageBox.Show(ex.Message, "Informacion", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Throw
             End Try
 
             Return Vigente
@@ -496,20 +496,20 @@ Namespace BusinessLayer
 
             Try
                 Using CONSULTA = New ConsultaCFDI.ConsultaCFDIServiceClient
-                    ' Unlike EsVigenteAnteSAT, a receptor RFC of Nothing throws here, and the
-                    ' method then returns an empty status.
-                    Dim Parameters As String = String.Format("?re={0}&rr={1}&tt={2}&id={3}", RFCEmisor.Replace("&", "&amp;"), RFCReceptor.Replace("&", "&amp;"), Convert.ToDecimal(Total).ToString("F6"), UUID)
+                    ' As in EsVigenteAnteSAT, a receptor RFC of Nothing is sent as empty.
+                    Dim Parameters As String = String.Format("?re={0}&rr={1}&tt={2}&id={3}", RFCEmisor.Replace("&", "&amp;"), If(RFCReceptor, String.Empty).Replace("&", "&amp;"), Convert.ToDecimal(Total).ToString("F6"), UUID)
 
                     Dim Acuse As ConsultaCFDI.Acuse = CONSULTA.Consulta(Parameters)
 
                     If Acuse IsNot Nothing Then
                         ' The state is returned trimmed and upper-cased. An empty string means
-                        ' there was no acuse or an error occurred.
+                        ' there was no acuse.
                         Estatus = Acuse.Estado.Trim.ToUpper
                     End If
                 End Using
             Catch ex As Exception
                 MessageBox.Show(ex.Message, "Informacion", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Throw
             End Try
 
             Return Estatus
@@ -630,11 +630,10 @@ Namespace BusinessLayer
                                             FieldName As String) As Integer
             Try
                 Dim I As Integer
-                Dim iIndex As Integer
+                Dim iIndex As Integer = -1
 
                 ' Returns the index of the first table named TableName that has FieldName. No
-                ' match returns 0, the same as a match at index 0, and so does an error such as a
-                ' DataSet of Nothing.
+                ' match returns -1, and so does an error such as a DataSet of Nothing.
                 Dim iLastIndex As Integer = DataSet.Tables.Count - 1
 
                 For I = 0 To iLastIndex
@@ -652,7 +651,7 @@ Namespace BusinessLayer
                 Return iIndex
 
             Catch ex As Exception
-                Return 0
+                Return -1
             End Try
 
         End Function
@@ -770,9 +769,10 @@ Namespace BusinessLayer
         ''' <returns></returns>
         Public Function GetAyudaPagosCancelados(RFCCliente As String) As DataTable
             Try
-                ' Errors are swallowed and the function returns Nothing.
+                ' Errors are rethrown with the method name as prefix.
                 Return m_ComprobanteDAO.GetAyudaPagosCancelados(RFCCliente)
             Catch ex As Exception
+                Throw New Exception(String.Format("GetAyudaPagosCancelados: {0}", ex.Message))
             End Try
         End Function
 
@@ -904,9 +904,9 @@ Namespace BusinessLayer
                 ' The report and its questions are saved only when ActualizarPorChk is set.
                 If ReportInfo.ActualizarPorChk Then Id = Reporte.Save(ReportInfo, Questions)
 
-                ' Id is not returned. The function has no Return, so its result is always Nothing
-                ' and its effect is the saved report.
+                ' The existing or saved report id is returned as text.
                 If ReportInfo.Id > 0 Then Id = ReportInfo.Id Else Id = Id
+                Return Id.ToString
             Catch ex As Exception
                 MessageBox.Show(String.Format("GetReporteFacRec: {0}", ex.Message))
             End Try
