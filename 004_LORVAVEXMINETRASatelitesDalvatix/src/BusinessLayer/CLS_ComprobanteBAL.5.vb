@@ -89,14 +89,14 @@ Namespace BusinessLayer
 
                 Dim Response As SOAP.WsResponseInfo = SoapClient.Invoke(Request)
 
-                ' This is checked before ResponseExceptionInfo, so an empty response returns
-                ' Nothing even when exception info is present.
-                If Response Is Nothing OrElse String.IsNullOrWhiteSpace(Response.ResponseString) Then
-                    Return Nothing
+                If Response IsNot Nothing AndAlso Response.ResponseExceptionInfo IsNot Nothing Then
+                    Throw New Exception(String.Format("{0}. {1}", Response.ResponseExceptionInfo.Status, Response.ResponseExceptionInfo.Message))
                 End If
 
-                If Response.ResponseExceptionInfo IsNot Nothing Then
-                    Throw New Exception(String.Format("{0}. {1}", Response.ResponseExceptionInfo.Status, Response.ResponseExceptionInfo.Message))
+                ' This is checked after ResponseExceptionInfo, so an empty response returns
+                ' Nothing only when no exception info is present.
+                If Response Is Nothing OrElse String.IsNullOrWhiteSpace(Response.ResponseString) Then
+                    Return Nothing
                 End If
 
                 Using ValidationResult As New DataSet
