@@ -68,8 +68,8 @@ Namespace BusinessLayer
                     ' original NumeroOrden, FolioSerie and FolioNumber.
                     Observaciones = String.Format("Refacturacion Folio: {0} Factura: {1}-{2} Factura Generada {3}-{4}", OperationInfo.NumeroOrden, Docs.Rows(0)("FolioSerie"), Docs.Rows(0)("FolioNumber"), OperationInfo.FolioSerie, OperationInfo.FolioNumber.ToString)
 
-                    lcsTipoComprobanteInfo = lcsTipoComprobanteBal.GetTipoComprobante(lcsSerieInfo.OperationType)
                     If Not IsNothing(lcsSerieInfo) Then
+                        lcsTipoComprobanteInfo = lcsTipoComprobanteBal.GetTipoComprobante(lcsSerieInfo.OperationType)
 
                         ' Identifiers, folio and generated state are cleared so the operation is
                         ' saved as a new record instead of carrying the invoice's values.
