@@ -414,9 +414,11 @@ Namespace BusinessLayer
                             If Not String.IsNullOrEmpty(resultcfdi) Then
                                 response = 1
 
-                                m_operacionInfo.IsCancelledonSAT = True
-                                m_operacionInfo.CancelledOnSAT = DateAndTime.Now()
-                                m_operacionDAO.UpdateStatusCanceladoOnSATCFDI(m_operacionInfo)
+                                If m_operacionInfo IsNot Nothing Then
+                                    m_operacionInfo.IsCancelledonSAT = True
+                                    m_operacionInfo.CancelledOnSAT = DateAndTime.Now()
+                                    m_operacionDAO.UpdateStatusCanceladoOnSATCFDI(m_operacionInfo)
+                                End If
 
                                 ComprobanteInfo.isCancelledSAT = True
                                 ComprobanteInfo.CancelledOnSAT = DateAndTime.Now()
@@ -520,11 +522,13 @@ Namespace BusinessLayer
 
 
                     Dim m_operacionInfo As CLS_OperacionInfo
-                    ' Expects the operation to exist; the result is used without a check.
+                    ' The operation may not exist; it is updated only when found.
                     m_operacionInfo = m_operacionDAO.GetOperacionByComprobante(serieInfo, ComprobanteInfo.OperationBookId, ComprobanteInfo.OperationId)
-                    m_operacionInfo.IsCancelled = True
-                    m_operacionInfo.CancelledOn = ComprobanteInfo.CancelledOn
-                    m_operacionDAO.UpdateStatusCancelado(m_operacionInfo)
+                    If m_operacionInfo IsNot Nothing Then
+                        m_operacionInfo.IsCancelled = True
+                        m_operacionInfo.CancelledOn = ComprobanteInfo.CancelledOn
+                        m_operacionDAO.UpdateStatusCancelado(m_operacionInfo)
+                    End If
 
                     ' No provider call for these versions. Success is assumed and response is set
                     ' to 1.
@@ -534,9 +538,11 @@ Namespace BusinessLayer
                         Try
                             response = 1
 
-                            m_operacionInfo.IsCancelledonSAT = True
-                            m_operacionInfo.CancelledOnSAT = DateAndTime.Now()
-                            m_operacionDAO.UpdateStatusCanceladoOnSATCFDI(m_operacionInfo)
+                            If m_operacionInfo IsNot Nothing Then
+                                m_operacionInfo.IsCancelledonSAT = True
+                                m_operacionInfo.CancelledOnSAT = DateAndTime.Now()
+                                m_operacionDAO.UpdateStatusCanceladoOnSATCFDI(m_operacionInfo)
+                            End If
 
                             ComprobanteInfo.isCancelledSAT = True
                             ComprobanteInfo.CancelledOnSAT = DateAndTime.Now()
