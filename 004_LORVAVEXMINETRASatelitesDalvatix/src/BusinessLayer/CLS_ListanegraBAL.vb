@@ -47,7 +47,7 @@ Namespace BusinessLayer
         End Sub
 
         ''' <summary>
-        ''' Replaces the stored lists. It truncates, downloads all five files into one DataTable,
+        ''' Replaces the stored lists. It downloads all five files into one DataTable, truncates,
         ''' bulk-inserts it, then renumbers. It returns 1 on success. Any failure is rethrown as a
         ''' new Exception that keeps only the message, prefixed with the method name.
         ''' </summary>
@@ -59,18 +59,16 @@ Namespace BusinessLayer
                 ' column schema from it. num_doc >= 0 also matches the placeholder 0 given to
                 ' every new row below.
                 Dim _Query As String = String.Format("select * from {0} where num_doc >= 0", _Tabla)
-                Dim CveBloq As String = New CLS_Book().GetBook(BookName).Id
-                ' This parses the short date with a fixed dd/MM/yyyy pattern, so it throws a
-                ' FormatException unless the current culture writes short dates that way.
+                Dim CveBloq As String = New CLS_Book With {.ConnectionString = ConnectionString}.GetBook(BookName).Id
+                ' Today's date at midnight.
                 ' Assigning the resulting DateTime to a String formats it again under the current
                 ' culture.
-                Dim CurrentDate As String = DateTime.ParseExact(DateTime.Now.ToShortDateString, "dd/MM/yyyy", System.Globalization.DateTimeFormatInfo.InvariantInfo)
+                Dim CurrentDate As String = DateTime.Today
 
-                Dim m_Repository As New CLS_ListanegraDAO
-                m_Repository.TruncateLista()
-                ' Reads through the system connection string, not through the ConnectionString
-                ' property.
-                Dim _ListanegraAdapter As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter(_Query, PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                Dim m_Repository As New CLS_ListanegraDAO With {.ConnectionString = ConnectionString}
+                ' Reads through the ConnectionString property, the same database as the
+                ' repository.
+                Dim _ListanegraAdapter As SqlClient.SqlDataAdapter = New SqlClient.SqlDataAdapter(_Query, ConnectionString)
                 ' Bracket quoting keeps the generated SQL valid for column names that are keywords
                 ' or contain spaces. GetXxxCommand(True) names parameters after columns. The
                 ' clones give the adapter its own commands, independent of the builder disposed at
@@ -88,6 +86,8 @@ Namespace BusinessLayer
                     ' Fill also creates the columns. Without it NewRow has no CVE_BLOQ, NUM_DOC or
                     ' other columns, and the assignments below throw.
                     _ListanegraAdapter.Fill(_Tmp)
+                    ' Drops the rows loaded from the current lists and keeps the columns.
+                    _Tmp.Clear()
                     Dim Url_LFContribuyentes_Incumplidos As String = SatListUrl("globalIncumplidos.xlsx")
                     Dim Url_LFContribuyentes_NoLocalizados As String = SatListUrl("globalNoLocalizados.xlsx")
                     Dim Url_LFContribuyentes_Presuntos As String = SatListUrl("globalPresuntos.xlsx")
@@ -97,8 +97,7 @@ Namespace BusinessLayer
                     Dim Name As String = ""
 
                     'Lista de contribuyentes incumplidos
-                    Using ms As New MemoryStream(New WebClient().DownloadData(Url_LFContribuyentes_Incumplidos))
-                        Dim workbook As New XLWorkbook(ms)
+                    Using wc As New WebClient(), ms As New MemoryStream(wc.DownloadData(Url_LFContribuyentes_Incumplidos)), workbook As New XLWorkbook(ms)
                         Dim workSheet As IXLWorksheet = workbook.Worksheet(1)
                         ' The range starts at the first used cell, so Cell(1) is the first used
                         ' column, not necessarily column A. The RFC must sit there with the name
@@ -133,8 +132,7 @@ Namespace BusinessLayer
                     End Using
 
                     'Lista de contribuyentes no localizados
-                    Using ms As New MemoryStream(New WebClient().DownloadData(Url_LFContribuyentes_NoLocalizados))
-                        Dim workbook As New XLWorkbook(ms)
+                    Using wc As New WebClient(), ms As New MemoryStream(wc.DownloadData(Url_LFContribuyentes_NoLocalizados)), workbook As New XLWorkbook(ms)
                         Dim workSheet As IXLWorksheet = workbook.Worksheet(1)
                         Dim excelRange As IXLRange = workSheet.Range(workSheet.FirstCellUsed().Address, workSheet.LastCellUsed().Address)
                         Dim excelTable As IXLTable = excelRange.CreateTable()
@@ -158,8 +156,7 @@ Namespace BusinessLayer
                     End Using
 
                     'Lista de contribuyentes presuntos
-                    Using ms As New MemoryStream(New WebClient().DownloadData(Url_LFContribuyentes_Presuntos))
-                        Dim workbook As New XLWorkbook(ms)
+                    Using wc As New WebClient(), ms As New MemoryStream(wc.DownloadData(Url_LFContribuyentes_Presuntos)), workbook As New XLWorkbook(ms)
                         Dim workSheet As IXLWorksheet = workbook.Worksheet(1)
                         Dim excelRange As IXLRange = workSheet.Range(workSheet.FirstCellUsed().Address, workSheet.LastCellUsed().Address)
                         Dim excelTable As IXLTable = excelRange.CreateTable()
@@ -181,8 +178,7 @@ Namespace BusinessLayer
                     End Using
 
                     'Lista de contribuyentes definitivos
-                    Using ms As New MemoryStream(New WebClient().DownloadData(Url_LFContribuyentes_Definitivos))
-                        Dim workbook As New XLWorkbook(ms)
+                    Using wc As New WebClient(), ms As New MemoryStream(wc.DownloadData(Url_LFContribuyentes_Definitivos)), workbook As New XLWorkbook(ms)
                         Dim workSheet As IXLWorksheet = workbook.Worksheet(1)
                         Dim excelRange As IXLRange = workSheet.Range(workSheet.FirstCellUsed().Address, workSheet.LastCellUsed().Address)
                         Dim excelTable As IXLTable = excelRange.CreateTable()
@@ -204,8 +200,7 @@ Namespace BusinessLayer
                     End Using
 
                     'Lista de contribuyentes desvirtuaron
-                    Using ms As New MemoryStream(New WebClient().DownloadData(Url_LFContribuyentes_Desvirtuaron))
-                        Dim workbook As New XLWorkbook(ms)
+                    Using wc As New WebClient(), ms As New MemoryStream(wc.DownloadData(Url_LFContribuyentes_Desvirtuaron)), workbook As New XLWorkbook(ms)
                         Dim workSheet As IXLWorksheet = workbook.Worksheet(1)
                         Dim excelRange As IXLRange = workSheet.Range(workSheet.FirstCellUsed().Address, workSheet.LastCellUsed().Address)
                         Dim excelTable As IXLTable = excelRange.CreateTable()
@@ -229,6 +224,7 @@ Namespace BusinessLayer
 
                     ' Reached only after all five downloads and parses succeed. If any of them
                     ' throws, no row from this run is inserted.
+                    m_Repository.TruncateLista()
                     m_Repository.BulkIns(_Tmp)
                     'Actualiza el Numero de Documento de la Lista Negra
                     m_Repository.UpdateBulk()
