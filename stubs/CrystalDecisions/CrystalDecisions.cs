@@ -128,6 +128,9 @@ namespace CrystalDecisions.CrystalReports.Engine
 
         public void SetDataSource(DataSet dataSet) => data = dataSet;
 
+        // Releases the loaded data source.
+        public void Close() => data = null;
+
         public void SetParameterValue(string name, object val)
         {
             var f = ParameterFields[name];

@@ -99,7 +99,7 @@ Public Class CLS_ReceivedComprobanteBAL
 
             Dim TipoComprobanteDAO As New CLS_TipoComprobanteDAO()
             Dim tpInfos As List(Of CLS_TipoComprobanteInfo) = TipoComprobanteDAO.FindBy(TipoComprobanteInfo)
-            If tpInfos IsNot Nothing AndAlso tpInfos.Count > 0 Then
+            If tpInfos IsNot Nothing AndAlso tpInfos.Count > 2 Then
                 'Si hay resultados nomás tomo la primer fila y genero la serie por default
                 TipoComprobanteInfo = tpInfos.Item(2)
 
@@ -173,7 +173,7 @@ Public Class CLS_ReceivedComprobanteBAL
 
             Dim TipoComprobanteDAO As New CLS_TipoComprobanteDAO()
             Dim tpInfos As List(Of CLS_TipoComprobanteInfo) = TipoComprobanteDAO.FindBy(TipoComprobanteInfo)
-            If tpInfos IsNot Nothing AndAlso tpInfos.Count > 0 Then
+            If tpInfos IsNot Nothing AndAlso tpInfos.Count > 5 Then
                 'Si hay resultados nomás tomo la primer fila y genero la serie por default
                 TipoComprobanteInfo = tpInfos.Item(5)
 
@@ -501,6 +501,9 @@ Public Class CLS_ReceivedComprobanteBAL
 
                 ' The bytes are read back from disk only after Export has written the file.
                 fileData = CLS_FileAccess.GetFileAsByteArray(fileName)
+                rptDocument.Close()
+                rptDocument.Dispose()
+                If File.Exists(fileName) Then File.Delete(fileName)
             Else
                 Throw New Exception("No encontré un rpt publicado para las facturas recibidas.")
             End If
@@ -553,6 +556,9 @@ Public Class CLS_ReceivedComprobanteBAL
                 rptDocument.Export()
 
                 fileData = CLS_FileAccess.GetFileAsByteArray(fileName)
+                rptDocument.Close()
+                rptDocument.Dispose()
+                If File.Exists(fileName) Then File.Delete(fileName)
             Else
                 Throw New Exception("No encontré un rpt publicado para las facturas recibidas.")
             End If
@@ -869,7 +875,7 @@ Public Class CLS_ReceivedComprobanteBAL
             lbtls = cbb.FindBy(cbbV)
             If lbtls Is Nothing OrElse lbtls.Count <= 0 Then
                 cbbV.ExeFullPath = "eFacturas.exe"
-                cbbV.ExeParameters = "&USR &PASS VFR &FOLIONUMBER"
+                cbbV.ExeParameters = "&USR &PASS MFR &FOLIONUMBER"
                 cbbV.ProcessType = CLS_ButtonInfo.eType.Programa
                 cbbV.Prompt = "Visualizar XML"
                 Dim btnid As Integer = cbb.Save(cbbV)
@@ -967,7 +973,7 @@ Public Class CLS_ReceivedComprobanteBAL
             lbtls = cbb.FindBy(cbVx)
             If lbtls Is Nothing OrElse lbtls.Count <= 0 Then
                 cbVx.ExeFullPath = "eFacturas.exe"
-                cbVx.ExeParameters = "&USR &PASS VFR &FOLIONUMBER"
+                cbVx.ExeParameters = "&USR &PASS MFR &FOLIONUMBER"
                 cbVx.ProcessType = CLS_ButtonInfo.eType.Programa
                 cbVx.Prompt = "Visualizar XML"
                 Dim btnid As Integer = cbb.Save(cbVx)
@@ -1528,7 +1534,7 @@ Public Class CLS_ReceivedComprobanteBAL
             If lbtlsx IsNot Nothing AndAlso lbtlsx.Count > 0 Then
                 Pb = lbtlsx.Item(0)
             End If
-            If lbtlsx Is Nothing OrElse lbtlsx.Count < 0 Then
+            If lbtlsx Is Nothing OrElse lbtlsx.Count <= 0 Then
                 With Pb
                     .IdConfiguracion = IntegradorId
                     .ProgramName = CLS_ButtonInfo.eProgramName.GestionDeFacturas.ToString
@@ -1546,15 +1552,17 @@ Public Class CLS_ReceivedComprobanteBAL
                 'Buscamos eel icono del ejecutable.
                 _iconPath = Objeto.GetResourceIcon_Path("BtnEnviarGuardata")
                 If Not String.IsNullOrEmpty(_iconPath) AndAlso File.Exists(_iconPath) Then
-                    'Si hay icono lo cargamos en la información del botón
-                    Pbb.UploadIconImageFile(_idBtn, _iconPath, gUsuario.Iniciales)
                     'Guardamos los cambios en el objeto
                     Pb.IconPath = _iconPath
                 End If
                 _idBtn = Pbb.Save(Pb)
+                If Not String.IsNullOrEmpty(_iconPath) AndAlso File.Exists(_iconPath) Then
+                    'Si hay icono lo cargamos en la información del botón
+                    Pbb.UploadIconImageFile(_idBtn, _iconPath, gUsuario.Iniciales)
+                End If
             End If
         End If
-        Return Nothing
+        Return IntegradorId > 0
     End Function
 #End Region
 End Class
