@@ -450,12 +450,12 @@ Namespace BusinessLayer.Complementos
                 Dim ClientInfo As New eBook.EntityObjects.DefaultBooks.CLS_ClientInfo
 
                 If IDCliente = 0 Then
-                    ' Unlike the single-payment version, the RFC is used as given, with spaces
-                    ' kept. Only the first payment's RFC selects the client and ledger account for
+                    ' As in the single-payment version, spaces are stripped from the RFC before the
+                    ' lookup. Only the first payment's RFC selects the client and ledger account for
                     ' the whole batch.
-                    ClientInfo = ClientBAL.GetClient(Pago(0).RFC)
+                    ClientInfo = ClientBAL.GetClient(Pago(0).RFC.Replace(" ", ""))
                 Else
-                    ClientInfo = ClientBAL.GetClient(Pago(0).RFC, IDCliente)
+                    ClientInfo = ClientBAL.GetClient(Pago(0).RFC.Replace(" ", ""), IDCliente)
                 End If
 
                 If ClientInfo Is Nothing Then
@@ -471,8 +471,8 @@ Namespace BusinessLayer.Complementos
                 End If
 
 
-                ' Holds the folio of each posting and is overwritten on every pass. The log entry
-                ' and the return value carry only the last payment's folio.
+                ' Holds the folio of the last posting that produced one. The log entry and the
+                ' return value carry only that folio.
                 Dim CuentaPago As Integer = 0
                 Dim AccountingSystemBAL As New eBook.BusinessLayer.InternalBooks.CLS_AccountingSystemBAL With {
                     .ConnectionString = Me.ConnectionString
@@ -533,18 +533,18 @@ Namespace BusinessLayer.Complementos
                             'Agregamos el renglon al dataset
                             CLS_BookDataset.HeaderTable.Rows.Add(poliza)
                         Next
-                        CuentaPago = Contabiliza.ContabilizaPagoCxC(CodigoCuentaContable,
+                        Dim FolioPago As Integer = Contabiliza.ContabilizaPagoCxC(CodigoCuentaContable,
                                                                  Item.Monto,
                                                                  Item.MonedaP,
                                                                  Item.CuentaPago, FechaPoliza,
                                                                  CLS_BookDataset, EsCancelacion)
+                        If FolioPago > 0 Then CuentaPago = FolioPago
                     Next
                 Else
                     Throw New Exception("No fue posible encontrar la configuración del sistema contable SINF.")
                 End If
 
-                ' When the last posting returns no positive folio, nothing is logged and "" is
-                ' returned, even if earlier payments were posted.
+                ' When no posting returns a positive folio, nothing is logged and "" is returned.
                 If CuentaPago > 0 Then
                     Dim Bitacora As New CoreFoundation.Estuder.BusinessLayer.CLS_Bitacora
                     Bitacora.PushBitacora(PROCNASA.GLOBAL.gUsuario.ID,
