@@ -285,7 +285,7 @@ Namespace BusinessLayer.Complementos
 
                     ' Fecha is copied back so that the stored InvoiceDate is the branch-converted
                     ' time used in the document.
-                    vCFDResponse.Fecha = vCFDComprobante.Fecha
+                    If Not vCFDResponse Is Nothing Then vCFDResponse.Fecha = vCFDComprobante.Fecha
 
                     If gGeneralConfig.CFDVersion = CLS_GeneralConfigInfo.eCFDVersion.v33 Then
 
@@ -574,6 +574,16 @@ Namespace BusinessLayer.Complementos
 
             Catch ex As Exception
 
+
+                If Not vSqlTransaction Is Nothing Then
+                    If Not vSqlTransaction.Transaction Is Nothing Then
+                        Try
+                            vSqlTransaction.RollBackTransaction()
+                            vSqlTransaction.Dispose()
+                        Catch ex2 As Exception
+                        End Try
+                    End If
+                End If
 
                 ' Logging failures are ignored, and the rethrown message is prefixed with the
                 ' method name, e.g. "CreateCfdWithLORVAVEXLibrary2: No hay folios disponibles.
