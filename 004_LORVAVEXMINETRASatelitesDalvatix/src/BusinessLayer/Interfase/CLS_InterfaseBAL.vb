@@ -139,7 +139,7 @@ Namespace BusinessLayer.Interfase
                                                             gSystemConfig.AutomaticSendToPrinterNota, gSystemConfig.PrinterNameNotas, "", "", "")
 
                                 Case Else
-                                    Call CfdBal.SendByMail3(mComprobanteInfo, mOperationInfo, True, True, gSystemConfig.AutomaticSendToPrinterFactura, "", "", "")
+                                    Call CfdBal.SendByMail3(mComprobanteInfo, mOperationInfo, True, True, gSystemConfig.PrinterNameFacturas, "", "", "")
 
                             End Select
                             SetNewMensaje(fileInfo, 3, True, "Impresión/Envio de forma correcta(5)")
@@ -398,7 +398,7 @@ Namespace BusinessLayer.Interfase
         ''' re-reading a file does not duplicate lines.
         ''' </summary>
         Public Sub GetInfoDetailsFromFile(ByVal FileInfo As CLS_FileInfo) Implements IDalvatixFilesInterfase.GetInfoDetailsFromFile
-            Dim mStream As StreamReader
+            Dim mStream As StreamReader = Nothing
             Dim mLineInfo As String
             Dim mArray() As String = Nothing
             Dim mGP As Boolean = False
@@ -451,6 +451,8 @@ Namespace BusinessLayer.Interfase
             Catch ex As Exception
 
                 Throw ex
+            Finally
+                If mStream IsNot Nothing Then mStream.Close()
             End Try
         End Sub
 
@@ -459,7 +461,7 @@ Namespace BusinessLayer.Interfase
         ''' are not read, and the goods list follows.
         ''' </summary>
         Public Sub GetInfoCCEFromFile(ByVal FileInfo As CLS_FileInfo) Implements IDalvatixFilesInterfase.GetInfoCCEFromFile
-            Dim mStream As StreamReader
+            Dim mStream As StreamReader = Nothing
             Dim mLineInfo As String
             Dim mArray() As String = Nothing
             Dim mGP As Boolean = False
@@ -494,8 +496,8 @@ Namespace BusinessLayer.Interfase
                         End If
 
                         .Observaciones = mArray(9).Trim
-                        .TipoCambioUSD = IIf(Not String.IsNullOrEmpty(mArray(10).Trim), Convert.ToDecimal(mArray(10).Trim), 0)
-                        .TotalUSD = IIf(Not String.IsNullOrEmpty(mArray(11).Trim), Convert.ToDecimal(mArray(11).Trim), 0)
+                        .TipoCambioUSD = If(Not String.IsNullOrEmpty(mArray(10).Trim), Convert.ToDecimal(mArray(10).Trim), 0D)
+                        .TotalUSD = If(Not String.IsNullOrEmpty(mArray(11).Trim), Convert.ToDecimal(mArray(11).Trim), 0D)
 
                         .Emisor = New CLS_Emisor
                         .Emisor.Curp = mArray(12).Trim
@@ -562,6 +564,8 @@ Namespace BusinessLayer.Interfase
             Catch ex As Exception
 
                 Throw ex
+            Finally
+                If mStream IsNot Nothing Then mStream.Close()
             End Try
         End Sub
 
