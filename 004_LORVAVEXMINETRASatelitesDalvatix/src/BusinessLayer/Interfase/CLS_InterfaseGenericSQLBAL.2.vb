@@ -49,7 +49,7 @@ Namespace BusinessLayer.Interfase
             ' GenPago is set only when some account results.
             If OperationInfo.MetodoPago = "PUE" Then
                 OperationInfo.CveCtaContablePago = gGeneralConfig.CuentaPagoDefault
-                If String.IsNullOrEmpty(OperationInfo.CveCtaContablePago) Or OperationInfo.CveCtaContablePago.Length < 10 Then
+                If String.IsNullOrEmpty(OperationInfo.CveCtaContablePago) OrElse OperationInfo.CveCtaContablePago.Length < 10 Then
                     If m_InterfaseDAO Is Nothing Then m_InterfaseDAO = New CLS_GenericSQLInterfaseDAO
                     OperationInfo.CveCtaContablePago = m_InterfaseDAO.GetCuentaByDescripcion("banco")
                 End If
