@@ -184,15 +184,17 @@ Namespace BusinessLayer.Procesos.Aldevia
                                 ""))
 
                     ' When both Saldo and TotalAPagar exist, Saldo wins. Without either, the
-                    ' amount comes from Cargo, or from Credito when Cargo is null.
+                    ' amount comes from Cargo, else from Credito, else from Abono.
                     ImporteFactura = If(rowFactura.Table.Columns.Contains("Saldo") AndAlso Not IsDBNull(rowFactura("Saldo")),
                                         rowFactura("Saldo"),
                                         If(rowFactura.Table.Columns.Contains("TotalAPagar") AndAlso Not IsDBNull(rowFactura("TotalAPagar")),
                                            rowFactura("TotalAPagar"),
                                            If(rowFactura.Table.Columns.Contains("Cargo") OrElse rowFactura.Table.Columns.Contains("Abono"),
-                                                If(Not IsDBNull(rowFactura("Cargo")),
+                                                If(rowFactura.Table.Columns.Contains("Cargo") AndAlso Not IsDBNull(rowFactura("Cargo")),
                                                    rowFactura("Cargo"),
-                                                   rowFactura("Credito")),
+                                                   If(rowFactura.Table.Columns.Contains("Credito") AndAlso Not IsDBNull(rowFactura("Credito")),
+                                                      rowFactura("Credito"),
+                                                      If(rowFactura.Table.Columns.Contains("Abono"), rowFactura("Abono"), ""))),
                                               "")))
 
                     ' The receptor name is taken from ReceptorName, then ReferPoliza, then
@@ -256,7 +258,7 @@ Namespace BusinessLayer.Procesos.Aldevia
                         ' factor: with ImportePago 580 and TotalAPagar 1160 the factor is 0.5, so
                         ' a line Importe of 400 posts 200. The scaled lines therefore add up to
                         ' the paid amount in the same proportions as the invoice.
-                        Dim totalCanti As Decimal = IIf(IsDBNull(rowDet("Importe")), 0, rowDet("Importe") * FactorCosteoImporte)
+                        Dim totalCanti As Decimal = If(IsDBNull(rowDet("Importe")), 0, rowDet("Importe") * FactorCosteoImporte)
                         Dim CveProd = rowDet("ClaveProducto").ToString.Trim
                         CLS_ContabilizaBAL.ObtenProducto(CveProd)
                         'Agregar descripcion del producto como concepto de servicio
@@ -420,12 +422,12 @@ Namespace BusinessLayer.Procesos.Aldevia
                     Else
                         .ReferenciaMovto = "FACTURAS PDTES. DE COBRO/" & SerieFactura & NumFactura & " #Cuenta Cliente: " & CuentaFacturasPendientesDeCobro
                     End If
-                    ' This block assigns in every branch, so the final reference is "CANCELA FAC/"
-                    ' when Estatus is "C", "CANCELA PAG/" when it is "P", and "CANCELA FAC/" for
+                    ' When Estatus is "C" the final reference is "CANCELA FAC/". On other
+                    ' cancellations it is "CANCELA PAG/" when Estatus is "P", and "CANCELA FAC/" for
                     ' any other value.
                     If Not String.IsNullOrWhiteSpace(Estatus) AndAlso Estatus = "C" Then
                         .ReferenciaMovto = "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, "")
-                    Else
+                    ElseIf EsCancelacion Then
                         .ReferenciaMovto = If(Estatus = "P", "CANCELA PAG/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""), "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""))
                     End If
 
@@ -452,7 +454,7 @@ Namespace BusinessLayer.Procesos.Aldevia
                     ' Side selection on the pending-collections account. On cancellation, "P"
                     ' posts a charge and any other status posts a credit. A negative amount is
                     ' flipped to positive and follows the same choice, so -150 with Estatus "F"
-                    ' gives Credito 150. Otherwise only "Polizas" posts a credit.
+                    ' gives Credito 150. Otherwise only "P" posts a credit.
                     If EsCancelacion Then
                         If Estatus = "P" Then 'CALZADA
                             .Credito = 0.0
@@ -472,7 +474,7 @@ Namespace BusinessLayer.Procesos.Aldevia
                             .Credito = CantidadAbonar * (-1)
                         End If
                     Else
-                        If Estatus = "Polizas" Then
+                        If Estatus = "P" Then
                             .Credito = CantidadAbonar
                             .Cargo = 0.0
 
@@ -537,11 +539,11 @@ Namespace BusinessLayer.Procesos.Aldevia
                     Else
                         .ReferenciaMovto = "INGRESO CUOTAS FACTURA/" & SerieFactura & NumFactura
                     End If
-                    ' Same rule as the charge side. Every branch assigns here, so this block
-                    ' decides the final reference text.
+                    ' Same rule as the charge side. For status "C" and for cancellations this
+                    ' block decides the final reference text.
                     If Not String.IsNullOrWhiteSpace(Estatus) AndAlso Estatus = "C" Then
                         .ReferenciaMovto = "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, "")
-                    Else
+                    ElseIf EsCancelacion Then
                         .ReferenciaMovto = If(Estatus = "P", "CANCELA PAG/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""), "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""))
                     End If
 
