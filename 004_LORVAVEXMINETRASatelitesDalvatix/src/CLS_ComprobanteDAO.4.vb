@@ -61,7 +61,7 @@ Partial Public Class CLS_ComprobanteDAO
             Dim PreFacturaBook As CLS_BookInfo = (New CLS_Book()).GetBook("eFact_SPAG09")
             Dim Where As String = String.Empty
             If PreFacturaBook IsNot Nothing Then
-                Where = String.Format(" WHERE tbl.OperationBookId <> {0} ", PreFacturaBook.Id)
+                Where = String.Format(" WHERE OperationBookId <> {0} ", PreFacturaBook.Id)
             End If
 
             'eFact, obtener el nombre de la tabla de la tabla de operaciones
@@ -149,7 +149,7 @@ Partial Public Class CLS_ComprobanteDAO
                                 "tbl.UUID,tbl.InvoiceDate, tbl.FechaTimbrado,tbl.ReceptorRFC,tbl.ReceptorName,tbl.SubTotal,tbl.Descuento,tbl.IVA,tbl.Total,tbl.isSent, " &
                                 "tbl.NoControl,tbl.NoDeOrden,tbl.NoRemision,tbl.isCancelled,tbl.CancelledOn,tbl.isCancelledSAT,tbl.CancelledOnSAT,tbl.IsProgramado,tbl.isPaid,tbl.PaidOn, " &
                                 "tbl.CVE_BLOQ as BookId, tbl.OperationBookId, tbl.OperationId, tbl.Moneda, tbl.Paridad, tbl.Departamento,tbl.IsInGuardata,tbl.IsCancelledInGuardata,FE_Operation.* " &
-                                " from {0} tbl {1} where (tbl.num_doc>0) and (tbl.isSent<>1 or tbl.isSent is null)  '{2}", sTablaEnc, Join, vbCrLf)
+                                " from {0} tbl {1} where (tbl.num_doc>0) and (tbl.isSent<>1 or tbl.isSent is null) and tbl.FolioSeries in (select us.serie from {3} us where us.asignadoausuario=''{4}'')  '{2}", sTablaEnc, Join, vbCrLf, TableNameUserSerie, Replace(gUsuario.Login, "'", "''''"))
                         )
                     End If
                 Else
