@@ -584,7 +584,11 @@ Partial Public Class CLS_ComprobanteDAO
                 intSortOrder += 1
 
                 colName = "AcuseCancelado"
-                colSQLName = String.Format("[{0}] nvarchar(MAX)", colName)
+                If isVersionLowerThan2005 Then
+                    colSQLName = String.Format("[{0}] text", colName)
+                Else
+                    colSQLName = String.Format("[{0}] nvarchar(MAX)", colName)
+                End If
                 colDesc = "Guarda el Acuse de Cancelación"
                 If Not DT.Columns.Contains(colName) Then
                     missingFields &= IIf(missingFields.Trim = "", colSQLName, ", " & colSQLName)
