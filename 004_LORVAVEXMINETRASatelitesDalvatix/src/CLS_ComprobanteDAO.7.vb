@@ -148,8 +148,8 @@ Partial Public Class CLS_ComprobanteDAO
 
     '20220818
     Public Function UpdateReferencia(ByVal ListaUUIDs As String, ByVal referencia As String) As Integer
-        ' If the table lookup or the update throws, the exception is caught and the function
-        ' returns 0.
+        ' If the table lookup or the update throws, the exception is passed on to the
+        ' caller.
         Try
             Dim query As String
             Dim oMaestraDAO As New CLS_MAESTRA With {.ConnectionString = Me.ConnectionString}
@@ -159,6 +159,7 @@ Partial Public Class CLS_ComprobanteDAO
             query = String.Format("update {0} set referencia = '{1}' where uuid in ({2})", tbl, Replace(referencia, "'", "''"), ToSqlStringList(ListaUUIDs))
             Return SqlHelper.ExecuteNonQuery(query, Me.ConnectionString)
         Catch ex As Exception
+            Throw
         End Try
     End Function
 
