@@ -115,7 +115,7 @@ Partial Public Class CLS_ComprobanteDAO
 
             Return existValue
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
 
@@ -135,7 +135,7 @@ Partial Public Class CLS_ComprobanteDAO
             Dim sql As String = String.Format("update {0} set DocSAP = '{1}', referencia = '{2}' where uuid = '{3}'", bookName, If(docsap, String.Empty).Replace("'", "''"), If(referencia, String.Empty).Replace("'", "''"), If(uuid, String.Empty).Replace("'", "''"))
             Return SqlHelper.ExecuteNonQuery(sql, ConnectionString)
         Catch ex As Exception
-
+            Throw ex
         End Try
     End Function
 
@@ -274,6 +274,7 @@ Partial Public Class CLS_ComprobanteDAO
                 row.Append(.IsCancelled.ToString)
                 row.Append("|")
             End With
+            Return row.ToString()
         Catch ex As Exception
             Throw ex
         End Try
