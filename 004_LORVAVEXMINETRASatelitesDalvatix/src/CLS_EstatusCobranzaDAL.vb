@@ -201,6 +201,8 @@ Public Class CLS_EstatusCobranzaDAL 'clase que maneja las consultas a la base de
 
             End If
 
+            Return True
+
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try
