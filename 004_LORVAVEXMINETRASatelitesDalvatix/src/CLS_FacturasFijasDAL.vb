@@ -63,7 +63,7 @@ Public Class CLS_FacturasFijasDAL
             SqlCommand.AppendLine("BEGIN TRY ")
             SqlCommand.AppendLine("  BEGIN TRAN GPEDIDO ")
             SqlCommand.AppendLine("      DECLARE @FOL_ACT AS INT;")
-            SqlCommand.AppendLine("      SELECT @FOL_ACT = FOL_ACT FROM dbCONF_BLOQ WHERE CVE_BLOQ = 465;")
+            SqlCommand.AppendLine("      SELECT @FOL_ACT = FOL_ACT FROM dbCONF_BLOQ WITH (UPDLOCK, HOLDLOCK) WHERE CVE_BLOQ = 465;")
 
             SqlCommand.AppendFormat("      INSERT INTO {0}", TBL_Pedidos)
             SqlCommand.AppendLine("      (CVE_BLOQ,NUM_DOC,FHA_ALTA, USUARIO, CONT_ENC,")
@@ -98,15 +98,16 @@ Public Class CLS_FacturasFijasDAL
             SqlCommand.AppendLine("  END TRY")
             SqlCommand.AppendLine("BEGIN CATCH")
             SqlCommand.AppendLine("  ROLLBACK TRAN GPEDIDO;")
-            SqlCommand.AppendLine("  Select ERROR_MESSAGE() As ERRORMESSAGE;  ")
+            SqlCommand.AppendLine("  DECLARE @ERRORMESSAGE NVARCHAR(4000) = ERROR_MESSAGE();")
+            SqlCommand.AppendLine("  RAISERROR(@ERRORMESSAGE, 16, 1);")
             SqlCommand.AppendLine("END CATCH")
 
             Dim obj = SqlHelper.ExecuteScalar(SqlCommand.ToString, ConnectionString)
 
             Dim intResult As Integer = 0
             Dim intValue As String = CStr(obj)
-            Dim shortNumber As Short = CShort(intResult)
-            Short.TryParse(intValue, shortNumber)
+            Dim shortNumber As Integer = intResult
+            Integer.TryParse(intValue, shortNumber)
             intResult = shortNumber
 
             iPEDNumDoc = intResult
