@@ -31,9 +31,9 @@ Public Class CLS_FileInfoDAO
                     cmd.Parameters.AddWithValue("@OperationID", FilesInfo.OperationID)
                     cmd.Parameters.AddWithValue("@ComprobanteID", FilesInfo.ComprobanteID)
                     cmd.Parameters.AddWithValue("@Error", IIf(FilesInfo.IsError, 1, 0))
-                    ' The date goes as an MM/dd/yyyy string, so any time of day is dropped. SQL
-                    ' Server then converts the text using its own date format settings.
-                    cmd.Parameters.AddWithValue("@Fecha", Format(FilesInfo.Fecha, "MM/dd/yyyy"))
+                    ' The date goes as a yyyyMMdd string, so any time of day is dropped. SQL
+                    ' Server reads that form the same way under any date format setting.
+                    cmd.Parameters.AddWithValue("@Fecha", Format(FilesInfo.Fecha, "yyyyMMdd"))
                     cnn.Open()
                     ' @@IDENTITY comes back as a Decimal, and CType narrows it to Integer.
                     l_id = CType(cmd.ExecuteScalar(), Integer)
@@ -81,10 +81,10 @@ Public Class CLS_FileInfoDAO
                     cmd.Parameters.AddWithValue("@FileNameEnc", If(FileInfo.FileEncabezado, String.Empty))
                     cmd.Parameters.AddWithValue("@FileNameDet", If(FileInfo.FileDetalle, String.Empty))
                     cmd.Parameters.AddWithValue("@FileNameCCE", If(FileInfo.FileCCE, String.Empty))
-                    cmd.Parameters.AddWithValue("@Fecha", Format(FileInfo.Fecha, "MM/dd/yyyy"))
+                    cmd.Parameters.AddWithValue("@Fecha", Format(FileInfo.Fecha, "yyyyMMdd"))
                     cmd.Parameters.AddWithValue("@FolioSerie", If(FileInfo.FolioSerie, String.Empty))
                     cnn.Open()
-                    l_status = CType(cmd.ExecuteScalar, Integer)
+                    l_status = cmd.ExecuteNonQuery
                     cnn.Close()
                 End Using
             End Using
