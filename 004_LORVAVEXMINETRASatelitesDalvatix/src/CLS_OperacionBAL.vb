@@ -153,8 +153,9 @@ Partial Public Class CLS_OperacionBAL
   ''' <returns>Objeto Operacion</returns>
   Public Function GetOperacion(ByVal SerieInfo As CLS_SerieInfo, ByVal OperacionId As Integer) As CLS_OperacionInfo
     Try
+      Dim _ConnString As String = ConnectionString
       m_OperacionDAO = New CLS_OperacionDAO
-      m_OperacionDAO.ConnectionString = ConnectionString
+      m_OperacionDAO.ConnectionString = _ConnString
       Dim _OperacionInfo As New CLS_OperacionInfo
       _OperacionInfo.Id = OperacionId
       _OperacionInfo = m_OperacionDAO.GetOperacion(SerieInfo, _OperacionInfo)
@@ -166,7 +167,9 @@ Partial Public Class CLS_OperacionBAL
 
   Public Function GetOperacionByComprobante(ByVal SerieInfo As CLS_SerieInfo, ByVal OperationBookId As Integer, ByVal OperationId As Integer) As CLS_OperacionInfo
     Try
+      Dim _ConnString As String = ConnectionString
       m_OperacionDAO = New CLS_OperacionDAO
+      m_OperacionDAO.ConnectionString = _ConnString
       Dim _OperacionInfo As New CLS_OperacionInfo
       _OperacionInfo.Id = OperationId
       _OperacionInfo = m_OperacionDAO.GetOperacionByComprobante(SerieInfo, OperationBookId, _OperacionInfo.Id)
@@ -178,8 +181,9 @@ Partial Public Class CLS_OperacionBAL
 
   Public Function GetOperacionByComprobantePago(ByVal Num_Doc As String, Optional ByVal ConnString As String = "") As CLS_OperacionInfo
     Try
+      Dim _ConnString As String = ConnectionString
       m_OperacionDAO = New CLS_OperacionDAO
-      m_OperacionDAO.ConnectionString = ConnectionString
+      m_OperacionDAO.ConnectionString = _ConnString
       Dim _OperacionInfo As New CLS_OperacionInfo
       ' Num_Doc must convert to an Integer, or CInt throws before the DAO is called.
       _OperacionInfo.Id = CInt(Num_Doc)
@@ -196,8 +200,9 @@ Partial Public Class CLS_OperacionBAL
     ''' </summary>
     Public Function GetOperacionesPendientesTable(Optional CamposExtra As String = "", Optional SkipSeriesId As List(Of Integer) = Nothing) As DataTable
     Try
+      Dim _ConnString As String = ConnectionString
       m_OperacionDAO = New CLS_OperacionDAO
-      m_OperacionDAO.ConnectionString = ConnectionString
+      m_OperacionDAO.ConnectionString = _ConnString
       Return m_OperacionDAO.GetOperacionesTable(False, CamposExtra, SkipSeriesId)
     Catch ex As Exception
       Throw ex
@@ -209,8 +214,9 @@ Partial Public Class CLS_OperacionBAL
     ''' </summary>
     Public Function GetOperacionesPendientesTableAll(Optional CamposExtra As String = "", Optional SkipSeriesId As List(Of Integer) = Nothing) As DataTable
         Try
+            Dim _ConnString As String = ConnectionString
             m_OperacionDAO = New CLS_OperacionDAO
-            m_OperacionDAO.ConnectionString = ConnectionString
+            m_OperacionDAO.ConnectionString = _ConnString
             Return m_OperacionDAO.GetOperacionesTableALDEVIA(True, CamposExtra, SkipSeriesId)
         Catch ex As Exception
             Throw ex
@@ -219,7 +225,9 @@ Partial Public Class CLS_OperacionBAL
 
   Public Function GetOperacionesPendientesTablePorUsuario() As DataTable
     Try
+      Dim _ConnString As String = ConnectionString
       m_OperacionDAO = New CLS_OperacionDAO
+      m_OperacionDAO.ConnectionString = _ConnString
       Dim _Table As DataTable = m_OperacionDAO.GetOperacionesTable(False, "", Nothing)
       ' Only the pending rows whose USUARIO matches the current user's trimmed initials are kept.
       Dim _Rows As DataRow() = _Table.Select("USUARIO = '" & gUsuario.Iniciales.Trim & "'")
@@ -239,7 +247,9 @@ Partial Public Class CLS_OperacionBAL
 
   Public Function GetLastOperacion(ByVal serie As String) As Integer
     Try
+      Dim _ConnString As String = ConnectionString
       m_OperacionDAO = New CLS_OperacionDAO
+      m_OperacionDAO.ConnectionString = _ConnString
       Return m_OperacionDAO.GetLastOperacion(serie)
     Catch ex As Exception
       Throw ex
