@@ -209,6 +209,7 @@ Partial Public Class CLS_OperacionDAO
 			' Header fields are checked before detail fields, and both use the same book id.
 			CheckFieldsHeader(BookName, docID)
 			CheckFieldsDetails(BookName, docID)
+			Return docID
 		Catch ex As System.Exception
 			Throw ex
 		End Try
