@@ -189,6 +189,7 @@ Partial Public Class CLS_OperacionDAO
 
             Next
 
+            Return True
         Catch eEx As Exception
             Throw eEx
         End Try
