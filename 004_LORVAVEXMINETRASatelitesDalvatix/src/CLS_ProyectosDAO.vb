@@ -34,8 +34,8 @@ Public Class CLS_ProyectosDAO
             Dim EntityObject As New CLS_ProyectosInfo
             If tbl IsNot Nothing AndAlso tbl.Rows.Count > 0 Then
                 EntityObject.Id = CInt(tbl.Rows(0)("num_doc"))
-                EntityObject.Clave = CStr(tbl.Rows(0)("Clave"))
-                EntityObject.Descripcion = CStr(tbl.Rows(0)("Descripcion"))
+                EntityObject.Clave = CStr(IIf(IsDBNull(tbl.Rows(0)("Clave")) = True, "", tbl.Rows(0)("Clave")))
+                EntityObject.Descripcion = CStr(IIf(IsDBNull(tbl.Rows(0)("Descripcion")) = True, "", tbl.Rows(0)("Descripcion")))
             End If
             Return EntityObject
         Catch ex As Exception
@@ -56,8 +56,8 @@ Public Class CLS_ProyectosDAO
             Dim EntityObject As New CLS_ProyectosInfo
             If tbl IsNot Nothing AndAlso tbl.Rows.Count > 0 Then
                 EntityObject.Id = CInt(IIf(IsDBNull(tbl.Rows(0)("num_doc")) = True, 0, tbl.Rows(0)("num_doc")))
-                EntityObject.Clave = CStr(IIf(IsDBNull(tbl.Rows(0)("Clave")) = True, 0, tbl.Rows(0)("Clave")))
-                EntityObject.Descripcion = CStr(IIf(IsDBNull(tbl.Rows(0)("Descripcion")) = True, 0, tbl.Rows(0)("Descripcion")))
+                EntityObject.Clave = CStr(IIf(IsDBNull(tbl.Rows(0)("Clave")) = True, "", tbl.Rows(0)("Clave")))
+                EntityObject.Descripcion = CStr(IIf(IsDBNull(tbl.Rows(0)("Descripcion")) = True, "", tbl.Rows(0)("Descripcion")))
             End If
             Return EntityObject
         Catch ex As Exception
