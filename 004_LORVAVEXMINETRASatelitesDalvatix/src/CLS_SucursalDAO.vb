@@ -472,9 +472,9 @@ Public Class CLS_SucursalDAO
                 End If
             Next
             If Filters IsNot Nothing AndAlso Filters.Count > 0 Then
-                For i As Integer = 0 To Filters.Count - 1
-                    oTempFilters.FilterCollection.RemoveAt(i)
-                Next
+                If oTempFilters.FilterCollection IsNot Nothing Then
+                    oTempFilters.FilterCollection.Clear()
+                End If
             End If
             ' A fresh collection means only the branches passed in this call become details.
             oTempFilters.FilterCollection = New List(Of LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_TemplateFilters_Detail)
