@@ -357,8 +357,11 @@ Public Class CLS_FacturasCancelacion_DAL
                     Dim pType As FieldType = FieldType.Texto
                     If oType Is GetType(String) Then
                         pType = FieldType.Texto
-                    ElseIf oType Is GetType(Integer) OrElse oType Is GetType(Short) OrElse oType Is GetType(Long) OrElse oType Is GetType(Single) OrElse oType Is GetType(Double) Then
+                    ElseIf oType Is GetType(Integer) OrElse oType Is GetType(Short) OrElse oType Is GetType(Long) OrElse oType Is GetType(Single) OrElse oType Is GetType(Double) OrElse oType Is GetType(Decimal) Then
                         pType = FieldType.Numero
+                    ElseIf oType.IsEnum Then
+                        pType = FieldType.Numero
+                        propValue = Convert.ToInt32(propValue)
                     ElseIf oType Is GetType(Boolean) Then
                         pType = FieldType.SINO
                     ElseIf oType Is GetType(DateTime) Then
@@ -518,12 +521,12 @@ Public Class CLS_FacturasCancelacion_DAL
 
                 ' The variable is named as a string but holds the integer value of EnProceso.
                 Dim strStatusNOTEqualTo As Integer = CType(CLS_ComprobanteInfo.eEstatusCancelacion.EnProceso, Integer)
-                ' Both bounds pass through dateadd(dd, datediff(dd, 0, x), 0), which cuts them to
-                ' midnight, so the 00:00:01 and 23:59:59 time parts have no effect. With dInicio
-                ' on day 1 and dFinal on day 5, FechaSolicitud is matched from day 1 00:00:00
-                ' through day 5 00:00:00. Rows whose status equals the EnProceso value are left
-                ' out.
-                Dim cmdText As String = String.Format("Select * from {0} where NUM_DOC>0 AND EstatusCancelacion <> {5} AND {1} AND {2} BETWEEN dateadd(dd, datediff(dd, 0, '{3}'), 0) and dateadd(dd, datediff(dd, 0, '{4}'), 0)", Me.HeaderTableName, strPropertyRFC, "FechaSolicitud", dInicio.ToString("yyyy-MM-dd 00:00:01"), dFinal.ToString("yyyy-MM-dd 23:59:59"), strStatusNOTEqualTo)
+                ' Both bounds pass through dateadd/datediff, which cuts them to midnight (the
+                ' upper one to the midnight after dFinal), so the 00:00:01 and 23:59:59 time parts
+                ' have no effect. With dInicio on day 1 and dFinal on day 5, FechaSolicitud is
+                ' matched from day 1 00:00:00 up to, but not including, day 6 00:00:00. Rows whose
+                ' status equals the EnProceso value are left out.
+                Dim cmdText As String = String.Format("Select * from {0} where NUM_DOC>0 AND EstatusCancelacion <> {5} AND {1} AND {2} >= dateadd(dd, datediff(dd, 0, '{3}'), 0) and {2} < dateadd(dd, datediff(dd, 0, '{4}') + 1, 0)", Me.HeaderTableName, strPropertyRFC, "FechaSolicitud", dInicio.ToString("yyyy-MM-dd 00:00:01"), dFinal.ToString("yyyy-MM-dd 23:59:59"), strStatusNOTEqualTo)
                 ' The query text is written to a file under the process's current directory before
                 ' it runs.
                 LORVAVEX.PROCNASA.BusinessLayer.CLS_FileAccess.WriteTextFile(IO.Path.Combine(Environment.CurrentDirectory, "FacturasCancelacionRangoFecha.txt"), cmdText.ToString())
@@ -572,7 +575,7 @@ Public Class CLS_FacturasCancelacion_DAL
                 ' The same midnight truncation applies here, but to FechaEmision, and no status is
                 ' excluded. The raw DataTable is returned as read, with no entity mapping, no
                 ' detail rows and no column renaming.
-                Dim cmdText As String = String.Format("Select * from {0} where NUM_DOC>0 AND {1} AND {2} BETWEEN dateadd(dd, datediff(dd, 0, '{3}'), 0) and dateadd(dd, datediff(dd, 0, '{4}'), 0)", Me.HeaderTableName, strPropertyRFC, "FechaEmision", dInicio.ToString("yyyy-MM-dd 00:00:01"), dFinal.ToString("yyyy-MM-dd 23:59:59"))
+                Dim cmdText As String = String.Format("Select * from {0} where NUM_DOC>0 AND {1} AND {2} >= dateadd(dd, datediff(dd, 0, '{3}'), 0) and {2} < dateadd(dd, datediff(dd, 0, '{4}') + 1, 0)", Me.HeaderTableName, strPropertyRFC, "FechaEmision", dInicio.ToString("yyyy-MM-dd 00:00:01"), dFinal.ToString("yyyy-MM-dd 23:59:59"))
                 Dim dt As DataTable = SqlHelper.ExecuteDatatable(cmdText, Me.ConnectionString)
                 Return dt
             Else
@@ -617,7 +620,7 @@ Public Class CLS_FacturasCancelacion_DAL
 
             Dim strClasificaciones As String = String.Empty
             For Each c In Clasificaciones
-                If Not String.IsNullOrWhiteSpace(strClasificaciones) Then strClasificaciones &= ","
+                If Not String.IsNullOrWhiteSpace(strClasificaciones) AndAlso Not String.IsNullOrWhiteSpace(c) Then strClasificaciones &= ","
                 ' Each classification is quoted, with single quotes doubled. If every entry is
                 ' blank, the method returns Nothing.
                 If Not String.IsNullOrWhiteSpace(c) Then strClasificaciones &= String.Format("'{0}'", SqlText(c))
