@@ -33,7 +33,7 @@ Namespace DataLayer.Interfaces
                     ' one "top 1" returns without an ORDER BY.
                     mSQLCmd = String.Format("select top 1 * from {0} where (num_doc>0);", mtablaencabezado)
                     Dim mTabla As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(mSQLCmd, Me.ConnectionString)
-                    If mTabla IsNot Nothing And mTabla.Rows.Count > 0 Then
+                    If mTabla IsNot Nothing AndAlso mTabla.Rows.Count > 0 Then
                         Dim mRow As DataRow = mTabla.Rows(0)
                         With HamptonOnQConfigurationInfo
                             If Not IsDBNull(mRow("DirectorioDeEntrada")) Then .DirectorioDeEntrada = mRow("DirectorioDeEntrada")
@@ -45,13 +45,13 @@ Namespace DataLayer.Interfaces
                             If Not IsDBNull(mRow("Serie")) Then .Serie = mRow("Serie")
                             ' Each flag is True only when the column equals 1; any other value
                             ' gives False.
-                            If mRow("PreFactPorUser") = 1 Then
+                            If Not IsDBNull(mRow("PreFactPorUser")) AndAlso mRow("PreFactPorUser") = 1 Then
                                 .PreFactPorUser = True
                             Else
                                 .PreFactPorUser = False
                             End If
                             If Not IsDBNull(mRow("TipoInterfaz")) Then .TipoInterfaz = mRow("TipoInterfaz")
-                            If mRow("FacturaMasDeUnaRazon") = 1 Then
+                            If Not IsDBNull(mRow("FacturaMasDeUnaRazon")) AndAlso mRow("FacturaMasDeUnaRazon") = 1 Then
                                 .FacturaMasDeUnaRazonSocial = True
                             Else
                                 .FacturaMasDeUnaRazonSocial = False
