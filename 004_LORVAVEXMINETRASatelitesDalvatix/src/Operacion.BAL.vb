@@ -301,7 +301,7 @@ Partial Public Class CLS_OperacionBAL
                     End If
 
                     ' The property account is added only when NumeroPredial holds non-empty text.
-                    If Not IsDBNull(_objData.CuentaPredial) AndAlso Not IsDBNull(_objData.CuentaPredial.NumeroPredial) AndAlso Not String.IsNullOrEmpty(_objData.CuentaPredial.NumeroPredial) Then
+                    If _objData.CuentaPredial IsNot Nothing AndAlso Not IsDBNull(_objData.CuentaPredial.NumeroPredial) AndAlso Not String.IsNullOrEmpty(_objData.CuentaPredial.NumeroPredial) Then
                         _complemento.CuentaPredial = New CFDLib.Entities.Complementos.PagoTerceros.CLS_CuentaPredial()
                         _complemento.CuentaPredial.Numero = _objData.CuentaPredial.NumeroPredial
                     End If
