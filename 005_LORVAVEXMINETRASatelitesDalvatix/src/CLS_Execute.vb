@@ -196,8 +196,9 @@ Public Class CLS_Execute
                 ' Inicia implementacion de opciones migradas de Estudar 20190923
                 Case "AAL"
                     ' Estatus de Configuracion de Folios [xFEC790010]=> AAL
-                    Dim frmx As New xFEC790010
-                    frmx.ShowDialog()
+                    Using frmx As New xFEC790010
+                        frmx.ShowDialog()
+                    End Using
                     ResponseSZ = GetResponseFromString(String.Format("{0}|true|OK|||||||", 0))
 
                 Case "CCB"
@@ -288,8 +289,9 @@ Public Class CLS_Execute
                     ResponseSZ = GetResponseFromString(String.Format("{0}|true|OK|||||||", 0))
 
                 Case "76"
-                    Dim frmx As New xFEC760010
-                    frmx.ShowDialog()
+                    Using frmx As New xFEC760010
+                        frmx.ShowDialog()
+                    End Using
                     ResponseSZ = GetResponseFromString(String.Format("{0}|true|OK|||||||", 0))
                 Case Else
                     ' Unknown keys go through the catch block and come back as an error response
@@ -546,6 +548,7 @@ Public Class CLS_Execute
                 frm.ViewOperation = ViewOperation
                 frm.ViewSeries = ViewSeries
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         End If
 
@@ -581,7 +584,9 @@ Public Class CLS_Execute
 
     Public Sub PerformMenuArchicoSat(ByVal Parent As Form)
         If ValidaSeries() Then
-            VerificaVersion3()
+            If Not VerificaVersion3() Then
+                Exit Sub
+            End If
             Dim frm As New xFEC560010
             If (Parent IsNot Nothing) Then
                 frm.MdiParent = Parent
@@ -956,11 +961,9 @@ Public Class CLS_Execute
 
                 ' Verificando si el certificado a expeirado
                 If (oCertificate.ValidTo.Date >= Now.Date) Then
-                    ' DateDiff by month counts calendar month boundaries crossed, not whole
-                    ' months. From Jan 31 to Mar 1 it gives 2, so the warning shows. From Jan 31
-                    ' to Apr 1 it gives 3, so it does not. Both branches still return True; this
-                    ' is only a warning.
-                    If DateDiff(DateInterval.Month, Now.Date, oCertificate.ValidTo) <= 2 Then
+                    ' The warning shows when the certificate expires less than two whole months
+                    ' from today. Both branches still return True; this is only a warning.
+                    If oCertificate.ValidTo.Date < Now.Date.AddMonths(2) Then
                         MessageBox.Show("Le quedan menos de 2 meses de vigencia a su certificado. Considere solicitar y configurar un nuevo certificado.", "Importante", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Return True
                     Else
