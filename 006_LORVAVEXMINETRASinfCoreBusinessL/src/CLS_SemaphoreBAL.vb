@@ -91,7 +91,7 @@ Public Class CLS_SemaphoreBAL
                 .ReportRedId = idRedReport
                 .DescriptionRed = "MAS DE 45 DIAS"
                 .ScheduleId = defaultSchedule.Id
-                .ScheduleId = scheduleAvanzada.Id
+                If Not scheduleAvanzada Is Nothing Then .ScheduleId = scheduleAvanzada.Id
                 .UsarAgenda = True
             End With
 
