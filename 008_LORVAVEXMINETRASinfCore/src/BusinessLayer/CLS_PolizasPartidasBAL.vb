@@ -65,6 +65,7 @@ Public Class CLS_PolizasPartidasBAL
                         Dim objBO As New CLS_CompaniaBAL With {.ConnectionString = ConnectionString}
                         Dim EntCompania As CLS_CompaniaInfo = objBO.GetCompaniaInfo
                         Dim EmpresaAContabilizar As String = String.Empty
+                        If EntCompania Is Nothing Then Throw New Exception("No se encontro la empresa configurada.")
                         ' The company name sent to the query is RazonSocial, or NombreComercial
                         ' when RazonSocial is null or empty.
                         If Not String.IsNullOrEmpty(EntCompania.RazonSocial) Then
@@ -151,8 +152,8 @@ Public Class CLS_PolizasPartidasBAL
                 Return DataAccess.SqlHelper.BuildSQLConnectionString(.EbookServer, .EbookUser, .EbookPassword, .EbookDatabase)
             End With
         Catch ex As Exception
-            ' Any failure, including an unknown ProjectKey, surfaces as this same exception.
-            Throw New Exception("GetProjectConnectionString:")
+            ' Any failure, including an unknown ProjectKey, surfaces as this exception with the original message.
+            Throw New Exception(String.Format("GetProjectConnectionString: {0}", ex.Message))
         End Try
     End Function
     ''' <summary>
