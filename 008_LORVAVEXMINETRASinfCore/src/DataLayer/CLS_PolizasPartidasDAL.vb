@@ -326,9 +326,9 @@ Public Class CLS_PolizasPartidasDAL
             sql.AppendLine("LEFT OUTER JOIN '+@COM_PARTIDA+' PT ON M.UUID = PT.UUIDFACTURA AND PT.NUM_DOC >0")
             sql.AppendLine("WHERE M.NUM_DOC >0 AND M.TIPOCOMPROBANTE <>''PAGO'' AND M.ORIGEN =''PROVEEDORES'' AND M.UUID = OC.UUID AND OC.ESTATUS =2 AND M.UUID ='''+REPLACE(@UUID,'''','''''') +'''' + CHAR(13) ")
             sql.AppendLine()
-            ' Row 4 is appended only when IVA is retained without ISR, and row 5 only when ISR is
-            ' retained without IVA. With both retained, or neither, no retention row is produced.
-            sql.AppendLine("IF(@RET_ISR=0 AND @RET_IVA>0) BEGIN	")
+            ' Row 4 is appended when IVA is retained, and row 5 when ISR is retained. With
+            ' neither retained, no retention row is produced.
+            sql.AppendLine("IF(@RET_IVA>0) BEGIN	")
             sql.AppendLine("	SET @SQL= @SQL+'UNION '+ CHAR(13) ")
             sql.AppendLine("	SET @SQL= @SQL+	'SELECT 4,'''+REPLACE(@EMPRESA,'''','''''') +''',M.UUID, OC.NODEORDEN, OC.NODEPEDIDO, M.FECHATIMBRADO,PT.CENTROCOSTO,''0'','''','''',0, '+ CAST(@RET_IVA AS NVARCHAR(50))+',M.SERIE,M.FOLIO,PT.NUMEROORDENCOMPRA + ''/'' + PT.NUMEROPARTIDA + ''/''+ '''+REPLACE(@CON_RET_IVA,'''','''''')+''','+ CAST(@PROJECTID AS NVARCHAR(50)) +','''+ REPLACE(@PROJECTKEY,'''','''''') +''',''IVARET'','''',NULL,0,0,0,0,M.UUID")
             sql.AppendLine("	FROM '+@GMAESTRA+' M")
@@ -338,7 +338,7 @@ Public Class CLS_PolizasPartidasDAL
             sql.AppendLine("	WHERE M.NUM_DOC >0 AND M.TIPOCOMPROBANTE <>''PAGO'' AND M.ORIGEN =''PROVEEDORES'' AND M.UUID = OC.UUID AND OC.ESTATUS =2 AND M.UUID ='''+REPLACE(@UUID,'''','''''') +'''' + CHAR(13) ")
             sql.AppendLine("END")
             sql.AppendLine()
-            sql.AppendLine("IF(@RET_ISR>0 AND @RET_IVA=0) BEGIN	")
+            sql.AppendLine("IF(@RET_ISR>0) BEGIN	")
             sql.AppendLine("	SET @SQL= @SQL+'UNION '+ CHAR(13)	")
             sql.AppendLine("	SET @SQL= @SQL+	'SELECT 5,'''+REPLACE(@EMPRESA,'''','''''') +''',M.UUID, OC.NODEORDEN, OC.NODEPEDIDO, M.FECHATIMBRADO,PT.CENTROCOSTO,''0'','''','''',0, '+ CAST(@RET_ISR AS NVARCHAR(50))+',M.SERIE,M.FOLIO,PT.NUMEROORDENCOMPRA + ''/'' + PT.NUMEROPARTIDA + ''/''+ '''+REPLACE(@CON_RET_ISR,'''','''''')+''','+ CAST(@PROJECTID AS NVARCHAR(50)) +','''+ REPLACE(@PROJECTKEY,'''','''''') +''',''ISRRET'','''',NULL,0,0,0,0,M.UUID")
             sql.AppendLine("	FROM '+@GMAESTRA+' M")
@@ -376,7 +376,7 @@ Public Class CLS_PolizasPartidasDAL
             sql.AppendLine()
             ' One cost center is used for the whole entry. Its account becomes DEPTO for every row
             ' that carries a cost center, while rows without one get '50'.
-            sql.AppendLine("SELECT TOP 1 @CENTROCOSTOTMP = CENTROCOSTO FROM #RESULT ")
+            sql.AppendLine("SELECT TOP 1 @CENTROCOSTOTMP = CENTROCOSTO FROM #RESULT WHERE ISNULL(CENTROCOSTO,'')<>'' ORDER BY ID ")
             sql.AppendLine()
             sql.AppendLine("SET @SQL='SELECT TOP 1 @CENTROCOSTO1=CTACONTABLE FROM '+@COM_CENTROSCOSTONAME+' WHERE NUM_DOC >0 AND CLAVE='''+REPLACE(@CENTROCOSTOTMP,'''','''''')+''''")
             sql.AppendLine("EXECUTE SP_EXECUTESQL @SQL,N'@CENTROCOSTO1 NVARCHAR(50) OUTPUT',@CENTROCOSTO1 = @CTACENTROCOSTO OUTPUT")
@@ -399,6 +399,7 @@ Public Class CLS_PolizasPartidasDAL
             sql.AppendLine("		SET @DEPTO='50'")
             sql.AppendLine("	END")
             sql.AppendLine()
+            sql.AppendLine("  SET @NOMBRECUENTA=''")
             sql.AppendLine(String.Format("  SELECT @NOMBRECUENTA= Descripcion FROM {0} WHERE NUM_DOC >0 AND CveCtaContable =@CUENTA", ECTACONTABLE))
             sql.AppendLine()
             sql.AppendLine("	IF (@IMPUESTO ='ISRRET') BEGIN")
@@ -409,7 +410,7 @@ Public Class CLS_PolizasPartidasDAL
             sql.AppendLine("			SET @CUENTA= @CTACONTABLE_ISR_RET")
             sql.AppendLine("			UPDATE #RESULT SET CUENTA =@CTACONTABLE_ISR_RET, DEPTO = @DEPTO WHERE IMPUESTO ='ISRRET'")
             sql.AppendLine("		END	")
-            sql.AppendLine(String.Format("		SELECT @NOMBRECUENTA= Descripcion FROM {0} WHERE NUM_DOC >0 AND CveCtaContable =@CTACONTABLE_ISR_RET", ECTACONTABLE))
+            sql.AppendLine(String.Format("		SELECT @NOMBRECUENTA= Descripcion FROM {0} WHERE NUM_DOC >0 AND CveCtaContable =@CUENTA", ECTACONTABLE))
             sql.AppendLine("	END")
             sql.AppendLine()
             sql.AppendLine("	IF (@IMPUESTO ='IVARET') BEGIN")
@@ -420,7 +421,7 @@ Public Class CLS_PolizasPartidasDAL
             sql.AppendLine("			SET @CUENTA= @CTACONTABLE_IVA_RET")
             sql.AppendLine("			UPDATE #RESULT SET CUENTA =@CTACONTABLE_IVA_RET, DEPTO = @DEPTO WHERE IMPUESTO ='IVARET'")
             sql.AppendLine("		END")
-            sql.AppendLine(String.Format("		SELECT @NOMBRECUENTA= Descripcion FROM {0} WHERE NUM_DOC >0 AND CveCtaContable =@CTACONTABLE_IVA_RET", ECTACONTABLE))
+            sql.AppendLine(String.Format("		SELECT @NOMBRECUENTA= Descripcion FROM {0} WHERE NUM_DOC >0 AND CveCtaContable =@CUENTA", ECTACONTABLE))
             sql.AppendLine("	END")
             sql.AppendLine()
             ' The name is written only where it is still empty, so the first cursor row that
@@ -492,7 +493,7 @@ Public Class CLS_PolizasPartidasDAL
 
             Dim sql As New StringBuilder
             sql.AppendLine(String.Format("SELECT 0 AS ID,'{0}' AS EMPRESA,'{1}' AS ORDENCOMPRA,'{2}' AS PARTIDA, FECHADOCUMENTO AS FECHA, CVECTACONTABLE AS CUENTA,DESCRIPCUENTA AS NOMBRECUENTA, CVEDEPARTAMENTO AS DEPTO,CARGO  AS CARGOS, CREDITO AS CREDITOS,", SqlText(Empresa), SqlText(ORDENCOMPRA), SqlText(PARTIDA)))
-            sql.AppendLine(String.Format("SERIEREFERENCIA, NUMREFERENCIA AS REFERN, {0} AS PROJECTID,'{1}' AS PROJECTKEY, REFERENCIAMOVTO  AS REFERC FROM EPOLIZA WHERE NUM_DOC>0 AND FOLIOPOLIZA ={2}", PROJECTID, SqlText(PROJECTKEY), FolioPoliza))
+            sql.AppendLine(String.Format("SERIEREFERENCIA, NUMREFERENCIA AS REFERN, {0} AS PROJECTID,'{1}' AS PROJECTKEY, REFERENCIAMOVTO  AS REFERC FROM {3} WHERE NUM_DOC>0 AND FOLIOPOLIZA ={2}", PROJECTID, SqlText(PROJECTKEY), FolioPoliza, ePoliza))
             REsult = DataAccess.SqlHelper.ExecuteDatatable(sql.ToString, NewConnectionString)
             Return REsult
         Catch ex As Exception
