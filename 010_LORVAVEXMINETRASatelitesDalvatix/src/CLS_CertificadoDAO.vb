@@ -209,9 +209,9 @@ Public Class CLS_CertificadoDAO
 
             ' Both comparisons are strict, so a date exactly equal to ValidFrom or ValidTo matches
             ' no row. The date is sent as text, month first with a 24-hour clock, so the server
-            ' must read that order. Active is not checked, and there is no ORDER BY, so when
-            ' several rows cover the date the one returned is whichever the server yields first.
-            Dim sql As String = String.Format("select top 1 * from {0} where (num_doc>0) and ValidFrom < '{1}' and ValidTo > '{1}';", _TableName, Format(InvoiceDate, "MM/dd/yyyy HH:mm:ss"))
+            ' must read that order. Only rows with Active = 1 are considered, and there is no ORDER BY, so when
+            ' several active rows cover the date the one returned is whichever the server yields first.
+            Dim sql As String = String.Format("select top 1 * from {0} where (num_doc>0) and (Active=1) and ValidFrom < '{1}' and ValidTo > '{1}';", _TableName, Format(InvoiceDate, "MM/dd/yyyy HH:mm:ss"))
             Dim dtResults As DataTable = SqlHelper.ExecuteDatatable(sql, Me.ConnectionString)
 
             If dtResults IsNot Nothing AndAlso dtResults.Rows.Count > 0 Then
