@@ -764,10 +764,11 @@ Public Class CLS_ChkCxCBAL
         For Each lstrOpcion As String In lcolOpciones
           lclsCLS__RibbonConfigurationInfo = New CoreFoundation.Estuder.EntityObjects.CLS_RibbonConfigurationInfo
           Dim lrowData As DataRow
-          ' GetValue(0) takes the first matching row. If no option has this exact text, the array
-          ' is empty and this line throws, which aborts the ribbon setup after the root and header
-          ' rows have already been inserted.
-          lrowData = dtbMenuOptionTable.Select(String.Format("Opcion = '{0}'", lstrOpcion)).GetValue(0)
+          ' Takes the first matching row. If no option has this exact text, the array is empty and
+          ' the option is skipped.
+          Dim lrowsFound As DataRow() = dtbMenuOptionTable.Select(String.Format("Opcion = '{0}'", lstrOpcion))
+          If lrowsFound.Length = 0 Then Continue For
+          lrowData = lrowsFound(0)
           ' Column 0 is read as the menu option id and column 1 as its description. This relies on
           ' the column order returned by GetOptionMenu.
           Dim lintMenuOptionId As Integer = CInt(lrowData(0))
@@ -810,7 +811,9 @@ Public Class CLS_ChkCxCBAL
         For Each strReporte As String In coListReporte
           lclsCLS__RibbonConfigurationInfo = New CoreFoundation.Estuder.EntityObjects.CLS_RibbonConfigurationInfo
           Dim lrowData As DataRow
-          lrowData = dtbMenuOptionTable.Select(String.Format("Opcion = '{0}'", strReporte)).GetValue(0)
+          Dim lrowsFound As DataRow() = dtbMenuOptionTable.Select(String.Format("Opcion = '{0}'", strReporte))
+          If lrowsFound.Length = 0 Then Continue For
+          lrowData = lrowsFound(0)
           Dim lintMenuOptionId As Integer = CInt(lrowData(0))
           Dim lstrDescription As String = CStr(lrowData(1))
 
