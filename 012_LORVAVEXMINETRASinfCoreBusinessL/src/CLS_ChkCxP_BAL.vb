@@ -557,7 +557,7 @@ Public Class CLS_ChkCxP_BAL
                     Throw New Exception("No fue posible encontrar el árbol jerarquico para el control de deptos.")
                 End If
 
-                Dim bPoliza As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL(ClavePolizaCxP)
+                Dim bPoliza As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza")
                 ' This must use the same key that ExecuteAssemblyBookStructure passes to
                 ' GetOrCreateCapturaPoliza. Setup stops here when no capture config is found under
                 ' it.
