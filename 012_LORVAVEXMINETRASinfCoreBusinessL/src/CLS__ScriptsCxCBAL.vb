@@ -58,11 +58,11 @@ Public Class CLS__ScriptsCxCBAL
             End If
             ' Actualizamos la funcion que necesitamos.
             sqlBase = "(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))"
-            Dim TableName As String = SqlHelper.ExecuteScalar(sqlBase, CONFIG.SystemConnectionString)
+            Dim TableName As String = Convert.ToString(SqlHelper.ExecuteScalar(sqlBase, CONFIG.SystemConnectionString))
             ' When the configured table differs, every occurrence of the text eClient in the
             ' script is replaced. For example, with table tblClientes, "eClient.RFC" becomes
             ' "tblClientes.RFC", and any identifier that contains eClient changes too.
-            If TableName <> "eClient" Then
+            If Not String.IsNullOrEmpty(TableName) AndAlso TableName <> "eClient" Then
                 ' CREATE becomes ALTER because by this point the function already exists,
                 ' either from before or from the step above. Replace is case-sensitive, so
                 ' only this exact spelling is switched.
