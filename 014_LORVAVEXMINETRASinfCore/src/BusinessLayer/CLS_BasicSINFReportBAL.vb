@@ -226,7 +226,7 @@ Namespace BusinessLayer
                         .IdSec = ReportId,
                         .AttachDate = Now(),
                         .FileName = XMLLayoutName,
-                        .FileData = FileArray
+                        .FileData = OlapCubeLayout
                     }
 
                     lclsFileAttachBillc.Save(lclsFileAttachInfo)
