@@ -320,7 +320,7 @@ Namespace BusinessLayer
                 .FieldType = "CLAVE"
                 .isMandatory = False
                 .BaseField = Fields.Nada
-                .TabIndex = 45
+                .TabIndex = 50
                 .Width = 112
                 .Hide = False
                 .Read_Only = False
