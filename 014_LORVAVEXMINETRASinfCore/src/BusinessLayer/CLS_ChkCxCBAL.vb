@@ -667,12 +667,13 @@ Namespace BusinessLayer
                         Dim oRibbonConfigCxC As New CLS_RibbonConfigurationInfo()
                         ' The caption goes inside single quotes in a DataTable filter, so every
                         ' name in the list above must match a menu option's Opcion text exactly
-                        ' and must not contain an apostrophe. If nothing matches, GetValue(0) on
-                        ' the empty result throws IndexOutOfRangeException, which reaches the
-                        ' caller wrapped with this method's name. If a caption appears twice in
-                        ' the menu, as "Catálogo de Clientes" and "Asigna Cuenta a Clientes" do,
-                        ' the first row returned is used.
-                        Dim optionRowCxC As DataRow = oRowOptions.Select(String.Format("Opcion = '{0}'", Option_CxC)).GetValue(0)
+                        ' and must not contain an apostrophe. A caption with no match is skipped,
+                        ' so an older menu lacking it still gets the rest of the ribbon. If a
+                        ' caption appears twice in the menu, as "Catálogo de Clientes" and
+                        ' "Asigna Cuenta a Clientes" do, the first row returned is used.
+                        Dim optionRowsCxC As DataRow() = oRowOptions.Select(String.Format("Opcion = '{0}'", Option_CxC))
+                        If optionRowsCxC.Length = 0 Then Continue For
+                        Dim optionRowCxC As DataRow = optionRowsCxC(0)
                         Dim MenuOptionIdCxC As Integer = optionRowCxC(0)
                         Dim descriptionCxC As String = optionRowCxC(1)
                         With oRibbonConfigCxC
@@ -712,7 +713,9 @@ Namespace BusinessLayer
                     ' VerifyCxCMenu.
                     For Each report_cxc As String In loCxCReportes
                         Dim oRibbonConfigCxCRt As New CLS_RibbonConfigurationInfo()
-                        Dim optionRowCxCRt As DataRow = oRowOptions.Select(String.Format("Opcion = '{0}'", report_cxc)).GetValue(0)
+                        Dim optionRowsCxCRt As DataRow() = oRowOptions.Select(String.Format("Opcion = '{0}'", report_cxc))
+                        If optionRowsCxCRt.Length = 0 Then Continue For
+                        Dim optionRowCxCRt As DataRow = optionRowsCxCRt(0)
                         Dim MenuOptionIdCxCRt As Integer = optionRowCxCRt(0)
                         Dim descriptionCxCRt As String = optionRowCxCRt(1)
                         With oRibbonConfigCxCRt
