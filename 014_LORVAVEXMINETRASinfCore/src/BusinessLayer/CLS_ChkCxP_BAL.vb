@@ -193,7 +193,7 @@ Public Class CLS_ChkCxP_BAL
             .AppendLine("SELECT  Num_Doc, NivelSum, Descripcion, CveCtaContable")
             .AppendLine("FROM ecuentaflujo")
             ' Rows with num_doc of 0 or below are skipped by both parts.
-            .AppendLine("where num_doc > 0")
+            .AppendLine("where num_doc > 0 ORDER BY CveCtaContable")
             .AppendLine("")
             .AppendLine("OPEN FillCtaInfo")
             ' Rows are handled in the order the cursor returns them. Part 2 reads the levels a
@@ -235,6 +235,8 @@ Public Class CLS_ChkCxP_BAL
             .AppendLine("DECLARE @NIVCTA1 NVARCHAR(50); DECLARE @NIVCTA2 NVARCHAR(50); DECLARE @NIVCTA3 NVARCHAR(50);")
             .AppendLine("DECLARE @NIVCTA4 NVARCHAR(50); DECLARE @NIVCTA5 NVARCHAR(50); DECLARE @NIVCTA6 NVARCHAR(50);")
             .AppendLine("DECLARE @NIVCTA7 NVARCHAR(50); DECLARE @NIVCTA8 NVARCHAR(50);")
+            .AppendLine("SELECT @TXNIVEL1 = NULL, @TXNIVEL2 = NULL, @TXNIVEL3 = NULL, @TXNIVEL4 = NULL, @TXNIVEL5 = NULL, @TXNIVEL6 = NULL, @TXNIVEL7 = NULL, @TXNIVEL8 = NULL;")
+            .AppendLine("SELECT @NIVCTA1 = NULL, @NIVCTA2 = NULL, @NIVCTA3 = NULL, @NIVCTA4 = NULL, @NIVCTA5 = NULL, @NIVCTA6 = NULL, @NIVCTA7 = NULL, @NIVCTA8 = NULL;")
             ' Level n copies levels 1 through n-1 from the parent. Level 1 matches no block and
             ' gets only part 1. Each following block repeats the same pattern with one more text
             ' and account pair.
