@@ -1126,6 +1126,7 @@ Namespace BusinessLayer
                 .AppendLine("SELECT  Num_Doc, NivelSum, Descripcion, CveCtaContable")
                 .AppendLine("FROM ecuentaflujo")
                 .AppendLine("where num_doc > 0")
+                .AppendLine("ORDER BY NivelSum, CveCtaContable")
                 .AppendLine("")
                 .AppendLine("OPEN FillCtaInfo")
                 ' The first FETCH comes before WHILE and the second at the end of the body. The
@@ -1162,7 +1163,7 @@ Namespace BusinessLayer
                 .AppendLine("DECLARE @NIVCTA7 NVARCHAR(50); DECLARE @NIVCTA8 NVARCHAR(50);")
                 ' Level N copies levels 1 to N-1 from the parent, and branches exist for levels 2
                 ' to 8. The values copied are whatever the parent row holds at that moment in the
-                ' loop. The cursor's SELECT has no ORDER BY.
+                ' loop. The cursor's SELECT orders by NivelSum, so a parent is filled before its children.
                 .AppendLine("IF (@NivelSum = 2) BEGIN")
                 .AppendLine("SELECT  @TXNIVEL1 = TEXTONIVEL1 FROM #TMP; SELECT  @NIVCTA1 = NIVEL1 FROM #TMP;")
                 .AppendLine("SET @Sql = N' UPDATE ECUENTAFLUJO SET' + ' TEXTONIVEL1 = ''' + REPLACE(@TXNIVEL1, '''', '''''') + N'''' + ', NIVEL1 = ''' + @NIVCTA1 + N'''' + ' WHERE NUM_DOC = ' + CONVERT(NVARCHAR(50),@Num_Doc)")
