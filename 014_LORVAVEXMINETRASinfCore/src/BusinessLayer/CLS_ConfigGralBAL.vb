@@ -1202,9 +1202,9 @@ Public Class CLS_ConfigGralBAL
     ''' Nothing raises an exception instead of returning 0.
     ''' </summary>
     Public Overloads Function Save(EntityObject As CLS_GeneralConfigInfo) As Integer
-        ' A fresh CLS_ConfigGralDAL is used here, not m_ConfigGralDAL, so a value set through
-        ' ConnectionString on this object is not handed to it by this method.
-        Dim configGralDAL As New CLS_ConfigGralDAL
+        ' m_ConfigGralDAL is used here, so a value set through ConnectionString on this object
+        ' also applies to this method.
+        Dim configGralDAL As CLS_ConfigGralDAL = Me.m_ConfigGralDAL
         Dim configGralId As Integer = 0
 
         Try
