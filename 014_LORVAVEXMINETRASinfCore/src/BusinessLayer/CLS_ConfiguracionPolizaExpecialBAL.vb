@@ -389,7 +389,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 50
+                .TabIndex = 70
                 .Unique = False
                 .Width = 150
             End With
@@ -408,7 +408,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 55
+                .TabIndex = 75
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -427,7 +427,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 60
+                .TabIndex = 80
                 .Unique = False
                 .Width = 150
             End With
@@ -446,7 +446,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 65
+                .TabIndex = 85
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -467,7 +467,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 50
+                .TabIndex = 90
                 .Unique = False
                 .Width = 150
             End With
@@ -486,7 +486,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 55
+                .TabIndex = 95
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -505,7 +505,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 60
+                .TabIndex = 100
                 .Unique = False
                 .Width = 150
             End With
@@ -524,7 +524,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 65
+                .TabIndex = 105
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -544,7 +544,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 50
+                .TabIndex = 110
                 .Unique = False
                 .Width = 150
             End With
@@ -563,7 +563,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 55
+                .TabIndex = 115
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -582,7 +582,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 60
+                .TabIndex = 120
                 .Unique = False
                 .Width = 150
             End With
@@ -601,7 +601,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 65
+                .TabIndex = 125
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -622,7 +622,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 50
+                .TabIndex = 130
                 .Unique = False
                 .Width = 150
             End With
@@ -641,7 +641,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 55
+                .TabIndex = 135
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -660,7 +660,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 60
+                .TabIndex = 140
                 .Unique = False
                 .Width = 150
             End With
@@ -679,7 +679,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 65
+                .TabIndex = 145
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -700,7 +700,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 50
+                .TabIndex = 150
                 .Unique = False
                 .Width = 150
             End With
@@ -719,7 +719,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 55
+                .TabIndex = 155
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -738,7 +738,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 60
+                .TabIndex = 160
                 .Unique = False
                 .Width = 150
             End With
@@ -757,7 +757,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 65
+                .TabIndex = 165
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -778,7 +778,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 50
+                .TabIndex = 170
                 .Unique = False
                 .Width = 150
             End With
@@ -797,7 +797,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 55
+                .TabIndex = 175
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -816,7 +816,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 60
+                .TabIndex = 180
                 .Unique = False
                 .Width = 150
             End With
@@ -835,7 +835,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 65
+                .TabIndex = 185
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -856,7 +856,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 50
+                .TabIndex = 190
                 .Unique = False
                 .Width = 150
             End With
@@ -875,7 +875,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 55
+                .TabIndex = 195
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
@@ -895,7 +895,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 60
+                .TabIndex = 200
                 .Unique = False
                 .Width = 150
             End With
@@ -914,7 +914,7 @@ Namespace BusinessLayer
                 .Letter = ""
                 .Read_Only = False
                 .SectionType = "E"
-                .TabIndex = 65
+                .TabIndex = 205
                 .Width = 50
             End With
             TempFieldCollection.Add(_Template_Field)
