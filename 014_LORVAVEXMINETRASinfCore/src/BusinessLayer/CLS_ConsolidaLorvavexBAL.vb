@@ -62,11 +62,9 @@ Namespace BusinessLayer
 
                     If objProjectInfoOnLine Is Nothing Then
 
-                        MsgBox(String.Format("No fue posible encontrar al proyecto [{0}] especificado en el Projects.sys", ProjectId))
-                        ' MsgBox blocks until the message is dismissed. Environment.Exit then ends
-                        ' the whole process with exit code 0, so the callers' Catch blocks and
-                        ' ERROR callbacks never run for an unknown project.
-                        Environment.Exit(0)
+                        ' The exception reaches the callers' Catch blocks, which report ERROR
+                        ' through the callback for an unknown project.
+                        Throw New Exception(String.Format("No fue posible encontrar al proyecto [{0}] especificado en el Projects.sys", ProjectId))
 
                     Else
 
@@ -337,7 +335,7 @@ Namespace BusinessLayer
                         ' receive the same new number.
                         If Not FolPol.Equals(r("FolioPoliza").ToString().Trim()) Then
 
-                            FolPol = r("FolioPoliza")
+                            FolPol = r("FolioPoliza").ToString().Trim()
                             FolPoliza += 1
 
                         End If
@@ -838,7 +836,7 @@ Namespace BusinessLayer
                 End If
 
                 CallBack.FireEvent(New BackgroundTask.CLS_BackgroundResponseInfo With {
-                                    .StepCustom = "BEGIN"
+                                    .StepCustom = "FINISHED"
                                 })
 
             Catch ex As Exception
