@@ -324,11 +324,11 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                     If .CxCContabilizaCtasOrden = CxCContabilizaOrdenPoliza Then
                         'Cliente (Cargo)
                         If Not IsDBNull(.CtaClienteOrden) Then
-                            ePolizaList.Add(InsertaCargo("F", StatusFactura, RowFactura, .CtaClienteOrden, "", CodigoServiciooFacAldeviaCancela, Date.MinValue))
+                            ePolizaList.Add(InsertaCargo("F", StatusFactura, RowFactura, .CtaClienteOrden, CodigoDeptoFacAldeviaCancela, CodigoServiciooFacAldeviaCancela, Date.MinValue))
 
                             'COND_CREDITO:
                             If Not IsDBNull(.CtaDevengarOrden) Then
-                                ePolizaList.Add(InsertaCreditoDevengarOrden("F", StatusFactura, RowFactura, .CtaDevengarOrden, "", CodigoServiciooFacAldeviaCancela))
+                                ePolizaList.Add(InsertaCreditoDevengarOrden("F", StatusFactura, RowFactura, .CtaDevengarOrden, CodigoDeptoFacAldeviaCancela, CodigoServiciooFacAldeviaCancela))
                             Else
                                 Throw New Exception("No se declaró una cuenta devengar orden, favor de configurar.")
                             End If
