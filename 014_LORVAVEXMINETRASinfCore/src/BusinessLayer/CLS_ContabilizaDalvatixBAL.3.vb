@@ -146,8 +146,8 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
             Dim total As Double = 0
             total = rowFactura("TotalAPagar")
             Dim mon As String = IIf(IsDBNull(rowFactura("Moneda")) = True, "", rowFactura("Moneda"))
-            ' A null Paridad goes through IIf as an empty string before it becomes a Double.
-            Dim Par As Double = IIf(IsDBNull(rowFactura("Paridad")) = True, "", rowFactura("Paridad"))
+            ' A null Paridad goes through IIf as 1 before it becomes a Double.
+            Dim Par As Double = IIf(IsDBNull(rowFactura("Paridad")) = True, 1, rowFactura("Paridad"))
             ' In complementary-entry mode a USD total is booked in dollars, for example 1730 at
             ' rate 17.3 gives 100. Other currencies keep the stored total here.
             If FacturasAPolizasDolaresAsientoComplementaria = "S" Then
@@ -253,7 +253,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                 Dim total As Double = 0
                 total = rowFactura.Item("TotalAPagar")
                 Dim mon As String = IIf(IsDBNull(rowFactura.Item("Moneda")) = True, "", rowFactura.Item("Moneda"))
-                Dim Par As Double = IIf(IsDBNull(rowFactura.Item("Paridad")) = True, "", rowFactura.Item("Paridad"))
+                Dim Par As Double = IIf(IsDBNull(rowFactura.Item("Paridad")) = True, 1, rowFactura.Item("Paridad"))
 
                 ' This mode divides USD only and skips the rounding below. Every currency other
                 ' than USD passes through unchanged.
