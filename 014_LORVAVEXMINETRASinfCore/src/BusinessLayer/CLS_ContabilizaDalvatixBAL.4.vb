@@ -85,7 +85,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                 Importe = rowFactura("TotalAPagar")
 
                 monedaObra = IIf(IsDBNull(rowFactura.Item("Moneda")), "", rowFactura.Item("Moneda"))
-                paridadFactura = IIf(IsDBNull(rowFactura.Item("Paridad")), "", rowFactura.Item("Paridad"))
+                paridadFactura = IIf(IsDBNull(rowFactura.Item("Paridad")), 1, rowFactura.Item("Paridad"))
                 ' The flag is compared with "S" exactly, and every other value takes the
                 ' round-trip branch below.
                 If FacturasAPolizasDolaresAsientoComplementaria = "S" Then
