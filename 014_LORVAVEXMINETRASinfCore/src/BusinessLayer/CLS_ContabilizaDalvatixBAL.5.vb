@@ -85,7 +85,7 @@ Namespace BusinessLayer
 
 
 			Catch ex As Exception
-				Throw New Exception(String.Format("inserta_ISH: " & ex.Message))
+				Throw New Exception("inserta_ISH: " & ex.Message)
 			End Try
 		End Function
 
@@ -142,7 +142,7 @@ Namespace BusinessLayer
 				ePoliza_Dataset.HeaderTable.Rows.Add(newRow)
 
 			Catch ex As Exception
-
+				Throw New Exception("insertaMovto_ISH: " & ex.Message)
 			End Try
 		End Sub
 #End Region
@@ -205,7 +205,7 @@ Namespace BusinessLayer
 				Return poliza
 
 			Catch ex As Exception
-				Throw New Exception(String.Format("inserta_ImpDerecho:    " & ex.Message))
+				Throw New Exception("inserta_ImpDerecho:    " & ex.Message)
 			End Try
 		End Function
 
@@ -257,7 +257,7 @@ Namespace BusinessLayer
 				ePoliza_Dataset.HeaderTable.Rows.Add(newRow)
 
 			Catch ex As Exception
-
+				Throw New Exception("insertaMovto_ImpDerecho: " & ex.Message)
 			End Try
 		End Sub
 
@@ -368,7 +368,7 @@ Namespace BusinessLayer
 				ePoliza_Dataset.HeaderTable.Rows.Add(newRow)
 
 			Catch ex As Exception
-
+				Throw New Exception("insertaMovto_ISR: " & ex.Message)
 			End Try
 		End Sub
 #End Region
