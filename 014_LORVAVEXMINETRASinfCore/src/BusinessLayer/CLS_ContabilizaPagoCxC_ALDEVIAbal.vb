@@ -180,7 +180,11 @@ Public Class CLS_ContabilizaPagoCxC_ALDEVIAbal
 
             'Buscaremos los datos necesarios para hacer la polizapuente  (Cargos)
             '2.- Hacer los Creditos a cada factura cxc
+            Dim folioPago As Integer = nextFolio
+            Dim fechaPago As Date = fechaPoliza_
             For Each dtrCreditosFacturas As Object In eFacturasPagar_DataSet.HeaderTable.Rows
+                nextFolio = folioPago
+                fechaPoliza_ = fechaPago
                 ' Each invoice row gets one client credit for its own Credito. The bank row above
                 ' carries MontoPagoTotal once, so the entry balances only when MontoPagoTotal
                 ' equals the sum of these Credito values.
@@ -224,7 +228,7 @@ Public Class CLS_ContabilizaPagoCxC_ALDEVIAbal
 
                         ' A null Importe gives a zero amount, and zero-amount rows are still
                         ' inserted on both accounts.
-                        Dim itemLineAmount As Decimal = IIf(IsDBNull(row("Importe")), 0, row("Importe") * porcDiv)
+                        Dim itemLineAmount As Decimal = If(IsDBNull(row("Importe")), 0, row("Importe") * porcDiv)
                         Dim CveConceptoServ As String = row("ClaveProducto").ToString().Trim()
                         ' Fills _CveCtaContableIngresos, which is read two lines below. The field
                         ' is reset first, so a key missing from eProduct leaves it empty and the
@@ -260,9 +264,9 @@ Public Class CLS_ContabilizaPagoCxC_ALDEVIAbal
                     Dim nextFolioPxP As Integer = 0
                     nextFolioPxP = impPoliza.obtenSiguienteFolioPoliza(Year(fechaPoliza_), Month(fechaPoliza_), idCaptura_PolizaCxC)
                     ' This call reassigns ePoliza_Dataset, nextFolio and fechaPoliza_ (to Now) and
-                    ' reloads the process period. Client rows inserted for later invoices in this
-                    ' loop, and the folio returned at the end, carry these values. The date passed
-                    ' here is not checked against the process period.
+                    ' reloads the process period. The payment's folio and date are put back at the
+                    ' start of each pass, so only the folio returned at the end carries its value.
+                    ' The date passed here is not checked against the process period.
                     ContabilizaPFCxC_ALDEVIAPOLIZA_AUX(ePoliza_Dataset, Now, nextFolioPxP, dtrCreditosFacturas, "P", EsCancelacion)
 
                 Else
@@ -369,7 +373,7 @@ Public Class CLS_ContabilizaPagoCxC_ALDEVIAbal
                 Dim porcDiv As Double = idcxccliente / _TotalAPagar
                 For Each row In dtDetFact.Rows
 
-                    Dim itemLineAmount As Decimal = IIf(IsDBNull(row("Importe")), 0, row("Importe") * porcDiv)
+                    Dim itemLineAmount As Decimal = If(IsDBNull(row("Importe")), 0, row("Importe") * porcDiv)
                     Dim CveConceptoServ As String = row("ClaveProducto").ToString().Trim()
                     ObtenInfo_eProductCOPA(CveConceptoServ)
                     Servicio = CveConceptoServ
@@ -635,7 +639,7 @@ Public Class CLS_ContabilizaPagoCxC_ALDEVIAbal
 
             If Not String.IsNullOrWhiteSpace(Estatus) AndAlso Estatus = "C" Then
                 row("ReferenciaMovto") = "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, "")
-            Else
+            ElseIf EsCancelacion Then
                 row("ReferenciaMovto") = If(Estatus = "P", "CANCELA PAG/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""), "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""))
             End If
 
@@ -727,7 +731,7 @@ REVISAR_PERIODO:
 
             If Not String.IsNullOrWhiteSpace(Estatus) AndAlso Estatus = "C" Then
                 row("ReferenciaMovto") = "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, "")
-            Else
+            ElseIf EsCancelacion Then
                 row("ReferenciaMovto") = If(Estatus = "P", "CANCELA PAG/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""), "CANCELA FAC/" & SerieFactura & NumFactura & If(Not String.IsNullOrWhiteSpace(ReceptorName), ReceptorName, ""))
             End If
             row("DescripCuenta") = CLS_ImportaPolizaBAL.obtenDescripcionCuenta(CuentaIngresosAldevia)
@@ -1012,8 +1016,8 @@ REVISAR_PERIODO:
             dtRes = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(strSQL, GLOBAL.CONFIG.SystemConnectionString)
 
             If dtRes IsNot Nothing AndAlso dtRes.Rows.Count > 0 Then
-                _CveCtaContableIngresos = dtRes.Rows(0)("CveCtaContable")
-                _CveDepartamentoIngresos = dtRes.Rows(0)("CveDepto")
+                _CveCtaContableIngresos = dtRes.Rows(0)("CveCtaContable").ToString()
+                _CveDepartamentoIngresos = dtRes.Rows(0)("CveDepto").ToString()
             End If
         Catch ex As Exception
             Throw ex
