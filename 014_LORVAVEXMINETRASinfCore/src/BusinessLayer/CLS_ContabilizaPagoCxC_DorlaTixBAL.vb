@@ -203,7 +203,7 @@ Namespace BusinessLayer
                 Dim dta_eConfigGral As DataTable
                 sqlQuery = "SELECT * FROM eConfigGral WHERE num_Doc>0"
                 dta_eConfigGral = SqlHelper.ExecuteDatatable(sqlQuery, CONFIG.SystemConnectionString)
-                strCtaBanco_Complementaria = dta_eConfigGral(0)("SOLBENOCtaBancosCom").ToString.Trim
+                strCtaBanco_Complementaria = dta_eConfigGral.Rows(0)("SOLBENOCtaBancosCom").ToString.Trim
                 If String.IsNullOrEmpty(strCtaBanco_Complementaria) Then
                     Dim resultado_Err As String
                     resultado_Err = "Falta configurar en el book 'eConfigGral', cual será la cuenta SOLBENO CveCtaBancos_ComplementariaMExt."
