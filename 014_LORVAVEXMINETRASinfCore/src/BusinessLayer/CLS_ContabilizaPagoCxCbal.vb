@@ -478,6 +478,7 @@ Public Class CLS_ContabilizaPagoCxCbal
             Me.ConfigGralInfo = CtaConfigBal.GetEntityObject()
 
             'Agregar Cargo a Banco
+            Dim MontoPagoOriginal As Double = MontoPagoTotal
             For Each PolizaFact_INFO As EntityObjects.DefaultBooks.CLS_PolizaInfo In ListaPolizaDetalles
 
                 ' A Paridad whose text is blank counts as 0.
@@ -504,7 +505,7 @@ Public Class CLS_ContabilizaPagoCxCbal
                 '-----------------------------------------------------
                 NumFactura = PolizaFact_INFO.NumReferencia
                 If String.Compare(Moneda, "MXN", True) <> 0 Then
-                    MontoPagoTotal = MontoPagoTotal * pEquivMnLoc
+                    MontoPagoTotal = MontoPagoOriginal * pEquivMnLoc
                 End If
                 ' Adds one bank charge per detail entry.
                 ListaPolPagoCxcFact_INFO.Add(InsertaPagoFacturaCxC_CargoBANCOEntityObject(CveCtaBanco, MontoPagoTotal, NumFactura, EsCancelacion))
@@ -871,8 +872,12 @@ Public Class CLS_ContabilizaPagoCxCbal
             End If
             '-----------------------------------------------------
 
+            ePoliza_Dataset = New BusinessLayer.CLS_BookDataset("ePoliza", "1 > 2", , Me.ConnectionString)
+
             Dim ImportaPolizaBal As New CLS_ImportaPolizaBAL
             ImportaPolizaBal.ConnectionString = Me.ConnectionString
+            nextFolio = ImportaPolizaBal.obtenSiguienteFolioPoliza(Year(FechaPoliza), Month(FechaPoliza), Me.idCapturaContable)
+            If nextFolio = 0 Then Throw New Exception("No se pudo obtener siguiente Folio de Póliza a utilizar")
 
             Dim NumFactura As String = eFacturasPagar_DataSet.HeaderTable.Rows(0)("NumReferencia")
 
@@ -1039,7 +1044,6 @@ Public Class CLS_ContabilizaPagoCxCbal
                 nRow.Item("FechaMovto") = fechaPoliza_
                 nRow.Item("FechaPoliza") = fechaPoliza_
             End If
-            nRow.Item("FechaMovto") = Now
             nRow.Item("FolioPoliza") = nextFolio
             nRow.Item("NumPoliza") = NumFacturaEncPol
             nRow.Item("IdCapturaContable") = Me.idCaptura_PolizaCxC
