@@ -586,7 +586,7 @@ Namespace BusinessLayer
 			TemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
 			With TemplateField
 				.Coord_X = 250
-				.Coord_Y = 185
+				.Coord_Y = 305
 				.Description = "RetIVA"
 				.FieldName = "RetIVA"
 				.FieldType = "NUMERO"
@@ -778,7 +778,7 @@ Namespace BusinessLayer
 			TemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
 			With TemplateField
 				.Coord_X = 250
-				.Coord_Y = 265
+				.Coord_Y = 325
 				.Description = "IdChequera18"
 				.FieldName = "IdChequera18"
 				.FieldType = "NUMERO"
@@ -795,7 +795,7 @@ Namespace BusinessLayer
 			TemplateField = New CoreFoundation.eBook.BusinessLayer.CLS_Template_Fields
 			With TemplateField
 				.Coord_X = 250
-				.Coord_Y = 286
+				.Coord_Y = 345
 				.Description = "TipoTransferencia"
 				.FieldName = "TipoTransferencia"
 				.FieldType = "TEXTO"
