@@ -10,8 +10,8 @@ Public Class CLS_GenDoctosPagoBAL
     Public Const BookName As String = "eTAB17"
 
     ''' <summary>
-    ''' Instance state, not reset between calls. obtenTipoDoctoDePago overwrites it when a checkbook
-    ''' matches, and the new value carries over to every later row and call on this object.
+    ''' Instance state. obtenTipoDoctoDePago overwrites it when a checkbook matches, and
+    ''' GrabaDoctosGenerar sets it back to "CHE" before each row's lookup.
     ''' </summary>
     Public CveBusqueda As String = "CHE"
 
@@ -565,6 +565,7 @@ Public Class CLS_GenDoctosPagoBAL
                     DR_Tab17("IdSupplier") = dRow("INV_IdSupplier").ToString.Trim
                 End If
                 Dim NumCtaContable As String = dRow("CveCtaContable").ToString.Trim
+                CveBusqueda = "CHE"
                 ' Each row runs up to three queries here, and the result also feeds the
                 ' description lookup on the next line.
                 Dim CveTipoDocto As String = obtenTipoDoctoDePago(NumCtaContable)
@@ -572,8 +573,7 @@ Public Class CLS_GenDoctosPagoBAL
                 DR_Tab17("DescripTipoDocto") = obtenDescripTipoDocto(CveTipoDocto)
                 ' CveBusqueda is read only after obtenTipoDoctoDePago has run for this row,
                 ' because that call may overwrite it. When the lookup takes a path that doesn't
-                ' set it, the row gets the value left by an earlier row, or "CHE" if no earlier
-                ' call set it.
+                ' set it, the row gets "CHE".
                 DR_Tab17("CveBus17") = CveBusqueda
 
                 tab17.HeaderTable.Rows.Add(DR_Tab17)
