@@ -81,7 +81,7 @@ Public Class CLS_ImportaPolizaBAL
             Dim vFolPol As Integer
 
             'Valida no existe BooK paso configurado
-            msjErr &= validaExisteBookPaso(ConfigImportaPolizaInfo.BookTemporal)
+            msjErr = validaExisteBookPaso(ConfigImportaPolizaInfo.BookTemporal)
             If msjErr <> "" Then Throw New Exception(msjErr)
 
             'Valida Captura Poliza , existe configuracion, etc...
@@ -126,7 +126,7 @@ Public Class CLS_ImportaPolizaBAL
                 cargosTot += IIf(rowPoliza("Cargos").ToString.Trim = "", 0, rowPoliza("Cargos").ToString.Trim)
                 creditosTot += IIf(rowPoliza("Creditos").ToString.Trim = "", 0, rowPoliza("Creditos").ToString.Trim)
 
-                fchmenor = rowPoliza("Fecha")
+                If nRenglon = 1 OrElse CDate(rowPoliza("Fecha")) < fchmenor Then fchmenor = rowPoliza("Fecha")
             Next
 
             'Valida Poliza Cuadrada
@@ -447,7 +447,7 @@ Public Class CLS_ImportaPolizaBAL
                         Dim bBook As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_Book()
 
                         'Prepara datos de "Gastos"
-                        Dim GastosDS As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookDataset("gMaestra", String.Format("UUID = '{0}'", rowPoliza(uuidXmlColumName).ToString()), "", ConfigDB.SystemConnectionString)
+                        Dim GastosDS As New LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.CLS_BookDataset("gMaestra", String.Format("UUID = '{0}'", Replace(rowPoliza(uuidXmlColumName).ToString(), "'", "''")), "", ConfigDB.SystemConnectionString)
                         If Not (GastosDS.HeaderTable Is Nothing OrElse GastosDS.HeaderTable.Rows.Count <= 0) Then
                             'Resguarda Propiedades de "Gastos" en la Importación
                             rowNew("IdGuardata") = GastosDS.HeaderTable.Rows(0)("num_doc")
