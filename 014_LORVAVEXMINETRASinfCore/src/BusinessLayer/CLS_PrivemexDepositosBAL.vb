@@ -363,7 +363,7 @@ Public Class CLS_PrivemexDepositosBAL
         ' First detail field. From here SectionType is "D" and X restarts at 0.
         templateField = New CLS_Template_Fields
         With templateField
-            .Description = "Version"
+            .Description = "UUID"
             .SectionType = "D"
             .FieldType = "TEXTO"
             .Length = 255
