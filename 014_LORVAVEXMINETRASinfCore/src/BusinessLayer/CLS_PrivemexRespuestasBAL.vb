@@ -357,7 +357,7 @@ Namespace BusinessLayer
         ''' <param name="Id">Identificador del registro</param>
         Public Function Delete(Id As Integer) As Integer
             Try
-                m_PrivemexRespuestasDAL.Delete(Id)
+                Return m_PrivemexRespuestasDAL.Delete(Id)
             Catch ex As Exception
                 Throw New Exception(String.Format("Delete: {0}", ex.Message))
             End Try
