@@ -203,14 +203,14 @@ Public Class CLS_SaldoBAL
 
 
     ''' <summary>
-    ''' Acts only when Periodo is 12. Net result = type 4 total minus type 5 total minus type 6
+    ''' Acts only when Periodo is 12 and a result account is given. Net result = type 4 total minus type 5 total minus type 6
     ''' total, summing SaldoFinal over rows with NivelSUM 8. The result goes into Saldo12 of the
     ''' result account in department 50 for this year, and into Saldo00 for next year.
     ''' </summary>
     Private Sub SetUtilidadPerdidaEjercicio(ByVal Ejercicio As Integer, ByVal Periodo As Integer, ByVal CuentaResultado As String, ByVal DtBalanza As DataTable, ByRef DsSaldos As CLS_BookDataset)
         Try
 
-            If Periodo = 12 Then
+            If Periodo = 12 AndAlso Not String.IsNullOrWhiteSpace(CuentaResultado) Then
                 Dim TotalVentas As Double
                 Dim TotalCostoVentas As Double
                 Dim TotalGastos As Double
