@@ -66,8 +66,7 @@ Public Class CLS_SemaphoreBAL
                 With _TAB_Report
                     Dim objClient As New Client() With {.ConnectionString = CONFIG.SystemConnectionString}
                     ' GetOrCreate_AvanzadaSchedule may return Nothing when the "Agenda_Sistema"
-                    ' book is missing. Reading its Id below then raises, and the configuration is
-                    ' not saved.
+                    ' book is missing. The collection schedule Id is then kept.
                     Dim objScheduleConfigInfo_COBRANZA As CLS_ScheduleConfigInfo = objClient.GetOrCreateDefaultSchedule()
                     Dim objScheduleConfigInfo_AVANZADA As CLS_ScheduleConfigInfo = Me.GetOrCreate_AvanzadaSchedule()
 
@@ -98,18 +97,19 @@ Public Class CLS_SemaphoreBAL
                         .DescriptionRed = "MAS DE 45 DIAS"
 
                         .ScheduleId = objScheduleConfigInfo_COBRANZA.Id
-                        .ScheduleId = objScheduleConfigInfo_AVANZADA.Id
+                        If Not IsNothing(objScheduleConfigInfo_AVANZADA) Then .ScheduleId = objScheduleConfigInfo_AVANZADA.Id
                         .UsarAgenda = True
 
                     End With
                 End With
 
-                ' A result of -1 is only written to the console. The method still goes on to
-                ' register the buttons, which take whatever Id semaphoreInfo holds.
+                ' A result of -1 is written to the console and raised, so no buttons are
+                ' registered against an unsaved configuration.
                 Dim intErr As Integer = _TAB_SemaphoreConfig.Save(semaphoreInfo)
                 Select Case intErr
                     Case -1
                         Console.WriteLine("CLS_SemaphoreBAL.CreateDefaultSemaphoreConfig: No se puede insertar la configuración del semáforo de cuentas por cobrar")
+                        Throw New Exception("No se puede insertar la configuración del semáforo de cuentas por cobrar")
                     Case Else
                         Console.WriteLine("CLS_SemaphoreBAL.CreateDefaultSemaphoreConfig: Se ha creado el semáforo de cuentas por cobrar con el ID {0}", semaphoreInfo.Id)
                 End Select
@@ -362,7 +362,9 @@ Public Class CLS_SemaphoreBAL
 
             ' Save(filename) picks the encoder from the bitmap's own format, not from the .PNG
             ' extension.
-            imgToExtract.Save(templateFN)
+            Using imgToExtract
+                imgToExtract.Save(templateFN)
+            End Using
             Return templateFN
 
         Catch ex As Exception
