@@ -202,7 +202,7 @@ Public Class CLS_cxpDB00pt18_detBAL
 		myfield.Letter = "G"
 		myfield.Read_Only = False
 		myfield.SectionType = "E"c
-		myfield.TabIndex = 14
+		myfield.TabIndex = 13
 		myfield.Width = 112
 		mycollection.Add(myfield)
 		'------------------------------------------------------------------------------------------
@@ -324,7 +324,7 @@ Public Class CLS_cxpDB00pt18_detBAL
 		myfield.Letter = "M"
 		myfield.Read_Only = False
 		myfield.SectionType = "E"c
-		myfield.TabIndex = 19
+		myfield.TabIndex = 20
 		myfield.Width = 112
 		mycollection.Add(myfield)
 
