@@ -201,9 +201,9 @@ Public Class CLS_ConfigCatalogoMaestroDAL
             If Not String.IsNullOrEmpty(TableName) Then
                 ' Soft delete of every row with this Cuenta: num_doc is negated, so readers
                 ' filtering on num_doc > 0 stop seeing it. For example, 42 becomes -42. Deleting
-                ' the same Cuenta again flips it back to 42, and a row with num_doc 0 is
+                ' the same Cuenta again leaves it at -42, and a row with num_doc 0 is
                 ' unaffected. The returned scalar is the count of rows changed.
-                Dim sqlQuery As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", TableName, "Cuenta", idProceso)
+                Dim sqlQuery As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", TableName, "Cuenta", idProceso)
                 Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(sqlQuery, [GLOBAL].CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
