@@ -141,9 +141,9 @@ Public Class CLS_ConfigEmpresasDAL
             ' of 0.
             If Not String.IsNullOrEmpty(tableName) Then
                 ' The sign flip turns num_doc 7 into -7, which hides the row from the num_doc > 0
-                ' reads. Calling it again on the same key turns -7 back into 7. @@RowCount returns
+                ' reads. Calling it again on the same key leaves -7 as it is. @@RowCount returns
                 ' the number of rows updated, which is 0 when the key is absent.
-                Dim strSQL As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", tableName, "ClaveHotel", idProceso)
+                Dim strSQL As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", tableName, "ClaveHotel", idProceso)
 
                 Delete = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(strSQL, PROCNASA.GLOBAL.CONFIG.SystemConnectionString))
                 Return Delete
