@@ -147,8 +147,8 @@ Public Class CLS_ConfigFormulasTempoDAL
             ' If no table name resolves, the update never runs and 0 is returned.
             If Not String.IsNullOrEmpty(tableName) Then
                 ' num_doc 12 becomes -12 and drops out of every num_doc > 0 read. A second call
-                ' restores it to 12. The scalar is the count of updated rows.
-                Dim strSQL As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", tableName, "CveMes", idProceso)
+                ' leaves it at -12. The scalar is the count of updated rows.
+                Dim strSQL As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", tableName, "CveMes", idProceso)
 
                 Delete = CInt(PROCNASA.DataAccess.SqlHelper.ExecuteScalar(strSQL, PROCNASA.GLOBAL.CONFIG.SystemConnectionString))
                 Return Delete
