@@ -178,6 +178,7 @@ Public Class CLS_ConfigGralDAL
                         list.Add(New CLS_FieldValues("CtaDevengarOrden", .CtaDevengarOrden, FieldType.fieldString))
                         list.Add(New CLS_FieldValues("CtaBancoOrden", .CtaBancoOrden, FieldType.fieldString))
 
+                        list.Add(New CLS_FieldValues("CtaChequeraDefault", CStr(.CtaChequeraDefault), FieldType.fieldInteger))
                         list.Add(New CLS_FieldValues("BlockAutomaticPolicies", CStr(.BlockAutomaticPolicies), FieldType.fieldLong))
 
                     End With
