@@ -388,6 +388,10 @@ Public Class CLS_ContabilizaDalvatixDAL
                 rowClienteArr = CLS_ContabilizaDalvatixDAL.obtenCliente(rfcFactura, IDCliente)
             End If
 
+            If rowClienteArr Is Nothing Then
+                Throw New Exception(String.Format("No se encontró el cliente [{0}].", rfcFactura))
+            End If
+
             cveCtaContable = rowClienteArr(0)("CveCtaContable").ToString.Trim
 
             Return cveCtaContable
