@@ -267,9 +267,12 @@ Namespace DataLayer
 
                 Else
 
-                    ' Insert does not send EntityObject.Id, so the new row here is not given the
-                    ' source num_doc.
-                    Insert(EntityObject, ConnString)
+                    ' The new row here is given the source num_doc, so later replicas find it.
+                    Dim ListFields As List(Of CLS_FieldValues) = New List(Of CLS_FieldValues)
+                    ListFields.Add(New CLS_FieldValues("num_doc", CStr(EntityObject.Id), eBOOK.DataLayer.FieldType.DECIMAL))
+                    ListFields.Add(New CLS_FieldValues("Dias", CStr(EntityObject.Dias), eBOOK.DataLayer.FieldType.DECIMAL))
+                    ListFields.Add(New CLS_FieldValues("Descripcion", EntityObject.Descripcion))
+                    eBOOK.DataLayer.Functions.InsertinBook(BookName, ListFields, Nothing, ConnString)
 
                 End If
 
