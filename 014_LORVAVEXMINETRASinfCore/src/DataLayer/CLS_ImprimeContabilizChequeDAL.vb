@@ -49,7 +49,7 @@ Public Class CLS_ImprimeContabilizChequeDAL
 
     ''' <summary>
     ''' Returns the NUM_DOC of an unposted cheque matching account, chequera, exact amount and
-    ''' NumPol18. Returns an empty string when nothing matches or when any error occurs.
+    ''' NumPol18. Returns an empty string when nothing matches.
     ''' </summary>
     Public Shared Function GetChequesSinContabilizarDeChequeraByVal(ByVal CveCuentaChequera As String, ByVal IdChequera As Integer,
                                                                ByVal Import As Double, ByVal NumPol As Integer) As String
@@ -80,9 +80,10 @@ Public Class CLS_ImprimeContabilizChequeDAL
             End If
             Return ChequeFolio
         Catch ex As Exception
-            ' Errors are swallowed here, unlike the other methods. A failure is indistinguishable
-            ' from "no cheque found".
-            Return String.Empty
+            ' Errors are rethrown with a prefixed message, as in the other methods.
+            Dim msgErr As String = String.Format("CLS_ImprimeContabilizChequeDAL.GetChequesSinContabilizarDeChequeraByVal: {0}", ex.Message)
+            Console.WriteLine(msgErr)
+            Throw New Exception(msgErr)
         End Try
     End Function
 
