@@ -368,7 +368,7 @@ Namespace DataLayer
                 End With
                 myDetailFieldsValues.Add(myDetailsFields)
             Next
-            UpdateinBook(BookName, myFieldsValues, myDetailFieldsValues, PrivemexDepositosInfo.Id)
+            retValue = UpdateinBook(BookName, myFieldsValues, myDetailFieldsValues, PrivemexDepositosInfo.Id, ConnectionString)
             Return retValue
         End Function
 
