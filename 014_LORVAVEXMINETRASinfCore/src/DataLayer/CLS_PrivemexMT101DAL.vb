@@ -94,23 +94,23 @@ Namespace DataLayer
                         With EntityObject
 
                             ' The key column is not in this list, so the book has to supply it.
-                            ' All fields are sent with FieldType.Number, and their order here is
+                            ' All fields are sent with FieldType.Text, and their order here is
                             ' the order handed to InsertinBook.
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("HeaderFile", .HeaderFile, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("MessageIndex", .MessageIndex, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("SenderReference", .SenderReference, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CustomerOrdering", .CustomerOrdering, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CustomrName", .CustomrName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("AccountServicingInstitution", .AccountServicingInstitution, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RequestedExecutionDate", .RequestedExecutionDate, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("TransactionReference", .TransactionReference, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CurrencyTransactionAmount", .CurrencyTransactionAmount, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("AcountWithInstitution", .AcountWithInstitution, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("BeneficiaryAccount", .BeneficiaryAccount, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("BeneficiaryName", .BeneficiaryName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RemitanceInformation", .RemitanceInformation, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RegulatoryReporting", .RegulatoryReporting, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("DetailsOfCharges", .DetailsOfCharges, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("HeaderFile", .HeaderFile, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("MessageIndex", .MessageIndex, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("SenderReference", .SenderReference, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CustomerOrdering", .CustomerOrdering, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CustomrName", .CustomrName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("AccountServicingInstitution", .AccountServicingInstitution, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RequestedExecutionDate", .RequestedExecutionDate, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("TransactionReference", .TransactionReference, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CurrencyTransactionAmount", .CurrencyTransactionAmount, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("AcountWithInstitution", .AcountWithInstitution, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("BeneficiaryAccount", .BeneficiaryAccount, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("BeneficiaryName", .BeneficiaryName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RemitanceInformation", .RemitanceInformation, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RegulatoryReporting", .RegulatoryReporting, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("DetailsOfCharges", .DetailsOfCharges, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
                         End With
 
                         ' Nothing is passed for the detail rows. The Integer that InsertinBook
@@ -151,21 +151,21 @@ Namespace DataLayer
                             ' sets it apart from the values being written.
                             wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("num_doc", .Id, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Key))
 
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("HeaderFile", .HeaderFile, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("MessageIndex", .MessageIndex, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("SenderReference", .SenderReference, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CustomerOrdering", .CustomerOrdering, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CustomrName", .CustomrName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("AccountServicingInstitution", .AccountServicingInstitution, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RequestedExecutionDate", .RequestedExecutionDate, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("TransactionReference", .TransactionReference, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CurrencyTransactionAmount", .CurrencyTransactionAmount, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("AcountWithInstitution", .AcountWithInstitution, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("BeneficiaryAccount", .BeneficiaryAccount, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("BeneficiaryName", .BeneficiaryName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RemitanceInformation", .RemitanceInformation, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RegulatoryReporting", .RegulatoryReporting, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
-                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("DetailsOfCharges", .DetailsOfCharges, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Number))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("HeaderFile", .HeaderFile, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("MessageIndex", .MessageIndex, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("SenderReference", .SenderReference, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CustomerOrdering", .CustomerOrdering, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CustomrName", .CustomrName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("AccountServicingInstitution", .AccountServicingInstitution, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RequestedExecutionDate", .RequestedExecutionDate, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("TransactionReference", .TransactionReference, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("CurrencyTransactionAmount", .CurrencyTransactionAmount, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("AcountWithInstitution", .AcountWithInstitution, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("BeneficiaryAccount", .BeneficiaryAccount, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("BeneficiaryName", .BeneficiaryName, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RemitanceInformation", .RemitanceInformation, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("RegulatoryReporting", .RegulatoryReporting, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
+                            wpHeaderValue.Add(New Common.DataLayer.CLS_FieldValues("DetailsOfCharges", .DetailsOfCharges, CoreFoundation.eBOOK.DataLayer.ModEnums.FieldType.Text))
                         End With
 
                         ' The Id is passed both in the field list as the key and as its own
