@@ -301,10 +301,10 @@ Namespace DataLayer
 
                     ' Soft delete: num_doc changes sign instead of the row being removed. A value
                     ' of 7 becomes -7, and the num_doc > 0 filter in the reads then hides the row.
-                    ' A second call on the same Cuenta turns -7 back into 7, so the row is listed
-                    ' again. A row with num_doc 0 stays at 0 and was never listed.
-                    Dim sql As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", HeaderTableName, "Cuenta", idProceso)
-                    ' @@RowCount counts every row with this Cuenta, so the result can be more than
+                    ' Only rows with num_doc > 0 change, so a second call on the same Cuenta leaves
+                    ' -7 as it is. A row with num_doc 0 stays at 0 and was never listed.
+                    Dim sql As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", HeaderTableName, "Cuenta", idProceso)
+                    ' @@RowCount counts every listed row with this Cuenta, so the result can be more than
                     ' 1 when several rows share the account. A result of 0 means nothing matched.
                     Return CInt(DataAccess.SqlHelper.ExecuteScalar(sql, [GLOBAL].CONFIG.SystemConnectionString))
                 End If
