@@ -403,9 +403,7 @@ Namespace DataLayer
                     ' The batch yields a single bit column, read below by ExecuteScalar.
                     mySQL &= String.Format("select cast(1 as bit) as [Exists] else select cast(0 as bit) as [Exists]")
 
-                    ' This runs against [GLOBAL].CONFIG.SystemConnectionString, not this
-                    ' instance's ConnectionString.
-                    Return CBool(DataAccess.SqlHelper.ExecuteScalar(mySQL, [GLOBAL].CONFIG.SystemConnectionString))
+                    Return CBool(DataAccess.SqlHelper.ExecuteScalar(mySQL, ConnectionString))
                 End If
                 Throw New Exception("No se recibieron los parámetros correctos.")
             Catch ex As Exception
