@@ -39,8 +39,8 @@ Public Class CLS__ScriptsSINFdal
             dt = Nothing
             strSQL = "EXECUTE sp_helpindex N'ePoliza'"
             dt = SqlHelper.ExecuteDatatable(strSQL, SystemConnectionString)
-            ' Creation happens only when ePoliza already has at least one index and none is named
-            ' CveCtaContable_NumReferencia; an empty result creates nothing.
+            ' The index is created when ePoliza has no index yet or none is named
+            ' CveCtaContable_NumReferencia.
             If (Not dt Is Nothing AndAlso dt.Rows.Count > 0) Then
                 Dim rowArray() As DataRow = dt.Select("index_Name = 'CveCtaContable_NumReferencia'")
                 If (Not rowArray Is Nothing AndAlso rowArray.Count = 0) Then
@@ -48,6 +48,8 @@ Public Class CLS__ScriptsSINFdal
                     strSQL = "CREATE INDEX CveCtaContable_NumReferencia ON ePoliza (CveCtaContable,NumReferencia)"
                     SqlHelper.ExecuteNonQuery(strSQL, SystemConnectionString)
                 End If
+            Else
+                SqlHelper.ExecuteNonQuery("CREATE INDEX CveCtaContable_NumReferencia ON ePoliza (CveCtaContable,NumReferencia)", SystemConnectionString)
             End If
         Catch ex As Exception
             Dim msg As String = String.Format("CLS__ScriptsSINFdal.Execute_createIndex_Poliza_CveCtaContableNumReferencia: {0}", ex.Message)
