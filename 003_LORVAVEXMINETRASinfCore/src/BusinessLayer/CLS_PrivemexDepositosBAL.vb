@@ -333,7 +333,7 @@ Public Class CLS_PrivemexDepositosBAL
         ' Detail columns all sit on Y 0, side by side at X = 112 × column index to match their
         ' Width of 112. UUID is at 0 and FolioSeries at 112, up to SaldoActual at index 10 and X
         ' 1120. A column appended after SaldoActual would go at 1232.
-        m_TemplateBO.Description = "Version"
+        m_TemplateBO.Description = "UUID"
         m_TemplateBO.SectionType = "D"c
         m_TemplateBO.FieldType = "TEXTO"
         m_TemplateBO.Length = 255
