@@ -158,10 +158,10 @@ Public Class CLS__ScriptsCxCBAL
             End If
             ' Actualizamos la funcion que necesitamos.
             sqlBase = "(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))"
-            Dim TableName As String = SqlHelper.ExecuteScalar(sqlBase, CONFIG.SystemConnectionString)
+            Dim TableName As String = Convert.ToString(SqlHelper.ExecuteScalar(sqlBase, CONFIG.SystemConnectionString))
             ' Runs on every call, so the function is altered again whenever the configured
             ' client table is not eClient.
-            If TableName <> "eClient" Then
+            If Not String.IsNullOrEmpty(TableName) AndAlso TableName <> "eClient" Then
                 scriptModificate = My.Resources.FNT_SEMAFOROIDCLIENTECXCFACTURA.ToString().Replace("eClient", TableName).Replace("CREATE FUNCTION", "ALTER FUNCTION")
                 objResult = SqlHelper.ExecuteScalar(scriptModificate, CONFIG.SystemConnectionString)
             End If
@@ -218,8 +218,8 @@ Public Class CLS__ScriptsCxCBAL
             End If
             ' Actualizamos la funcion que necesitamos.
             sqlBase = "(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))"
-            Dim TableName As String = SqlHelper.ExecuteScalar(sqlBase, CONFIG.SystemConnectionString)
-            If TableName <> "eClient" Then
+            Dim TableName As String = Convert.ToString(SqlHelper.ExecuteScalar(sqlBase, CONFIG.SystemConnectionString))
+            If Not String.IsNullOrEmpty(TableName) AndAlso TableName <> "eClient" Then
                 ' Both replacements work on the embedded script, not on the function already
                 ' in the database, so any changes made to it in the database are overwritten.
                 scriptModificate = My.Resources.FNT_SEMAFORORFCCXCFACTURA.ToString().Replace("eClient", TableName).Replace("CREATE FUNCTION", "ALTER FUNCTION")
@@ -277,8 +277,8 @@ Public Class CLS__ScriptsCxCBAL
             End If
             ' Actualizamos la funcion que necesitamos.
             sqlBase = "(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))"
-            Dim TableName As String = SqlHelper.ExecuteScalar(sqlBase, CONFIG.SystemConnectionString)
-            If TableName <> "eClient" Then
+            Dim TableName As String = Convert.ToString(SqlHelper.ExecuteScalar(sqlBase, CONFIG.SystemConnectionString))
+            If Not String.IsNullOrEmpty(TableName) AndAlso TableName <> "eClient" Then
                 scriptModificate = My.Resources.FNT_SEMAFOROTELEFONOCXCFACTURA.ToString().Replace("eClient", TableName).Replace("CREATE FUNCTION", "ALTER FUNCTION")
                 objResult = SqlHelper.ExecuteScalar(scriptModificate, CONFIG.SystemConnectionString)
             End If
