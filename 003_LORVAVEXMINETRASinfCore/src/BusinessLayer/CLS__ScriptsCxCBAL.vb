@@ -55,8 +55,8 @@ Public Class CLS__ScriptsCxCBAL
             End If
 
             'modificar funcion
-            Dim tablename as string = SqlHelper.ExecuteScalar("(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))", CONFIG.SystemConnectionString)
-            If tablename <> "eClient" Then
+            Dim tablename as string = Convert.ToString(SqlHelper.ExecuteScalar("(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))", CONFIG.SystemConnectionString))
+            If Not String.IsNullOrEmpty(tablename) AndAlso tablename <> "eClient" Then
                 ' ALTER FUNCTION needs the function to exist, so the create step must come first.
                 ' This runs on every call while the names differ, and its scalar result is
                 ' ignored.
@@ -130,8 +130,8 @@ Public Class CLS__ScriptsCxCBAL
             End If
 
             'modificar funcion
-            Dim tablename as string = SqlHelper.ExecuteScalar("(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))", CONFIG.SystemConnectionString)
-            If tablename <> "eClient" Then
+            Dim tablename as string = Convert.ToString(SqlHelper.ExecuteScalar("(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))", CONFIG.SystemConnectionString))
+            If Not String.IsNullOrEmpty(tablename) AndAlso tablename <> "eClient" Then
                 SqlHelper.ExecuteScalar(My.Resources.FNT_SEMAFOROIDCLIENTECXCFACTURA.ToString().Replace("eClient", tablename).Replace("CREATE FUNCTION", "ALTER FUNCTION"), CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
@@ -171,8 +171,8 @@ Public Class CLS__ScriptsCxCBAL
             End If
 
             'modificar funcion
-            Dim tablename as string = SqlHelper.ExecuteScalar("(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))", CONFIG.SystemConnectionString)
-            If tablename <> "eClient" Then
+            Dim tablename as string = Convert.ToString(SqlHelper.ExecuteScalar("(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))", CONFIG.SystemConnectionString))
+            If Not String.IsNullOrEmpty(tablename) AndAlso tablename <> "eClient" Then
                 SqlHelper.ExecuteScalar(My.Resources.FNT_SEMAFORORFCCXCFACTURA.ToString().Replace("eClient", tablename).Replace("CREATE FUNCTION", "ALTER FUNCTION"), CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
@@ -213,8 +213,8 @@ Public Class CLS__ScriptsCxCBAL
             End If
 
             'modificar funcion
-            Dim tablename as string = SqlHelper.ExecuteScalar("(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))", CONFIG.SystemConnectionString)
-            If tablename <> "eClient" Then
+            Dim tablename as string = Convert.ToString(SqlHelper.ExecuteScalar("(select top 1 TAB_ENC FROM dbMAESTRA where CVE_BLOQ=(select top 1 CVE_BLOQ from dbconf_bloq where des_bloq='eClient'))", CONFIG.SystemConnectionString))
+            If Not String.IsNullOrEmpty(tablename) AndAlso tablename <> "eClient" Then
                 SqlHelper.ExecuteScalar(My.Resources.FNT_SEMAFOROTELEFONOCXCFACTURA.ToString().Replace("eClient", tablename).Replace("CREATE FUNCTION", "ALTER FUNCTION"), CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
