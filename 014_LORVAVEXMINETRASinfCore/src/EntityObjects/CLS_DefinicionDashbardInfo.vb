@@ -610,125 +610,124 @@ Public Class CLS_SubirDatosPHRInfo
 
 
     ''' <summary>
-    ''' The balance fields are Integer, so they hold whole numbers only, from -2,147,483,648 to
-    ''' 2,147,483,647. A fraction is lost on conversion, and CInt rounds halves to even, so 2.5
-    ''' becomes 2 and 3.5 becomes 4. A value beyond the range raises OverflowException.
+    ''' The balance fields are Decimal, so they keep the fraction stored in the book's numeric
+    ''' columns.
     ''' </summary>
-    Private m_sal00 As Integer
-    Public Property sal00() As Integer
+    Private m_sal00 As Decimal
+    Public Property sal00() As Decimal
         Get
             Return m_sal00
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_sal00 = value
         End Set
     End Property
-    Private m_ene As Integer
-    Public Property ene() As Integer
+    Private m_ene As Decimal
+    Public Property ene() As Decimal
         Get
             Return m_ene
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_ene = value
         End Set
     End Property
-    Private m_feb As Integer
-    Public Property feb() As Integer
+    Private m_feb As Decimal
+    Public Property feb() As Decimal
         Get
             Return m_feb
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_feb = value
         End Set
     End Property
-    Private m_mar As Integer
-    Public Property mar() As Integer
+    Private m_mar As Decimal
+    Public Property mar() As Decimal
         Get
             Return m_mar
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_mar = value
         End Set
     End Property
-    Private m_abr As Integer
-    Public Property abr() As Integer
+    Private m_abr As Decimal
+    Public Property abr() As Decimal
         Get
             Return m_abr
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_abr = value
         End Set
     End Property
-    Private m_may As Integer
-    Public Property may() As Integer
+    Private m_may As Decimal
+    Public Property may() As Decimal
         Get
             Return m_may
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_may = value
         End Set
     End Property
-    Private m_jun As Integer
-    Public Property jun() As Integer
+    Private m_jun As Decimal
+    Public Property jun() As Decimal
         Get
             Return m_jun
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_jun = value
         End Set
     End Property
-    Private m_jul As Integer
-    Public Property jul() As Integer
+    Private m_jul As Decimal
+    Public Property jul() As Decimal
         Get
             Return m_jul
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_jul = value
         End Set
     End Property
 
-    Private m_ago As Integer
-    Public Property ago() As Integer
+    Private m_ago As Decimal
+    Public Property ago() As Decimal
         Get
             Return m_ago
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_ago = value
         End Set
     End Property
-    Private m_sep As Integer
-    Public Property sep() As Integer
+    Private m_sep As Decimal
+    Public Property sep() As Decimal
         Get
             Return m_sep
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_sep = value
         End Set
     End Property
-    Private m_oct As Integer
-    Public Property oct() As Integer
+    Private m_oct As Decimal
+    Public Property oct() As Decimal
         Get
             Return m_oct
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_oct = value
         End Set
     End Property
-    Private m_nov As Integer
-    Public Property nov() As Integer
+    Private m_nov As Decimal
+    Public Property nov() As Decimal
         Get
             Return m_nov
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_nov = value
         End Set
     End Property
-    Private m_dic As Integer
-    Public Property dic() As Integer
+    Private m_dic As Decimal
+    Public Property dic() As Decimal
         Get
             Return m_dic
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_dic = value
         End Set
     End Property
@@ -766,43 +765,43 @@ Public Class CLS_SubirDatosPHRInfo
             m_cuentadepto = value
         End Set
     End Property
-    Private m_t00 As Integer
-    Public Property t00() As Integer
+    Private m_t00 As Decimal
+    Public Property t00() As Decimal
         Get
             Return m_t00
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_t00 = value
         End Set
     End Property
     ''' <summary>
-    ''' tmes, tacu and tmesant sit beside t00 as Integer fields, while tnombremes is the only text
+    ''' tmes, tacu and tmesant sit beside t00 as Decimal fields, while tnombremes is the only text
     ''' field in that group.
     ''' </summary>
-    Private m_tmes As Integer 'Titulo balance Mes
-    Public Property tmes() As Integer
+    Private m_tmes As Decimal 'Titulo balance Mes
+    Public Property tmes() As Decimal
         Get
             Return m_tmes
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_tmes = value
         End Set
     End Property
-    Private m_tacu As Integer
-    Public Property tacu() As Integer
+    Private m_tacu As Decimal
+    Public Property tacu() As Decimal
         Get
             Return m_tacu
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_tacu = value
         End Set
     End Property
-    Private m_tmesant As Integer
-    Public Property tmesant() As Integer
+    Private m_tmesant As Decimal
+    Public Property tmesant() As Decimal
         Get
             Return m_tmesant
         End Get
-        Set(value As Integer)
+        Set(value As Decimal)
             m_tmesant = value
         End Set
     End Property
