@@ -799,7 +799,7 @@ Public Class CLS_DB00pt18BAL
         ' From this field on, Hide is False again.
         With mTemplate_Fields
             .Coord_X = 250
-            .Coord_Y = 265
+            .Coord_Y = 325
             .Description = "IdChequera18"
             .FieldName = "IdChequera18"
             .FieldType = "NUMERO"
@@ -816,7 +816,7 @@ Public Class CLS_DB00pt18BAL
         mTemplate_Fields = New CLS_Template_Fields
         With mTemplate_Fields
             .Coord_X = 250
-            .Coord_Y = 286
+            .Coord_Y = 345
             .Description = "TipoTransferencia"
             .FieldName = "TipoTransferencia"
             .FieldType = "TEXTO"
