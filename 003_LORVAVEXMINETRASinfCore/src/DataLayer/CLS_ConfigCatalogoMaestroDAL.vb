@@ -185,7 +185,7 @@ Namespace DataLayer
             Try
                 Dim headerTable As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName(BookName)
                 If Not String.IsNullOrEmpty(headerTable) Then
-                    Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", headerTable, "Cuenta", idProceso), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString))
+                    Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", headerTable, "Cuenta", idProceso), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString))
                 End If
             Catch ex As Exception
                 Dim msg As String = String.Format("CLS_ConfigCatalogoMaestroDAL.Delete: {0}", ex.Message)
