@@ -96,7 +96,7 @@ Public Class CLS_ConfigEmpresasDAL
     End Function
     ''' <summary>
     ''' This is a soft delete: num_doc is negated, so 7 becomes -7 and reads that filter on num_doc
-    ''' &gt; 0 skip the row. A second call on the same row turns it back to 7. Returns the number of
+    ''' &gt; 0 skip the row. A second call on the same row leaves it at -7. Returns the number of
     ''' rows updated.
     ''' </summary>
     Public Shared Function Delete(ByVal idProceso As Int32) As Int32
@@ -104,7 +104,7 @@ Public Class CLS_ConfigEmpresasDAL
             Dim TableName = GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(TableName) Then
                 'CONTROL DE LA TRANSACCION LOCAL
-                Return SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", TableName, "ClaveHotel", idProceso), [GLOBAL].CONFIG.SystemConnectionString)
+                Return SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", TableName, "ClaveHotel", idProceso), [GLOBAL].CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
             Dim ErrMsg As String = String.Format("CLS_ConfigEmpresasDAL.Delete: {0}", ex.Message)
