@@ -98,14 +98,14 @@ Public Class CLS_ConfigFormulasTempoDAL
     End Function
     ''' <summary>
     ''' Marks rows deleted by negating num_doc, so 3 becomes -3 and the reads above no longer return
-    ''' them. Calling it again on the same row restores 3. Returns the updated row count.
+    ''' them. Calling it again on the same row leaves it at -3. Returns the updated row count.
     ''' </summary>
     Public Shared Function Delete(ByVal idProceso As Int32) As Int32
         Try
             Dim TableName = GetHeaderTableName(BookName)
             If Not String.IsNullOrEmpty(TableName) Then
                 'CONTROL DE LA TRANSACCION LOCAL
-                Return SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", TableName, "CveMes", idProceso), [GLOBAL].CONFIG.SystemConnectionString)
+                Return SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", TableName, "CveMes", idProceso), [GLOBAL].CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
             Dim ErrMsg As String = String.Format("CLS_ConfigBackOffice_ConfigDAL.Delete: {0}", ex.Message)
