@@ -106,14 +106,14 @@ Namespace DataLayer
 
         ''' <summary>
         ''' Soft delete: num_doc is negated, so 12 becomes -12 and the row drops out of every
-        ''' num_doc &gt; 0 query. A repeated call flips it back to positive. Returns the number of
+        ''' num_doc &gt; 0 query. A repeated call leaves it negative. Returns the number of
         ''' rows changed, or 0 when no header table name is found.
         ''' </summary>
         Public Shared Function Delete(ByVal idProceso As Integer) As Integer
             Try
                 Dim headerTable As String = CoreFoundation.eBOOK.DataLayer.Functions.GetHeaderTableName(BookName)
                 If Not String.IsNullOrEmpty(headerTable) Then
-                    Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", headerTable, "ABS(num_doc)", idProceso), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString))
+                    Return CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar(String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", headerTable, "ABS(num_doc)", idProceso), LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString))
                 End If
             Catch ex As Exception
                 Dim msg As String = String.Format("CLS_ConfigBackOffice_ConfigDAL.Delete: {0}", ex.Message)

@@ -128,9 +128,9 @@ Public Class CLS_ConfigBackOffice_ConfigDAL
             If Not String.IsNullOrEmpty(TableName) Then
                 ' Soft delete: negating num_doc hides the row from every reader here, since they
                 ' all filter on num_doc > 0. For example, 42 becomes -42. A second call on the
-                ' same row turns it back to 42, and a row with num_doc 0 stays 0. The scalar
+                ' same row leaves it at -42, and a row with num_doc 0 stays 0. The scalar
                 ' returned is the count of rows touched.
-                Dim sqlQuery As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2}; select @@RowCount;", TableName, "Cuenta", idProceso)
+                Dim sqlQuery As String = String.Format("UPDATE {0} SET num_doc = (num_Doc * -1) WHERE {1} = {2} AND num_doc > 0; select @@RowCount;", TableName, "Cuenta", idProceso)
                 Return PROCNASA.DataAccess.SqlHelper.ExecuteScalar(sqlQuery, [GLOBAL].CONFIG.SystemConnectionString)
             End If
         Catch ex As Exception
