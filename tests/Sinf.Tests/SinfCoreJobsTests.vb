@@ -103,6 +103,9 @@ Public Class SinfCoreJobsTests
         Dim t = SqlHelper.ExecuteDatatable("SELECT Saldo01, MovMes01, Saldo02, MovMes02 FROM eSaldo WHERE CveCtaContable = '" & cuenta & "' AND CveAnioEjer = 2025 AND TipoInfo = 1 AND NUM_DOC > 0", Cs())
         Dim r = Assert.Single(t.Rows.Cast(Of DataRow)())
         Assert.Equal({600.0, 600.0, 650.0, 50.0}, {CDbl(r(0)), CDbl(r(1)), CDbl(r(2)), CDbl(r(3))})
+        ' A December close from the Cierres screen gives no result account, so it writes no balance row without an account.
+        Assert.True(New CLS_SaldoBAL().CierreMensualSaldosIniciales(12, 2025))
+        Assert.Equal(0, CInt(Scalar("SELECT COUNT(*) FROM eSaldo WHERE ISNULL(CveCtaContable, '') = ''")))
     End Sub
 
 End Class
