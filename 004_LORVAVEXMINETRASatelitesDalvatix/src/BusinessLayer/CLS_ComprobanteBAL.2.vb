@@ -427,8 +427,8 @@ Namespace BusinessLayer
                             If operacionInfo IsNot Nothing Then
                                 operacionInfo.IsCancelledonSAT = True
                                 operacionInfo.CancelledOnSAT = Now
+                                operacionDAO.UpdateStatusCanceladoOnSATCFDI(operacionInfo)
                             End If
-                            operacionDAO.UpdateStatusCanceladoOnSATCFDI(operacionInfo)
 
                             invoiceControlBAL = New LORVAVEX.MINETRA.Satelites.Dalvatix.BusinessLayer.Interfaces.CLS_InvoiceControlBAL
                             ' The provider service is notified only when the invoice-control row
