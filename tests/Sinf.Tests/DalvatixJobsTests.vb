@@ -52,6 +52,14 @@ Public Class DalvatixJobsTests
         Assert.Equal(1, CInt(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT IsCancelledOnSAT FROM " & New CLS_Book().GetBook(s.BookId).HeaderTableName & " WHERE NUM_DOC = " & c.OperationId, Cs())))
         Assert.False(control.Delete(c.FolioSeries, CInt(c.FolioNumber), c.EmisorRFC))
 
+        ' An invoice whose operation is no longer found is still recorded as cancelled at SAT and frees its folio.
+        Dim c3 = Issued(s)
+        control.Insert(c3.FolioSeries, CInt(c3.FolioNumber), c3.EmisorRFC)
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("DELETE FROM " & New CLS_Book().GetBook(s.BookId).HeaderTableName & " WHERE NUM_DOC = " & c3.OperationId, Cs())
+        Assert.Equal(1, bal.CancelaComprobante(c3))
+        Assert.True(bal.GetComprobante(c3.UUID).isCancelledSAT)
+        Assert.False(control.Delete(c3.FolioSeries, CInt(c3.FolioNumber), c3.EmisorRFC))
+
         DalvatixStampingTests.StoreGeneralConfig(Sub(r) r("UserName") = "")
         Dim c2 = Issued(s)
         Dim ex = Assert.ThrowsAny(Of Exception)(Function() bal.CancelaComprobante(c2))
