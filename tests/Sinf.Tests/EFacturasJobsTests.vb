@@ -71,6 +71,9 @@ Public Class EFacturasJobsTests
         Dim sello = Convert.FromBase64String(fb.EncryptDataSHA1("||cadena original||", keyFile))
         Assert.True(DirectCast(x509.PublicKey.Key, Security.Cryptography.RSACryptoServiceProvider).VerifyData(Text.Encoding.UTF8.GetBytes("||cadena original||"), "SHA1", sello))
         Assert.Equal(x509.NotAfter, fb.GetDateOfExpiry(keyFile))
+        ' Once taken out of use (Active off) it is no longer the active certificate on a date it covers.
+        LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery("UPDATE " & New CLS_Book().GetBook(CLS_CertificadoDAO.BookName).HeaderTableName & " SET Active = 0 WHERE NUM_DOC = " & cert.Id, Cs())
+        Assert.NotEqual(serial, New CLS_CertificadoBAL().GetCertificadoActivo(x509.NotBefore.AddHours(1))?.SerialNumber)
     End Sub
 
     <Fact>
