@@ -451,7 +451,9 @@ Partial Public Class CLS_OperacionBAL
     ''' </summary>
     Public Function GetOperacionTableSchema() As DataTable
         Try
+            Dim _ConnString As String = ConnectionString
             m_OperacionDAO = New CLS_OperacionDAO()
+            m_OperacionDAO.ConnectionString = _ConnString
 
             Return m_OperacionDAO.GetOperacionTableSchema()
         Catch ex As Exception
@@ -464,7 +466,9 @@ Partial Public Class CLS_OperacionBAL
     ''' </summary>
     Public Function GetOperacionDetailTableSchema() As DataTable
         Try
+            Dim _ConnString As String = ConnectionString
             m_OperacionDAO = New CLS_OperacionDAO
+            m_OperacionDAO.ConnectionString = _ConnString
 
             Return m_OperacionDAO.GetOperacionDetailTableSchema()
         Catch ex As Exception
