@@ -458,7 +458,7 @@ Public Class CLS_SucursalDAO
             Dim Filters As List(Of LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_TemplateFilters) = LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer.InternalBooks.CLS_TemplateFilters.FindBy(oTempFilters)
             If Filters IsNot Nothing AndAlso Filters.Count > 0 Then
                 For i As Integer = 0 To Filters.Count - 1
-                    Filters(i).FilterCollection.RemoveAt(i)
+                    Filters(i).FilterCollection.Clear()
                 Next
             End If
             Dim strSelection As String = ""
