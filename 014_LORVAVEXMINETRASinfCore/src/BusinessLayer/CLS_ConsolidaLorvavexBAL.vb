@@ -158,7 +158,7 @@ Namespace BusinessLayer
                 objProjectInfo = obj.GetProjectFromSys(Convert.ToInt32(ProjectId))
 
                 ' The lookup is local first with the web service as fallback. An unknown project
-                ' also ends the process here.
+                ' is reported to the caller by the exception below.
                 If objProjectInfo Is Nothing Then
 
                     Using svcOnLine As New CoreFoundation.MinetraLicenseService.Service
@@ -172,8 +172,7 @@ Namespace BusinessLayer
 
                         If objProjectInfoOnLine Is Nothing Then
 
-                            MsgBox(String.Format("No fue posible encontrar al proyecto [{0}] especificado en el Projects.sys", ProjectId))
-                            Environment.Exit(0)
+                            Throw New Exception(String.Format("No fue posible encontrar al proyecto [{0}] especificado en el Projects.sys", ProjectId))
 
                         Else
 
