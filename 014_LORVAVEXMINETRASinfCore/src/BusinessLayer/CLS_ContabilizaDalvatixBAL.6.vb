@@ -308,7 +308,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                 TotalXML = 0
                 TotalXML = rowFactura("TotalAPagar")
                 logCamTras = IIf(IsDBNull(rowFactura("Moneda")), "", rowFactura("Moneda"))
-                logParidad = IIf(IsDBNull(rowFactura("Paridad")), "", rowFactura("Paridad"))
+                logParidad = IIf(IsDBNull(rowFactura("Paridad")), 1, rowFactura("Paridad"))
 
                 ' With the complementary-entry setting "S", only USD is divided by Paridad and
                 ' nothing is rounded. For example 1,850.00 at 18.50 posts 100.00. Every other
