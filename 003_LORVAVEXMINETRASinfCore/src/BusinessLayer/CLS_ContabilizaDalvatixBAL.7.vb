@@ -192,9 +192,8 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                 Dim MontoPoliza As Double = 0
                 MontoPoliza = rowFactura("TotalAPagar")
                 Dim TMoneda As String = IIf(IsDBNull(rowFactura("Moneda")) = True, "", rowFactura("Moneda"))
-                ' Paridad must be set. The "" fallback cannot convert to Double, so a null rate
-                ' makes this line throw.
-                Dim TParidad As Double = IIf(IsDBNull(rowFactura("Paridad")) = True, "", rowFactura("Paridad"))
+                ' A null rate counts as 1, as in InsertaCargo.
+                Dim TParidad As Double = IIf(IsDBNull(rowFactura("Paridad")) = True, 1, rowFactura("Paridad"))
                 ' With the flag "S", USD amounts are recorded divided by the rate, so the line is
                 ' in dollars. They are rounded only at the final step below.
                 If FacturasAPolizasDolaresAsientoComplementaria = "S" Then
