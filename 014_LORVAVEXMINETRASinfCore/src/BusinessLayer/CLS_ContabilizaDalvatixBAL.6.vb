@@ -130,7 +130,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
             Me.ePoliza_Dataset.HeaderTable.Rows.Add(newRowMovto)
 
         Catch ex As Exception
-
+            Throw New Exception("insertaMovto_PropinaFront: " & ex.Message)
         End Try
     End Sub
 
@@ -237,7 +237,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
             Me.ePoliza_Dataset.HeaderTable.Rows.Add(newRowMovto)
 
         Catch ex As Exception
-
+            Throw New Exception("insertaMovto_Ajuste: " & ex.Message)
         End Try
     End Sub
 
