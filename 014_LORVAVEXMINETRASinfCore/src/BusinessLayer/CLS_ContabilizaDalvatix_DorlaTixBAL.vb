@@ -1080,6 +1080,7 @@ SALIR:
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
     Public Sub insertaMovto_ImpDerecho(StatusFactura As String, rowFactura As DataRow, cuenta_ImpDerecho As String, nextPolizaFolio As Integer, FhaPoliza As Date)
@@ -1125,6 +1126,7 @@ SALIR:
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
 
@@ -1173,6 +1175,7 @@ SALIR:
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
 
@@ -1219,6 +1222,7 @@ SALIR:
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
 
@@ -1267,6 +1271,7 @@ SALIR:
             ePoliza_Dataset.HeaderTable.Rows.Add(rowPoliza)
 
         Catch ex As Exception
+            Throw ex
         End Try
     End Sub
 
