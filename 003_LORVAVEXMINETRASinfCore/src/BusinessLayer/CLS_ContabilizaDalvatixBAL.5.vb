@@ -148,7 +148,7 @@ Namespace BusinessLayer
 
                 Return Polizainfo
             Catch ex As Exception
-                Throw New Exception(String.Format("inserta_ISH: " & ex.Message))
+                Throw New Exception("inserta_ISH: " & ex.Message)
             End Try
         End Function
 
@@ -256,7 +256,7 @@ Namespace BusinessLayer
 
                 Return Polizainfo
             Catch ex As Exception
-                Throw New Exception(String.Format("inserta_ImpDerecho:    " & ex.Message))
+                Throw New Exception("inserta_ImpDerecho:    " & ex.Message)
             End Try
         End Function
 
@@ -313,7 +313,7 @@ Namespace BusinessLayer
 
                 Return Polizainfo
             Catch ex As Exception
-                Throw New Exception(String.Format("inserta_ImpDerecho:    " & ex.Message))
+                Throw New Exception("inserta_ImpDerecho:    " & ex.Message)
             End Try
         End Function
 
