@@ -1091,8 +1091,8 @@ Namespace BusinessLayer
                 Dim tablename As String = bk.GetBook("eProduct").HeaderTableName
                 Dim dt As DataTable = SqlHelper.ExecuteDatatable(String.Concat("SELECT * FROM " & tablename) & " WHERE Clave = '" & SqlTexto(CveConceptoServicio) & "'" & " AND num_doc>0", GLOBAL.CONFIG.SystemConnectionString)
                 If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
-                    Me._CveCtaContableIngresos = dt.Rows(0)("CveCtaContable")
-                    Me._CveDepartamentoIngresos = dt.Rows(0)("CveDepto")
+                    Me._CveCtaContableIngresos = dt.Rows(0)("CveCtaContable").ToString()
+                    Me._CveDepartamentoIngresos = dt.Rows(0)("CveDepto").ToString()
                 End If
 
 
