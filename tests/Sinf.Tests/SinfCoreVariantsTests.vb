@@ -196,6 +196,8 @@ Public Class SinfCoreVariantsTests
     <Fact>
     Public Sub AldeviaReceipt_OfTwoInvoices_CreditsBothClientsInTheReceiptsEntry()
         Dim c = Factura("ALQ"), c2 = Factura("ALR")
+        ' The second invoice's product has no department.
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET CveDepto = NULL WHERE Clave = '{1}'", New CLS_Book().GetBook("eProduct").HeaderTableName, Scalar("SELECT ClaveProducto FROM [" & c2.Book.DetailTableName & "] WHERE NUM_DOC = " & c2.NumDoc)), Cs())
         Dim d = Pago(c), r = d.HeaderTable.NewRow()
         r("NumReferencia") = c2.Folio : r("SerieReferencia") = c2.S.Serie : r("CveCtaContable") = c2.Cliente : r("Credito") = 116 : r("Moneda") = "MXN" : r("Paridad") = 1 : r("UUIDxml") = ""
         d.HeaderTable.Rows.Add(r)
