@@ -370,11 +370,12 @@ Namespace BusinessLayer
                                             If(rowFactura.Table.Columns.Contains("NumReferencia") AndAlso Not IsDBNull(rowFactura.Item("NumReferencia")), rowFactura.Item("NumReferencia"), "")))
 
                     ' The balance is taken from Saldo, then TotalAPagar. Otherwise it is Cargo
-                    ' when not null, else Credito. When TotalAPagar is used, the factor computed
-                    ' below is 1, so full product amounts are posted.
+                    ' when not null, else Credito, else Abono. When TotalAPagar is used, the factor
+                    ' computed below is 1, so full product amounts are posted.
                     SaldoFactura = CDbl(If(rowFactura.Table.Columns.Contains("Saldo") AndAlso Not IsDBNull(rowFactura.Item("Saldo")), rowFactura.Item("Saldo"),
                                            If(rowFactura.Table.Columns.Contains("TotalAPagar") AndAlso Not IsDBNull(rowFactura.Item("TotalAPagar")), rowFactura.Item("TotalAPagar"),
-                                           If(rowFactura.Table.Columns.Contains("Cargo") OrElse rowFactura.Table.Columns.Contains("Abono"), If(Not IsDBNull(rowFactura.Item("Cargo")), rowFactura.Item("Cargo"), rowFactura.Item("Credito")), ""))))
+                                           If(rowFactura.Table.Columns.Contains("Cargo") OrElse rowFactura.Table.Columns.Contains("Abono"), If(rowFactura.Table.Columns.Contains("Cargo") AndAlso Not IsDBNull(rowFactura.Item("Cargo")), rowFactura.Item("Cargo"),
+                                           If(rowFactura.Table.Columns.Contains("Credito") AndAlso Not IsDBNull(rowFactura.Item("Credito")), rowFactura.Item("Credito"), If(rowFactura.Table.Columns.Contains("Abono"), rowFactura.Item("Abono"), ""))), ""))))
 
                     ' The name is taken from ReceptorName, then ReferPoliza, then NombreComercial,
                     ' else "". It is passed to the insert methods together with Estatus.
