@@ -316,12 +316,12 @@ Public Class CLS_ContabilizaPagoCxC_ALDEVIAbal
                 Pago_NumFactura = If((rowFactura.Table.Columns.Contains("FolioNumber") AndAlso Not IsDBNull(rowFactura.Item("FolioNumber"))),
                                         rowFactura.Item("FolioNumber"), If((rowFactura.Table.Columns.Contains("NumReferencia") AndAlso Not IsDBNull(rowFactura.Item("NumReferencia"))),
                                         rowFactura.Item("NumReferencia"), ""))
-                ' Amount order: Saldo, then TotalAPagar, then Cargo, or Credito when Cargo is
-                ' null.
+                ' Amount order: Saldo, then TotalAPagar, then Cargo, else Credito, else Abono.
                 Credito = If((rowFactura.Table.Columns.Contains("Saldo") AndAlso Not IsDBNull(rowFactura.Item("Saldo"))),
                                         rowFactura.Item("Saldo"), If((rowFactura.Table.Columns.Contains("TotalAPagar") AndAlso Not IsDBNull(rowFactura.Item("TotalAPagar"))),
                                         rowFactura.Item("TotalAPagar"), If((rowFactura.Table.Columns.Contains("Cargo") Or rowFactura.Table.Columns.Contains("Abono")),
-                                        If(Not IsDBNull(rowFactura.Item("Cargo")), rowFactura.Item("Cargo"), rowFactura.Item("Credito")), "")))
+                                        If((rowFactura.Table.Columns.Contains("Cargo") AndAlso Not IsDBNull(rowFactura.Item("Cargo"))), rowFactura.Item("Cargo"),
+                                        If((rowFactura.Table.Columns.Contains("Credito") AndAlso Not IsDBNull(rowFactura.Item("Credito"))), rowFactura.Item("Credito"), If(rowFactura.Table.Columns.Contains("Abono"), rowFactura.Item("Abono"), ""))), "")))
                 ' Name order: ReceptorName, then ReferPoliza, then NombreComercial.
                 ReceptorName = If((rowFactura.Table.Columns.Contains("ReceptorName") AndAlso Not IsDBNull(rowFactura.Item("ReceptorName"))),
                                         rowFactura.Item("ReceptorName"), If((rowFactura.Table.Columns.Contains("ReferPoliza") AndAlso Not IsDBNull(rowFactura.Item("ReferPoliza"))),
