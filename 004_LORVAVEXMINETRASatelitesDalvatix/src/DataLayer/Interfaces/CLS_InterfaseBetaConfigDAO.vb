@@ -33,7 +33,7 @@ Public Class CLS_InterfaseBetaConfigDAO
             ' Only one row is read, and rows with num_doc zero or below are never returned.
             Dim lo_sql As String = String.Format("select top 1 * from {0} where (num_doc>0);", book)
             Dim res As DataTable = PROCNASA.DataAccess.SqlHelper.ExecuteDatatable(lo_sql, ConnectionString)
-            If Not IsNothing(res) And res.Rows.Count > 0 Then
+            If Not IsNothing(res) AndAlso res.Rows.Count > 0 Then
                 Dim o_dr As DataRow = res.Rows(0)
                 lo_return_Config = New CLS_InterfaseBetaConfigInfo
                 With lo_return_Config
