@@ -517,6 +517,7 @@ Public Class CLS_Execute
                 frm.ViewOperation = ViewOperation
                 frm.ViewSeries = ViewSeries
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         End If
     End Sub
@@ -533,6 +534,7 @@ Public Class CLS_Execute
                 frm.ViewOperation = ViewOperation
                 frm.ViewSeries = ViewSeries
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         End If
     End Sub
@@ -565,6 +567,7 @@ Public Class CLS_Execute
                 frm.Show()
             Else
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         Else
             MessageBox.Show("No podrá utilizar esta opción hasta que haya configurado series de folios en la configuracion básica.")
@@ -593,6 +596,7 @@ Public Class CLS_Execute
                 frm.Show()
             Else
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         End If
 
@@ -714,6 +718,7 @@ Public Class CLS_Execute
             frmx.Show()
         Else
             frmx.ShowDialog()
+            frmx.Dispose()
         End If
     End Sub
 
@@ -741,6 +746,7 @@ Public Class CLS_Execute
             frmx.Show()
         Else
             frmx.ShowDialog()
+            frmx.Dispose()
         End If
     End Sub
 
@@ -760,6 +766,7 @@ Public Class CLS_Execute
                 frm.Show()
             Else
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         Catch ex As Exception
             MessageBox.Show("PerformMenuCorreoTemplateClick: " & ex.Message)
@@ -774,6 +781,7 @@ Public Class CLS_Execute
                 frm.Show()
             Else
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         Catch ex As Exception
             MessageBox.Show("rbbtnNueva_ItemClick: " & ex.Message)
@@ -788,6 +796,7 @@ Public Class CLS_Execute
                 frm.Show()
             Else
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         Catch ex As Exception
             MessageBox.Show(String.Format("PerformMenuGeneralConfigClick: {0}", ex.Message))
@@ -801,6 +810,7 @@ Public Class CLS_Execute
             frmx.Show()
         Else
             frmx.ShowDialog()
+            frmx.Dispose()
         End If
     End Sub
 
@@ -812,6 +822,7 @@ Public Class CLS_Execute
                 frm.Show()
             Else
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         Catch ex As Exception
             MessageBox.Show(String.Format("PerformMenuGeneralConfigClick: {0}", ex.Message))
@@ -841,6 +852,7 @@ Public Class CLS_Execute
             frmx.Show()
         Else
             frmx.ShowDialog()
+            frmx.Dispose()
         End If
     End Sub
 
@@ -925,6 +937,7 @@ Public Class CLS_Execute
                 frm.Show()
             Else
                 frm.ShowDialog()
+                frm.Dispose()
             End If
         Catch ex As Exception
             MessageBox.Show(String.Format("PerformMenuRestriccionesClick: {0}", ex.Message))
