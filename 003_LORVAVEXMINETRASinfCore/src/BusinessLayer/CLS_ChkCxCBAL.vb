@@ -679,12 +679,14 @@ Namespace BusinessLayer
                         ribbonEO = New CLS_RibbonConfigurationInfo
                         ' Options are matched by their menu text, so each name in the lists must
                         ' equal the text given to CreateMenuOption in VerifyCxCMenu, accents
-                        ' included. With no match, Select returns an empty array and GetValue(0)
-                        ' throws, which the Catch below rewraps. A name holding a single quote
+                        ' included. A name with no match is skipped, so an older menu lacking it
+                        ' still gets the rest of the ribbon. A name holding a single quote
                         ' would break the filter expression. When two menu options share a text,
                         ' as "Catálogo de Clientes" and "Asigna Cuenta a Clientes" do, the row the
                         ' filter returns first is used.
-                        rowSelected = optionRows.Select(String.Format("Opcion = '{0}'", optionMenu)).GetValue(0)
+                        Dim rowsFound() As DataRow = optionRows.Select(String.Format("Opcion = '{0}'", optionMenu))
+                        If rowsFound.Length = 0 Then Continue For
+                        rowSelected = rowsFound(0)
                         ' Id and description are read by position, so they depend on the column
                         ' order GetOptionMenu returns.
                         menuOptionId = rowSelected.Item(0)
@@ -720,7 +722,9 @@ Namespace BusinessLayer
                     For Each [option] As String In opcionesReportesEnRibbon
                         'Creamos el ribbon hijo para cada reporte
                         ribbonEO = New CLS_RibbonConfigurationInfo
-                        rowSelected = optionRows.Select(String.Format("Opcion = '{0}'", [option])).GetValue(0)
+                        Dim rowsFound() As DataRow = optionRows.Select(String.Format("Opcion = '{0}'", [option]))
+                        If rowsFound.Length = 0 Then Continue For
+                        rowSelected = rowsFound(0)
                         menuOptionId = rowSelected.Item(0)
                         menuDescription = rowSelected.Item(1)
                         ribbonEO.Descripcion = menuDescription
