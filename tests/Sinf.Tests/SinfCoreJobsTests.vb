@@ -36,6 +36,20 @@ Public Class SinfCoreJobsTests
             Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM dbREPORTS WHERE Name = '" & report & "'")))
         Next
         Assert.True(New CLS_Book().GetBookId("cxpDB00po14") > 0)
+
+        ' An older menu that lacks one option of the CxC ribbon: the ribbon still gets its other buttons.
+        Dim semaforo = "Semáforo de Facturas VENCIDAS"
+        Scalar("UPDATE dbDBFILE01 SET DESCCT01 = DESCCT01 + N' (antes)' WHERE DESCCT01 = N'" & semaforo & "'")
+        Scalar("DELETE FROM dbRIBBON WHERE ProgramCode = 'CxC'")
+        Try
+            Call New CLS_ChkCxCBAL().VerifyCxCRibbon()
+            Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM dbRIBBON WHERE ProgramCode = 'CxC' AND Descripcion = 'Antiguedad de Saldos Historial'")))
+        Finally
+            Scalar("UPDATE dbDBFILE01 SET DESCCT01 = N'" & semaforo & "' WHERE DESCCT01 = N'" & semaforo & " (antes)'")
+            Scalar("DELETE FROM dbRIBBON WHERE ProgramCode = 'CxC'")
+            Call New CLS_ChkCxCBAL().VerifyCxCRibbon()
+        End Try
+        Assert.Equal(ribbon, CInt(Scalar("SELECT COUNT(*) FROM dbRIBBON")))
     End Sub
 
     <Fact>
