@@ -859,11 +859,12 @@ Public Class CLS_ChkCxP_BAL
                 For Each item As String In OptionsList
                     ribbonInfo = New CoreFoundation.Estuder.EntityObjects.CLS_RibbonConfigurationInfo
                     ' Each ribbon entry is found by its exact menu option text, including trailing
-                    ' periods. If no option matches, GetValue(0) on the empty result throws, and
-                    ' the outer Catch reports it. An apostrophe in a name would break the filter
-                    ' expression.
-                    Dim oRow As DataRow = DirectCast(ojgOptions.Select(String.Format("Opcion = '{0}'", item)).GetValue(0),
-                                          DataRow)
+                    ' periods. A name no option matches is skipped, so an older menu lacking it
+                    ' still gets the rest of the ribbon. An apostrophe in a name would break the
+                    ' filter expression.
+                    Dim oRowsFound() As DataRow = ojgOptions.Select(String.Format("Opcion = '{0}'", item))
+                    If oRowsFound.Length = 0 Then Continue For
+                    Dim oRow As DataRow = oRowsFound(0)
                     ' This relies on column positions in the GetOptionMenu table: column 0 is the
                     ' option Id and column 1 is its description.
                     Dim IdMenu = CInt(oRow(0))
@@ -891,8 +892,9 @@ Public Class CLS_ChkCxP_BAL
                 CuentasList.Add("Asigna Cuenta a Proveedores")
                 For Each item As String In CuentasList
                     ribbonInfo = New CoreFoundation.Estuder.EntityObjects.CLS_RibbonConfigurationInfo
-                    Dim oRow As DataRow = DirectCast(ojgOptions.Select(String.Format("Opcion = '{0}'", item)).GetValue(0),
-                                          DataRow)
+                    Dim oRowsFound() As DataRow = ojgOptions.Select(String.Format("Opcion = '{0}'", item))
+                    If oRowsFound.Length = 0 Then Continue For
+                    Dim oRow As DataRow = oRowsFound(0)
                     Dim IdMenu = CInt(oRow(0))
                     Dim Descrip = CStr(oRow(1))
                     ribbonInfo.Descripcion = Descrip
@@ -918,8 +920,9 @@ Public Class CLS_ChkCxP_BAL
                 ReportesList.Add("Antiguedad de Saldos Historial.")
                 For Each item As String In ReportesList
                     ribbonInfo = New CoreFoundation.Estuder.EntityObjects.CLS_RibbonConfigurationInfo
-                    Dim oRow As DataRow = DirectCast(ojgOptions.Select(String.Format("Opcion = '{0}'", item)).GetValue(0),
-                                         DataRow)
+                    Dim oRowsFound() As DataRow = ojgOptions.Select(String.Format("Opcion = '{0}'", item))
+                    If oRowsFound.Length = 0 Then Continue For
+                    Dim oRow As DataRow = oRowsFound(0)
                     Dim IdMenu = CInt(oRow(0))
                     Dim Descrip = CStr(oRow(1))
                     ribbonInfo.Descripcion = Descrip
