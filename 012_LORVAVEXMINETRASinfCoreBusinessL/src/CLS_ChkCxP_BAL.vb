@@ -731,11 +731,12 @@ Public Class CLS_ChkCxP_BAL
                 Dim dtOpcion As DataTable = ribbonBAL.GetOptionMenu
                 For Each sItem As String In lstInput
                     eoRibbon = New LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects.CLS_RibbonConfigurationInfo
-                    ' An unmatched caption leaves Select empty, and GetValue(0) then throws. That
-                    ' stops the remaining ribbon rows, while the root and groups already inserted
-                    ' stay. Captions must not contain a single quote, because they are pasted into
-                    ' the filter expression.
-                    Dim drOp As DataRow = dtOpcion.Select(String.Format("Opcion = '{0}'", sItem)).GetValue(0)
+                    ' An unmatched caption is skipped, so an older menu lacking it still gets the
+                    ' rest of the ribbon. Captions must not contain a single quote, because they
+                    ' are pasted into the filter expression.
+                    Dim drFound As DataRow() = dtOpcion.Select(String.Format("Opcion = '{0}'", sItem))
+                    If drFound.Length = 0 Then Continue For
+                    Dim drOp As DataRow = drFound(0)
                     ' Column 0 becomes MenuOptionId and column 1 the ribbon text, so the table
                     ' from GetOptionMenu must keep that column order.
                     Dim idMenuOption As Integer = drOp.Item(0)
@@ -770,7 +771,9 @@ Public Class CLS_ChkCxP_BAL
                 lstInput.Add("Asigna Cuenta a Proveedores")
                 For Each sItem As String In lstInput
                     eoRibbon = New LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects.CLS_RibbonConfigurationInfo
-                    Dim drOp As DataRow = dtOpcion.Select(String.Format("Opcion = '{0}'", sItem)).GetValue(0)
+                    Dim drFound As DataRow() = dtOpcion.Select(String.Format("Opcion = '{0}'", sItem))
+                    If drFound.Length = 0 Then Continue For
+                    Dim drOp As DataRow = drFound(0)
                     Dim idMenuOption As Integer = drOp.Item(0)
                     Dim descmenu As String = drOp.Item(1)
                     With eoRibbon
@@ -801,7 +804,9 @@ Public Class CLS_ChkCxP_BAL
                 lstInput.Add("Antiguedad de Saldos Historial.")
                 For Each sItem As String In lstInput
                     eoRibbon = New LORVAVEX.MINETRA.CoreFoundation.Estuder.EntityObjects.CLS_RibbonConfigurationInfo
-                    Dim drOp As DataRow = dtOpcion.Select(String.Format("Opcion = '{0}'", sItem)).GetValue(0)
+                    Dim drFound As DataRow() = dtOpcion.Select(String.Format("Opcion = '{0}'", sItem))
+                    If drFound.Length = 0 Then Continue For
+                    Dim drOp As DataRow = drFound(0)
                     Dim idMenuOption As Integer = drOp.Item(0)
                     Dim descmenu As String = drOp.Item(1)
                     With eoRibbon
