@@ -726,11 +726,13 @@ Public Class CLS_ChkCxP_BAL
                 Dim optionMenu As DataTable = ribSinf.GetOptionMenu()
                 For Each strItem In optionMenuList
                     ribCfg = New CLS_RibbonConfigurationInfo()
-                    ' GetValue(0) throws when no menu option has this text, which aborts the
-                    ' ribbon after the nodes already inserted. When several options share the
+                    ' A text that no menu option has is skipped, so an older menu lacking it
+                    ' still gets the rest of the ribbon. When several options share the
                     ' text, the first row returned is used. A single quote in the text would have
                     ' to be doubled for the filter.
-                    rows1 = DirectCast(optionMenu.Select(String.Format("Opcion = '{0}'", strItem)).GetValue(0), DataRow)
+                    Dim found1 As DataRow() = optionMenu.Select(String.Format("Opcion = '{0}'", strItem))
+                    If found1.Length = 0 Then Continue For
+                    rows1 = found1(0)
 
                     ' Column 0 is taken as the menu option id and column 1 as its text.
                     Dim idOpt As Integer = rows1(0)
@@ -769,7 +771,9 @@ Public Class CLS_ChkCxP_BAL
 
                 For Each strItem2 In optionMenuList2
                     ribCfg = New CLS_RibbonConfigurationInfo()
-                    rows2 = DirectCast(optionMenu.Select(String.Format("Opcion = '{0}'", strItem2)).GetValue(0), DataRow)
+                    Dim found2 As DataRow() = optionMenu.Select(String.Format("Opcion = '{0}'", strItem2))
+                    If found2.Length = 0 Then Continue For
+                    rows2 = found2(0)
 
                     Dim idOpt2 As Integer = rows2(0)
                     Dim OpcionMenu2 As String = rows2(1)
@@ -809,7 +813,9 @@ Public Class CLS_ChkCxP_BAL
                 Dim rows3 As DataRow
                 For Each strItem3 In optionMenuList3
                     ribCfg = New CLS_RibbonConfigurationInfo()
-                    rows3 = DirectCast(optionMenu.Select(String.Format("Opcion = '{0}'", strItem3)).GetValue(0), DataRow)
+                    Dim found3 As DataRow() = optionMenu.Select(String.Format("Opcion = '{0}'", strItem3))
+                    If found3.Length = 0 Then Continue For
+                    rows3 = found3(0)
 
                     Dim idOpt3 As Integer = rows3(0)
                     Dim OpcionMenu3 As String = rows3(1)
