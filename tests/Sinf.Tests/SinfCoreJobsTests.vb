@@ -37,18 +37,20 @@ Public Class SinfCoreJobsTests
         Next
         Assert.True(New CLS_Book().GetBookId("cxpDB00po14") > 0)
 
-        ' An older menu that lacks one option of the CxC ribbon: the ribbon still gets its other buttons.
-        Dim semaforo = "Semáforo de Facturas VENCIDAS"
-        Scalar("UPDATE dbDBFILE01 SET DESCCT01 = DESCCT01 + N' (antes)' WHERE DESCCT01 = N'" & semaforo & "'")
-        Scalar("DELETE FROM dbRIBBON WHERE ProgramCode = 'CxC'")
-        Try
-            Call New CLS_ChkCxCBAL().VerifyCxCRibbon()
-            Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM dbRIBBON WHERE ProgramCode = 'CxC' AND Descripcion = 'Antiguedad de Saldos Historial'")))
-        Finally
-            Scalar("UPDATE dbDBFILE01 SET DESCCT01 = N'" & semaforo & "' WHERE DESCCT01 = N'" & semaforo & " (antes)'")
-            Scalar("DELETE FROM dbRIBBON WHERE ProgramCode = 'CxC'")
-            Call New CLS_ChkCxCBAL().VerifyCxCRibbon()
-        End Try
+        ' An older menu that lacks one option of the CxC (CxP) ribbon: the ribbon still gets its other buttons.
+        For Each c In {({"CxC", "Semáforo de Facturas VENCIDAS", "Antiguedad de Saldos Historial"}), ({"CxP", "Manager Proveedores", "Antiguedad de Saldos Historial."})}
+            Dim verify As Action = If(c(0) = "CxC", Sub() Call New CLS_ChkCxCBAL().VerifyCxCRibbon(), Sub() Call New CLS_ChkCxP_BAL().VerifyCxPRibbon())
+            Scalar("UPDATE dbDBFILE01 SET DESCCT01 = DESCCT01 + N' (antes)' WHERE DESCCT01 = N'" & c(1) & "'")
+            Scalar("DELETE FROM dbRIBBON WHERE ProgramCode = '" & c(0) & "'")
+            Try
+                verify()
+                Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) FROM dbRIBBON WHERE ProgramCode = '" & c(0) & "' AND Descripcion = '" & c(2) & "'")))
+            Finally
+                Scalar("UPDATE dbDBFILE01 SET DESCCT01 = N'" & c(1) & "' WHERE DESCCT01 = N'" & c(1) & " (antes)'")
+                Scalar("DELETE FROM dbRIBBON WHERE ProgramCode = '" & c(0) & "'")
+                verify()
+            End Try
+        Next
         Assert.Equal(ribbon, CInt(Scalar("SELECT COUNT(*) FROM dbRIBBON")))
     End Sub
 
