@@ -545,7 +545,7 @@ Public Class CLS_ChkCxP_BAL
                 If objTreeInfoDptoCtnbl Is Nothing OrElse objTreeInfoDptoCtnbl.Id <= 0 Then
                     Throw New Exception("No fue posible encontrar el árbol jerarquico para el control de deptos.")
                 End If
-                Dim objPolizaBAL As New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL(ClavePolizaCxP)
+                Dim objPolizaBAL As New CoreFoundation.eBook.BusinessLayer.DefaultBooks.CLS_PolizaBAL("ePoliza")
                 ' The capture configuration is looked up under ClavePolizaCxP, which is the same
                 ' key ExecuteAssemblyBookStructure passes to GetOrCreateCapturaPoliza. A Nothing
                 ' result stops the menu build.
