@@ -500,7 +500,7 @@ Public Class CLS_ChkCxP_BAL
                     Throw New Exception("No fue posible encontrar el árbol jerarquico para el control de deptos.")
                 End If
 
-                Dim polBAL As New CLS_PolizaBAL(ClavePolizaCxP)
+                Dim polBAL As New CLS_PolizaBAL("ePoliza")
                 Dim polCfg As CoreFoundation.eBook.EntityObjects.InternalBooks.CLS_PolicyConfigInfo = polBAL.GetCapturaPolizaCxC_CxP(ClavePolizaCxP)
                 If polCfg Is Nothing Then
                     Throw New Exception("No fue posible encontrar la configuración de la captura de póliza para CxP.")
