@@ -1277,6 +1277,7 @@ Public Class CLS_ChkSINFbal
         ' Rows with Num_Doc of zero or below are left untouched. Every dynamic UPDATE addresses
         ' rows by Num_Doc, so rows that share a Num_Doc receive the same values.
         lQuery.AppendLine("where num_doc > 0")
+        lQuery.AppendLine("ORDER BY NivelSum, CveCtaContable")
         lQuery.AppendLine("")
         lQuery.AppendLine("OPEN FillCtaInfo")
         lQuery.AppendLine("FETCH FillCtaInfo INTO  @Num_Doc, @NivelSum, @Descripcion, @CveCtaContable  WHILE (@@FETCH_STATUS = 0 ) BEGIN")
