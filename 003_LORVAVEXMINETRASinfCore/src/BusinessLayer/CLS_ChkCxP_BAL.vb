@@ -206,8 +206,8 @@ Public Class CLS_ChkCxP_BAL
         Sql.AppendLine("@Descripcion Nvarchar(255),")
         Sql.AppendLine("@CveCtaContable Int")
         Sql.AppendLine("")
-        ' The cursor query has no ORDER BY, so rows are visited in whatever order the server
-        ' returns them. The levels copied from a parent are whatever that parent row holds at the
+        ' The cursor visits rows by CveCtaContable, so a parent (a lower key) is filled before its
+        ' children. The levels copied from a parent are whatever that parent row holds at the
         ' moment this row is reached.
         Sql.AppendLine("DECLARE FillCtaInfo CURSOR FOR")
         Sql.AppendLine("")
@@ -215,7 +215,7 @@ Public Class CLS_ChkCxP_BAL
         Sql.AppendLine("FROM ecuentaflujo")
         ' Rows with Num_Doc of zero or below are never updated. The parent lookup in part 2 has no
         ' such filter, so those rows can still be chosen as a parent.
-        Sql.AppendLine("where num_doc > 0")
+        Sql.AppendLine("where num_doc > 0 ORDER BY CveCtaContable")
         Sql.AppendLine("")
         Sql.AppendLine("OPEN FillCtaInfo")
         ' This first FETCH primes the loop. The FETCH at the end of the body advances it, and the
