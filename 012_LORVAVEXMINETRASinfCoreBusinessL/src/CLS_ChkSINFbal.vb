@@ -1117,6 +1117,7 @@ Public Class CLS_ChkSINFbal
             .AppendLine("SELECT  Num_Doc, NivelSum, Descripcion, CveCtaContable")
             .AppendLine("FROM ecuentaflujo")
             .AppendLine("where num_doc > 0")
+            .AppendLine("ORDER BY NivelSum, CveCtaContable")
 
             .AppendLine("")
             .AppendLine("OPEN FillCtaInfo")
