@@ -217,7 +217,7 @@ Public Class CLS_ChkCxP_BAL
             .AppendLine("FROM ecuentaflujo")
             ' Rows whose num_doc is 0, negative or NULL are never fetched, so their level columns
             ' are left as they are.
-            .AppendLine("where num_doc > 0")
+            .AppendLine("where num_doc > 0 ORDER BY CveCtaContable")
             .AppendLine("")
 
             .AppendLine("OPEN FillCtaInfo")
@@ -261,6 +261,8 @@ Public Class CLS_ChkCxP_BAL
             .AppendLine("DECLARE @NIVCTA1 NVARCHAR(50); DECLARE @NIVCTA2 NVARCHAR(50); DECLARE @NIVCTA3 NVARCHAR(50);")
             .AppendLine("DECLARE @NIVCTA4 NVARCHAR(50); DECLARE @NIVCTA5 NVARCHAR(50); DECLARE @NIVCTA6 NVARCHAR(50);")
             .AppendLine("DECLARE @NIVCTA7 NVARCHAR(50); DECLARE @NIVCTA8 NVARCHAR(50);")
+            .AppendLine("SELECT @TXNIVEL1 = NULL, @TXNIVEL2 = NULL, @TXNIVEL3 = NULL, @TXNIVEL4 = NULL, @TXNIVEL5 = NULL, @TXNIVEL6 = NULL, @TXNIVEL7 = NULL, @TXNIVEL8 = NULL;")
+            .AppendLine("SELECT @NIVCTA1 = NULL, @NIVCTA2 = NULL, @NIVCTA3 = NULL, @NIVCTA4 = NULL, @NIVCTA5 = NULL, @NIVCTA6 = NULL, @NIVCTA7 = NULL, @NIVCTA8 = NULL;")
             ' Each block copies the parent's levels 1 to NivelSum-1. The parent's own Part 1
             ' update already put its text and key at that last level. In the example above, 1110
             ' gets TextoNivel1/Nivel1 and TextoNivel2/Nivel2 as they are stored on row 1100 when
