@@ -107,6 +107,7 @@ Namespace BusinessLayer
 
                     ' The id returned by Save links every button below through IdConfiguracion.
                     _semaphoreId = _semaphoreBal.Save(_semaphore)
+                    If _semaphoreId = -1 Then Throw New Exception("No se puede insertar la configuración del semáforo de cuentas por cobrar")
 
                 Else
                     _semaphoreId = _semaphore.Id
