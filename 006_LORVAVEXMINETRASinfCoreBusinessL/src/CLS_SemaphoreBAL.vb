@@ -98,6 +98,7 @@ Public Class CLS_SemaphoreBAL
             ' The id returned here is what links every button below to this configuration, so the
             ' configuration must be saved before any button.
             Dim idConfiguration As Integer = semaforoConfigBAL.Save(semaphoreConfig)
+            If idConfiguration = -1 Then Throw New Exception("No se puede insertar la configuración del semáforo de cuentas por cobrar")
 
             'Creamos los botones por default
             '1. Ver factura
