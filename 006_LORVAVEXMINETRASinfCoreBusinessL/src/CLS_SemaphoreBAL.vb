@@ -326,7 +326,9 @@ Public Class CLS_SemaphoreBAL
             End Select
 
             ' Nothing here deletes the file, so every call leaves a new PNG behind in CXCtmp.
-            result.Save(fileTmpPath)
+            Using result
+                result.Save(fileTmpPath)
+            End Using
             Return fileTmpPath
         Catch ex As Exception
             ' Throw ex restarts the stack trace at this line.
