@@ -22,7 +22,7 @@ Public Class CLS_ConfigGralDAL
 #Region " Propiedades "
 
     ''' <summary>
-    ''' Writes one new settings record to the "eConfigGral" book on the system connection string. It
+    ''' Writes one new settings record to the "eConfigGral" book on this object's ConnectionString. It
     ''' returns the Int32 that InsertinBook gives back, unchanged. A Nothing argument raises an
     ''' exception, and the Catch below prefixes that one too.
     ''' </summary>
@@ -95,7 +95,7 @@ Public Class CLS_ConfigGralDAL
                     End With
                     ' The book name is a literal here and in Update, and the two must stay the
                     ' same.
-                    Return Functions.InsertinBook("eConfigGral", list, Nothing, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                    Return Functions.InsertinBook("eConfigGral", list, Nothing, Me.ConnectionString)
                 End With
             Else
                 ' This is thrown inside the Try, so the Catch below wraps it, and callers see it
@@ -184,7 +184,7 @@ Public Class CLS_ConfigGralDAL
                     End With
                     ' The book name literal must match the one in Insert, or updates land in a
                     ' different book from inserts.
-                    Return Functions.UpdateinBook("eConfigGral", list, Nothing, .Id, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                    Return Functions.UpdateinBook("eConfigGral", list, Nothing, .Id, Me.ConnectionString)
                 End With
             Else
                 Throw New Exception("No recibí el parámetro de Configuración General.")
