@@ -25,7 +25,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                 .Estatus = "P"
                 .CveCtaContable = CveCtaContable
                 ' A blank department defaults to "50", the same department the VAT lines use.
-                .CveDepartamento = CType(If(String.IsNullOrWhiteSpace(CveDepartamentoContable), "50", CveDepartamentoContable), String)
+                .CveDepartamento = If(String.IsNullOrWhiteSpace(CveDepartamentoContable), "50", CveDepartamentoContable)
                 .EstatusDet = 0
                 .DescripCuenta = CLS_ImportaPolizaBAL.obtenDescripcionCuenta(CveCtaContable)
 
@@ -60,7 +60,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
 
                 .IdCapturaContable = idCaptura_PolizaCxC
                 .NumMovimiento = 1
-                .CopaConceptoServicio = CType(If(String.IsNullOrWhiteSpace(ConceptoServicio), "", ConceptoServicio), String)
+                .CopaConceptoServicio = If(String.IsNullOrWhiteSpace(ConceptoServicio), "", ConceptoServicio)
 
                 Dim Monto As Double = 0
                 Monto = rowFactura("TotalAPagar")
@@ -286,7 +286,7 @@ Partial Public Class CLS_ContabilizaDalvatixBAL
                     .NumPoliza = rowFactura("FolioNumber")
                     .IdCapturaContable = idCaptura_PolizaCxC
                     .NumMovimiento = numMovto
-                    .CopaConceptoServicio = CType(If(String.IsNullOrWhiteSpace(CveConceptoServicio), "", CveConceptoServicio), String)
+                    .CopaConceptoServicio = If(String.IsNullOrWhiteSpace(CveConceptoServicio), "", CveConceptoServicio)
                     .Cargo = 0
                     .Credito = Math.Round(rowConcepto("Importe"), 2)
                     TotalCreditos += rowConcepto("Importe")
