@@ -97,8 +97,7 @@ Namespace eBook.BusinessLayer.DefaultBooks
             Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-Cuenta", "Ayuda de cuentas contables", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción")
         End Function
         Public Shared Function GetHelp_CuentaNivel8() As Integer
-            Dim id = eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-Nivel8", "Ayuda de cuentas de nivel 8", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción", "NivelSum", "Nivel")
-            Return id
+            Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-Nivel8", "Ayuda de cuentas de nivel 8", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción", "NivelSum", "Nivel")
         End Function
         Public Shared Function GetHelp_CuentasCapitalNivel8() As Integer
             Return eBook.DataLayer.CLS_TAB_EST.HelpOn("eCuentaContable-CapitalNivel8", "Ayuda de cuentas de capital de nivel 8", "eCuentaContable", "CveCtaContable", "Cuenta", "Descripcion", "Descripción", "TipoCuenta", "Tipo")
