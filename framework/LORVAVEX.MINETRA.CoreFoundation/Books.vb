@@ -413,7 +413,7 @@ Namespace eBook.BusinessLayer
         End Sub
 
         Public Sub SetNumDocto(ByVal numDoc As Integer)
-            Carga("NUM_DOC = " & CInt(numDoc))
+            Carga("NUM_DOC = " & numDoc)
         End Sub
         Private Sub Carga(ByVal filtro As String)
             m_Data = New CLS_BookDataset(m_Book, filtro, filtro, m_Cs)

@@ -67,7 +67,7 @@ Namespace eBook
                 Dim book = New CLS_Book().GetBook(New CLS_Book().GetBookName(BookId))
                 If book Is Nothing Then Throw New Exception(String.Format("No existe el book {0}.", BookId))
                 Text = If(String.IsNullOrEmpty(book.Description), book.Name, book.Description)
-                Dim filter = If(OnlyOneDocument OrElse DocumentNumber > 0, "NUM_DOC = " & CInt(DocumentNumber), Me.Filter)
+                Dim filter = If(OnlyOneDocument OrElse DocumentNumber > 0, "NUM_DOC = " & DocumentNumber, Me.Filter)
                 m_Grid.LoadBook(BookId, filter)
                 If OnlyOneDocument AndAlso m_Grid.Table.Rows.Count = 0 AndAlso m_Grid.AddRow(False) IsNot Nothing Then m_Grid.SaveBook()
             Catch ex As Exception
@@ -142,7 +142,7 @@ Namespace eBook
         End Sub
 
         Private Sub LoadJournal()
-            m_Data = New CLS_BookDataset(m_BookId, String.Format("FolioPoliza = {0} AND IdCapturaContable = {1} AND NUM_DOC > 0 ORDER BY NumMovimiento", CInt(GrupoValue), CInt(ConfigurationId)))
+            m_Data = New CLS_BookDataset(m_BookId, String.Format("FolioPoliza = {0} AND IdCapturaContable = {1} AND NUM_DOC > 0 ORDER BY NumMovimiento", GrupoValue, ConfigurationId))
             If m_Data.HeaderTable Is Nothing Then Throw New Exception(String.Format("No existe el book {0}.", m_BookId))
             m_Headers.DataSource = m_Data.HeaderTable
         End Sub
