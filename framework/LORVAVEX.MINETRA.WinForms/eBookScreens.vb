@@ -211,7 +211,7 @@ Namespace eBook
         Public Shared Function GetData(ByVal report As CLS_ReportInfo, ByVal parameters As IList) As DataTable
             Dim questions = New CLS_ReportBAL().GetQuestions(report.Id)
             Using cn As New System.Data.SqlClient.SqlConnection(PROCNASA.[GLOBAL].CONFIG.SystemConnectionString)
-                Dim isProc = report.ReportType = 2 AndAlso Not String.IsNullOrWhiteSpace(report.StoredProcedure)
+                Dim isProc = report.ReportType = CLS_ReportInfo.eReportType.StoredProcedure AndAlso Not String.IsNullOrWhiteSpace(report.StoredProcedure)
                 Dim cmd As New System.Data.SqlClient.SqlCommand(If(isProc, report.StoredProcedure, report.SQLStatement), cn)
                 If isProc Then cmd.CommandType = CommandType.StoredProcedure
                 For i = 0 To questions.Count - 1
