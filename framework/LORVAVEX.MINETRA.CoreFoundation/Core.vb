@@ -201,7 +201,7 @@ Public Class CLS_BaseDataObject
         End Set
     End Property
     ''' <summary>This object: derived data objects write CLS_BaseDataObject.ConnectionString for their own
-    ''' connection (004 CLS_ComprobanteDAO.2); a Shared property could not be set in the callers' object initializers.</summary>
+    ''' connection (004's CLS_ComprobanteDAO); a Shared property could not be set in the callers' object initializers.</summary>
     Protected ReadOnly Property CLS_BaseDataObject As CLS_BaseDataObject
         Get
             Return Me
