@@ -194,7 +194,7 @@ static class Functions
                 108 or 8 => dt.ToString("HH:mm:ss", Inv), 111 => dt.ToString("yyyy/MM/dd", Inv), 112 => dt.ToString("yyyyMMdd", Inv),
                 23 => dt.ToString("yyyy-MM-dd", Inv), 120 or 20 => dt.ToString("yyyy-MM-dd HH:mm:ss", Inv),
                 121 or 21 or 126 => dt.ToString(style == 126 ? "yyyy-MM-ddTHH:mm:ss.fff" : "yyyy-MM-dd HH:mm:ss.fff", Inv),
-                _ => Months[dt.Month - 1] + dt.ToString(" d yyyy h:mmtt", Inv).Replace(" ", dt.Day < 10 ? "  " : " ").Insert(0, "").Trim()
+                _ => Months[dt.Month - 1] + dt.ToString(" d yyyy h:mmtt", Inv).Replace(" ", dt.Day < 10 ? "  " : " ").Trim()
             };
         }
         else s = Values.ToText(v);
