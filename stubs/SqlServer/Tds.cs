@@ -60,7 +60,7 @@ class TdsConnection : ISink
                     case 0x06: DoneToken(0xFD, 0x20, 0); break;
                     default: Error(0, $"TDS message type {type} is not supported"); DoneToken(0xFD, 2, 0); break;
                 }
-                Send(type == 0x12 ? (byte)0x04 : (byte)0x04);
+                Send(0x04);
             }
         }
         catch (Exception e) when (e is IOException or EndOfStreamException or SocketException) { }
