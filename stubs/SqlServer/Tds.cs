@@ -300,8 +300,8 @@ class TdsConnection : ISink
         if (v is DBNull) v = null;
         if (v != null && Fixed(c) != null)
         {
-            var ms = buf.Position; WriteValue(new Col(null, c.Kind) { Precision = c.Precision, Scale = c.Scale }, v);
-            var b = buf.ToArray()[(int)ms..]; buf.SetLength(ms); buf.Position = ms; w.Write(b, 1, b.Length - 1); return; // without the length byte
+            var start = buf.Position; WriteValue(new Col(null, c.Kind) { Precision = c.Precision, Scale = c.Scale }, v);
+            var b = buf.ToArray()[(int)start..]; buf.SetLength(start); buf.Position = start; w.Write(b, 1, b.Length - 1); return; // without the length byte
         }
         switch (c.Kind)
         {
