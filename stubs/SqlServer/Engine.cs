@@ -593,13 +593,13 @@ CREATE TEMP VIEW IF NOT EXISTS INFORMATION_SCHEMA_COLUMNS AS SELECT 'dbo' AS TAB
 
     static readonly System.Reflection.FieldInfo RecordField = typeof(SqliteDataReader).GetField("_record", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
 
-    // The column's declared type in full (GetDataTypeName drops the "(18,2)"), or null for an expression.
     static SQLitePCL.sqlite3_stmt Stmt(SqliteDataReader rd)
     {
         var rec = RecordField?.GetValue(rd);
         return rec?.GetType().GetProperty("Handle", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance)?.GetValue(rec) as SQLitePCL.sqlite3_stmt;
     }
 
+    // The column's declared type in full (GetDataTypeName drops the "(18,2)"), or null for an expression.
     static string DeclType(SqliteDataReader rd, int i)
     {
         if (Stmt(rd) is { } h) return SQLitePCL.raw.sqlite3_column_decltype(h, i).utf8_to_string();
