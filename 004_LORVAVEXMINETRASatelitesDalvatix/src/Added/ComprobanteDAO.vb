@@ -1,5 +1,5 @@
 ' Written from the callers: members of CLS_ComprobanteDAO that no copy holds (look-ups over the issued CFDI
-' books eFact_Cfds / eFact_CfdsYYYYMM, whose columns CLS_ComprobanteDAO.6 CheckFields makes).
+' books eFact_Cfds / eFact_CfdsYYYYMM, whose columns CLS_ComprobanteDAO.CheckFields makes).
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer
