@@ -1,5 +1,5 @@
 ' Written from the callers: members of CLS_OperacionDAO that no copy holds (operation books: header = the
-' pre-invoice, detail = its lines, columns named as CLS_OperacionDAO.3 reads them).
+' pre-invoice, detail = its lines, columns named as CLS_OperacionDAO.GetOperacion reads them).
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects
 Imports LORVAVEX.MINETRA.CoreFoundation.Common.DataLayer
