@@ -91,7 +91,7 @@ Namespace DataLayer
     End Class
 
     Public Class CLS_ReflectionDAO
-        ''' <summary>The bytes of a file embedded in this assembly (Added/Layouts), found by its file name.</summary>
+        ''' <summary>The bytes of a file embedded in this assembly (Layouts), found by its file name.</summary>
         Public Shared Function LoadEmbeddedFileResource(fileName As String) As Byte()
             Dim asm = GetType(CLS_ReflectionDAO).Assembly
             Dim name = asm.GetManifestResourceNames().FirstOrDefault(Function(n) n.EndsWith(fileName, StringComparison.OrdinalIgnoreCase))
