@@ -1,4 +1,4 @@
-' Written from the callers: import of CFDI XML files (xFEC580010, CLS_ReceivedComprobanteBAL, CLS_ComprobanteBAL.4).
+' Written from the callers: import of CFDI XML files (xFEC580010, CLS_ReceivedComprobanteBAL, CLS_ComprobanteBAL).
 ' Each imported CFDI is kept in table ImportCFDXML (file name, UUID, version, direction, XML text).
 Imports System.IO
 Imports System.Xml.Linq
