@@ -22,15 +22,15 @@ namespace LORVAVEX.MINETRA.Satelites.InvertXML.Core.BusinessLayer
 
         public List<CLS_BookStructure> GetDefaultBookStruct()
         {
-            var l = new List<CLS_BookStructure>();
+            var books = new List<CLS_BookStructure>();
             foreach (var s in Systems)
             {
-                l.Add(new CLS_CuentaContableBAL(s).GetBookStructure("InfoSAT"));
-                l.Add(new CLS_DepartamentoBAL(Depto(s)).GetBookStructure("InfoSAT"));
-                l.Add(new CLS_SaldoBAL { BookName = Saldo(s) }.GetBookStructure("InfoSAT"));
-                l.Add(new CLS_PolizaBAL(Poliza(s)).GetBookStructure("InfoSAT"));
+                books.Add(new CLS_CuentaContableBAL(s).GetBookStructure("InfoSAT"));
+                books.Add(new CLS_DepartamentoBAL(Depto(s)).GetBookStructure("InfoSAT"));
+                books.Add(new CLS_SaldoBAL { BookName = Saldo(s) }.GetBookStructure("InfoSAT"));
+                books.Add(new CLS_PolizaBAL(Poliza(s)).GetBookStructure("InfoSAT"));
             }
-            return l;
+            return books;
         }
 
         /// <summary>Default rows shared by the InfoSAT systems: the SAT catalogues (grouping code, entry types, currencies, payment methods).</summary>
@@ -66,9 +66,9 @@ namespace LORVAVEX.MINETRA.Satelites.InvertXML.Core.BusinessLayer
         /// <summary>Stores the statement that totals the movements of the three systems by flow account.</summary>
         public void CreateCuentaFlujoProcedure()
         {
-            var m = new CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA();
+            var maestra = new CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA();
             string union = string.Join(" UNION ALL ", Systems.Select(s => string.Format(
-                "SELECT '{0}' AS Sistema, AnioProceso, MesProceso, CveCtaFlujo, Cargo, Credito FROM [{1}] WHERE NUM_DOC > 0", s, m.GetHeaderTableName(Poliza(s)))));
+                "SELECT '{0}' AS Sistema, AnioProceso, MesProceso, CveCtaFlujo, Cargo, Credito FROM [{1}] WHERE NUM_DOC > 0", s, maestra.GetHeaderTableName(Poliza(s)))));
             new CLS_ProceduresDbBAL().Save(new CLS_ProceduresDbInfo { Code = "InfoSAT_CuentaFlujo", Name = "eCuentaFlujo",
                 StoredProcedure = "SELECT Sistema, AnioProceso, MesProceso, CveCtaFlujo, SUM(Cargo) AS Cargos, SUM(Credito) AS Abonos FROM (" + union +
                     ") M GROUP BY Sistema, AnioProceso, MesProceso, CveCtaFlujo" });
@@ -95,11 +95,11 @@ namespace LORVAVEX.MINETRA.Satelites.InvertXML.Core.BusinessLayer
             var bal = new CLS_ReportBAL();
             int id = bal.GetId(name);
             if (id > 0) return id;
-            var m = new CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA();
-            string x = m.GetHeaderTableName(CLS_CHK_InfoSAT_BAL.Poliza("InfoSAT_XML")), e = m.GetHeaderTableName(CLS_CHK_InfoSAT_BAL.Poliza("InfoSAT_ERPpolizas"));
+            var maestra = new CoreFoundation.eBOOK.DataLayer.CLS_MAESTRA();
+            string xmlTable = maestra.GetHeaderTableName(CLS_CHK_InfoSAT_BAL.Poliza("InfoSAT_XML")), erpTable = maestra.GetHeaderTableName(CLS_CHK_InfoSAT_BAL.Poliza("InfoSAT_ERPpolizas"));
             string sql = string.Format("SELECT U.UUIDxml, (SELECT COUNT(*) FROM [{0}] A WHERE A.UUIDxml = U.UUIDxml AND A.AnioProceso = @ANIO AND A.MesProceso = @MES) AS EnXML, " +
                 "(SELECT COUNT(*) FROM [{1}] B WHERE B.UUIDxml = U.UUIDxml AND B.AnioProceso = @ANIO AND B.MesProceso = @MES) AS EnERP FROM " +
-                "(SELECT UUIDxml FROM [{0}] WHERE AnioProceso = @ANIO AND MesProceso = @MES AND UUIDxml <> '' UNION SELECT UUIDxml FROM [{1}] WHERE AnioProceso = @ANIO AND MesProceso = @MES AND UUIDxml <> '') U ORDER BY U.UUIDxml", x, e);
+                "(SELECT UUIDxml FROM [{0}] WHERE AnioProceso = @ANIO AND MesProceso = @MES AND UUIDxml <> '' UNION SELECT UUIDxml FROM [{1}] WHERE AnioProceso = @ANIO AND MesProceso = @MES AND UUIDxml <> '') U ORDER BY U.UUIDxml", xmlTable, erpTable);
             return bal.Save(new CLS_ReportInfo { Name = name, Description = "Comparador de UUIDs: Pólizas XML vs ERP pólizas", ReportType = CLS_ReportInfo.eReportType.SQL, SQLStatement = sql },
                 new List<CLS_ReportQuestionInfo> {
                     new CLS_ReportQuestionInfo { FilterName = "@ANIO", FilterPrompt = "Año", FieldType = "NUMERO", CompareOperator = "=", Obligatorio = true },
