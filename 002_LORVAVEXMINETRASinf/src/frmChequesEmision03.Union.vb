@@ -1,5 +1,5 @@
-' Added: frmChequesEmision03 is the cheque form that CXP#4 opens (frmChequesEmision02, the other version of it,
-' is built too). Its designer builds these controls, which no file of 03 declares (02's files do), and
+' Added: frmChequesEmision03 is another version of frmChequesEmision02, the cheque form that CXP#4 opens; 03 stays
+' out of the build. Its designer builds these controls, which no file of 03 declares (02's files do), and
 ' its handler bodies carry no Handles clause: both are joined here.
 Partial Class frmChequesEmision03
     Friend WithEvents RibbonPage1 As DevExpress.XtraBars.Ribbon.RibbonPage
