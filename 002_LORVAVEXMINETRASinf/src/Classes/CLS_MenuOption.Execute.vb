@@ -275,7 +275,7 @@ Namespace Classes
                 Return
             End If
             Dim r = bal.ContabilizaNotaDeCredito(CInt(Val(IdPreFactura.Replace("=", ""))), bk.Id)
-            MessageBox.Show("Nota de crédito contabilizada: " & Convert.ToString(r), "", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("Nota de crédito contabilizada: " & r, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Sub
 #End Region
 
