@@ -168,8 +168,7 @@ Public Class frmCtaMayorAltaAutomatica
     End Sub
 
     Private Sub frmCtaMayorAltaAutomatica_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim dt = New CLS_CuentaContableBAL().GetCuentasNivelX(1)
-        Muestra(dt)
+        Muestra(New CLS_CuentaContableBAL().GetCuentasNivelX(1))
     End Sub
 
     Private Sub Acepta()
