@@ -16,4 +16,4 @@ mono stubs/Smtp/bin/Debug/SmtpSink.exe 2525 "$(dirname "$db")/mail" &
 smtp=$!
 trap 'kill $server $smtp 2>/dev/null' EXIT
 for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
-cd 002_LORVAVEXMINETRASinf/src/bin/Debug && mono Sinf.exe "$@"
+cd LORVAVEX.MINETRA.Sinf/src/bin/Debug && mono Sinf.exe "$@"
