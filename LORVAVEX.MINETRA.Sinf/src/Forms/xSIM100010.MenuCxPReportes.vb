@@ -191,7 +191,7 @@ Namespace Forms
         Private Sub InterfaseFac_PolizaADDSABButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles InterfaseFac_PolizaADDSABButtonItm.ItemClick
             Call ExecuteOption("SOLDENIA_INTFACT")
         End Sub
-        Private Sub ProcesarXLS_QUITAREALBButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles ProcesarXLS_DALLATIABButtonItm.ItemClick
+        Private Sub ProcesarXLS_DALLATIABButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles ProcesarXLS_DALLATIABButtonItm.ItemClick
             Call ExecuteOption("QR_EXCEL")
         End Sub
         Private Sub ImportarPolizarDEMARBButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles ImportarPolizarDEMARBButtonItm.ItemClick
