@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): the Execute_* routines that CLS_MenuOption's dispatchers and
+' The Execute_* routines that CLS_MenuOption's dispatchers and
 ' Sinf's forms call, written from their keys, the ribbon captions and the forms beside them.
 Imports System.Data.SqlClient
 Imports LORVAVEX.PROCNASA

@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): the constructor that Sinf's start and the main window call, and the
+' The constructor that Sinf's start and the main window call, and the
 ' shared routines that Sinf's forms call.
 Imports System.Data.SqlClient
 Imports LORVAVEX.PROCNASA

@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): reads the dBase (.dbf) tables of SINF for DOS that frmImportaSINF imports.
+' Reads the dBase (.dbf) tables of SINF for DOS that frmImportaSINF imports.
 Imports System.IO
 Imports System.Text
 

@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): the user controls that Sinf's forms place, written from those forms.
+' The user controls that Sinf's forms place, written from those forms.
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer

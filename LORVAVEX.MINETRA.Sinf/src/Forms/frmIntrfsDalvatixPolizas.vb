@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): the standard Dalvatix invoice interface (INTERFASE, INTERFASE_PEND_CONT);
+' The standard Dalvatix invoice interface (INTERFASE, INTERFASE_PEND_CONT);
 ' ECUA, ALDEVIA and SOLDENIA are the customers' versions of it.
 Imports DevExpress.XtraEditors
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer

@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): plain screens of Sinf's accounting options, written from the
+' Plain screens of Sinf's accounting options, written from the
 ' options that open them (CLS_MenuOption) and the SinfCore routines they run.
 Imports DevExpress.XtraEditors
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer

@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): plain screens of Sinf's payables and cheque options, written from
+' Plain screens of Sinf's payables and cheque options, written from
 ' the options that open them (CLS_MenuOption) and the SinfCore routines they run.
 Imports DevExpress.XtraEditors
 Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer

@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): plain screens of Sinf's journal imports, budgets, financial statements and
+' Plain screens of Sinf's journal imports, budgets, financial statements and
 ' consolidation options, written from the options that open them (CLS_MenuOption.Importaciones/.Interfases) and the SinfCore routines.
 Imports DevExpress.XtraEditors
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.BusinessLayer

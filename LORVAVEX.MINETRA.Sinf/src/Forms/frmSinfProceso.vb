@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): the plain frame of the Sinf screens written here from their
+' The plain frame of the Sinf screens written here from their
 ' callers: a row of editors and buttons on top, a grid with the data, a status line below.
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid

@@ -1,4 +1,4 @@
-' Added (no copy in the first commit): small screens and helpers that Sinf's forms use, written from their callers.
+' Small screens and helpers that Sinf's forms use, written from their callers.
 Imports LORVAVEX.MINETRA.CoreFoundation.eBook.EntityObjects.Sinf
 Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer
 Imports LORVAVEX.MINETRA.SinfCore.EntityObjects
