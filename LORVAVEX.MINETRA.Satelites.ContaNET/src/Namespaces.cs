@@ -1,4 +1,4 @@
-// Added for the C# ContaNET/ConteNET library: the copies come from parts that used two names for one
+// The C# ContaNET/ConteNET library: the copies come from parts that used two names for one
 // library (…ContaNET.Core.* and …ConteNET.ContaNetCore.*); every file sees both. Empty namespaces stand
 // for names that some files import but that hold nothing these files use.
 global using LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer;

@@ -1,4 +1,4 @@
-' Added: handlers frmChequesEmision02 names but lacks (no file of 02 holds them); written after the bodies of the same
+' Handlers frmChequesEmision02 names but lacks (no file of 02 holds them); written after the bodies of the same
 ' names in frmChequesEmision03.Validaciones/.Botones/.ClaveFlujo, with 02's posting-date panel in place of 03's date input box.
 Imports LORVAVEX.PROCNASA
 Imports LORVAVEX.MINETRA.SinfCore.BusinessLayer

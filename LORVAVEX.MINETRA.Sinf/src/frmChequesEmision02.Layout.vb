@@ -1,4 +1,4 @@
-' Added: frmChequesEmision02's designer only declares its controls; this builds them (positions and captions as in
+' frmChequesEmision02's designer only declares its controls; this builds them (positions and captions as in
 ' frmChequesEmision03.designer.vb, the other version of the form) plus 02's own posting-date panel, and joins Load.
 Imports System.Drawing
 

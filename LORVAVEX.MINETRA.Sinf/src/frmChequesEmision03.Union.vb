@@ -1,4 +1,4 @@
-' Added: frmChequesEmision03 is another version of frmChequesEmision02, the cheque form that CXP#4 opens; 03 stays
+' frmChequesEmision03 is another version of frmChequesEmision02, the cheque form that CXP#4 opens; 03 stays
 ' out of the build. Its designer builds these controls, which no file of 03 declares (02's files do), and
 ' its handler bodies carry no Handles clause: both are joined here.
 Partial Class frmChequesEmision03

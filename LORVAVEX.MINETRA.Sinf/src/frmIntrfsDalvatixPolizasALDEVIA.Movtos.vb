@@ -1,4 +1,4 @@
-' Added: the members that frmIntrfsDalvatixPolizasALDEVIA's parts use and none of them declares (its sibling
+' The members that frmIntrfsDalvatixPolizasALDEVIA's parts use and none of them declares (its sibling
 ' forms ECUA and SOLDENIA hold the same members for themselves): the pending-only flag, the CxC policy
 ' configuration and the journal lines of an invoice.
 Partial Class frmIntrfsDalvatixPolizasALDEVIA

@@ -1,4 +1,4 @@
-' Added: fields that frmIntrfsDalvatixPolizasECUA's parts use and none of them declares (declared as in its
+' Fields that frmIntrfsDalvatixPolizasECUA's parts use and none of them declares (declared as in its
 ' sibling SOLDENIA): the operation types and the CxC policy configuration.
 Partial Class frmIntrfsDalvatixPolizasECUA
     Private dtTiposOperacion As DataTable

@@ -1,4 +1,4 @@
-// Added: book definitions and default records of ContaNET's configuration and SAT catalogue books,
+// Book definitions and default records of ContaNET's configuration and SAT catalogue books,
 // for the installers (SinfCore's CLS_ChkSINFbal, CLS_ContaNET) and Sinf's ContaNET screens.
 using System;
 using System.Data;

@@ -1,4 +1,4 @@
-// Added: book definitions (and the few operations callers use) of ContaNET's SAT books: chart of
+// Book definitions (and the few operations callers use) of ContaNET's SAT books: chart of
 // accounts, trial balance, journal entries, entry types, account auxiliary, income accounts, and
 // the PELRETIA chart of accounts. Used by CLS_ContaNET (CHK_CONTANET) and SinfCore's CLS_ChkSINFbal.
 using System;

@@ -1,4 +1,4 @@
-// Added: payment and foreign-receipt nodes of a transaction (SAT PLZ schema), as CLS_PLZ_Transaccion,
+// Payment and foreign-receipt nodes of a transaction (SAT PLZ schema), as CLS_PLZ_Transaccion,
 // the XML writers in CLS_ContabilidadHandler*BAL and Sinf's frmContabilidadElectronicaXML use them.
 using System;
 

@@ -1,4 +1,4 @@
-' Added: frmContabilidadElectronicaXML/XML2 import both SinfCore.BusinessLayer and ContaNET's business layer; their
+' frmContabilidadElectronicaXML/XML2 import both SinfCore.BusinessLayer and ContaNET's business layer; their
 ' CLS_ContabilidadElectronicaBAL resolves to SinfCore's class, while the journal-entry reads they call are ContaNET's.
 ' These hand the two calls on to ContaNET's CLS_ContabilidadElectronicaBAL.
 Imports System.Runtime.CompilerServices

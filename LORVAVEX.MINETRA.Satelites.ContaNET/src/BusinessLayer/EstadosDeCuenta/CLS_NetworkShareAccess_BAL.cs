@@ -1,4 +1,4 @@
-// Added stand-in for the network-share logon that CLS_ExternalAccountStatements_BAL opens around its
+// Stand-in for the network-share logon that CLS_ExternalAccountStatements_BAL opens around its
 // repository copy: there is no Windows networking here, so it only checks that the share is reachable.
 using System;
 using System.IO;

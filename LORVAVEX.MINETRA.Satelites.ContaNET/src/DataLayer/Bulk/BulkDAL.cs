@@ -1,4 +1,4 @@
-// Added: bulk loading of eBook tables for BulkBAL (structure, SqlBulkCopy insert, folio update).
+// Bulk loading of eBook tables for BulkBAL (structure, SqlBulkCopy insert, folio update).
 using System.Data;
 using System.Data.SqlClient;
 using LORVAVEX.MINETRA.CoreFoundation.eBOOK.DataLayer;

@@ -1,4 +1,4 @@
-// Added: data access of the PapelTrabajoERP book for CLS_PapelTrabajoERP_BAL.
+// Data access of the PapelTrabajoERP book for CLS_PapelTrabajoERP_BAL.
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -1,4 +1,4 @@
-// Added: entities of the account-statement jobs, with the members CLS_EstadoCuenta_DAL and the
+// Entities of the account-statement jobs, with the members CLS_EstadoCuenta_DAL and the
 // CLS_ExternalAccountStatements_* classes read.
 using System;
 using System.Collections.Generic;

@@ -1,4 +1,4 @@
-// Added: the list of marking styles that CLS_MarkingPDF loads from ContaNetConfig\Templates\MarkingConfiguration.xml.
+// The list of marking styles that CLS_MarkingPDF loads from ContaNetConfig\Templates\MarkingConfiguration.xml.
 using System.Collections.Generic;
 
 namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtility

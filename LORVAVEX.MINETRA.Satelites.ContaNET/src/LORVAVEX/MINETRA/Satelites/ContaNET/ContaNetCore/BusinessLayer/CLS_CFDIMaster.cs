@@ -1,4 +1,4 @@
-// Added: CLS_CFDIMaster, which CLS_ContaNET (016) runs to "download" the SAT's CFDI 3.3 catalogues. There is no
+// CLS_CFDIMaster, which CLS_ContaNET (016) runs to "download" the SAT's CFDI 3.3 catalogues. There is no
 // remote source here: the catalogues ship as a small resource (Resources\CatalogosCfdi33.txt: catalogue, key,
 // description) and are loaded into one table per catalogue (Clave, Descripcion), adding the keys that are missing.
 using System.IO;

@@ -1,4 +1,4 @@
-// Added: Sinf (002) names the general settings by …ContaNET.Core.* full names; these are the same
+// Sinf (002) names the general settings by …ContaNET.Core.* full names; these are the same
 // settings as …ConteNET.ContaNetCore.*, under that name.
 namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.EntityLayer
 {

@@ -1,4 +1,4 @@
-// Added: the classes of the InvertXML satellite that CLS_ContaNET (016) calls; that satellite is not in the
+// The classes of the InvertXML satellite that CLS_ContaNET (016) calls; that satellite is not in the
 // repository. Plainest working form, after SinfCore's CLS_SistemaContableBAL: each InfoSAT account system S
 // has its own books (S = accounts, S_eDepartamentoContable, S_eSaldo, S_ePoliza), an accounting-system record
 // and the reports the ContaNET menu opens by name (S_cxc…).

@@ -1,4 +1,4 @@
-// Added: ContaNET's PELRETIA interface settings (server, database and company of the ERP and of
+// ContaNET's PELRETIA interface settings (server, database and company of the ERP and of
 // its payroll), read from the ContaNET_ConfigGralPELRETIA book; and the BALs of 016's DALs.
 using System;
 using System.Data;

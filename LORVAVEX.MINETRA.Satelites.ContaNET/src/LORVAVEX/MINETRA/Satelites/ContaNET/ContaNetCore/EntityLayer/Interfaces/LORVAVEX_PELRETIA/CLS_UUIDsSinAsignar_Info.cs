@@ -1,4 +1,4 @@
-// Added: a row of the ContanetAMR_UUIDsSob book, as CLS_UUIDsSinAsignar_DAL fills it.
+// A row of the ContanetAMR_UUIDsSob book, as CLS_UUIDsSinAsignar_DAL fills it.
 using System;
 
 namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.EntityLayer.Interfaces.LORVAVEX_PELRETIA
