@@ -1,4 +1,4 @@
-' Stand-in: Sinf's My.Resources (the first commit ships none). Strings come from Resources.resx;
+' Stand-in: Sinf's My.Resources (none shipped). Strings come from Resources.resx;
 ' the images are blank placeholders.
 Namespace My.Resources
     Friend Module Resources
