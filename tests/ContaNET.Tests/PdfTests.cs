@@ -91,6 +91,14 @@ namespace ContaNET.Tests
             }
         }
 
+        // A text field's value is searched as it is written; amounts and dates take their format.
+        [Fact]
+        public void TextFieldValueIsKeptAsWritten()
+        {
+            Assert.Equal("DEPOSITO", CLS_PDFUtility.GetFormat("DEPOSITO", "N2", CLS_PDFUtility.FieldType.Texto));
+            Assert.Equal("12.00", CLS_PDFUtility.GetFormat("12", "N2", CLS_PDFUtility.FieldType.Numero));
+        }
+
         // The marking search of one statement keeps its matches, with their pages, down to the last page.
         [Fact]
         public void MarkingSearchFindsAmountsOnEveryPage()

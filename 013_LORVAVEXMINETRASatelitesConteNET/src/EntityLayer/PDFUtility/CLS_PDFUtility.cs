@@ -280,8 +280,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
         }
 
         /// <summary>
-        /// Empty value or format throws rather than passing through. Texto is routed through number
-        /// formatting too, so a non-numeric text value throws; SINO is returned unchanged.
+        /// Empty value or format throws rather than passing through. Texto and SINO are returned
+        /// unchanged.
         /// </summary>
         public static string GetFormat(string oldValue, string strFormat, FieldType Type)
         {
@@ -291,7 +291,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
                 if (string.IsNullOrWhiteSpace(strFormat)) throw new Exception("Formato no especificado para la conversión");
                 switch (Type)
                 {
-                    case FieldType.Texto:
                     case FieldType.Numero:
                         oldValue = GetNumberToFormat(oldValue, strFormat);
                         break;

@@ -209,8 +209,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
         }
 
         /// <summary>
-        /// Text values go through number formatting too, so a non-numeric text throws. SINO values
-        /// are returned unchanged. An empty value or empty format throws.
+        /// Text and SINO values are returned unchanged. An empty value or empty format throws.
         /// </summary>
         public static string GetFormat(string oldValue, string strFormat, FieldType Type)
         {
@@ -226,7 +225,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
                 }
                 switch (Type)
                 {
-                    case FieldType.Texto:
                     case FieldType.Numero:
                         oldValue = GetNumberToFormat(oldValue, strFormat);
                         break;

@@ -210,9 +210,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
             }
         }
         /// <summary>
-        /// Both arguments must be non-blank or this throws. Texto also goes through numeric
-        /// formatting, so a non-numeric text value throws; SINO and any other type return the value
-        /// unchanged.
+        /// Both arguments must be non-blank or this throws. Texto, SINO and any other type return
+        /// the value unchanged.
         /// </summary>
         public static string GetFormat(string oldValue, string strFormat, FieldType Type)
         {
@@ -228,7 +227,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.EntityLayer.PDFUtilit
                 }
                 switch (Type)
                 {
-                    case FieldType.Texto:
                     case FieldType.Numero:
                         oldValue = GetNumberToFormat(oldValue, strFormat);
                         break;
