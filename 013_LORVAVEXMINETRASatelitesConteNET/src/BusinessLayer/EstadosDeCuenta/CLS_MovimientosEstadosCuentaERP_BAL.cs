@@ -514,30 +514,33 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                                     CallBack.FireEvent(new CLS_BackgroundResponseInfo { StepCustom = "MESSAGE", IntValue = this.IndexFile, StrValue = "Importado Correctamente" });
                                 i++;
                             }
-                            // Groups the buffered rows by trimmed Tipo and takes the first and
+                            // Groups the buffered rows by Tipo as stored and takes the first and
                             // last FechaPago of each group. For example, type "A" rows paid on
-                            // days 3, 9 and 5 give the range 3 to 9. Every row needs a Tipo,
-                            // because Trim runs on it. A group with no payment dates converts to
-                            // DateTime.MinValue.
+                            // days 3, 9 and 5 give the range 3 to 9. A group with no payment dates
+                            // converts to DateTime.MinValue. The groups are taken here, before
+                            // Commit empties the buffer.
                             var result = bulkBAL.Books.Find(x => x.BookName == "PapelTrabajoERP").Data.AsEnumerable()
-                                        .GroupBy(r => r.Field<String>("Tipo").Trim())
+                                        .GroupBy(r => r.Field<String>("Tipo"))
                                         .Select(t => new
                                         {
                                             typeValue = t.Key.ToString(),
                                             minDate = Convert.ToDateTime(t.Min(d => d.Field<DateTime?>("FechaPago"))),
                                             maxDate = Convert.ToDateTime(t.Max(d => d.Field<DateTime?>("FechaPago")))
-                                        });
-                            // Before committing, every stored PapelTrabajoERP record of each Tipo
-                            // whose payment date falls within this file's range is deleted.
-                            // Re-importing a file therefore replaces those records instead of
-                            // duplicating them. The delete has to happen before Commit, or the new
-                            // rows would be removed along with the old ones.
+                                        }).ToArray();
+                            // The new rows are numbered from the first staged row's NUM_DOC on,
+                            // above every stored record.
+                            int firstNewDoc = Convert.ToInt32(bulkBAL.Books.Find(x => x.BookName == "PapelTrabajoERP").Data.Rows[0]["NUM_DOC"]);
+                            bulkBAL.Commit();
+                            // After committing, every earlier PapelTrabajoERP record (numbered
+                            // below firstNewDoc) of each Tipo whose payment date falls within this
+                            // file's range is deleted. Re-importing a file therefore replaces those
+                            // records instead of duplicating them, and a failed Commit leaves them
+                            // stored.
                             if (result != null && result.ToArray().Length > 0)
                             {
                                 foreach (var r in result.ToArray())
-                                    papelTrabajoERPBAL.DeleteByDateBeforeUpload(CallBack, r.typeValue, r.minDate.ToString("yyyy-MM-dd"), r.maxDate.ToString("yyyy-MM-dd"));
+                                    papelTrabajoERPBAL.DeleteByDateBeforeUpload(CallBack, r.typeValue, r.minDate.ToString("yyyy-MM-dd"), r.maxDate.ToString("yyyy-MM-dd"), firstNewDoc);
                             }
-                            bulkBAL.Commit();
                             dtFiles.Rows[this.IndexFile]["Imported"] = true;
                         }
                         else
@@ -617,7 +620,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                 DataRow newRow = dtBulk.NewRow();
 
                 if (row[0] != null) newRow["Version"] = row[0];
-                if (row[1] != null) newRow["Tipo"] = row[1];
+                if (row[1] != null) newRow["Tipo"] = Convert.ToString(row[1]);
                 if (row[2] != null) newRow["CuentaOrigen"] = Convert.ToString(row[2]).Trim();
                 if (row[3] != null) newRow["ReferenciaERP"] = row[3].ToString().Trim();
                 if (row[4] != null) newRow["ClaveAgrupador"] = Convert.ToString(row[4]).Trim();

@@ -809,13 +809,14 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
         }
 
         /// <summary>
-        /// Removes stored rows of the given type within the date range before a new upload.
+        /// Removes stored rows of the given type within the date range, numbered below beforeDoc (all
+        /// by default), around a new upload.
         /// </summary>
-        public void DeleteByDateBeforeUpload(CLS_BackgroundCallBack CallBack, string type, string startDate, string endDate)
+        public void DeleteByDateBeforeUpload(CLS_BackgroundCallBack CallBack, string type, string startDate, string endDate, int beforeDoc = int.MaxValue)
         {
             try
             {
-                PapelTrabajoERPDAL.DeleteByDateBeforeUpload(CallBack, type, startDate, endDate);
+                PapelTrabajoERPDAL.DeleteByDateBeforeUpload(CallBack, type, startDate, endDate, beforeDoc);
             }
             catch (Exception ex)
             {

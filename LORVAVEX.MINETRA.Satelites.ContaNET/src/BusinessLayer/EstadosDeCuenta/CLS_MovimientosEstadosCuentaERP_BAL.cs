@@ -540,21 +540,27 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
                                            group r by r.Field<string>("Tipo") into t
                                            select new { typeValue = t.Key.ToString(), minDate = Convert.ToDateTime(t.Min(d => d.Field<DateTime?>("FechaPago"))), maxDate = Convert.ToDateTime(t.Max(d => d.Field<DateTime?>("FechaPago"))) };
 
+                                // The new rows take the book's folios from the first staged
+                                // row's NUM_DOC on, above every record already stored.
+                                int firstNewDoc = Convert.ToInt32(objBulkBAL.Books.Find(x => x.BookName == "PapelTrabajoERP").Data.Rows[0]["NUM_DOC"]);
+
+                                // The commit comes before the deletes, so a failure leaves the
+                                // earlier records stored.
+                                objBulkBAL.Commit();
+
                                 if (temp != null && temp.ToArray().Length > 0)
                                 {
 
                                     // Earlier working-paper records for each Tipo in its min..max
-                                    // payment-date range are removed before the commit, so the new
+                                    // payment-date range are removed after the commit, so the new
                                     // upload replaces them. Example: Tipo "A" with payments on 2
                                     // and 9 of a month deletes that Tipo's records from the 2nd to
-                                    // the 9th, inclusive per the yyyy-MM-dd strings passed.
+                                    // the 9th, inclusive per the yyyy-MM-dd strings passed. Only
+                                    // records numbered below firstNewDoc go, not the freshly
+                                    // imported ones.
                                     foreach (var st in temp.ToArray())
-                                        PapelTrabajoERPBAL.DeleteByDateBeforeUpload(CallBack, st.typeValue, st.minDate.ToString("yyyy-MM-dd"), st.maxDate.ToString("yyyy-MM-dd"));
+                                        PapelTrabajoERPBAL.DeleteByDateBeforeUpload(CallBack, st.typeValue, st.minDate.ToString("yyyy-MM-dd"), st.maxDate.ToString("yyyy-MM-dd"), firstNewDoc);
                                 }
-
-                                // The commit comes only after the deletes, so records of the same
-                                // range are not left side by side with the freshly imported ones.
-                                objBulkBAL.Commit();
 
                                 dtFiles.Rows[IndexFile]["Imported"] = true;
                             }

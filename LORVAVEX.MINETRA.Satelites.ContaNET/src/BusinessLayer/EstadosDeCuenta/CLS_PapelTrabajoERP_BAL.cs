@@ -922,14 +922,14 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.Estados
         }
 
         /// <summary>
-        /// Deletes by type and date range before an upload. The dates are passed through as strings
-        /// without parsing.
+        /// Deletes by type and date range, of the records numbered below beforeDoc (all by default),
+        /// around an upload. The dates are passed through as strings without parsing.
         /// </summary>
-        public void DeleteByDateBeforeUpload(CLS_BackgroundCallBack CallBack, String type, String startDate, String endDate)
+        public void DeleteByDateBeforeUpload(CLS_BackgroundCallBack CallBack, String type, String startDate, String endDate, int beforeDoc = int.MaxValue)
         {
             try
             {
-                PapelTrabajoERPDAL.DeleteByDateBeforeUpload(CallBack, type, startDate, endDate);
+                PapelTrabajoERPDAL.DeleteByDateBeforeUpload(CallBack, type, startDate, endDate, beforeDoc);
             }
             catch (Exception ex)
             {

@@ -81,9 +81,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.DataLayer.EstadosDeCu
                 Execute("DELETE FROM " + HeaderTableName + " WHERE ReferenciaERP = @key", new Hashtable { { "@key", key } });
         }
 
-        /// <summary>Deletes the rows of one type whose payment date falls in the range about to be uploaded again.</summary>
-        public void DeleteByDateBeforeUpload(CLS_BackgroundCallBack CallBack, string type, string startDate, string endDate) =>
-            Execute("DELETE FROM " + HeaderTableName + " WHERE Tipo = @type AND FechaPago >= @ini AND FechaPago < @fin",
-                    new Hashtable { { "@type", type }, { "@ini", DateTime.Parse(startDate).Date }, { "@fin", DateTime.Parse(endDate).Date.AddDays(1) } });
+        /// <summary>Deletes the rows of one type, numbered below beforeDoc, whose payment date falls in the range uploaded again.</summary>
+        public void DeleteByDateBeforeUpload(CLS_BackgroundCallBack CallBack, string type, string startDate, string endDate, int beforeDoc) =>
+            Execute("DELETE FROM " + HeaderTableName + " WHERE Tipo = @type AND FechaPago >= @ini AND FechaPago < @fin AND NUM_DOC < @doc",
+                    new Hashtable { { "@type", type }, { "@ini", DateTime.Parse(startDate).Date }, { "@fin", DateTime.Parse(endDate).Date.AddDays(1) }, { "@doc", beforeDoc } });
     }
 }
