@@ -772,11 +772,10 @@ namespace LORVAVEX.MINETRA.Satelites.ContaNET.Core.BusinessLayer
                         CLS_RepAux_CompExt compExt = new CLS_RepAux_CompExt();
                         compExt.NumFactExt = CompExt["NumFactExt"].ToString().Trim();
                         compExt.TaxID = CompExt["TaxID"].ToString().Trim();
-                        // No exchange rate is set for foreign vouchers, although the template
-                        // defines a CompExtTipoCambio field.
                         compExt.MontoTotal = string.IsNullOrEmpty(CompExt["CompExtMontoTotal"].ToString().Trim()) ? 0m : Convert.ToDecimal(CompExt["CompExtMontoTotal"]);
                         compExt.MetPagoAux = CompExt["CompExtMetPagoAux"].ToString().Trim();
                         compExt.Moneda = CompExt["CompExtMoneda"].ToString().Trim();
+                        compExt.TipCamb = string.IsNullOrEmpty(CompExt["CompExtTipoCambio"].ToString().Trim()) ? 0m : Convert.ToDecimal(CompExt["CompExtTipoCambio"]);
 
                         det.CompExt.Add(compExt);
                     }
