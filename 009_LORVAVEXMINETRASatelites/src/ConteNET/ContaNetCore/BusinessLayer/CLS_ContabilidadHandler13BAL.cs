@@ -42,10 +42,11 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                 // The certificate is looked up for today's date, and its expiry is checked against
                 // today as well.
                 SATCert = certBAL.GetCertificadoActivo(DateTime.Today);
-                fbCrypto = new FirebirdCryptography { PrivateKeySize = SATCert.PrivateKeyLength };
+                fbCrypto = new FirebirdCryptography();
 
                 if (SATCert != null)
                 {
+                    fbCrypto.PrivateKeySize = SATCert.PrivateKeyLength;
                     // The key file is restored from the database before the expiry check, because
                     // the expiry date is read from that file.
                     SATCert.ResultKeyFile = certBAL.RestoreCertificadoFileFromDb(SATCert);
@@ -440,10 +441,11 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             {
                 CLS_CertificadoBAL certBAL = new CLS_CertificadoBAL();
                 SATCert = certBAL.GetCertificadoActivo(DateTime.Today);
-                fbCrypto = new FirebirdCryptography { PrivateKeySize = SATCert.PrivateKeyLength };
+                fbCrypto = new FirebirdCryptography();
 
                 if (SATCert != null)
                 {
+                    fbCrypto.PrivateKeySize = SATCert.PrivateKeyLength;
                     SATCert.ResultKeyFile = certBAL.RestoreCertificadoFileFromDb(SATCert);
                     FechaVigencia = fbCrypto.GetDateOfExpiry(SATCert.ResultKeyFile);
 
@@ -809,10 +811,11 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
             {
                 CLS_CertificadoBAL certBAL = new CLS_CertificadoBAL();
                 SATCert = certBAL.GetCertificadoActivo(DateTime.Today);
-                fbCrypto = new FirebirdCryptography { PrivateKeySize = SATCert.PrivateKeyLength };
+                fbCrypto = new FirebirdCryptography();
 
                 if (SATCert != null)
                 {
+                    fbCrypto.PrivateKeySize = SATCert.PrivateKeyLength;
                     SATCert.ResultKeyFile = certBAL.RestoreCertificadoFileFromDb(SATCert);
                     FechaVigencia = fbCrypto.GetDateOfExpiry(SATCert.ResultKeyFile);
 
