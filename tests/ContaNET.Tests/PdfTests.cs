@@ -91,7 +91,7 @@ namespace ContaNET.Tests
             }
         }
 
-        // A text field's value is searched as it is written; amounts and dates take their format.
+        // A text field's value is searched as it is written; an amount takes its format.
         [Fact]
         public void TextFieldValueIsKeptAsWritten()
         {
