@@ -103,6 +103,18 @@ Public Class SinfOptionsTests
     End Sub
 
     <Fact>
+    Public Sub MainMenu_ConnectionButton_ShowsTheDatabaseWithoutThePassword()
+        Install()
+        ' As the program's start sets it.
+        LORVAVEX.PROCNASA.[GLOBAL].CONFIG.CONN_STRING_BOOK = Cs()
+        Using menu As New LORVAVEX.MINETRA.Sinf.Forms.xSIM100010, d As New Dialogos
+            DirectCast(Miembro(menu, "BarButtonItem3"), DevExpress.XtraBars.BarButtonItem).PerformClick()
+            Dim cadena As New System.Data.SqlClient.SqlConnectionStringBuilder(d.Mensajes.Single())
+            Assert.Equal({"127.0.0.1", "LORVAVEX", ""}, {cadena.DataSource.Split(","c)(0), cadena.InitialCatalog, cadena.Password})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub GeneralConfig_StoresItsDefaultsAndOpensTheBook()
         Install()
         Dim abierto As String = Nothing

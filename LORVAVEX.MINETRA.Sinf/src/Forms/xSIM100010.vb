@@ -211,7 +211,10 @@ Partial Public Class xSIM100010
     End Sub
 
     Private Sub BarButtonItem3_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarButtonItem3.ItemClick
-        MsgBox(CONFIG.CONN_STRING_BOOK)
+        ' Shows which database the program is on, without the password.
+        Dim cadena As New System.Data.SqlClient.SqlConnectionStringBuilder(CONFIG.CONN_STRING_BOOK)
+        cadena.Remove("Password")
+        MsgBox(cadena.ConnectionString)
     End Sub
 
     Private Sub ConfigGralCxCBButtonItm_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles ConfigGralCxCBButtonItm.ItemClick
