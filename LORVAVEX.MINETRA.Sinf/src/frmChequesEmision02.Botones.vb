@@ -41,7 +41,7 @@ Partial Public Class frmChequesEmision02
             End If
             ' Aceptar now overwrites the focused row until a clear resets the mode.
             bNewRow = False
-            Dim r As DataRow = GridView.GetDataRow(GridView.GetFocusedDataSourceRowIndex)
+            Dim r As DataRow = GridView.GetDataRow(GridView.FocusedRowHandle)
             Dim S = Function(c As String) If(IsDBNull(r(c)), "", r(c).ToString)
             Dim N = Function(c As String) If(IsDBNull(r(c)), 0, CDbl(r(c)))
             CveCuentaTextBox.Text = S("CveBen18") : DescripCuentaTextBox.Text = S("DesBen18")
@@ -63,7 +63,7 @@ Partial Public Class frmChequesEmision02
                 Exit Sub
             End If
             If MessageBox.Show("¿Confirma que desea quitar la partida seleccionada?", "Pregunta", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                GridView.DeleteRow(GridView.GetFocusedDataSourceRowIndex)
+                GridView.DeleteRow(GridView.FocusedRowHandle)
                 btnClear_Click(btnClear, New EventArgs())
                 MuestraSumaCheque()
                 If GridView.RowCount = 0 Then MontoChequeTextBox.Text = "0" : MontoChequeTextBox.Tag = 0

@@ -149,7 +149,7 @@ Partial Public Class frmChequesEmision03
                 Dim r As DataRow
                 ' The row overwritten is the one focused at the moment of accepting, not
                 ' necessarily the one loaded by Edit.
-                r = GridView.GetDataRow(GridView.GetFocusedDataSourceRowIndex)
+                r = GridView.GetDataRow(GridView.FocusedRowHandle)
                 r("CveBen18") = CveCuentaTextBox.Text
                 r("DesBen18") = DescripCuentaTextBox.Text
                 r("IdSupplier") = IdProveedTextBox.Text
@@ -236,7 +236,7 @@ Partial Public Class frmChequesEmision03
                 bNewRow = False
 
                 Dim r As DataRow
-                r = GridView.GetDataRow(GridView.GetFocusedDataSourceRowIndex)
+                r = GridView.GetDataRow(GridView.FocusedRowHandle)
 
                 ' DBNull cells load as empty text and withholdings as 0, so a row with missing
                 ' values can still be edited.
@@ -280,7 +280,7 @@ Partial Public Class frmChequesEmision03
         Try
             If Not GridView.DataSource Is Nothing AndAlso GridView.DataRowCount > 0 Then
                 If MessageBox.Show("¿Confirma que desea quitar la partida seleccionada?", "Pregunta", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                    GridView.DeleteRow(GridView.GetFocusedDataSourceRowIndex)
+                    GridView.DeleteRow(GridView.FocusedRowHandle)
                     btnClear_Click(btnClear, New EventArgs())
 
                     Dim sumCheq As Double = GridView.Columns("CantPagarProv").SummaryItem.SummaryValue

@@ -87,6 +87,40 @@ Public Class CxpJobsTests
     End Sub
 
     <Fact>
+    Public Sub ChequeForm_CXP4_SortedGrid_EditsAndDeletesTheFocusedLine()
+        Install()
+        Dim p = Proveedor(Cuenta("118"))
+        Dim id = New CLS_ChequerasBAL().GetChequeraInfo(p(1)).Id
+        Dim segunda = CStr(CLng(p(3)) + 1), cargada As String = Nothing, lineas As String() = Nothing, quedan As String() = Nothing
+        Dialogos.Ejecuta("CXP#4", Sub(f)
+                                      If Not TypeOf f Is LORVAVEX.MINETRA.Sinf.frmChequesEmision02 Then Return
+                                      Dim T = Function(n As String) DirectCast(Miembro(f, n), TextBox)
+                                      Dim v = DirectCast(Miembro(f, "GridView"), DevExpress.XtraGrid.Views.Grid.GridView)
+                                      T("ChequeraTextBox").Text = p(1) : T("ChequeraTextBox").Tag = id
+                                      For Each l In {({segunda, "2320", "320"}), ({p(3), "1160", "160"})}
+                                          T("CveCuentaTextBox").Text = p(0) : T("FacturaTextBox").Text = l(0)
+                                          T("CantidadPagoTextBox").Text = l(1) : T("IVAacreeditableTextBox").Text = l(2)
+                                          DirectCast(Miembro(f, "btnAceptt"), Button).PerformClick()
+                                      Next
+                                      ' Grouped by amount, the first invoice (the table's second line) comes first.
+                                      v.Columns("CantPagarProv").Group()
+                                      v.FocusedRowHandle = 0
+                                      DirectCast(Miembro(f, "btnEdit"), Button).PerformClick()
+                                      cargada = T("FacturaTextBox").Text
+                                      T("CantidadPagoTextBox").Text = "1000"
+                                      DirectCast(Miembro(f, "btnAceptt"), Button).PerformClick()
+                                      lineas = DirectCast(v.DataSource, DataTable).Rows.Cast(Of DataRow)().Select(Function(r) r("NumFactura").ToString & ":" & CDbl(r("CantPagarProv"))).ToArray()
+                                      ' Still in amount order (1000, 2320): the second invoice is deleted.
+                                      v.FocusedRowHandle = 1
+                                      DirectCast(Miembro(f, "btnDelete"), Button).PerformClick()
+                                      quedan = Enumerable.Range(0, v.RowCount).Select(Function(i) v.GetDataRow(i)("NumFactura").ToString).ToArray()
+                                  End Sub, id.ToString, p(1), "0")
+        Assert.Equal(p(3), cargada)
+        Assert.Equal({segunda & ":2320", p(3) & ":1000"}, lineas)
+        Assert.Equal({p(3)}, quedan)
+    End Sub
+
+    <Fact>
     Public Sub DocumentsToPay_1251_CarryTheRfc_1252_UnselectsOne_1254_GivesEachChequeItsOwnDocumentAndVat()
         Install()
         Dim x = Cuenta("118"), a = Cuenta("119")
