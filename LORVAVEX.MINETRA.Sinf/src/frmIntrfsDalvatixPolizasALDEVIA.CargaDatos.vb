@@ -509,14 +509,14 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                 nSerie += 1
             Next
             dtFacturasPdtesContabilizar = SqlHelper.ExecuteDatatable(sQuery, CONFIG.SystemConnectionString)
-            ' The payment-method filter is applied in memory, on Observaciones10 of the
+            ' The payment-method filter is applied in memory, on MetodoDePago of the
             ' fetched rows.
             If ConfigInfo.FiltraFacturasAPolizas = "S" AndAlso ConfigInfo.CveFiltroFacturasAPolizas <> "" Then
                 sQuery = sQuery & " AND MetodoDePago = '" & ConfigInfo.CveFiltroFacturasAPolizas & "'"
                 ' Clone copies the schema without rows, so matching rows are imported into an
                 ' empty table of the same shape.
                 Dim dtTemp As DataTable = dtFacturasPdtesContabilizar.Clone()
-                Dim rows() As DataRow = dtFacturasPdtesContabilizar.Select("Observaciones10 = '" & ConfigInfo.CveFiltroFacturasAPolizas.Replace("'", "''") & "'")
+                Dim rows() As DataRow = dtFacturasPdtesContabilizar.Select("MetodoDePago = '" & ConfigInfo.CveFiltroFacturasAPolizas.Replace("'", "''") & "'")
                 If Not rows Is Nothing AndAlso rows.Count > 0 Then
                     For Each dr As DataRow In rows
                         dtTemp.ImportRow(dr)

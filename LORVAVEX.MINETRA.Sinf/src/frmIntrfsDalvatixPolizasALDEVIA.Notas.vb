@@ -76,7 +76,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
             dtFacturasPdtesContabilizar = SqlHelper.ExecuteDatatable(stSQL, CONFIG.SystemConnectionString)
 
 
-            ' With filtering on and a key set, only rows whose Observaciones10 equals the key are
+            ' With filtering on and a key set, only rows whose MetodoDePago equals the key are
             ' returned, as a copy that shares the schema.
             If ConfigInfo.FiltraFacturasAPolizas = "S" Then
                 'FILTRO POR DGII
@@ -85,7 +85,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
 
                     Dim filteredFacturasDT As DataTable = dtFacturasPdtesContabilizar.Clone
                     'aplica filtro manualmente, porque por la logica de los querys que necesitamos es complicado
-                    Dim foundRows As DataRow() = dtFacturasPdtesContabilizar.Select("Observaciones10 = '" & ConfigInfo.CveFiltroFacturasAPolizas.Replace("'", "''") & "'")
+                    Dim foundRows As DataRow() = dtFacturasPdtesContabilizar.Select("MetodoDePago = '" & ConfigInfo.CveFiltroFacturasAPolizas.Replace("'", "''") & "'")
 
                     If (Not (foundRows) Is Nothing) AndAlso (foundRows.Count > 0) Then
 

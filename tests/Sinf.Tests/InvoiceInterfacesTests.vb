@@ -145,6 +145,26 @@ Public Class InvoiceInterfacesTests
     End Sub
 
     <Fact>
+    Public Sub AldeviaInvoices_PendingToPost_WithThePaymentMethodFilter_ListsTheInvoicesOfThatMethod()
+        Dim c = SinfCoreVariantsTests.Factura("ALW")
+        Dim metodo = "M" & Guid.NewGuid().ToString("N").Substring(0, 5)
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET MetodoDePago = '{1}', Observaciones10 = '' WHERE NUM_DOC = {2}", c.Book.HeaderTableName, metodo, c.NumDoc), Cs())
+        Dim antes = SqlHelper.ExecuteDatatable("SELECT FiltraFacturasAPolizas, CveFiltroFacturasAPolizas FROM eConfigGral WHERE num_doc > 0", Cs()).Rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray()
+        Dim pon = Sub(v() As String) SqlHelper.ExecuteNonQuery(String.Format("UPDATE eConfigGral SET FiltraFacturasAPolizas = '{0}', CveFiltroFacturasAPolizas = '{1}' WHERE num_doc > 0", v(0), v(1)), Cs())
+        pon({"S", metodo})
+        Dim filas As DataTable = Nothing
+        Try
+            Using d As New Dialogos With {.AlAbrir = Sub(f) filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)},
+                  pantalla As New LORVAVEX.MINETRA.Sinf.frmIntrfsDalvatixPolizasALDEVIA With {.lPend_Conta_Mostrar = True}
+                pantalla.ShowDialog()
+            End Using
+        Finally
+            pon(antes)
+        End Try
+        Assert.Equal({c.Folio}, filas.Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("FolioNumber"))))
+    End Sub
+
+    <Fact>
     Public Sub AldeviaInvoices_FromCOPA_INTFACT_AnInvoiceWithoutProductLinesIsSkipped_AndTheNextOneIsStillPosted()
         SinfCoreVariantsTests.Factura("ALV")
         Dim s = DalvatixStampingTests.Setup("ALW")
