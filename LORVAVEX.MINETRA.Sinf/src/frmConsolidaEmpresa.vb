@@ -180,6 +180,12 @@ Public Class frmConsolidaEmpresa
                         dtPolizas.Columns.Remove("Cve_enc")
                         dtPolizas.Columns.Remove("Actualizado")
 
+                        ' From here on every command runs inside one transaction, so a failure
+                        ' leaves the earlier copies as they were.
+                        Dim zCHKConnections As New LORVAVEX.PROCNASA.Clases.CLS_CHKConnections
+                        zCHKConnections.StartConnectionsAndTransactions()
+                        LORVAVEX.PROCNASA.DataAccess.SqlHelper.CHKConnections = zCHKConnections
+
                         For Each col As DataColumn In dtEmpresasAConsolidar.Columns
                             ' Only the first configuration row is read. Any column whose value
                             ' text is "True" names a consolidating company.
@@ -308,8 +314,8 @@ Public Class frmConsolidaEmpresa
 
                                 Next
                                 ' The rows are written once per consolidating company. If a later
-                                ' company fails, the companies already written keep their new rows
-                                ' and their marked earlier copies.
+                                ' company fails, the rollback below also undoes the companies
+                                ' already written.
                                 dsInsertFields.Update()
                             End If
                         Next
@@ -321,6 +327,7 @@ Public Class frmConsolidaEmpresa
                         sSQL = "UPDATE " & infoBook.HeaderTableName & " SET ConsolidaMesNum=" & iMesAct & ", ConsolidaMesEnv='" & sMesNombre & "', ConsolidaAnioEn=" & iAnioAct
                         sSQL = sSQL & " WHERE ClaveSINF='" & sEmpresaSql & "' AND num_doc>0"
                         LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteNonQuery(sSQL, LORVAVEX.PROCNASA.GLOBAL.CONFIG.SystemConnectionString)
+                        zCHKConnections.CloseWithCommit()
 
                         MessageBox.Show("Proceso de Consolidación terminado con éxito.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
@@ -343,6 +350,7 @@ Public Class frmConsolidaEmpresa
 
 
         Catch ex As Exception
+            If LORVAVEX.PROCNASA.DataAccess.SqlHelper.CHKConnections IsNot Nothing Then LORVAVEX.PROCNASA.DataAccess.SqlHelper.CHKConnections.CloseWithRollBack()
             MessageBox.Show("AVISO: " & ex.Message & " No se guardó ninguna información.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Me.Cursor = Cursors.Default
         Finally

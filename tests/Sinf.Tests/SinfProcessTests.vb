@@ -148,6 +148,27 @@ Public Class SinfProcessTests
     End Sub
 
     <Fact>
+    Public Sub CompanyConsolidation_ThatFailsHalfWay_KeepsTheCopiesOfTheRunBefore()
+        Install()
+        Dim cons = Consolidadora()
+        Dim mes = Today.AddMonths(-1)
+        Dim cta = Cuenta("1")
+        Insert("ePoliza", "CveCtaContable", cta, "Cargo", 180, "Credito", 0, "FolioPoliza", 902, "NumMovimiento", 1, "FechaPoliza", mes, "MesProceso", mes.Month, "AnioProceso", mes.Year, "NumReferencia", 1, "ReferenciaMovto", "C")
+        Assert.Equal("Proceso de Consolidación terminado con éxito.", Dialogos.Ejecuta("CONSOLIDA_EMPRESA", Nothing, "SINF").Last())
+        ' The consolidator's journal capture is gone, so the next run fails when it asks for the new entries' folio.
+        cons.IdCapturaContable = 987654
+        Call New CLS_AccountingSystemBAL().Save(cons)
+        Dim mensajes As List(Of String)
+        Try
+            mensajes = Dialogos.Ejecuta("CONSOLIDA_EMPRESA", Nothing, "SINF")
+        Finally
+            Consolidadora()
+        End Try
+        Assert.EndsWith("No se guardó ninguna información.", mensajes.Last())
+        Assert.Equal({cta & ":180"}, Tabla("SELECT CveCtaContable, Cargo FROM ePolizaCons WHERE CveCtaContable = '" & cta & "' AND num_doc > 0"))
+    End Sub
+
+    <Fact>
     Public Sub FullClose_EF_CIERRE_COMPLETO_ConsolidatesTheCompanyAndThenItsBudget()
         Install()
         Consolidadora()
