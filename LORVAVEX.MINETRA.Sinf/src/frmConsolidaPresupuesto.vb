@@ -125,7 +125,11 @@ Public Class frmConsolidaPresupuesto
 
                         ' The parent's rows for the year are removed before the totals are built.
                         ' The parent's own figures are therefore replaced, not added to. This runs
-                        ' only after the user confirms.
+                        ' only after the user confirms, inside one transaction with the writes
+                        ' below, so a failure leaves the parent's rows as they were.
+                        Dim zCHKConnections As New LORVAVEX.PROCNASA.Clases.CLS_CHKConnections
+                        zCHKConnections.StartConnectionsAndTransactions()
+                        SqlHelper.CHKConnections = zCHKConnections
                         SqlHelper.ExecuteNonQuery("DELETE FROM " + bookPresupuestosInfo.HeaderTableName + " WHERE CVEANIOEJER=" & CveAnioEjer & " AND num_doc>0", CONFIG.SystemConnectionString)
 
                         ' 2. Inserta información
@@ -143,6 +147,7 @@ Public Class frmConsolidaPresupuesto
                             ' Se inicializa objeto y se obtiene Sistema Contable a Consolidar
                             Dim consolidasAccountSystemInfo = New CoreFoundation.eBook.EntityObjects.InternalBooks.CLS_AccountingSystemInfo
                             consolidasAccountSystemInfo = myAccountSystemBAL.GetEntityObjects(cveSistemaConsn)
+                            If consolidasAccountSystemInfo Is Nothing Then Throw New Exception("No encontró Sistema Contable clave: " + cveSistemaConsn + ".")
 
                             Dim consolidasIdBookPresupuestos As Integer = consolidasAccountSystemInfo.IdBookPresupuestos
 
@@ -221,6 +226,7 @@ Public Class frmConsolidaPresupuesto
 
                         ' 2. Actualiza el database
                         bdBOOKPRESUP.Update()
+                        zCHKConnections.CloseWithCommit()
 
                         MessageBox.Show("Proceso de Consolidación terminado con éxito.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         ' The form is closed only after a successful save. On error or cancel it
@@ -245,6 +251,7 @@ Public Class frmConsolidaPresupuesto
             Return
 
         Catch ex As Exception
+            If SqlHelper.CHKConnections IsNot Nothing Then SqlHelper.CHKConnections.CloseWithRollBack()
             MessageBox.Show("AVISO: " + ex.Message + " No se guardó ninguna información.", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Me.Cursor = Cursors.Default
             Return

@@ -169,6 +169,27 @@ Public Class SinfProcessTests
     End Sub
 
     <Fact>
+    Public Sub BudgetConsolidation_WithAMemberThatIsNoAccountingSystem_StopsAndKeepsTheConsolidatorsBudget()
+        Install()
+        Consolidadora()
+        Dim cta = Cuenta("4"), clave = "X" & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpper()
+        Insert("ePresupuestoCons", "CveAnioEjer", Today.Year, "TipoInfo", 1, "CveCtaContable", cta, "CveDepartamento", "50", "Saldo01", 75)
+        Insert("EmpresasConsolida", "ClaveSINF", clave, "Nombre", clave, "CONS", "True")
+        Dim mensajes As List(Of String)
+        Try
+            mensajes = Dialogos.Ejecuta("CONSOLIDA_PRESUPUESTO", Sub(f)
+                                                                DirectCast(Miembro(f, "EmpresaComboBox"), ComboBox).SelectedValue = "CONS"
+                                                                DirectCast(Miembro(f, "btnConsolidaEmpresa"), DevExpress.XtraBars.BarButtonItem).PerformClick()
+                                                            End Sub)
+        Finally
+            ' The member leaves the list, so the other tests' consolidation of CONS stays theirs.
+            SqlHelper.ExecuteNonQuery("UPDATE EmpresasConsolida SET num_doc = -num_doc WHERE ClaveSINF = '" & clave & "' AND num_doc > 0", Cs())
+        End Try
+        Assert.Equal("AVISO: No encontró Sistema Contable clave: " & clave & ". No se guardó ninguna información.", mensajes.Last())
+        Assert.Equal({"75"}, Tabla("SELECT Saldo01 FROM ePresupuestoCons WHERE CveCtaContable = '" & cta & "' AND num_doc > 0"))
+    End Sub
+
+    <Fact>
     Public Sub FullClose_EF_CIERRE_COMPLETO_ConsolidatesTheCompanyAndThenItsBudget()
         Install()
         Consolidadora()
