@@ -299,7 +299,8 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                 If StatusFactura <> "C" Then
 
                     ' The debit lines carry TotalAPagar and Descuento. The credit lines carry
-                    ' Gravable0, Gravable10+Gravable15, IepsImporte and IvaCalculado. For example,
+                    ' Gravable0, Gravable10+Gravable15, IepsImporte, IvaCalculado, ISHimporte and
+                    ' Propina. For example,
                     ' Gravable10+Gravable15 = 1000, IVA 160, Descuento 100 and TotalAPagar 1060
                     ' give debits 1160 and credits 1160. The check further down compares exactly
                     ' these sums.
@@ -323,6 +324,10 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                     'IVA 
                     InsertMovimientoPoliza(TipoMovimiento.Abono, "FAC", foliop, fechaPoliza_, ConfiguracionPolizaSoldeniaInfo.CuentaIVA_credito, ConfiguracionPolizaSoldeniaInfo.DeptoIVA_credito, "FAC/" & r_eBook_Facturas("FolioSerie").ToString() & r_eBook_Facturas("FolioNumber").ToString() & " " & r_eBook_Facturas("NombreComercial").ToString(), Val(r_eBook_Facturas("IvaCalculado")), r_eBook_Facturas("FolioSerie").ToString(), r_eBook_Facturas("FolioNumber").ToString(), r_eBook_Facturas("RFC").ToString(), r_eBook_Facturas("UUID").ToString, Val(r_eBook_Facturas("TotalAPagar")))
 
+                    'ISH y Propina
+                    InsertMovimientoPoliza(TipoMovimiento.Abono, "FAC", foliop, fechaPoliza_, cuenta_ISH, "50", "IMPUESTO SOBRE HOSPEDAJE FAC/" & r_eBook_Facturas("FolioSerie").ToString() & r_eBook_Facturas("FolioNumber").ToString() & " " & r_eBook_Facturas("NombreComercial").ToString(), CDbl(IIf(IsDBNull(r_eBook_Facturas("ISHimporte")), 0, r_eBook_Facturas("ISHimporte"))), r_eBook_Facturas("FolioSerie").ToString(), r_eBook_Facturas("FolioNumber").ToString(), r_eBook_Facturas("RFC").ToString(), r_eBook_Facturas("UUID").ToString, Val(r_eBook_Facturas("TotalAPagar")))
+                    If dtFacturas.Columns.Contains("Propina") Then InsertMovimientoPoliza(TipoMovimiento.Abono, "FAC", foliop, fechaPoliza_, cuenta_Propina, "50", "PROPINA FRONT FAC/" & r_eBook_Facturas("FolioSerie").ToString() & r_eBook_Facturas("FolioNumber").ToString() & " " & r_eBook_Facturas("NombreComercial").ToString(), CDbl(IIf(IsDBNull(r_eBook_Facturas("Propina")), 0, r_eBook_Facturas("Propina"))), r_eBook_Facturas("FolioSerie").ToString(), r_eBook_Facturas("FolioNumber").ToString(), r_eBook_Facturas("RFC").ToString(), r_eBook_Facturas("UUID").ToString, Val(r_eBook_Facturas("TotalAPagar")))
+
                 Else
                     'Para las cancelaciones
                     InsertMovimientoPoliza(TipoMovimiento.Abono, "CAN", foliop, fechaPoliza_, cveCtaContable, "50", "CANCELA FAC/" & r_eBook_Facturas("FolioSerie").ToString() & r_eBook_Facturas("FolioNumber").ToString() & " " & r_eBook_Facturas("NombreComercial").ToString(), Val(r_eBook_Facturas("TotalAPagar")), r_eBook_Facturas("FolioSerie").ToString(), r_eBook_Facturas("FolioNumber").ToString(), r_eBook_Facturas("RFC").ToString(), r_eBook_Facturas("UUID").ToString, Val(r_eBook_Facturas("TotalAPagar")))
@@ -340,6 +345,9 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                     InsertMovimientoPoliza(TipoMovimiento.Cargo, "CAN", foliop, fechaPoliza_, ConfiguracionPolizaSoldeniaInfo.CuentaIEPS_cargo, ConfiguracionPolizaSoldeniaInfo.DeptoIEPS_cargo, "CANCELA FAC/" & r_eBook_Facturas("FolioSerie").ToString() & r_eBook_Facturas("FolioNumber").ToString() & " " & r_eBook_Facturas("NombreComercial").ToString(), Val(r_eBook_Facturas("IepsImporte")), r_eBook_Facturas("FolioSerie").ToString(), r_eBook_Facturas("FolioNumber").ToString(), r_eBook_Facturas("RFC").ToString(), r_eBook_Facturas("UUID").ToString, Val(r_eBook_Facturas("TotalAPagar")))
 
                     InsertMovimientoPoliza(TipoMovimiento.Cargo, "CAN", foliop, fechaPoliza_, ConfiguracionPolizaSoldeniaInfo.CuentaIVA_cargo, ConfiguracionPolizaSoldeniaInfo.DeptoIVA_cargo, "CANCELA FAC/" & r_eBook_Facturas("FolioSerie").ToString() & r_eBook_Facturas("FolioNumber").ToString() & " " & r_eBook_Facturas("NombreComercial").ToString(), Val(r_eBook_Facturas("IvaCalculado")), r_eBook_Facturas("FolioSerie").ToString(), r_eBook_Facturas("FolioNumber").ToString(), r_eBook_Facturas("RFC").ToString(), r_eBook_Facturas("UUID").ToString, Val(r_eBook_Facturas("TotalAPagar")))
+
+                    InsertMovimientoPoliza(TipoMovimiento.Cargo, "CAN", foliop, fechaPoliza_, cuenta_ISH, "50", "CANCELA IMPUESTO SOBRE HOSPEDAJE FAC/" & r_eBook_Facturas("FolioSerie").ToString() & r_eBook_Facturas("FolioNumber").ToString() & " " & r_eBook_Facturas("NombreComercial").ToString(), CDbl(IIf(IsDBNull(r_eBook_Facturas("ISHimporte")), 0, r_eBook_Facturas("ISHimporte"))), r_eBook_Facturas("FolioSerie").ToString(), r_eBook_Facturas("FolioNumber").ToString(), r_eBook_Facturas("RFC").ToString(), r_eBook_Facturas("UUID").ToString, Val(r_eBook_Facturas("TotalAPagar")))
+                    If dtFacturas.Columns.Contains("Propina") Then InsertMovimientoPoliza(TipoMovimiento.Cargo, "CAN", foliop, fechaPoliza_, cuenta_Propina, "50", "CANCELA PROPINA FRONT FAC/" & r_eBook_Facturas("FolioSerie").ToString() & r_eBook_Facturas("FolioNumber").ToString() & " " & r_eBook_Facturas("NombreComercial").ToString(), CDbl(IIf(IsDBNull(r_eBook_Facturas("Propina")), 0, r_eBook_Facturas("Propina"))), r_eBook_Facturas("FolioSerie").ToString(), r_eBook_Facturas("FolioNumber").ToString(), r_eBook_Facturas("RFC").ToString(), r_eBook_Facturas("UUID").ToString, Val(r_eBook_Facturas("TotalAPagar")))
                 End If
 
 

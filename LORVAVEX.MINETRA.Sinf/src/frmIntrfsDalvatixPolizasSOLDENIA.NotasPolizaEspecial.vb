@@ -267,6 +267,12 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                                                contador("RFC").ToString, contador("UUID").ToString, Val(contador("TotalAPagar")))
 
 
+                        InsertMovimientoPoliza(TipoMovimiento.Cargo, "FAC", FolioPoliza, fechaPoliza_, cuenta_ISH, "50", _
+                                               String.Format("IMPUESTO SOBRE HOSPEDAJE FAC/{0}{1} {2}", contador("FolioSerie").ToString, _
+                                               contador("FolioNumber").ToString, contador("NombreComercial").ToString), _
+                                               CDbl(IIf(IsDBNull(contador("ISHimporte")), 0, contador("ISHimporte"))), contador("FolioSerie").ToString, contador("FolioNumber").ToString, _
+                                               contador("RFC").ToString, contador("UUID").ToString, Val(contador("TotalAPagar")))
+
                         ' IVA is the last charge. If the amounts read from the row do not add up
                         ' to TotalAPagar plus Descuento, the balance check below discards the
                         ' entry.
@@ -329,6 +335,12 @@ Partial Public Class frmIntrfsDalvatixPolizasSOLDENIA
                                                String.Format("CANCELA FAC/{0}{1} {2}", contador("FolioSerie").ToString, _
                                                contador("FolioNumber").ToString, contador("NombreComercial").ToString), _
                                                Val(contador("IvaCalculado")), contador("FolioSerie").ToString, contador("FolioNumber").ToString, _
+                                               contador("RFC").ToString, contador("UUID").ToString, Val(contador("TotalAPagar")))
+
+                        InsertMovimientoPoliza(TipoMovimiento.Abono, "CAN", FolioPoliza, fechaPoliza_, cuenta_ISH, "50", _
+                                               String.Format("CANCELA IMPUESTO SOBRE HOSPEDAJE FAC/{0}{1} {2}", contador("FolioSerie").ToString, _
+                                               contador("FolioNumber").ToString, contador("NombreComercial").ToString), _
+                                               CDbl(IIf(IsDBNull(contador("ISHimporte")), 0, contador("ISHimporte"))), contador("FolioSerie").ToString, contador("FolioNumber").ToString, _
                                                contador("RFC").ToString, contador("UUID").ToString, Val(contador("TotalAPagar")))
 
                     End If
