@@ -761,7 +761,7 @@ Namespace BusinessLayer
 
             Campo = New CLS_Template_Fields
             Campo.Coord_X = 600
-            Campo.Coord_Y = 445
+            Campo.Coord_Y = 465
             Campo.Description = "TendMovtosMes09"
             Campo.FieldName = "TendMovtosMes09"
             Campo.FieldType = "TEXTO"
@@ -776,7 +776,7 @@ Namespace BusinessLayer
 
             Campo = New CLS_Template_Fields
             Campo.Coord_X = 600
-            Campo.Coord_Y = 465
+            Campo.Coord_Y = 485
             Campo.Description = "TendMovtosMes10"
             Campo.FieldName = "TendMovtosMes10"
             Campo.FieldType = "TEXTO"
@@ -791,7 +791,7 @@ Namespace BusinessLayer
 
             Campo = New CLS_Template_Fields
             Campo.Coord_X = 600
-            Campo.Coord_Y = 485
+            Campo.Coord_Y = 505
             Campo.Description = "TendMovtosMes11"
             Campo.FieldName = "TendMovtosMes11"
             Campo.FieldType = "TEXTO"
@@ -806,7 +806,7 @@ Namespace BusinessLayer
 
             Campo = New CLS_Template_Fields
             Campo.Coord_X = 600
-            Campo.Coord_Y = 505
+            Campo.Coord_Y = 525
             Campo.Description = "TendMovtosMes12"
             Campo.FieldName = "TendMovtosMes12"
             Campo.FieldType = "TEXTO"
