@@ -79,4 +79,27 @@ Public Class SinfCoreTests
         Assert.Equal(0D, CDec(LORVAVEX.PROCNASA.DataAccess.SqlHelper.ExecuteScalar("SELECT dbo.FNT_SEMAFOROSALDOCXCFACTURA('105-99', 1)", cs)))
     End Sub
 
+    <Fact>
+    Public Sub SubirDatosPHR_Template_GivesEachFieldAPlaceOfItsOwn()
+        Dim campos = CLS_SubirDatosPHRbal.GetTemplateFieldCollection()
+        Assert.Empty(campos.GroupBy(Function(c) c.Coord_X & "," & c.Coord_Y).Where(Function(g) g.Count() > 1).Select(Function(g) String.Join("/", g.Select(Function(c) c.FieldName))))
+    End Sub
+
+    <Fact>
+    Public Sub MainBalanceQuery_ListsTwoEqualEntriesOfAnAccountAsTwoMovements()
+        Database.SignIn()
+        Call New CLS_ChkSINFbal().ExecuteAssemblyBookStructure()
+        Dim cuenta = Database.Cuenta("103")
+        Insert("eSaldo", "CveAnioEjer", 2001, "TipoInfo", 1, "CveCtaContable", cuenta, "CveDepartamento", "50", "Saldo02", 70)
+        For i = 1 To 2
+            Insert("ePoliza", "CveCtaContable", cuenta, "CveDepartamento", "50", "Cargo", 10, "Credito", 0, "FechaPoliza", #3/9/2001#, "MesProceso", 3, "AnioProceso", 2001)
+        Next
+        Dim t As New DataTable
+        Using cn As New SqlClient.SqlConnection(Cs()), cmd As New SqlClient.SqlCommand(New LORVAVEX.MINETRA.SinfCore.DataLayer.CLS_BasicCxCReportDAL().GetSaldosQueryPrincipalScript(), cn)
+            cmd.Parameters.AddWithValue("@MES", 3) : cmd.Parameters.AddWithValue("@YEAR", 2001)
+            Call New SqlClient.SqlDataAdapter(cmd).Fill(t)
+        End Using
+        Assert.Equal({"80", "80"}, t.Select("CVECTACONTABLE = '" & cuenta & "'").Select(Function(r) CDbl(r("SALDODIARIO")).ToString()).ToArray())
+    End Sub
+
 End Class

@@ -382,9 +382,10 @@ Public Class CLS_BasicCxCReportDAL
         mySQL.AppendLine("JOIN ECUENTACONTABLE C ON C.CVECTACONTABLE=P.CVECTACONTABLE")
         mySQL.AppendLine("JOIN #TEMPORALSALDO TMP ON TMP.CVECTACONTABLE=C.CVECTACONTABLE")
         mySQL.AppendLine("WHERE(P.NUM_DOC > 0 And P.MESPROCESO = @MES And P.ANIOPROCESO = @YEAR)")
-        ' With no aggregates, this GROUP BY collapses rows that are identical in every listed
-        ' column. Two entries on the same account, date, department and amounts come out as one.
-        mySQL.AppendLine("GROUP BY C.CVECTACONTABLE,TMP.SALDOINICIAL,C.DESCRIPCION,P.CARGO,P.CREDITO,P.FECHAPOLIZA,P.CVEDEPARTAMENTO,C.TIPOCUENTA")
+        ' With no aggregates and the entry's own NUM_DOC listed, this GROUP BY collapses only the
+        ' repeats of one entry. Two entries on the same account, date, department and amounts
+        ' stay two rows.
+        mySQL.AppendLine("GROUP BY C.CVECTACONTABLE,TMP.SALDOINICIAL,C.DESCRIPCION,P.CARGO,P.CREDITO,P.FECHAPOLIZA,P.CVEDEPARTAMENTO,C.TIPOCUENTA,P.NUM_DOC")
         mySQL.AppendLine("ORDER BY P.FECHAPOLIZA, C.CVECTACONTABLE")
 
         Return mySQL.ToString()

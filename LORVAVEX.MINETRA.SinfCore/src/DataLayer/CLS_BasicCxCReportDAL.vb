@@ -385,9 +385,9 @@ Public Class CLS_BasicCxCReportDAL
         ' Only rows with NUM_DOC > 0 count. SALDODIARIO is the opening balance plus a single
         ' entry, not a running total.
         Str.AppendLine("WHERE(P.NUM_DOC > 0 And P.MESPROCESO = @MES And P.ANIOPROCESO = @YEAR)")
-        ' The grouping has no aggregates, so entries identical in every listed column collapse
-        ' into one row.
-        Str.AppendLine("GROUP BY C.CVECTACONTABLE,TMP.SALDOINICIAL,C.DESCRIPCION,P.CARGO,P.CREDITO,P.FECHAPOLIZA,P.CVEDEPARTAMENTO,C.TIPOCUENTA")
+        ' The grouping has no aggregates; with the entry's own NUM_DOC in it, only the repeats of
+        ' one entry collapse into one row, while two equal entries stay two rows.
+        Str.AppendLine("GROUP BY C.CVECTACONTABLE,TMP.SALDOINICIAL,C.DESCRIPCION,P.CARGO,P.CREDITO,P.FECHAPOLIZA,P.CVEDEPARTAMENTO,C.TIPOCUENTA,P.NUM_DOC")
         Str.AppendLine("ORDER BY P.FECHAPOLIZA, C.CVECTACONTABLE")
         Return Str.ToString
     End Function
