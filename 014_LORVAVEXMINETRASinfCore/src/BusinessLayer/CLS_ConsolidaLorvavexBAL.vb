@@ -421,9 +421,9 @@ Namespace BusinessLayer
 
 
         ''' <summary>
-        ''' Replaces one year's balances in the target with one row per account. Each row sums the
-        ''' Saldo, MovMes and previous-year columns of every matching row from all projects and
-        ''' departments.
+        ''' Replaces one year's balances in the target with one row per account and department. Each
+        ''' row sums the Saldo, MovMes and previous-year columns of every matching row from all
+        ''' projects in that department.
         ''' </summary>
         Public Sub GetBalance(CallBack As BackgroundTask.CLS_BackgroundCallBack, YearProcess As String, Projects As List(Of String), Project As String)
 
@@ -487,9 +487,8 @@ Namespace BusinessLayer
 
                         Threading.Thread.Sleep(1)
 
-                        ' One row is created per account and filled from every department, so all
-                        ' departments of an account are folded into this single row.
-                        Dim NewRow As DataRow = TableTemp.NewRow()
+                        ' One row is created per department of the account, so the departments of
+                        ' an account keep their own rows.
 
                         ' Department and account pairs that do not occur in the data are skipped.
                         For Each dep As String In Departamentos
@@ -498,6 +497,7 @@ Namespace BusinessLayer
                             If (views.Length = 0) Then
                                 Continue For
                             End If
+                            Dim NewRow As DataRow = TableTemp.NewRow()
 
                             Dim r As DataRow
                             For Each r In views
@@ -552,10 +552,10 @@ Namespace BusinessLayer
                                 NewRow("SaldoDICAnt") = Convert.ToDecimal(IIf(Not DBNull.Value.Equals(NewRow("SaldoDICAnt")), NewRow("SaldoDICAnt"), 0)) + Convert.ToDecimal(IIf(Not DBNull.Value.Equals(r("SaldoDICAnt")), r("SaldoDICAnt"), 0))
 
                             Next
+                            TableTemp.Rows.Add(NewRow)
 
                         Next
 
-                        TableTemp.Rows.Add(NewRow)
                         Count += 1
 
                     Next

@@ -356,7 +356,8 @@ Namespace BusinessLayer
         End Sub
         ''' <summary>
         ''' Consolidates one year's balances. It merges every source's data, calls DeleteBalance
-        ''' for the year and writes one esaldo row per distinct account with the amounts summed.
+        ''' for the year and writes one esaldo row per distinct account and department with the
+        ''' amounts summed.
         ''' </summary>
         Public Sub GetBalance(ByVal CallBack As BackgroundTask.CLS_BackgroundCallBack, ByVal YearProcess As String, ByVal Projects As List(Of String), ByVal Project As String)
             Try
@@ -383,7 +384,7 @@ Namespace BusinessLayer
                     Dim dtTableModel As DataTable = objConsolidaNASADAL.GetStructureTable("esaldo")
                     Dim counter As Integer = 1
                     ' Accounts and departments are collected across all companies, and each
-                    ' account becomes exactly one output row.
+                    ' account becomes one output row per department it has balances in.
                     Dim listaCuentas As List(Of String) = dtDataProcess.AsEnumerable().Select(Function(r) r.Field(Of String)("cveCtaContable")).Distinct().ToList()
                     Dim departamento As List(Of String) = dtDataProcess.AsEnumerable().Select(Function(r) r.Field(Of String)("CveDepartamento")).Distinct().ToList()
 
@@ -394,18 +395,17 @@ Namespace BusinessLayer
                                                                                                 .MssgDet = String.Format("Procesando....... {0} de {1}", counter, listaCuentas.Count),
                                                                                                 .IntValue = CType(counter * 100 / listaCuentas.Count, Integer)})
                         Threading.Thread.Sleep(1)
-                        Dim dRow As DataRow = dtTableModel.NewRow
 
 
-                        ' dRow is created once per account and reused for every department, so the
-                        ' Saldo and MovMes columns end up summed across all departments and all
-                        ' source companies. CveDepartamento, DescripDepto and the other copied
-                        ' fields keep the value of the last row added. Example: Saldo01 of 100 in
-                        ' one department and 50 in another yield one row with Saldo01 = 150.
+                        ' dRow is created for each department of the account, so the Saldo and
+                        ' MovMes columns are summed across the source companies within one
+                        ' department only. Example: Saldo01 of 100 in one department and 50 in
+                        ' another yield two rows, with Saldo01 = 100 and Saldo01 = 50.
                         For Each dp As String In departamento
                             Dim dtRows() As DataRow
                             dtRows = dtDataProcess.Select(String.Format("cveCtaContable = '{0}' AND CveDepartamento = '{1}'", numeroCuenta, dp))
                             If dtRows.Length <> 0 Then
+                                Dim dRow As DataRow = dtTableModel.NewRow
                                 For Each rowData As DataRow In dtRows
                                     dRow("Cve_bloq") = BookIdSaldo
                                     dRow("FHA_ALTA") = Now()
@@ -455,10 +455,10 @@ Namespace BusinessLayer
                                     dRow("SaldoNOVAnt") = CDec(IIf(Not DBNull.Value.Equals(dRow("SaldoNOVAnt")), dRow("SaldoNOVAnt"), 0)) + CDec(IIf(Not DBNull.Value.Equals(rowData("SaldoNOVAnt")), rowData("SaldoNOVAnt"), 0))
                                     dRow("SaldoDICAnt") = CDec(IIf(Not DBNull.Value.Equals(dRow("SaldoDICAnt")), dRow("SaldoDICAnt"), 0)) + CDec(IIf(Not DBNull.Value.Equals(rowData("SaldoDICAnt")), rowData("SaldoDICAnt"), 0))
                                 Next
+                                dtTableModel.Rows.Add(dRow)
                             End If
                         Next
 
-                        dtTableModel.Rows.Add(dRow)
                         counter += 1
                     Next
 
