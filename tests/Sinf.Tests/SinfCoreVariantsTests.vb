@@ -167,6 +167,17 @@ Public Class SinfCoreVariantsTests
     End Sub
 
     <Fact>
+    Public Sub DorlaTixDollarInvoice_WithoutExchangeRate_ChargesItsTotalToTheClientsDollarAccount()
+        Dim c = Factura("DTU")
+        Dim dolares = Cuenta("106"), complementaria = Cuenta("106")
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET CtaMonedaExtran = '{1}', CtaComplementar = '{2}' WHERE RFC = '{3}'", New CLS_Book().GetBook("eClient").HeaderTableName, dolares, complementaria, c.Rfc), Cs())
+        SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET Moneda = 'USD', Paridad = NULL WHERE NUM_DOC = {1}", c.Book.HeaderTableName, c.NumDoc), Cs())
+        Dim msg = New CLS_ContabilizaDalvatix_DorlaTixBAL().ContabilizaFactura(c.Folio, c.S.BookId)
+        Assert.StartsWith("<SI> Importada Folio: ", msg)
+        Assert.Equal({dolares & ":116:0:1", complementaria & ":0:0:1"}, Database.Tabla(String.Format("SELECT CveCtaContable, Cargo, Credito, Paridad FROM ePoliza WHERE NumPoliza = {0} AND CveCtaContable IN ('{1}', '{2}') AND num_doc > 0 ORDER BY NUM_DOC", c.Folio, dolares, complementaria)))
+    End Sub
+
+    <Fact>
     Public Sub AldeviaCreditNote_FromCOPA_INTFACT_CreditsTheClient_AndChargesVatAndIncome()
         Dim c = Factura("ALN", 2)
         Dim nota = CInt(Interfase(c, "btnViewInvoices", 2)("cxcFolioPoliza"))

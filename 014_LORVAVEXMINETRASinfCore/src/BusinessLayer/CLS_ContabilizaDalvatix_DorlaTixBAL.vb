@@ -789,7 +789,7 @@ SALIR:
 
             'si es factura en dolares la convertimos a pesos antes de insertarla
             Dim sMoneda As String = IIf(IsDBNull(rowFactura.Item("Moneda")), "", rowFactura.Item("Moneda"))
-            Dim dblParidad As Double = IIf(IsDBNull(rowFactura.Item("Paridad")), "", rowFactura.Item("Paridad"))
+            Dim dblParidad As Double = IIf(IsDBNull(rowFactura.Item("Paridad")) OrElse rowFactura.Item("Paridad") = 0, 1, rowFactura.Item("Paridad"))
 
             ' Only the share of the total divided by Paridad goes on the foreign-currency account.
             ' The complementary line posts the remainder, so the pair together equals the invoice
@@ -878,7 +878,7 @@ SALIR:
 
             'si es factura en dolares la convertimos a pesos antes de insertarla
             Dim sMoneda As String = IIf(IsDBNull(rowFactura.Item("Moneda")), "", rowFactura.Item("Moneda"))
-            Dim dblParidad As Double = IIf(IsDBNull(rowFactura.Item("Paridad")), "", rowFactura.Item("Paridad"))
+            Dim dblParidad As Double = IIf(IsDBNull(rowFactura.Item("Paridad")) OrElse rowFactura.Item("Paridad") = 0, 1, rowFactura.Item("Paridad"))
             Dim TotalAPagarDolar As Double = 0
             ' The foreign-currency line gets the total divided by Paridad and this line gets the
             ' rest, so the two lines always add back to the full total. With a total of 1000 and

@@ -801,7 +801,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             If DblPropina <> 0 Then DblGranTotal = rowFactura("TotalAPagar") + DblPropina
 
             Dim Moneda As String = IIf(IsDBNull(rowFactura("Moneda")), "", rowFactura("Moneda"))
-            Dim Paridad As Double = IIf(IsDBNull(rowFactura("Paridad")), "", rowFactura("Paridad"))
+            Dim Paridad As Double = IIf(IsDBNull(rowFactura("Paridad")) OrElse rowFactura("Paridad") = 0, 1, rowFactura("Paridad"))
             ' Converts the total into the invoice currency by dividing by Paridad. A total of 1000
             ' at Paridad 20 posts a charge of 50 to the foreign-currency account.
             DblGranTotal = DblGranTotal / Paridad
@@ -914,7 +914,7 @@ Public Class CLS_ContabilizaDalvatix_DorlaTixBAL
             If DblPropina <> 0 Then DblGranTotal = rowFactura("TotalAPagar") + DblPropina
 
             Dim Moneda As String = IIf(IsDBNull(rowFactura("Moneda")), "", rowFactura("Moneda"))
-            Dim Paridad As Double = IIf(IsDBNull(rowFactura("Paridad")), "", rowFactura("Paridad"))
+            Dim Paridad As Double = IIf(IsDBNull(rowFactura("Paridad")) OrElse rowFactura("Paridad") = 0, 1, rowFactura("Paridad"))
             Dim resta As Double = 0
             ' The complementary line carries the total minus its foreign-currency share. With a
             ' total of 1000 and Paridad 20, resta is 50 and the charge here is 950, so this line
