@@ -32,4 +32,21 @@ Public Class DalvatixTests
         Assert.Equal({"En curso", "Pendiente", "Terminada"}, names)
     End Sub
 
+    <Fact>
+    Public Sub CycleReports_MadeAgainForAnotherCycle_ReadThatCycle()
+        DalvatixStampingTests.Setup("DCIC")
+        Dim bal As New BusinessLayer.CLS_BasicReportsBAL()
+        Dim reportes As New Dictionary(Of String, Func(Of Integer, Integer)) From {
+            {BusinessLayer.CLS_BasicReportsBAL.ReporteCicloFirmasRecibidas, AddressOf bal.ReporteBaseFirmasDeFacturasRecibidas},
+            {BusinessLayer.CLS_BasicReportsBAL.ReporteCicloFirmasGenerales, AddressOf bal.ReporteBaseFirmasDeFacturasRecibidasGenerales},
+            {BusinessLayer.CLS_BasicReportsBAL.ReporteCicloFirmasFirmadas, AddressOf bal.ReporteBaseFirmasDeFacturasRecibidasFirmadas},
+            {BusinessLayer.CLS_BasicReportsBAL.ReporteCicloFirmasPorFirmar, AddressOf bal.ReporteBaseFirmasDeFacturasRecibidasPorRealizar}}
+        For Each r In reportes
+            Dim id = r.Value(901)
+            Assert.Equal(id, r.Value(902))
+            Dim sql = New CLS_ReportBAL().GetReport(r.Key).SQLStatement.ToUpper()
+            Assert.True(sql.Contains("= 902") AndAlso Not sql.Contains("901"), r.Key & ": " & sql)
+        Next
+    End Sub
+
 End Class

@@ -601,18 +601,18 @@ Namespace BusinessLayer
             bytResources = bytResources.Replace("#FirmasDelDocumento", strFirmasDelDocumento)
             bytResources = bytResources.Replace("#TiposDeOperacion", strTiposOperacion)
             bytResources = bytResources.Replace("#GruposFirmantes", strGruposFirmantes)
-            ' The cycle id is written into the SQL text, so the stored report stays bound to the
-            ' first IdCiclo it was created with. String.Replace is case-sensitive: only the exact
+            ' The cycle id is written into the SQL text, so the stored report is saved again when
+            ' it was made for another IdCiclo. String.Replace is case-sensitive: only the exact
             ' spelling "@IdCiclo" is replaced. Example: IdCiclo 12 turns "@IdCiclo" into "12".
             bytResources = bytResources.Replace("@IdCiclo", IdCiclo)
 
             Dim bllReport As New CLS_ReportBAL
             Dim objReport As CLS_ReportInfo = bllReport.GetReport(ReporteCicloFirmasRecibidas)
-            ' Cycle reports are only created when missing. An existing report is returned as is,
-            ' so a changed resource SQL, renamed tables or a different IdCiclo have no effect
-            ' until that report is removed.
-            If objReport Is Nothing OrElse objReport.Id <= 0 Then
-                objReport = New CLS_ReportInfo
+            ' Cycle reports are created when missing and saved again, under the same Id, when
+            ' their SQL differs (a changed resource SQL, renamed tables or a different IdCiclo).
+            ' Otherwise the existing report is returned as is.
+            If objReport Is Nothing OrElse objReport.Id <= 0 OrElse objReport.SQLStatement <> bytResources Then
+                If objReport Is Nothing Then objReport = New CLS_ReportInfo
                 With objReport
                     .Name = ReporteCicloFirmasRecibidas
                     .Description = "Reporte básico de firmas de las facturas recibidas."
@@ -639,8 +639,8 @@ Namespace BusinessLayer
                 End With
                 objReportQuestions.Add(obj1)
 
-                ' Questions are built and saved only together with a new report. An existing
-                ' report keeps whatever questions it already has.
+                ' Questions are built and saved only together with a new or changed report. An
+                ' unchanged report keeps whatever questions it already has.
                 By_ref_id_report = bllReport.Save(objReport, objReportQuestions)
 
                 ' When the save assigns an Id to the object, that Id is preferred over the
@@ -675,8 +675,8 @@ Namespace BusinessLayer
 
             Dim bllReport As New CLS_ReportBAL
             Dim objReport As CLS_ReportInfo = bllReport.GetReport(ReporteCicloFirmasGenerales)
-            If objReport Is Nothing OrElse objReport.Id <= 0 Then
-                objReport = New CLS_ReportInfo
+            If objReport Is Nothing OrElse objReport.Id <= 0 OrElse objReport.SQLStatement <> bytResources Then
+                If objReport Is Nothing Then objReport = New CLS_ReportInfo
                 With objReport
                     .Name = ReporteCicloFirmasGenerales
                     .Description = "Reporte básico CFD general de firmas."
@@ -737,8 +737,8 @@ Namespace BusinessLayer
 
             Dim bllReport As New CLS_ReportBAL
             Dim objReport As CLS_ReportInfo = bllReport.GetReport(ReporteCicloFirmasFirmadas)
-            If objReport Is Nothing OrElse objReport.Id <= 0 Then
-                objReport = New CLS_ReportInfo
+            If objReport Is Nothing OrElse objReport.Id <= 0 OrElse objReport.SQLStatement <> bytResources Then
+                If objReport Is Nothing Then objReport = New CLS_ReportInfo
                 With objReport
                     .Name = ReporteCicloFirmasFirmadas
                     .Description = "Reporte básico CFD de firmas realizadas."
@@ -817,8 +817,8 @@ Namespace BusinessLayer
             Dim bllReport As New CLS_ReportBAL
             Dim objReport As CLS_ReportInfo = bllReport.GetReport(ReporteCicloFirmasPorFirmar)
 
-            If objReport Is Nothing OrElse objReport.Id <= 0 Then
-                objReport = New CLS_ReportInfo
+            If objReport Is Nothing OrElse objReport.Id <= 0 OrElse objReport.SQLStatement <> bytResources Then
+                If objReport Is Nothing Then objReport = New CLS_ReportInfo
                 With objReport
                     .Name = ReporteCicloFirmasPorFirmar
                     .Description = "Reporte básico CFD de firmas por realizar."
