@@ -460,6 +460,8 @@ Public Class CLS_SucursalDAO
                 For i As Integer = 0 To Filters.Count - 1
                     Filters(i).FilterCollection.Clear()
                 Next
+                ' The user's stored filter is saved again under its own Id instead of adding one.
+                oTempFilters.Id = Filters(0).Id
             End If
             Dim strSelection As String = ""
             For i As Integer = 0 To SucursalesList.Count - 1

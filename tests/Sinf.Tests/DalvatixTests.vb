@@ -49,4 +49,14 @@ Public Class DalvatixTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub BranchFilterOfAUser_SavedAgain_ReplacesTheStoredOne()
+        DalvatixStampingTests.Setup("DSUC")
+        Dim dao As New CLS_SucursalDAO()
+        Dim usuario = "U" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim primero = dao.GetFilterByUser(usuario, New List(Of String) From {"Centro", "Norte"})
+        Assert.Equal(primero, dao.GetFilterByUser(usuario, New List(Of String) From {"Sur"}))
+        Assert.Equal({"Sur"}, Database.Tabla("SELECT d.DefValue FROM dbTemplateFilters f JOIN dbTemplateFilters_Detail d ON d.FilterId = f.Id WHERE f.FilterDescription LIKE '%" & usuario & " %'"))
+    End Sub
+
 End Class
