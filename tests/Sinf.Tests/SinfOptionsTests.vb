@@ -126,8 +126,9 @@ Public Class SinfOptionsTests
     <Fact>
     Public Sub Reports_ListsTheInstalledReportsAndRunsTheFocusedOne()
         Install()
-        Dim reportes As DataTable = Nothing, corrio As String = Nothing
+        Dim reportes As DataTable = Nothing, corrio As String = Nothing, avisos As List(Of String)
         Using d As New Dialogos
+            avisos = d.Mensajes
             d.AlAbrir = Sub(f)
                             If TypeOf f Is LORVAVEX.MINETRA.Sinf.frmReportes Then
                                 reportes = DirectCast(Controles(f).OfType(Of DevExpress.XtraGrid.GridControl)().First().DataSource, DataTable)
@@ -139,7 +140,7 @@ Public Class SinfOptionsTests
             Call New CLS_MenuOption("REPORTE").PerformOption()
         End Using
         Assert.Contains(reportes.Rows.Cast(Of DataRow)(), Function(r) r("Name").ToString() = "cxcBalanzaDeComprobacion")
-        Assert.NotNull(corrio)
+        Assert.True(corrio IsNot Nothing, String.Join(" | ", avisos))
     End Sub
 
     <Fact>
