@@ -131,7 +131,10 @@ Public Class SinfOptionsTests
             avisos = d.Mensajes
             d.AlAbrir = Sub(f)
                             If TypeOf f Is LORVAVEX.MINETRA.Sinf.frmReportes Then
-                                reportes = DirectCast(Controles(f).OfType(Of DevExpress.XtraGrid.GridControl)().First().DataSource, DataTable)
+                                Dim g = Controles(f).OfType(Of DevExpress.XtraGrid.GridControl)().First()
+                                reportes = DirectCast(g.DataSource, DataTable)
+                                ' One that Install makes: other tests may have saved reports of their own before it.
+                                DirectCast(g.MainView, DevExpress.XtraGrid.Views.Grid.GridView).FocusedRowHandle = reportes.Rows.IndexOf(reportes.Select("Name = 'cxcAuxiliarDeCuentasAnual'")(0))
                                 Pulsa(f, "Ejecutar")
                             ElseIf TypeOf f Is LORVAVEX.MINETRA.WinForms.eBook.xEBCScreenBase Then
                                 corrio = f.Text
