@@ -449,9 +449,10 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
         End Try
     End Function
 
-    Private Function carga_dtFacturasDetalles() As DataTable
+    Private Function carga_dtFacturasDetalles(Optional ByVal BookId_Factura As Integer = 0) As DataTable
         Try
-            Dim BookId_Factura As Integer = SerieFacturas.SelectedValue
+            ' Without a book, the series chosen in the combo.
+            If BookId_Factura = 0 Then BookId_Factura = SerieFacturas.SelectedValue
             Dim ObjBook As New CLS_Book
             Dim FacturasDBook As CLS_BookInfo
             FacturasDBook = ObjBook.GetBook(BookId_Factura)
@@ -495,7 +496,7 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
                 ' The column list is fixed so every per-series SELECT yields the same columns
                 ' for the UNION. CVE_BLOQ is exposed as BookId so each pending row carries its
                 ' book.
-                sQuery = sQuery & "Select CVE_BLOQ as BookId, NUM_DOC,RFC,RazonSocial,NombreComercial,InvoiceDate,FolioSerie,FolioNumber,TOT_Importe, IVACalculado,TotalaPagar, Descuento, numIVA, ISHimporte, IsGenerated, IsCancelled, CancelledOn,cxcFolioPoliza,cxcFolioPolizaCanc, MetodoDePago, Observaciones10, Propina"
+                sQuery = sQuery & "Select CVE_BLOQ as BookId, NUM_DOC,RFC,RazonSocial,NombreComercial,InvoiceDate,FolioSerie,FolioNumber,TOT_Importe, IVACalculado,TotalaPagar, Descuento, numIVA, ISHimporte, IsGenerated, IsCancelled, CancelledOn,cxcFolioPoliza,cxcFolioPolizaCanc, MetodoDePago, Observaciones10, Propina, CveCtaContable"
                 sQuery = sQuery & " FROM " & sTablaFact
                 ' A row is pending when it is generated but has no posting folio, or cancelled
                 ' but has no cancellation posting folio. An empty string and NULL both count

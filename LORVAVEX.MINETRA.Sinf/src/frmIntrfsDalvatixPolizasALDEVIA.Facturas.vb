@@ -29,11 +29,12 @@ Partial Public Class frmIntrfsDalvatixPolizasALDEVIA
             SetProgramMessage(String.Format("Procesando factura {0} de {1}...", Array.IndexOf(RowsCiclo, dr) + 1, RowsCiclo.Length))
             System.Windows.Forms.Application.DoEvents()
 
-            ' The book is loaded once, from the first row's BookId, and reused for every later row
-            ' and every later call.
-            If Book_PreFacturas Is Nothing Then
+            ' The book is loaded from the first row's BookId, and again, with its detail rows, for a
+            ' row of another series: the pending list gathers the invoices of every series.
+            If Book_PreFacturas Is Nothing OrElse (dr.Table.Columns.Contains("BookId") AndAlso Book_PreFacturas.Id <> CInt(dr("BookId"))) Then
                Dim idbook = CInt(dr("BookId"))
                Book_PreFacturas = New LORVAVEX.MINETRA.CoreFoundation.eBOOK.BusinessLayer.CLS_Book().GetBook(idbook)
+               carga_dtFacturasDetalles(idbook)
             End If
             Dim cveCtaCte = ""
             Dim cctacte = dr("CveCtaContable").ToString.Trim

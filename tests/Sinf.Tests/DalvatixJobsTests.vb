@@ -111,6 +111,14 @@ Public Class DalvatixJobsTests
 
     ''' <summary>PrintAndSendByMail mails the CFDI's XML to its address through the configured SMTP server and marks it sent.</summary>
     <Fact>
+    Public Sub CreateOperacionPago_InASeriesGiven_TakesThatSeriesFolio()
+        Dim s = DalvatixStampingTests.Setup("DPGS")
+        s.NextFolio = 37 : Call New CLS_SerieBAL With {.ConnectionString = Cs()}.Save(s, False)
+        Dim o = New BusinessLayer.Complementos.CLS_RecepcionPagosBAL With {.ConnectionString = Cs()}.CreateOperacionPago("64000", "XAXX010101000", "PUBLICO", "", "", "", SeriePago:="DPGS")
+        Assert.Equal(("DPGS", 37), (o.FolioSerie, o.FolioNumber))
+    End Sub
+
+    <Fact>
     Public Sub PrintAndSendByMail_MailsTheXmlToTheCustomerAndMarksItSent()
         Dim s = DalvatixStampingTests.Setup("DMAI")
         Dim c = Issued(s)

@@ -165,6 +165,39 @@ Public Class InvoiceInterfacesTests
     End Sub
 
     <Fact>
+    Public Sub AldeviaInvoices_PendingToPost_OfTwoSeries_ArePostedEachWithItsOwnLines()
+        Dim metodo = "M" & Guid.NewGuid().ToString("N").Substring(0, 5)
+        Dim casos = {SinfCoreVariantsTests.Factura("ALX"), SinfCoreVariantsTests.Factura("ALY")}
+        For Each c In casos
+            SqlHelper.ExecuteNonQuery(String.Format("UPDATE [{0}] SET MetodoDePago = '{1}', Observaciones10 = '' WHERE NUM_DOC = {2}", c.Book.HeaderTableName, metodo, c.NumDoc), Cs())
+        Next
+        Dim antes = SqlHelper.ExecuteDatatable("SELECT FiltraFacturasAPolizas, CveFiltroFacturasAPolizas FROM eConfigGral WHERE num_doc > 0", Cs()).Rows(0).ItemArray.Select(Function(v) v.ToString()).ToArray()
+        Dim pon = Sub(v() As String) SqlHelper.ExecuteNonQuery(String.Format("UPDATE eConfigGral SET FiltraFacturasAPolizas = '{0}', CveFiltroFacturasAPolizas = '{1}' WHERE num_doc > 0", v(0), v(1)), Cs())
+        pon({"S", metodo})
+        Dim filas As DataTable = Nothing, mensajes As List(Of String)
+        Try
+            Using d As New Dialogos With {.AlAbrir = Sub(f)
+                                                         Dim tipos = DirectCast(Miembro(f, "TiposOperacion"), ComboBox)
+                                                         tipos.SelectedIndex = tipos.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("CFDType")) = 1)
+                                                         filas = DirectCast(DirectCast(Miembro(f, "GridControl1"), DevExpress.XtraGrid.GridControl).DataSource, DataTable)
+                                                         DirectCast(Miembro(f, "btnProcess"), DevExpress.XtraBars.BarItem).PerformClick()
+                                                     End Sub},
+                  pantalla As New LORVAVEX.MINETRA.Sinf.frmIntrfsDalvatixPolizasALDEVIA With {.lPend_Conta_Mostrar = True}
+                pantalla.ShowDialog()
+                mensajes = d.Mensajes
+            End Using
+        Finally
+            pon(antes)
+        End Try
+        ' Each invoice is marked in its own series' book, after its own product lines were read.
+        For Each c In casos
+            Dim fila = filas.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("BookId")) = c.Book.Id)
+            Assert.True(fila("Mensaje").ToString().StartsWith("<SI> Importada Folio: "), fila("Mensaje").ToString() & " | " & String.Join(" | ", mensajes))
+            Assert.Equal(fila("cxcFolioPoliza").ToString(), Scalar("SELECT cxcFolioPoliza FROM [" & c.Book.HeaderTableName & "] WHERE NUM_DOC = " & c.NumDoc).ToString())
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AldeviaInvoices_FromCOPA_INTFACT_AnInvoiceWithoutProductLinesIsSkipped_AndTheNextOneIsStillPosted()
         SinfCoreVariantsTests.Factura("ALV")
         Dim s = DalvatixStampingTests.Setup("ALW")

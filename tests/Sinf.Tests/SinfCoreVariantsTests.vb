@@ -220,6 +220,29 @@ Public Class SinfCoreVariantsTests
     End Sub
 
     <Fact>
+    Public Sub ForeignReceipt_OfTwoInvoices_WithTheComplementaryEntry_IsBalanced()
+        Dim c = Factura("FXR")
+        Campos("eConfigGral", "FacturasAPolizasDolaresAsientoComplementaria", "CveCtaDolaresComplementariaClientes", "CveCtaUtilidadPerdidaDolares")
+        Dim cfg As New CLS_BookDataset("eConfigGral", "num_doc > 0"), r = cfg.HeaderTable.Rows(0)
+        r("FacturasAPolizasDolaresAsientoComplementaria") = "S" : r("CveCtaDolaresComplementariaClientes") = Cuenta("106") : r("CveCtaUtilidadPerdidaDolares") = Cuenta("701")
+        cfg.Update()
+        Try
+            ' 1,000 USD at 17.50 pay 400 USD of an invoice at 17.00 and 600 USD of one at 17.20.
+            Dim d As New CLS_BookDataset("ePoliza", "1 > 2")
+            For Each l In {(400, 17.0), (600, 17.2)}
+                Dim x = d.HeaderTable.NewRow()
+                x("NumReferencia") = c.Folio : x("SerieReferencia") = c.S.Serie : x("CveCtaContable") = c.Cliente : x("Credito") = l.Item1 : x("Moneda") = "USD" : x("Paridad") = 17.5 : x("MontoXML") = l.Item2 : x("UUIDxml") = ""
+                d.HeaderTable.Rows.Add(x)
+            Next
+            Dim folio = New CLS_ContabilizaPagoCxCbal().ContabilizaPagoCxC(c.Cliente, 1000, "USD", c.Banco, c.Fecha, d)
+            Dim t = SqlHelper.ExecuteDatatable(String.Format("SELECT SUM(Cargo), SUM(Credito) FROM ePoliza WHERE NumPoliza = {0} AND FolioPoliza = {1} AND num_doc > 0", c.Folio, folio), Cs()).Rows(0)
+            Assert.Equal(Math.Round(CDbl(t(0)), 2), Math.Round(CDbl(t(1)), 2))
+        Finally
+            r("FacturasAPolizasDolaresAsientoComplementaria") = "" : cfg.Update()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DorlaTixReceipt_ThroughItsEntry_ChargesTheBankCreditsTheClient_TheVatAndTheCollectedIncome()
         Dim c = Factura("DTP")
         Dim folio = New CLS_ContabilizaPagoCxC_DorlaTixBAL().ContabilizaPagoCxC(c.Rfc, c.Cliente, 116, c.Banco, c.Fecha, Pago(c))

@@ -435,12 +435,10 @@ Namespace BusinessLayer
                         InsertaPagoFacturaCxC_CargoBANCO(strCtaBanco_Complementaria, Monto_BancoComplementaria, numFacturaEncPol, EsCancelacion, MonedaFacPago, ParidadFacxPag)
                     End If
 
-                    ' This branch posts only when both currencies are MXN, crediting the client
-                    ' with Credito at parity 1. An MXN invoice paid in another currency matches
-                    ' none of the client branches and gets no client line. It also reaches the
-                    ' percentage step with Monto_Complementaria still 0, so its IVA and revenue
-                    ' lines are 0.
-                    If MonedaFacPago = "MXN" And MonedaFacxPag = "MXN" Then
+                    ' Every MXN invoice, whatever the payment currency, credits the client with
+                    ' Credito at parity 1, and the percentage step reads that amount from
+                    ' Monto_Complementaria.
+                    If MonedaFacxPag = "MXN" Then
                         ''- Ventas en Pesos.
                         Monto_Complementaria = IIf(IsDBNull(rowPagos("Credito")), 0, rowPagos("Credito"))
 

@@ -271,6 +271,7 @@ Public Class CLS_ContabilizaPagoCxCbal
 
             'Cargo BANCO
             Call InsertaPagoFacturaCxC_CargoBANCO(CveCtaBanco, MontoPagoTotal, NumFactura, EsCancelacion, strClaveConceptoSerCop, strDepartamentoContCop)
+            Dim MontoPagoRestante As Double = MontoPagoTotal
 
             'Crédito CLIENTE
             For Each drCxCNotas As DataRow In eFacturasPagar_DataSet.HeaderTable.Rows
@@ -346,7 +347,8 @@ Public Class CLS_ContabilizaPagoCxCbal
                     If Not String.IsNullOrEmpty(Moneda__) Then
                         If String.Compare(Moneda, "MXN", True) <> 0 Then
                             'Llenar Diferencia (para liquidar complementaria en dólares) - EN DÓLARES
-                            Dim Diferencia As Double = MontoPagoTotal - CDbl(MontoDolResta) - (CDbl(MontoDolResta) * (pEquivMnLoc - CDbl(MontoDolaresEnXML)))
+                            Dim Diferencia As Double = MontoPagoRestante - CDbl(MontoDolResta) - (CDbl(MontoDolResta) * (pEquivMnLoc - CDbl(MontoDolaresEnXML)))
+                            MontoPagoRestante = 0 ' the complementary line takes up what is left of the payment
                             Call InsertaPagoFacturaCxC_ComplementariaDolares(Me.ConfigGralInfo.CveCtaDolaresComplementariaClientes, NumReferencia, Diferencia, NumFactura, SerieReferencia, EsCancelacion)
                             'Diferencia de Utilidad Perdida
                             'Aquí se obtiene el Tipo de Cambio (Diario o de la Fecha de Pago) y se compara contra el de la Factura Original
@@ -678,6 +680,7 @@ Public Class CLS_ContabilizaPagoCxCbal
                 End If
                 ' Passing 0 stores movement 1, so every payment's bank charge is movement 1.
                 Call InsertaPagoFacturaCxC_CargoBANCO(CveCtaBanco(secFact), Montos, CStr(numFact), EsCancelacion, strClaveConceptoSerCop, , 0)
+                Dim MontoPagoRestante As Double = Montos
 
                 For Each drCxCNotas As DataRow In eFacturasPagar_DataSet(secFact).HeaderTable.Rows
                     Dim SerieFactura As String = drCxCNotas("SerieReferencia")
@@ -728,7 +731,8 @@ Public Class CLS_ContabilizaPagoCxCbal
                         ' Tests the payment's currency, not the row's.
                         If String.Compare(Moneda(secFact), "MXN", True) <> 0 Then
                             'Llenar Diferencia (para liquidar complementaria en dólares) - EN DÓLARES
-                            Dim Diferencia As Double = Montos - CDbl(MontoDolResta) - (CDbl(MontoDolResta) * (pEquivMnLoc - CDbl(MontoDolaresEnXML)))
+                            Dim Diferencia As Double = MontoPagoRestante - CDbl(MontoDolResta) - (CDbl(MontoDolResta) * (pEquivMnLoc - CDbl(MontoDolaresEnXML)))
+                            MontoPagoRestante = 0 ' the complementary line takes up what is left of the payment
                             Call InsertaPagoFacturaCxC_ComplementariaDolares(Me.ConfigGralInfo.CveCtaDolaresComplementariaClientes, CStr(NumFactura), Diferencia, CStr(numFact), SerieFactura, EsCancelacion)
                             'Diferencia de Utilidad Perdida
                             'Aquí se obtiene el Tipo de Cambio (Diario o de la Fecha de Pago) y se compara contra el de la Factura Original
@@ -888,6 +892,7 @@ Public Class CLS_ContabilizaPagoCxCbal
 
             ' Posted without concept or department, so the bank row takes department "50".
             Call InsertaPagoFacturaCxC_CargoBANCO(CveCtaBanco, MontoPagoTotal, NumFactura, EsCancelacion)
+            Dim MontoPagoRestante As Double = MontoPagoTotal
 
             For Each rowFacturas As DataRow In eFacturasPagar_DataSet.HeaderTable.Rows
                 Dim SerieFactura As String = rowFacturas("SerieReferencia")
@@ -931,7 +936,8 @@ Public Class CLS_ContabilizaPagoCxCbal
                     If Not String.IsNullOrEmpty(Moneda__) Then
                         If String.Compare(Moneda, "MXN", True) <> 0 Then
                             'Llenar Diferencia (para liquidar complementaria en dólares) - EN DÓLARES
-                            Dim Diferencia As Double = MontoPagoTotal - CDbl(MontoDolResta) - (CDbl(MontoDolResta) * (pEquivMnLoc - CDbl(MontoDolaresEnXML)))
+                            Dim Diferencia As Double = MontoPagoRestante - CDbl(MontoDolResta) - (CDbl(MontoDolResta) * (pEquivMnLoc - CDbl(MontoDolaresEnXML)))
+                            MontoPagoRestante = 0 ' the complementary line takes up what is left of the payment
                             Call InsertaPagoFacturaCxC_ComplementariaDolares(Me.ConfigGralInfo.CveCtaDolaresComplementariaClientes, NumReferencia, Diferencia, NumFactura, SerieFactura, EsCancelacion)
                             'Diferencia de Utilidad Perdida
                             'Aquí se obtiene el Tipo de Cambio (Diario o de la Fecha de Pago) y se compara contra el de la Factura Original

@@ -257,6 +257,7 @@ Namespace BusinessLayer
                 ' untouched.
                 InsertaPagoFacturaCxC_CargoBANCO(CveCtaBanco, MontoPagoTotal, NumFactura,
                                                  EsCancelacion, ConcepServ, DeptoContable)
+                Dim MontoPagoRestante As Double = MontoPagoTotal
                 'recorremos todos los renglones del dataset de facturasxPagar para hacer los cargos y creditos
                 For Each dataRowItem In eFacturasPagar_DataSet.HeaderTable.Rows
                     'SE CAPTURAN LAS VARIABLES ORIGINALES EN DÓLARES DE LA PARTIDA A GENERAR
@@ -348,13 +349,15 @@ Namespace BusinessLayer
                     If ConfigGralInfo.FacturasAPolizasDolaresAsientoComplementaria = "S" Then
                         ' The row's own currency only has to be non-empty; whether the row counts
                         ' as foreign here is decided by the header Moneda. Each row starts from
-                        ' the whole converted MontoPagoTotal, not from what earlier rows left.
+                        ' what earlier rows left of the converted MontoPagoTotal.
                         ' Example: total 17,500, credit 400 at MontoXML 17.00 gives
                         ' CantidadAbonar_ 6,800, and Paridad 17.50 gives 17,500 - 6,800 - 400 ×
-                        ' 0.50 = 10,500.
+                        ' 0.50 = 10,500. The complementary line takes up all that is left, so a
+                        ' next row starts from 0 and its line gives back what its credit takes.
                         If Not String.IsNullOrEmpty(Moneda_) AndAlso String.Compare(Moneda, "MXN", True) <> 0 Then
                             'A CANTIDAD PAGADO HAY QUE IRSELE RESTANDO EL CONTRAVALOR DE LO PAGADO, DIFERENCIA A FAVOR EN DOLARES DEL AJUSTE DEL SALDO A LA PARIDAD
-                            Dim CantidadComplementaria As Double = MontoPagoTotal - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
+                            Dim CantidadComplementaria As Double = MontoPagoRestante - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
+                            MontoPagoRestante = 0
                             'CUENTA COMPLEMENTARIA AFECTADA EN DOLARES
                             InsertaPagoFacturaCxC_ComplementariaDolares(ConfigGralInfo.CveCtaDolaresComplementariaClientes,
                                                                         NumFactura_, CantidadComplementaria,
@@ -576,6 +579,7 @@ Namespace BusinessLayer
 
                     PolizaDetalles.Add(InsertaPagoFacturaCxC_CargoBANCOEntityObject(CveCtaBanco, MontoPagoTotal, NumFactura, EsCancelacion))
                 End If
+                Dim MontoPagoRestante As Double = MontoPagoTotal
 
 
                 For Each PolizaDetalle In ListaPolizaDetalles
@@ -628,11 +632,12 @@ Namespace BusinessLayer
                     End If
 
                     If ConfigGralInfo.FacturasAPolizasDolaresAsientoComplementaria = "S" Then
-                        ' The formula matches the DataRow overload: the whole converted
-                        ' MontoPagoTotal minus the credit minus the rate-difference term.
+                        ' The formula matches the DataRow overload: what earlier rows left of the
+                        ' converted MontoPagoTotal minus the credit minus the rate-difference term.
                         If Not String.IsNullOrEmpty(Moneda_) AndAlso String.Compare(Moneda, "MXN", True) <> 0 Then
                             'SE CALCULA EL SALDO RESTARIO PARA GENERAR LA CUENTA COMPLEMENTARIA EN DÓLARES
-                            Dim CantidadComplementaria As Double = MontoPagoTotal - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
+                            Dim CantidadComplementaria As Double = MontoPagoRestante - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
+                            MontoPagoRestante = 0
 
                             PolizaDetalles.Add(InsertaPagoFacturaCxC_ComplementariaDolaresEntityObject(ConfigGralInfo.CveCtaDolaresComplementariaClientes, NumFacturaEncPol,
                                                                         CantidadComplementaria, NumFactura, SerieFactura, EsCancelacion))
@@ -731,6 +736,7 @@ Namespace BusinessLayer
                 ' Only three arguments are passed, so the bank line takes department "50", no
                 ' concept and NumMovimiento 1.
                 InsertaPagoFacturaCxC_CargoBANCO(CveCtaBanco, MontoPagoTotal, NumFactura, EsCancelacion)
+                Dim MontoPagoRestante As Double = MontoPagoTotal
 
                 'recorremos todos los renglones del dataset de facturasxPagar para hacer los cargos y creditos
                 For Each dataRowItem In eFacturasPagar_DataSet.HeaderTable.Rows
@@ -793,7 +799,8 @@ Namespace BusinessLayer
                         If Not String.IsNullOrEmpty(Moneda_) AndAlso String.Compare(Moneda, "MXN", True) <> 0 Then
 
                             'SE CALCULA EL SALDO RESTARIO PARA GENERAR LA CUENTA COMPLEMENTARIA EN DÓLARES
-                            Dim CantidadComplementaria As Double = MontoPagoTotal - CantidadAbonar_ - (CantidadAbonar_ * (Paridad - MontoXML))
+                            Dim CantidadComplementaria As Double = MontoPagoRestante - CantidadAbonar_ - (CantidadAbonar_ * (Paridad - MontoXML))
+                            MontoPagoRestante = 0
                             'CUENTA COMPLEMENTARIA AFECTADA EN DÓLARES
                             InsertaPagoFacturaCxC_ComplementariaDolares(ConfigGralInfo.CveCtaDolaresComplementariaClientes, NumFactura_, CantidadComplementaria, NumFactura, SerieFactura, EsCancelacion)
 
@@ -932,6 +939,7 @@ Namespace BusinessLayer
                     ' NumMovimiento 1.
                     InsertaPagoFacturaCxC_CargoBANCO(CveCtaBanco(cont_dt), dataRowItem, NumFactura,
                                                      EsCancelacion, ConcepServ)
+                    Dim MontoPagoRestante As Double = dataRowItem
                     'recorremos todos los renglones del dataset de facturasxPagar para hacer los cargos y creditos
                     For Each dataRowItem2 In eFacturasPagar_DataSet(cont_dt).HeaderTable.Rows
                         'SE CAPTURAN LAS VARIABLES ORIGINALES EN DÓLARES DE LA PARTIDA A GENERAR
@@ -999,12 +1007,13 @@ Namespace BusinessLayer
 
                         If ConfigGralInfo.FacturasAPolizasDolaresAsientoComplementaria = "S" Then
                             ' The foreign test uses this payment's Moneda(cont_dt). Each row
-                            ' starts from the whole converted payment: 17,500 - 7,000 - 400 ×
-                            ' 0.50 = 10,300.
+                            ' starts from what earlier rows left of the converted payment: 17,500 -
+                            ' 7,000 - 400 × 0.50 = 10,300 for the first.
                             If String.Compare(Moneda(cont_dt), "MXN", True) <> 0 Then
 
                                 'SE CALCULA EL SALDO RESTARIO PARA GENERAR LA CUENTA COMPLEMENTARIA EN DÓLARES
-                                Dim CantidadComplementaria As Double = dataRowItem - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
+                                Dim CantidadComplementaria As Double = MontoPagoRestante - CantidadAbonar_ - (CantidadAbonar * (Paridad - MontoXML))
+                                MontoPagoRestante = 0
                                 'CUENTA COMPLEMENTARIA AFECTADA EN DÓLARES CXC
                                 InsertaPagoFacturaCxC_ComplementariaDolares(ConfigGralInfo.CveCtaDolaresComplementariaClientes, NumFactura_,
                                         CantidadComplementaria, NumFactura, SerieFactura_, EsCancelacion)

@@ -191,10 +191,10 @@ Namespace BusinessLayer.Complementos
                     SerieBAL.Save(SerieInfo, False)
                 End If
             End If
-            ' SeriePago replaces only the series name. NextFolio and OperationType still come from
-            ' the default series found or created above, so the folio number does not follow the
-            ' overriding series.
+            ' SeriePago overrides the default series: when a series of that name exists, its
+            ' NextFolio and OperationType are used; otherwise only the name is replaced.
             If Not String.IsNullOrEmpty(SeriePago) Then
+                SerieInfo = If(SerieBAL.GetSeriesBySerie(SeriePago), SerieInfo)
                 SerieInfo.Serie = SeriePago
             End If
             'Si se envio un No. de control
