@@ -133,5 +133,26 @@ namespace ContaNET.Tests
                 Assert.Equal(2, m.PageNumber);
             }
         }
+
+        // A row mark's left label is drawn in a box that ends at the row's left edge (x = 50), not a page width further left.
+        [Fact]
+        public void RowMarkLeftLabelEndsAtRowEdge()
+        {
+            string pdf = MakeStatementPages(new[] { "01/03 DEPOSITO 1,500.50" });
+            var dt = new DataTable();
+            foreach (var c in new[] { "No", "LugarMarca", "Posicion", "TipoMarca", "Marca", "Color", "PosicionPDF", "ColorFila" }) dt.Columns.Add(c);
+            dt.Rows.Add(1, "Fila", "Izquierda", "No aplica", "MKL", Color.Black.ToArgb(), 0, 0);
+            var p = new CLS_PDFProcessor { ListFiles = new List<string>(), PDFSearchResults = new List<CLS_PDFSearchResult_Info>
+                { new CLS_PDFSearchResult_Info { Id = 1, Page = 1, Top = 700, Left = 300, Width = 60, Height = 12, ItIsValid = true } } };
+            string marked = Path.ChangeExtension(pdf, ".marked.pdf");
+            p.MarkPDF(new CLS_BackgroundCallBack(), dt, pdf, marked);
+            using (var check = new PdfDocumentProcessor())
+            {
+                check.LoadDocument(marked);
+                var m = check.FindText("MKL");
+                Assert.Equal(PdfTextSearchStatus.Found, m.Status);
+                Assert.InRange(m.Rectangles[0].Left, -51, -45);
+            }
+        }
     }
 }

@@ -947,7 +947,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
                                                 rect = new RectangleF(new PointF((float)x, (float)Page.CropBox.Height - (float)posYArriba), new SizeF(changeWidth, rowHeight));
                                                 break;
                                             case CLS_PDFUtility.Posicion.Izquierda:
-                                                rect = new RectangleF(new PointF(((float)x - width), (float)Page.CropBox.Height - (float)y), new SizeF(changeWidth, rowHeight));
+                                                rect = new RectangleF(new PointF(((float)x - (changeWidth > 0 ? changeWidth : width)), (float)Page.CropBox.Height - (float)y), new SizeF(changeWidth, rowHeight));
                                                 break;
                                             case CLS_PDFUtility.Posicion.Derecha:
                                                 rect = new RectangleF(new PointF(((float)x + width), (float)Page.CropBox.Height - (float)y), new SizeF(changeWidth, rowHeight));
