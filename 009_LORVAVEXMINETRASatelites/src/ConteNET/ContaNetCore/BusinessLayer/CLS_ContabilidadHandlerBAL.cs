@@ -2673,9 +2673,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                             if (itemDetAuxFol.ComprNalOtr != null && itemDetAuxFol.ComprNalOtr.Count > 0)
                             {
-                                writer.WriteStartElement("RepAux:ComprNalOtr");
                                 foreach (var itemComprNalOtr in itemDetAuxFol.ComprNalOtr)
                                 {
+                                    writer.WriteStartElement("RepAux:ComprNalOtr");
                                     if(!string.IsNullOrEmpty(itemComprNalOtr.CFD_CBB_Serie.ToString().Trim()))
                                     {
                                         writer.WriteStartAttribute("CFD_CBB_Serie");
@@ -2723,15 +2723,15 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         writer.WriteString(itemComprNalOtr.TipCamb.ToString().Trim());
                                         writer.WriteEndAttribute();
                                     }
+                                    writer.WriteEndElement();
                                 }
-                                writer.WriteEndElement();
                             }
 
                             if (itemDetAuxFol.CompExt != null && itemDetAuxFol.CompExt.Count > 0)
                             {
-                                writer.WriteStartElement("RepAux:ComprExt");
                                 foreach (var itemCompExt in itemDetAuxFol.CompExt)
                                 {
+                                    writer.WriteStartElement("RepAux:ComprExt");
                                     if (!string.IsNullOrEmpty(itemCompExt.NumFactExt.ToString().Trim()))
                                     {
                                         writer.WriteStartAttribute("NumFactExt");
@@ -2773,8 +2773,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         writer.WriteString(itemCompExt.TipCamb.ToString().Trim());
                                         writer.WriteEndAttribute();
                                     }
+                                    writer.WriteEndElement();
                                 }
-                                writer.WriteEndElement();
                             }
                             writer.WriteEndElement();
                         }
