@@ -2910,6 +2910,7 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
                         string NumPoliza = "";
+                        bool primerDetAuxFol = true;
 
                         writer.WriteStartElement("RepAux:DetAuxFol");
 
@@ -2918,16 +2919,17 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                             // The first item fills the DetAuxFol element opened before the loop.
                             // Each later item opens its own element. Every iteration closes one
                             // element at its end, so the open and close calls stay balanced.
-                            if (NumPoliza == "")
+                            if (primerDetAuxFol)
                             {
+                                primerDetAuxFol = false;
                                 if (!string.IsNullOrEmpty(itemDet.NumUnIdenPol.ToString().Trim()))
                                 {
                                     writer.WriteStartAttribute("NumUnIdenPol");
                                     writer.WriteString(itemDet.NumUnIdenPol.ToString().Trim());
                                     writer.WriteEndAttribute();
-                                    // NumPoliza is set only when the item has a number. If the
-                                    // first item has none, the next item also uses the branch
-                                    // above.
+                                    // NumPoliza is set only when the item has a number. Only
+                                    // the first item takes this branch, whether or not it has
+                                    // one.
                                     NumPoliza = itemDet.NumUnIdenPol.ToString().Trim();
                                 }
                                 if (!string.IsNullOrEmpty(itemDet.Fecha.ToString().Trim()))
