@@ -2265,15 +2265,14 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                             //Nodo Comprobante Nacional
                             if (detAux.CompNal != null && detAux.CompNal.Count > 0)
                             {
-                                // A single ComprNal element is opened for the whole list. Only the
-                                // entries whose NumPoliza matches this DetAuxFol add attributes to
-                                // it.
-                                writer.WriteStartElement("RepAux:ComprNal");
+                                // Each entry whose NumPoliza matches this DetAuxFol is written
+                                // as its own ComprNal element.
                                 foreach (CLS_RepAux_CompNal comprNal in detAux.CompNal)
                                 {
                                     //Filtrar por Poliza aqui para que se agregue el atributo en esta seccion
                                     if (comprNal.NumPoliza.ToString().Trim() == detAux.NumUnIdenPol.ToString().Trim())
                                     {
+                                        writer.WriteStartElement("RepAux:ComprNal");
                                         //Atributo UUID_CFDI
                                         if (!string.IsNullOrEmpty(comprNal.UUID_CFDI.ToString().Trim()))
                                         {
@@ -2316,17 +2315,17 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                             writer.WriteString(comprNal.TipCambio.ToString().Trim());
                                             writer.WriteEndAttribute();
                                         }
+                                        writer.WriteEndElement();
                                     }
                                 }
-                                writer.WriteEndElement();
                             }
 
                             //Nodo Comprobante Nacional Otro
                             if (detAux.ComprNalOtr != null && detAux.ComprNalOtr.Count > 0)
                             {
-                                writer.WriteStartElement("RepAux:ComprNalOtr");
                                 foreach (CLS_RepAux_ComprNalOtr comprNalOtr in detAux.ComprNalOtr)
                                 {
+                                    writer.WriteStartElement("RepAux:ComprNalOtr");
                                     //Atributo CFD_CBB_Serie
                                     if (!string.IsNullOrEmpty(comprNalOtr.CFD_CBB_Serie.ToString().Trim()))
                                     {
@@ -2376,16 +2375,16 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         writer.WriteString(comprNalOtr.TipCamb.ToString().Trim());
                                         writer.WriteEndAttribute();
                                     }
+                                    writer.WriteEndElement();
                                 }
-                                writer.WriteEndElement();
                             }
 
                             //Nodo Comprobante Externo
                             if (detAux.CompExt != null && detAux.CompExt.Count > 0)
                             {
-                                writer.WriteStartElement("RepAux:ComprExt");
                                 foreach (CLS_RepAux_CompExt comprExt in detAux.CompExt)
                                 {
+                                    writer.WriteStartElement("RepAux:ComprExt");
                                     //Atributo NumFactExt
                                     if (!string.IsNullOrEmpty(comprExt.NumFactExt.ToString().Trim()))
                                     {
@@ -2428,8 +2427,8 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                         writer.WriteString(comprExt.TipCamb.ToString().Trim());
                                         writer.WriteEndAttribute();
                                     }
+                                    writer.WriteEndElement();
                                 }
-                                writer.WriteEndElement();
                             }
                             writer.WriteEndElement();
                         }
