@@ -2551,17 +2551,19 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
                         string NumUnIdenPolAnt = "";
+                        bool primerDetAuxFol = true;
 
                         //Inicio Nodo DetAuxFol - Mascara
                         writer.WriteStartElement("RepAux:DetAuxFol");
                         //Nodo de Det Aux Fol - Datos Polizas
                         foreach (CLS_RepAux_DetAuxFol detAux in RepAux.DetAuxFol)
                         {
-                            // NumUnIdenPolAnt is still empty only until a policy number has been
-                            // written. A first row with no number therefore keeps the next row in
-                            // the already open element.
-                            if (NumUnIdenPolAnt.Equals(""))
+                            // Only the first row writes into the element opened before the loop,
+                            // whether or not it has a policy number. Each later row opens its own
+                            // element.
+                            if (primerDetAuxFol)
                             {
+                                primerDetAuxFol = false;
                                 //Atributo NumUnidenPol
                                 if (!string.IsNullOrEmpty(detAux.NumUnIdenPol.ToString().Trim()))
                                 {
