@@ -134,7 +134,7 @@ namespace ContaNET.Tests
             }
         }
 
-        // A row mark's left label is drawn in a box that ends at the row's left edge (x = 50), not a page width further left.
+        // A row mark's left label ends at the row's left edge (x = 50), on the page, not a page width further left.
         [Fact]
         public void RowMarkLeftLabelEndsAtRowEdge()
         {
@@ -151,7 +151,7 @@ namespace ContaNET.Tests
                 check.LoadDocument(marked);
                 var m = check.FindText("MKL");
                 Assert.Equal(PdfTextSearchStatus.Found, m.Status);
-                Assert.InRange(m.Rectangles[0].Left, -51, -45);
+                Assert.InRange(m.Rectangles[0].Left, 0, 49);
             }
         }
     }

@@ -947,7 +947,9 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer.PDFUtil
                                                 rect = new RectangleF(new PointF((float)x, (float)Page.CropBox.Height - (float)posYArriba), new SizeF(changeWidth, rowHeight));
                                                 break;
                                             case CLS_PDFUtility.Posicion.Izquierda:
-                                                rect = new RectangleF(new PointF(((float)x - (changeWidth > 0 ? changeWidth : width)), (float)Page.CropBox.Height - (float)y), new SizeF(changeWidth, rowHeight));
+                                                // A row label ends at the row's left edge, its text measured as DrawString
+                                                // measures it; other labels start one hit width to the left.
+                                                rect = new RectangleF(new PointF(((float)x - (changeWidth > 0 ? TextRenderer.MeasureText(Convert.ToString(row["Marca"]), new Font("Arial", 8)).Width : width)), (float)Page.CropBox.Height - (float)y), new SizeF(changeWidth, rowHeight));
                                                 break;
                                             case CLS_PDFUtility.Posicion.Derecha:
                                                 rect = new RectangleF(new PointF(((float)x + width), (float)Page.CropBox.Height - (float)y), new SizeF(changeWidth, rowHeight));
