@@ -2550,7 +2550,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
-                        string NumUnIdenPolAnt = "";
                         bool primerDetAuxFol = true;
 
                         //Inicio Nodo DetAuxFol - Mascara
@@ -2570,7 +2569,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     writer.WriteStartAttribute("NumUnIdenPol");
                                     writer.WriteString(detAux.NumUnIdenPol.ToString().Trim());
                                     writer.WriteEndAttribute();
-                                    NumUnIdenPolAnt = detAux.NumUnIdenPol.ToString().Trim();
                                 }
                                 //Atributo Fecha
                                 if (!string.IsNullOrEmpty(detAux.Fecha.ToString().Trim()))
@@ -2591,7 +2589,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     writer.WriteStartAttribute("NumUnIdenPol");
                                     writer.WriteString(detAux.NumUnIdenPol.ToString().Trim());
                                     writer.WriteEndAttribute();
-                                    NumUnIdenPolAnt = detAux.NumUnIdenPol.ToString().Trim();
                                 }
                                 //Atributo Fecha
                                 if (!string.IsNullOrEmpty(detAux.Fecha.ToString().Trim()))

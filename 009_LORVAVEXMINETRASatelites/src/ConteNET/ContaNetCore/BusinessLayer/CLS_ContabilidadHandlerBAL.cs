@@ -2909,7 +2909,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
 
                     if (RepAux.DetAuxFol != null && RepAux.DetAuxFol.Count > 0)
                     {
-                        string NumPoliza = "";
                         bool primerDetAuxFol = true;
 
                         writer.WriteStartElement("RepAux:DetAuxFol");
@@ -2927,10 +2926,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     writer.WriteStartAttribute("NumUnIdenPol");
                                     writer.WriteString(itemDet.NumUnIdenPol.ToString().Trim());
                                     writer.WriteEndAttribute();
-                                    // NumPoliza is set only when the item has a number. Only
-                                    // the first item takes this branch, whether or not it has
-                                    // one.
-                                    NumPoliza = itemDet.NumUnIdenPol.ToString().Trim();
                                 }
                                 if (!string.IsNullOrEmpty(itemDet.Fecha.ToString().Trim()))
                                 {
@@ -2947,7 +2942,6 @@ namespace LORVAVEX.MINETRA.Satelites.ConteNET.ContaNetCore.BusinessLayer
                                     writer.WriteStartAttribute("NumUnIdenPol");
                                     writer.WriteString(itemDet.NumUnIdenPol.ToString().Trim());
                                     writer.WriteEndAttribute();
-                                    NumPoliza = itemDet.NumUnIdenPol.ToString().Trim();
                                 }
                                 if (!string.IsNullOrEmpty(itemDet.Fecha.ToString().Trim()))
                                 {
